@@ -1,0 +1,63 @@
+Partial Class Form3D
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents Panel27 As System.Windows.Forms.Panel
+    Friend WithEvents updMinorThickness As System.Windows.Forms.NumericUpDown
+    Friend WithEvents btnMinorColor As System.Windows.Forms.Button
+    Friend WithEvents Label115 As System.Windows.Forms.Label
+    Friend WithEvents Label116 As System.Windows.Forms.Label
+    Friend WithEvents Panel28 As System.Windows.Forms.Panel
+    Friend WithEvents radMinor_Dot As System.Windows.Forms.RadioButton
+    Friend WithEvents radMinor_Dash As System.Windows.Forms.RadioButton
+    Friend WithEvents radMinor_Solid As System.Windows.Forms.RadioButton
+    Friend WithEvents TableLayoutPanel10 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents rbReset2DLabels As System.Windows.Forms.Button
+    Friend WithEvents rb2DSettings As System.Windows.Forms.Button
+    Friend WithEvents Label117 As System.Windows.Forms.Label
+    Friend WithEvents TableLayoutPanel11 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Panel29 As System.Windows.Forms.Panel
+    Friend WithEvents radGrid_Major_minor As System.Windows.Forms.RadioButton
+    Friend WithEvents radGrid_Major As System.Windows.Forms.RadioButton
+    Friend WithEvents radGrid_No As System.Windows.Forms.RadioButton
+    Friend WithEvents Label118 As System.Windows.Forms.Label
+    Friend WithEvents TableLayoutPanel12 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label119 As System.Windows.Forms.Label
+    Friend WithEvents Panel30 As System.Windows.Forms.Panel
+    Friend WithEvents radMajor_Dot As System.Windows.Forms.RadioButton
+    Friend WithEvents radMajor_Dash As System.Windows.Forms.RadioButton
+    Friend WithEvents radMajor_Solid As System.Windows.Forms.RadioButton
+    Friend WithEvents Panel31 As System.Windows.Forms.Panel
+    Friend WithEvents updMajorThickness As System.Windows.Forms.NumericUpDown
+    Friend WithEvents btnMajorColor As System.Windows.Forms.Button
+    Friend WithEvents Label120 As System.Windows.Forms.Label
+    Friend WithEvents TableLayoutPanel14 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label121 As System.Windows.Forms.Label
+    Friend WithEvents chkTransparent As System.Windows.Forms.CheckBox
+    Friend WithEvents Panel32 As System.Windows.Forms.Panel
+    Friend WithEvents updAngle As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label122 As System.Windows.Forms.Label
+    Friend WithEvents Panel33 As System.Windows.Forms.Panel
+    Friend WithEvents updAlpha As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label123 As System.Windows.Forms.Label
+    Friend WithEvents LayoutTopView As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label124 As System.Windows.Forms.Label
+    Friend WithEvents Panel34 As System.Windows.Forms.Panel
+    Friend WithEvents txtPlanViewX As System.Windows.Forms.Label
+    Friend WithEvents Label125 As System.Windows.Forms.Label
+    Friend WithEvents Panel35 As System.Windows.Forms.Panel
+    Friend WithEvents txtPlanViewY As System.Windows.Forms.Label
+    Friend WithEvents Label126 As System.Windows.Forms.Label
+    Friend WithEvents rb3DScreenTab As System.Windows.Forms.TabPage
+    Friend WithEvents Panel39 As System.Windows.Forms.Panel
+    Friend WithEvents chkShowAnnotations As System.Windows.Forms.CheckBox
+    Friend WithEvents chkShowComments As System.Windows.Forms.CheckBox
+    Friend WithEvents Panel38 As System.Windows.Forms.Panel
+    Friend WithEvents radJustThisCurve As System.Windows.Forms.RadioButton
+    Friend WithEvents radAllCurves As System.Windows.Forms.RadioButton
+    Friend WithEvents rbCreateAnnotation As System.Windows.Forms.Button
+
+    Friend WithEvents rbShowCompass As System.Windows.Forms.CheckBox
+    Friend WithEvents chkShowTC As System.Windows.Forms.CheckBox
+    Friend WithEvents chkShowSurveyMarkers As System.Windows.Forms.CheckBox
+    Friend WithEvents chkShowSliding As System.Windows.Forms.CheckBox
+End Class

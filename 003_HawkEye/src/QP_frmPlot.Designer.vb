@@ -1,0 +1,54 @@
+Partial Class QP_frmPlot
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents lblVscale As Label
+    Friend WithEvents lblHScale As Label
+    Friend WithEvents NumericUpDown2 As CoolSoft.UI.NumericUpDownEx
+    Friend WithEvents numericupdown1 As CoolSoft.UI.NumericUpDownEx
+    Friend WithEvents ButTC As Button
+    Friend WithEvents TCPic As PictureBox
+    Friend WithEvents chkLithologyList As CheckBox
+    Friend WithEvents AddImage As Button
+    Friend WithEvents pnlTC As Panel
+    Friend WithEvents GroupBox2 As GroupBox
+    Friend WithEvents radHighSide As RadioButton
+    Friend WithEvents radGridNorth As RadioButton
+    Friend WithEvents radTrueNorth As RadioButton
+    Friend WithEvents NumericUpDown_TCScale As CoolSoft.UI.NumericUpDownEx
+    Friend WithEvents lblScale As Label
+    Friend WithEvents Label10 As Label
+    Friend WithEvents Label11 As Label
+    Friend WithEvents chkShowNoGo As CheckBox
+    Friend WithEvents txtToMD As TextBox
+    Friend WithEvents txtfromMD As TextBox
+    Friend WithEvents Label12 As Label
+    Friend WithEvents Button12 As Button
+    Friend WithEvents Button7 As Button
+    Friend WithEvents NumericUpDown_TCStep As CoolSoft.UI.NumericUpDownEx
+    Friend WithEvents lblStep As Label
+    Friend WithEvents Label14 As Label
+    Friend WithEvents radAsDrilled As RadioButton
+    Friend WithEvents radRefPlan As RadioButton
+    Friend WithEvents TCGroup As GroupBox
+    Friend WithEvents btnApply As Button
+    Friend WithEvents lblFlip As Label
+    Friend WithEvents txtMagtoHS As TextBox
+    Friend WithEvents Label9 As Label
+    Friend WithEvents tcPanel As Panel
+    Friend WithEvents TabControl1 As TabControl
+    Friend WithEvents TabPage1 As TabPage
+    Friend WithEvents TabPage2 As TabPage
+    Friend WithEvents radCircular As RadioButton
+    Friend WithEvents chkIncludeTRUE As CheckBox
+    Friend WithEvents Button13 As Button
+    Friend WithEvents pnlProjections As Panel
+    Friend WithEvents lblTCUnit As Label
+    Friend WithEvents cmbEllipseInterval As ComboBox
+    Friend WithEvents pnlTCrads As Panel
+    Friend WithEvents radQuad2 As RadioButton
+    Friend WithEvents radQuad4 As RadioButton
+    Friend WithEvents radQuad1 As RadioButton
+    Friend WithEvents radQuad3 As RadioButton
+    Friend WithEvents Panel6 As Panel
+    Friend WithEvents Label13 As Label
+End Class

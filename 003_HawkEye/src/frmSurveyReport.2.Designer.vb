@@ -1,0 +1,51 @@
+Partial Class frmSurveyReport
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents grpReportType As System.Windows.Forms.GroupBox
+    Friend WithEvents radDistanceReport As System.Windows.Forms.RadioButton
+    Friend WithEvents radSurveyReport As System.Windows.Forms.RadioButton
+    Friend WithEvents radLeastDist As System.Windows.Forms.RadioButton
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents cmbRefCurve As System.Windows.Forms.ComboBox
+    Friend WithEvents btnCreateReport As System.Windows.Forms.Button
+    Friend WithEvents CheckBox4 As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBox3 As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBox2 As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBox1 As System.Windows.Forms.CheckBox
+    Friend WithEvents cmbPaperSizes As System.Windows.Forms.ComboBox
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents chkLithology As System.Windows.Forms.CheckBox
+    Friend WithEvents chkLeaseLines As System.Windows.Forms.CheckBox
+    Friend WithEvents chkHardLines As System.Windows.Forms.CheckBox
+    Friend WithEvents radCriticalPoints As System.Windows.Forms.RadioButton
+    Friend WithEvents lblIncrement1 As System.Windows.Forms.Label
+    Friend WithEvents radInterpolateSurvey As System.Windows.Forms.RadioButton
+    Friend WithEvents txtIncrement As System.Windows.Forms.TextBox
+    Friend WithEvents lblUnit As System.Windows.Forms.Label
+    Friend WithEvents lblUnit2 As System.Windows.Forms.Label
+    Friend WithEvents txtIncrementCurve As System.Windows.Forms.TextBox
+    Friend WithEvents lblIncrement2 As System.Windows.Forms.Label
+    Friend WithEvents chkWithLith As System.Windows.Forms.CheckBox
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents chkShowProjection As System.Windows.Forms.CheckBox
+    Friend WithEvents txtMaxDist As System.Windows.Forms.TextBox
+    Friend WithEvents TblWellpathFormationTableAdapter As HawkEye.Dataset_TargetTableAdapters.tblWellpathFormationTableAdapter
+    Friend WithEvents FileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuGetTemplate As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSaveTemplate As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuExportCSV As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPrint As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PrintLastPageToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents mnuLoadLogo As ToolStripMenuItem
+    Friend WithEvents MenuStrip1 As MenuStrip
+    Friend WithEvents chkWithTarget As CheckBox
+    Friend WithEvents chkWithCasing As CheckBox
+    Friend WithEvents grpInterpolate As GroupBox
+    Friend WithEvents chkWith3DAnno As CheckBox
+    Friend WithEvents AnnotationForCurvesTableAdapter As Dataset_TargetTableAdapters.AnnotationForCurvesTableAdapter
+    Friend WithEvents btnKeepCurve As Button
+    Friend WithEvents Button1 As Button
+    Friend WithEvents radGrid As RadioButton
+    Friend WithEvents radLatLong As RadioButton
+End Class

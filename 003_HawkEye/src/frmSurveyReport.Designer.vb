@@ -1,0 +1,61 @@
+Partial Class frmSurveyReport
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents PrintDocument1 As System.Drawing.Printing.PrintDocument
+    Friend WithEvents PrintPreviewDialog1 As System.Windows.Forms.PrintPreviewDialog
+    Friend WithEvents PrintPreviewControl1 As System.Windows.Forms.PrintPreviewControl
+    Friend WithEvents PrintDialog1 As System.Windows.Forms.PrintDialog
+    Friend WithEvents PageSetupDialog1 As System.Windows.Forms.PageSetupDialog
+    Friend WithEvents ListBox1 As System.Windows.Forms.ListBox
+    Friend WithEvents ListBox2 As System.Windows.Forms.ListBox
+    Friend WithEvents btnExport As System.Windows.Forms.Button
+    Friend WithEvents btnFromMD As System.Windows.Forms.Button
+    Friend WithEvents lblAvailable As System.Windows.Forms.Label
+    Friend WithEvents btnGetTemplate As System.Windows.Forms.Button
+    Friend WithEvents btnSaveTemplate As System.Windows.Forms.Button
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+
+    Friend WithEvents DataSet_Target As HawkEye.Dataset_Target
+    Friend WithEvents SURVEYSBindingSource As System.Windows.Forms.BindingSource
+    Friend WithEvents SURVEYSTableAdapter As HawkEye.Dataset_TargetTableAdapters.SURVEYSTableAdapter
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents lblCentered As System.Windows.Forms.TextBox
+    Friend WithEvents chkLandScape As System.Windows.Forms.CheckBox
+    Friend WithEvents btnPrint As System.Windows.Forms.Button
+    Friend WithEvents chkComments As System.Windows.Forms.CheckBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents ProjectSurveys As System.Windows.Forms.ListBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents btnLoadLogo As System.Windows.Forms.Button
+    Private WithEvents toolBar1 As System.Windows.Forms.ToolBar
+    Private WithEvents tbtPrint As System.Windows.Forms.ToolBarButton
+    Private WithEvents tlbtZoom As System.Windows.Forms.ToolBarButton
+    Private WithEvents separator2 As System.Windows.Forms.ToolBarButton
+    Private WithEvents tbtOne As System.Windows.Forms.ToolBarButton
+    Private WithEvents tbtTwo As System.Windows.Forms.ToolBarButton
+    Private WithEvents tbtThree As System.Windows.Forms.ToolBarButton
+    Private WithEvents tbtFour As System.Windows.Forms.ToolBarButton
+    Private WithEvents tbtSix As System.Windows.Forms.ToolBarButton
+    Private WithEvents tbtPageSetup As System.Windows.Forms.ToolBarButton
+    Private WithEvents toolbarImages As System.Windows.Forms.ImageList
+    Private WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents chkSnapShot As System.Windows.Forms.CheckBox
+    Friend WithEvents chkCoverPage As System.Windows.Forms.CheckBox
+    Private WithEvents contextMenu1 As System.Windows.Forms.ContextMenu
+    Private WithEvents menuAuto As System.Windows.Forms.MenuItem
+    Private WithEvents menu10 As System.Windows.Forms.MenuItem
+    Private WithEvents menu25 As System.Windows.Forms.MenuItem
+    Private WithEvents menu50 As System.Windows.Forms.MenuItem
+    Private WithEvents menu75 As System.Windows.Forms.MenuItem
+    Private WithEvents menu100 As System.Windows.Forms.MenuItem
+    Private WithEvents menu150 As System.Windows.Forms.MenuItem
+    Private WithEvents menu200 As System.Windows.Forms.MenuItem
+    Private WithEvents menu250 As System.Windows.Forms.MenuItem
+    Private WithEvents menu500 As System.Windows.Forms.MenuItem
+    Friend WithEvents btnMakeDefault As System.Windows.Forms.Button
+    Friend WithEvents lblCover As System.Windows.Forms.Label
+    Friend WithEvents txtCoverPage As System.Windows.Forms.TextBox
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents chkNorthArrow As System.Windows.Forms.CheckBox
+    Friend WithEvents cmbMD As System.Windows.Forms.ComboBox
+End Class
