@@ -375,7 +375,7 @@ Partial Public Class Form3D
                 Collision3CharMN = "Else"
             Case "Cyl"
                 Dim temp As Integer = indexCurrentCurve
-                ProcessLookAtPoint()
+                ProcessLookAtPoint(0, 0)
                 Collision3CharMN = "Else"
             Case "Cas"
                 Dim ArrParts() As String = CollisionMeshTag.Split("|")

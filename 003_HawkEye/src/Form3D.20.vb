@@ -12,7 +12,6 @@ Imports Ab3d.DirectX.Materials
 Partial Public Class Form3D
     Inherits System.Windows.Forms.Form
 
-    Public blnFixedTargetPlanes As Boolean
 
     Private Sub ProcessUpdateTargetPlanes(ByVal LithRot As Double)
         Try

@@ -21,7 +21,6 @@ Partial Public Class Form3D
   Friend WithEvents mnuOnOffAllTargets As System.Windows.Forms.ToolStripMenuItem
   Friend WithEvents mnuStructTargetList As System.Windows.Forms.ToolStripMenuItem
 
-  Dim strSlotNodes As String
 
   Public Sub ProcessAddNewSlot(ByVal blnSetAsRefSlot As Boolean, ByVal SelectedStructID As Integer, _
 ByVal TurnOffNewCurves As Boolean, Optional ByRef OutSlotID As Integer = -1)

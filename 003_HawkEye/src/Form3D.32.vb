@@ -12,7 +12,6 @@ Partial Public Class Form3D
 	Friend WithEvents Aligned As System.Windows.Forms.Button
 	Public UserBuild As Double
 	Private RMIN As Double ' find rmin to determine if the inc>rmin 
-	Private KOPAlignedInc As Double
 	Public TieTVD() As Double
 	Private NORTHREFERENCE As Double
 

@@ -45,7 +45,7 @@ Partial Public Class Form3D
             Dim dtDPAnnotation As DataTable = XMLDataset.Tables("DP_Annotation")
             ' Sorting keeps each well|wellbore's annotations together and in sequence order.
             ' sequence_no is converted so it sorts as a number.
-            For Each rowPR As DataRow In From rowPR In dtDPAnnotation Order By rowPR("well_id"), rowPR("wellbore_id"), Convert.ToDouble(rowPR("sequence_no")) Select rowPR
+            For Each rowPR As DataRow In From r In dtDPAnnotation Order By r("well_id"), r("wellbore_id"), Convert.ToDouble(r("sequence_no")) Select r
                 indexSurveys += 1
                 arrAnno(0, indexSurveys) = rowPR("well_id") & "|" & rowPR("wellbore_id")
                 arrAnno(1, indexSurveys) = rowPR("prognosed_md")
@@ -90,7 +90,7 @@ Partial Public Class Form3D
 
             ' Without a geo_offset_east column, raw slot values are used and distances are
             ' measured from the slot origin.
-            For Each rowWell As DataRow In From rowWell In dtCD_WELL Order By rowWell("slot_ew"), rowWell("slot_ns") Select rowWell
+            For Each rowWell As DataRow In From r In dtCD_WELL Order By r("slot_ew"), r("slot_ns") Select r
 
                 indexWell += 1
 

@@ -548,7 +548,6 @@ Partial Public Class Form3D
     ''' <summary>
     ''' Dividing radians by DTR gives degrees.
     ''' </summary>
-    Public Const DTR As Double = Pi / 180
     Private maxWellWin3D As Long
 
 #End Region

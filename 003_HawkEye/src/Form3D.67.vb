@@ -4,7 +4,6 @@ Imports Xceed.Grid
 Partial Public Class Form3D
     Inherits System.Windows.Forms.Form
 
-    Private KOPSlantInc As Double
 
 
     Friend WithEvents tbtQ1DLS2 As System.Windows.Forms.TextBox

@@ -17,7 +17,6 @@ Partial Public Class Form3D
     Inherits System.Windows.Forms.Form
 
 #Region "Variables"
-    Dim strCurveNodes As String
     Public Slot_Sort_Table As DataTable
 #End Region
 

@@ -641,7 +641,7 @@ Partial Public Class Form3D
                                 LT_Viewer.SaveDataTableToTablesTrack(con, "targets")
                                 LT_Viewer.SaveDataTableToTablesTrack(con, "targpoly")
                             End Using
-                            RT_LogChange("targets", Now, iTargID, TargetName)
+                            RT_LogChange("targets", Now, iTargID, TargetName, 1, "")
                         End With
                     End If
                 End If

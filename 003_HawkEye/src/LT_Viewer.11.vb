@@ -1,8 +1,5 @@
 Partial Module LT_Viewer
 
-    Public JobEndDate2 As String
-    Public JobEndInd As String
-    Public SurfDepthEndInd As String
 
     ''' <summary>
     ''' Offline path for the first time log: takes the date range from the log master, then prefers

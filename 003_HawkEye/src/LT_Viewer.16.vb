@@ -8,7 +8,6 @@ Imports System.Web.Services.Protocols
 
 Partial Module LT_Viewer
 
-    Public T2 As DateTime
 
     ''' <summary>
     ''' System.Timers events run on thread-pool threads. Ticks are ignored while IsInitializingData

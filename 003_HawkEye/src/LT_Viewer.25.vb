@@ -9,7 +9,6 @@ Imports WITSML_1_3_1_1
 Partial Module LT_Viewer
 
     Public Const MaxLoopNum As Integer = 500
-    Public arrTraj As Object(,)
 
     Public Sub GetMessagesForLogViewer(ByVal InputDate As Date)
         Dim cnRTOpen As New System.Data.SqlClient.SqlConnection(RTConnect)

@@ -6,7 +6,6 @@ Imports Gnostice.Documents
 Imports System.Reflection
 
 Partial Module LT_Viewer
-    Public JobEndDate As String
     ''' <summary>
     ''' A key value of Nothing is sent as an empty string, so the parameter is always supplied.
     ''' ADO.NET would fail the command if a parameter's value were null. The ID key always comes
@@ -330,7 +329,7 @@ Partial Module LT_Viewer
     ''' -9999.95 means "no value". If both depths carry it, the method returns before touching the
     ''' database. If only one does, only the other column is updated.
     ''' </summary>
-    Public Sub UpdateAzureTblLogMaster(ByVal WbUID As String, ByVal LogUID As String, ByVal MinDrillDepth As Double, ByVal MaxDrillDepth As Double)
+    Public Sub UpdateAzureTblLogMaster(ByVal WbUID As String, ByVal LogUID As String, ByVal MinDrillDepth As Double, Optional ByVal MaxDrillDepth As Double = -9999.95)
         Dim MyCommand As SqlCommand
         Dim RowsAffected As Integer = -1
         If MinDrillDepth = -9999.95 And MaxDrillDepth = -9999.95 Then Exit Sub

@@ -24,7 +24,6 @@ Module LT_Viewer
 
     Public frm3D As Form3D
 
-    Public FolderRTJob As String
 
 
     Public curJob As JobInformation
@@ -34,10 +33,7 @@ Module LT_Viewer
 
     Public SS As TimeLogData
 
-    Public arrTime() As String
 
-    Public arrLogComments(,) As String
-    Private NeedUpdateNoLogDates As Boolean
 
 #Region "Rig Time Standards"
 

@@ -1,6 +1,5 @@
 Imports Ab3d.Utilities
 Imports Newtonsoft.Json
-Imports System.Data.Linq
 Imports System.Data.Linq.SqlClient
 Imports SurveyNavMode
 Imports System.Data.SqlClient

@@ -178,7 +178,7 @@ Partial Module NAV_Module
         End Try
     End Sub
 
-    Public Sub WriteKPIData(ByVal FileName As String, ByVal XMLPath As String, ByVal minDateTime As DateTime, ByVal maxDateTime As DateTime, ByVal blnAppend As Boolean)
+    Public Sub WriteKPIData(ByVal FileName As String, ByVal XMLPath As String, ByVal minDateTime As DateTime, ByVal maxDateTime As DateTime, Optional ByVal blnAppend As Boolean = False)
         Dim t As DateTime = Now
         Try
 

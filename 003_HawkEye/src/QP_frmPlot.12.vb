@@ -11,7 +11,6 @@ Partial Public Class QP_frmPlot
 
 #Region "Variables"
 
-    Private Property PD As PrintDocument
 
 #End Region
 

@@ -387,7 +387,7 @@ Partial Public Class frmSurveyReport
     Private Sub LoadSurveyNames()
         frm3D.SurvinfoTableAdapter.FillByProjectID(frm3D.DataSet_Target.survinfo, CurProject.Project_ID)
 
-        For io = 0 To frm3D.DataSet_Target.survinfo.Rows.Count - 1
+        For io As Integer = 0 To frm3D.DataSet_Target.survinfo.Rows.Count - 1
 
             Me.ProjectSurveys.Items.Add(frm3D.DataSet_Target.survinfo.Rows(io).Item("Well_ID") & "," & frm3D.DataSet_Target.survinfo.Rows(io).Item("Wellpath_name"))
         Next

@@ -1,0 +1,164 @@
+Option Explicit On
+Imports Surveys
+
+''' <summary>
+''' A curve in memory: its stations (XSurvey) and the well, slot, reference and display data the
+''' program keeps with it. Xsurveycalculation fills the computed columns of the stations.
+''' </summary>
+<Serializable()>
+Public Class XSurv
+    Public Property XSurvey As New SurveyCollection
+    Public Property SurveyID As String = ""
+    Public Property SurveyType As String = ""
+    Public Property Curvename As String = ""
+    Public Property Units As Object = ""
+    Public Property UnitType As SurvCurvParms
+    Public Property IsModified As Boolean
+    Public Property IsCurrent As Boolean
+    Public Property plotflag As Boolean = True
+    Public Property Labelflag As Integer
+    Public Property LabelFrequency As Double
+    Public Property LineColor As Integer
+    Public Property LineType As Integer
+    Public Property LINEWIDTH As Integer
+    Public Property Line_direction As Integer
+    Public Property CalculationType As Integer
+    Public Property IndexCurve As Integer
+    Public Property IndexCurveType As Integer
+    Public Property Well_ID As Integer
+    Public Property SlotID As Integer
+    Public Property STRUCTID As Integer
+    Public Property FIELDID As Integer
+    Public Property Project_ID As Integer
+    Public Property GroupID As Integer
+    Public Property ParentWellID As Integer
+    Public Property RootPlanID As Integer
+    Public Property DatabaseType As Integer
+    Public Property ToolGroup As Integer
+    Public Property Jobno As String = ""
+    Public Property WellUid As String = ""
+    Public Property WellboreUid As String = ""
+    Public Property WellboreName As String = ""
+    Public Property TrajUid As String = ""
+    Public Property TrajName As String = ""
+    Public Property dTimLastChange As String = ""
+    Public Property TA As String = ""
+    Public Property NotUseSurveys As String = ""
+    Public Property WellTargets As TARGWELLS
+    Public Property ListofMultiNudge As List(Of String)
+    Public Property MultiNudge As String
+    Public Property LastMultiNudgeIndex As Integer
+    ''' <summary>0 grid north, -1 true north.</summary>
+    Public Property NORTHREFERENCE As Integer
+    Public Property VSP As Double
+    Public Property VsRef As Double
+    Public Property DIP As Double
+    Public Property Rkb As Double
+    Public Property RKBTVD As Double
+    Public Property Subsea As Double
+    Public Property RefTVDtosubsea As Double
+    Public Property Ellipsemodel As Integer
+    Public Property Ellipse_Flag As Integer
+    Public Property CASING_FLAG As Integer
+    Public Property BittoSen As Double
+    Public Property FNLFSL As Double
+    Public Property FELFWL As Double
+    Public Property Easting As Double
+    Public Property Northing As Double
+    Public Property ReferenceEasting As Double
+    Public Property ReferenceNorthing As Double
+    Public Property FirstSurveyEasting As Double
+    Public Property FirstSurveyNorthing As Double
+    Public Property TieNS As Double
+    Public Property TieEW As Double
+    Public Property TieTVD As Double
+    Public Property MagDate As Date = Today
+    Public Property MagManual As Boolean
+    Public Property Latitude As Double
+    Public Property Magnetic_Declination As Double
+    Public Property BField As Double
+    Public Property MDip As Double
+    Public Property XVSPMarks As Object = 10
+    Public Property YVSPMarks As Object = 10
+    Public Property XTopViewMarks As Object = 10
+    Public Property YTopViewMarks As Object = 10
+    Public Property LookAtMD As Double
+    Public Property LookAtStation As Integer
+    Public Property CamRadius As Double
+    Public Property CamAngle As Double
+    Public Property CamVerAngle As Double
+    Public Property ShowSight As Boolean
+    Public Property FreeRotAnnotations As Integer = 1
+    Public Property TurnOnComments As Integer
+    Public Property LookAtProjection As String = ""
+    Public Property ProjectionString As String = ""
+    Public Property LithDirection As Double
+
+    ''' <summary>Appends a station; Xsurveycalculation computes its position.</summary>
+    Public Sub AddRow(ByVal MD As Double, ByVal Inc As Double, ByVal Azm As Double, ByVal BHAno As Object, ByVal Type As String,
+                      Optional ByVal Comment As String = "", Optional ByVal SurvTie As String = "")
+        Dim s As New Survey(MD, Inc, Azm, Comment, Type)
+        s.BHAno = If(BHAno, 0)
+        s.SurvTie = SurvTie
+        s.Number = XSurvey.Count
+        XSurvey.Add(s)
+        IsModified = True
+    End Sub
+
+End Class
+
+''' <summary>Curve settings object that a curve carries (XSurv.UnitType).</summary>
+<Serializable()>
+Public Class SurvCurvParms
+End Class
+
+''' <summary>The target IDs assigned to a well.</summary>
+<Serializable()>
+Public Class TARGWELLS
+    Inherits List(Of Integer)
+End Class
+
+''' <summary>
+''' The loaded curves (CurXSurveys, curXProjections): by key (String, the curve's SurveyID) or by
+''' position (a number, from 1), like a Visual Basic Collection.
+''' </summary>
+Public Class XSurvs
+    Private ReadOnly Keys As New List(Of String)
+    Private ReadOnly Curves As New List(Of XSurv)
+
+    Default Public ReadOnly Property Item(ByVal Index As Object) As XSurv
+        Get
+            If TypeOf Index Is String Then Return Curves(Keys.IndexOf(Index))
+            Return Curves(CInt(Index) - 1)
+        End Get
+    End Property
+
+    Public ReadOnly Property Items(ByVal Index As Object) As XSurv
+        Get
+            Return Item(Index)
+        End Get
+    End Property
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return Curves.Count
+        End Get
+    End Property
+
+    Public Function IsContain(ByVal Index As Object) As Boolean
+        If Index Is Nothing Then Return False
+        If TypeOf Index Is String Then Return Keys.Contains(Index)
+        Return CInt(Index) >= 1 AndAlso CInt(Index) <= Curves.Count
+    End Function
+
+    Public Sub Add(ByVal Curve As XSurv, ByVal Key As String)
+        If Keys.Contains(Key) Then Throw New ArgumentException("Key already in the collection: " & Key)
+        Keys.Add(Key)
+        Curves.Add(Curve)
+    End Sub
+
+    Public Sub Clear()
+        Keys.Clear()
+        Curves.Clear()
+    End Sub
+End Class
