@@ -31,45 +31,15 @@ Imports System.Web.UI
 Imports xBHA.mod3DSetting
 Imports WinSurvWPF
 
-Namespace Global.GaldeRo
 Partial Public Class Form3D
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents chkHorizontalAutoCalc2 As System.Windows.Forms.CheckBox
-    Friend WithEvents chkQuijaAutoCalc2 As System.Windows.Forms.CheckBox
-    Friend WithEvents chkBOTAutoCalc2 As System.Windows.Forms.CheckBox
-    Friend WithEvents chkMDAutoCalc2 As System.Windows.Forms.CheckBox
-    Friend WithEvents chkTVDAutoCalc2 As System.Windows.Forms.CheckBox
-    Friend WithEvents chkBitAutoCalc2 As System.Windows.Forms.CheckBox
-    Friend WithEvents chkSlantAutoCalc2 As System.Windows.Forms.CheckBox
-    Friend WithEvents chkAlignedAutoCalc2 As System.Windows.Forms.CheckBox
-    Friend WithEvents RightTab As System.Windows.Forms.TabControl
-    Public WithEvents Picture0 As System.Windows.Forms.PictureBox
-    Public WithEvents tblLadderPlot As System.Data.DataTable
-    Friend WithEvents cmbReferencedCurve As System.Windows.Forms.ComboBox
-    Friend WithEvents Timer5 As System.Windows.Forms.Timer
-    Friend WithEvents grdSeperationFactor As System.Windows.Forms.DataGridView
     Friend WithEvents Timer6 As System.Windows.Forms.Timer
-    Friend WithEvents Timer8 As System.Windows.Forms.Timer
-    Friend WithEvents Timer9 As System.Windows.Forms.Timer
     Friend WithEvents grpProjectCurves As System.Windows.Forms.GroupBox
-    Public WithEvents picCompass As System.Windows.Forms.PictureBox
     Friend WithEvents RICHINFO As System.Windows.Forms.RichTextBox
-    Public WithEvents picSight As System.Windows.Forms.PictureBox
-    Public WithEvents GridWellData As Xceed.Grid.GridControl
-    Friend WithEvents tabTFEfficiency As System.Windows.Forms.TabPage
-    Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
-    Friend WithEvents WebBrowser1 As System.Windows.Forms.WebBrowser
 
-    Public DatasetSeparationFactor As DataSet
-    Private blnProposalSightClicked As Boolean
     Private vtEvenCameraDist As DxVBLibA.D3DVECTOR
     Private vtOddCameraDist As DxVBLibA.D3DVECTOR
-    Private intTimer5 As Integer
-    Public CurTarget As TargetInfor
-    Public curGridRow As Xceed.Grid.DataRow
-    Private Collision3CharMN As String
-    Private y As Integer
 
     Private Sub Timer5_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
 
@@ -136,7 +106,6 @@ Partial Public Class Form3D
     End Sub
 
 
-    Public frmProgress As ProgressInfo
 
     Private Sub Timer7_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
         frmProgress.lblMessage.Text = frmProgress.ProgressBar1.Value
@@ -150,11 +119,6 @@ Partial Public Class Form3D
         blnPic0MouseWheel = False
     End Sub
 
-    Private blnLoadingPlanCurve As Boolean
-    Public TextOrCombobox As String
-    Dim curPlanningCellValue As Object
-    Dim curPlanningRowIndex, curPlanningColIndex As Integer
-    Dim curPlanningFieldName As String
     Private Sub Timer9_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Timer9.Stop()
         Timer9.Enabled = False
@@ -170,9 +134,6 @@ Partial Public Class Form3D
         End Select
 
     End Sub
-    Private intInterval As Integer
-    Private blnMouseWheelingForLITH As Boolean
-    Private blnMouseWheelingForTargets As Boolean
     Private TFFormView As frmSVGTFDiagram
 
     Private Sub Timer10_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -407,4 +368,3 @@ Partial Public Class Form3D
 
 End Class
 
-End Namespace

@@ -19,7 +19,6 @@ Imports Xceed.Grid
 Imports Xceed.SmartUI.Controls.CheckedListBox
 Imports System.Resources
 
-Namespace Global.GaldeRo
 Partial Public Class Form3D
     Inherits Form
 
@@ -643,4 +642,3 @@ Partial Public Class Form3D
 
 
 End Class
-End Namespace

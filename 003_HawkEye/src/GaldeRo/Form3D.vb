@@ -1,26 +1,17 @@
 Imports HawkEye
-Namespace Global.GaldeRo
 Partial Public Class Form3D
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents DataSet_Target As Global.GaldeRo.Dataset_Target
-    Friend WithEvents SurvinfoTableAdapter As Global.GaldeRo.Dataset_TargetTableAdapters.survinfoTableAdapter
-    Friend WithEvents TblWellpathFormationTableAdapter As Global.GaldeRo.Dataset_TargetTableAdapters.tblWellpathFormationTableAdapter
-    Friend WithEvents TblWellPathCasingTableAdapter As Global.GaldeRo.Dataset_TargetTableAdapters.tblWellPathCasingTableAdapter
-    Friend WithEvents TblLithologyTableAdapter As Global.GaldeRo.Dataset_TargetTableAdapters.tblLithologyTableAdapter
-    Friend WithEvents TbkCASING1TableAdapter As Global.GaldeRo.Dataset_TargetTableAdapters.tbkCASING1TableAdapter
+    Friend WithEvents TblLithologyTableAdapter As Dataset_TargetTableAdapters.tblLithologyTableAdapter
 
     ''' <summary>
     ''' CompassDataset must be assigned before either import runs. Both imports add their rows to
     ''' its tables.
     ''' </summary>
-    Dim CompassDataset As Dataset_Target
     ''' <summary>
     ''' outCompassConv and convCompassLength multiply every imported depth. If either is 0,
     ''' formation depths become 0 and casing depths become minus the survey offset.
     ''' </summary>
-    Private outCompassConv As Double
-    Private convCompassLength As Double
     ''' <summary>
     ''' Returns -1 on missing tables or on error, otherwise the casing count minus one. The casing
     ''' rows of every survey slot up to countField are saved together.
@@ -610,4 +601,3 @@ Partial Public Class Form3D
     End Function
 
 End Class
-End Namespace
