@@ -51,11 +51,11 @@ Partial Public Class frmSurveyReport
             RowStart = R2 + RowsIter - StartSurv
 
             For col = 0 To AddColumns
-                ws.Columns(col).SetWidth(0.6, LengthUnit.Centimeter)
+                ws.Columns(col).SetWidth(0.6, GemBox.Spreadsheet.LengthUnit.Centimeter)
             Next
             If SurveyList Then
                 ws.Cells(0, 0).Value = "Comment"
-                ws.Columns(0).SetWidth(3, LengthUnit.Centimeter)
+                ws.Columns(0).SetWidth(3, GemBox.Spreadsheet.LengthUnit.Centimeter)
             End If
             Dim PPRO$ = ""
             If ws.Name = "Proposal" Then
