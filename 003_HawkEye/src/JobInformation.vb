@@ -80,24 +80,24 @@ Public Class JobInformation
             End If
             TblJOBTableAdapter.Connection.ConnectionString = ConnectString
             TblJOBTableAdapter.ClearBeforeFill = True
-            TblJOBTableAdapter.Fill(datasettarget.tblJOB)
+            TblJOBTableAdapter.Fill(DataSet_Target.tblJOB)
             ' After this clear, only the rows taken from the Winsurv2 job list remain.
-            datasettarget.tblJOB.Clear()
+            DataSet_Target.tblJOB.Clear()
             If dtblJOB.Rows.Count > 0 Then
                 Dim i As Integer
                 For i = 0 To dtblJOB.Rows.Count - 1
                     ' Rows are added by position from ItemArray, so the Winsurv2 column order must
                     ' match tblJOB's column order.
-                    datasettarget.tblJOB.Rows.Add(dtblJOB.Rows(i).ItemArray)
+                    DataSet_Target.tblJOB.Rows.Add(dtblJOB.Rows(i).ItemArray)
                 Next
             End If
 
-            Job_IDComboBox.DataSource = datasettarget.tblJOB
+            Job_IDComboBox.DataSource = DataSet_Target.tblJOB
             Job_IDComboBox.DisplayMember = "Job ID"
             Job_IDComboBox.ValueMember = "Job ID"
             Dim intFound As Integer = -1
-            For i As Integer = 0 To datasettarget.tblJOB.Rows.Count - 1
-                Dim drwJOB As DataRow = datasettarget.tblJOB.Rows(i)
+            For i As Integer = 0 To DataSet_Target.tblJOB.Rows.Count - 1
+                Dim drwJOB As DataRow = DataSet_Target.tblJOB.Rows(i)
                 ' Column 0 is compared with the Job ID text from before the refill, so the same
                 ' job stays selected when it exists in Winsurv2.
                 If drwJOB(0) = strJobIDCombo Then
@@ -113,7 +113,7 @@ Public Class JobInformation
             Else
                 Job_IDComboBox.SelectedIndex = 0
             End If
-            selectedRow = datasettarget.tblJOB.FindByJob_ID(selectedJobID)
+            selectedRow = DataSet_Target.tblJOB.FindByJob_ID(selectedJobID)
         Catch ex As Exception
             LogException(ex)
             If DebugMode Then MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "FillcmbJobIDsWithWinsurv2")
@@ -131,29 +131,29 @@ Public Class JobInformation
             TblJOBTableAdapter.Connection.ConnectionString = strConnect
             ' The create-new placeholder row is added first so it appears at the top of the list,
             ' ahead of the database jobs.
-            datasettarget.tblJOB.Rows.Clear()
-            Dim drNewRow As DataRow = datasettarget.tblJOB.NewRow
+            DataSet_Target.tblJOB.Rows.Clear()
+            Dim drNewRow As DataRow = DataSet_Target.tblJOB.NewRow
             drNewRow("Job ID") = strCreateNewJobID
-            datasettarget.tblJOB.Rows.Add(drNewRow)
+            DataSet_Target.tblJOB.Rows.Add(drNewRow)
             If blnEnterNewJob Then
-                Dim drwnewjob As DataRow = datasettarget.tblJOB.NewRow
+                Dim drwnewjob As DataRow = DataSet_Target.tblJOB.NewRow
                 drwnewjob("Job ID") = strNewJobID
-                datasettarget.tblJOB.Rows.Add(drwnewjob)
+                DataSet_Target.tblJOB.Rows.Add(drwnewjob)
             End If
 
             ' ClearBeforeFill must be False here so the placeholder rows added above survive the
             ' Fill. The Finally block restores True for every other caller.
             TblJOBTableAdapter.ClearBeforeFill = False
-            TblJOBTableAdapter.Fill(datasettarget.tblJOB)
-            Job_IDComboBox.DataSource = datasettarget.tblJOB
+            TblJOBTableAdapter.Fill(DataSet_Target.tblJOB)
+            Job_IDComboBox.DataSource = DataSet_Target.tblJOB
             Job_IDComboBox.DisplayMember = "Job ID"
             Job_IDComboBox.ValueMember = "Job ID"
             Job_IDComboBox.SelectedIndex = -1
             ' If the current job is not in the database, add a row built from the text boxes so
             ' SelectedValue below has a row to select.
-            Dim DRW As DataRow = datasettarget.tblJOB.FindByJob_ID(CurrentJobNo)
+            Dim DRW As DataRow = DataSet_Target.tblJOB.FindByJob_ID(CurrentJobNo)
             If DRW Is Nothing Then
-                DRW = (datasettarget.tblJOB.NewRow())
+                DRW = (DataSet_Target.tblJOB.NewRow())
                 With DRW
                     .Item("Job ID") = CurrentJobNo
                     .Item("Company") = CompanyTextBox.Text
@@ -166,7 +166,7 @@ Public Class JobInformation
                     .Item("Comment") = CommentTextBox.Text
                     .Item("UNUSEDSTR2") = LEASEWELLTEXTBOX.Text
                 End With
-                datasettarget.tblJOB.Rows.Add(DRW)
+                DataSet_Target.tblJOB.Rows.Add(DRW)
             End If
             If blnEnterNewJob Then
                 Job_IDComboBox.SelectedValue = strNewJobID
@@ -175,7 +175,7 @@ Public Class JobInformation
             End If
             ' selectedJobID was set by SelectedIndexChanged, which ran during the SelectedValue
             ' assignment above.
-            selectedRow = datasettarget.tblJOB.FindByJob_ID(selectedJobID)
+            selectedRow = DataSet_Target.tblJOB.FindByJob_ID(selectedJobID)
         Catch ex As Exception
             LogException(ex)
         Finally
@@ -213,12 +213,12 @@ Public Class JobInformation
                 ' Refill data table with current Job combo box value 
                 TblJOBTableAdapter.Connection.ConnectionString = ConnectString
                 TblJOBTableAdapter.ClearBeforeFill = True
-                datasettarget.tblJOB.Rows.Clear()
-                TblJOBTableAdapter.FillByJobID(datasettarget.tblJOB, selectedJobID)
-                If datasettarget.tblJOB.Rows.Count = 0 Then
-                    Dim drwJOB As DataRow = datasettarget.tblJOB.NewRow
+                DataSet_Target.tblJOB.Rows.Clear()
+                TblJOBTableAdapter.FillByJobID(DataSet_Target.tblJOB, selectedJobID)
+                If DataSet_Target.tblJOB.Rows.Count = 0 Then
+                    Dim drwJOB As DataRow = DataSet_Target.tblJOB.NewRow
                     drwJOB("Job ID") = selectedJobID
-                    datasettarget.tblJOB.Rows.Add(drwJOB)
+                    DataSet_Target.tblJOB.Rows.Add(drwJOB)
                 Else
                     ' The default button is No, so pressing Enter keeps the existing job.
                     myResult = MessageBox.Show("Hawkeye database currently has a job which has the same name" & vbCrLf & _
@@ -245,19 +245,19 @@ Public Class JobInformation
                     Finally
                         CloseSQL_Connection(sqlConnect)
                     End Try
-                    TblJOBTableAdapter.FillByJobID(datasettarget.tblJOB, selectedJobID)
-                    If datasettarget.tblJOB.Rows.Count = 0 Then
-                        Dim drwJOB As DataRow = datasettarget.tblJOB.NewRow
+                    TblJOBTableAdapter.FillByJobID(DataSet_Target.tblJOB, selectedJobID)
+                    If DataSet_Target.tblJOB.Rows.Count = 0 Then
+                        Dim drwJOB As DataRow = DataSet_Target.tblJOB.NewRow
                         drwJOB("Job ID") = selectedJobID
-                        datasettarget.tblJOB.Rows.Add(drwJOB)
+                        DataSet_Target.tblJOB.Rows.Add(drwJOB)
                     End If
                 End If
                 ' FillByJobID leaves at most this one row, and one is added when none exists, so
                 ' row 0 is the job being imported.
-                With datasettarget.tblJOB.Rows(0)
+                With DataSet_Target.tblJOB.Rows(0)
                     ' Copy only the columns both rows have. For example, 12 imported values and 10
                     ' table columns copy indices 0 to 9.
-                    Dim iCopyColumns As Integer = Math.Min(ori.GetUpperBound(0), datasettarget.tblJOB.Columns.Count - 1)
+                    Dim iCopyColumns As Integer = Math.Min(ori.GetUpperBound(0), DataSet_Target.tblJOB.Columns.Count - 1)
                     Dim i As Integer
                     For i = 0 To iCopyColumns
                         .Item(i) = ori(i)
@@ -278,7 +278,7 @@ Public Class JobInformation
                     .Item("Comment") = CommentTextBox.Text
                     .Item("UNUSEDSTR2") = LEASEWELLTEXTBOX.Text
                 End With
-                TblJOBTableAdapter.Update(datasettarget.tblJOB)
+                TblJOBTableAdapter.Update(DataSet_Target.tblJOB)
 
                 Dim blnSuccess As Boolean = False
                 Dim wsws2 As WorkWS2 = Nothing
@@ -354,7 +354,7 @@ Public Class JobInformation
                     FillcmbJobIDsWithHawkeye(ConnectString)
                     Exit Sub
                 End If
-                selectedRow = datasettarget.tblJOB.FindByJob_ID(selectedJobID)
+                selectedRow = DataSet_Target.tblJOB.FindByJob_ID(selectedJobID)
                 CurrentJobNo = selectedJobID
                 ' While OK is saving, the refills clear and reload tblJOB, which can raise this
                 ' event. Skipping the reload stops the text boxes from being overwritten with

@@ -39,7 +39,7 @@ Partial Public Class frmSurveyReport
         Dim intMultNum As Double = IIf(LENUNIT = True, 1, 0.3048)
 
         For i = 1 To LT_Viewer.frm3D.XTARGETS.Count
-            Dim row As TARGETSRow = LT_Viewer.frm3D.XTARGETS.Item(i).TargetInfo
+            Dim row As Dataset_Target.TARGETSRow = LT_Viewer.frm3D.XTARGETS.Item(i).TargetInfo
             Dim eeww As Double = row.EW
             Dim nnss As Double = row.NS
             Dim tvdd As Double = row.TVD
