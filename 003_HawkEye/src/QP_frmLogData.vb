@@ -1,0 +1,3 @@
+Public Class QP_frmLogData
+
+End Class

@@ -1,0 +1,3 @@
+Public Class frmFilterCompass
+
+End Class

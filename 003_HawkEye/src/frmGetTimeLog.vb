@@ -1,0 +1,3 @@
+Public Class frmGetTimeLog
+
+End Class

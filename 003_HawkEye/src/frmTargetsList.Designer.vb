@@ -1,0 +1,24 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmTargetsList
+    Inherits System.Windows.Forms.Form
+
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.gridAuthor = New DataGridView With {.Name = "gridAuthor", .Dock = DockStyle.Fill, .AllowUserToAddRows = False}
+        Me.pnlButtons = New Panel With {.Name = "pnlButtons", .Dock = DockStyle.Bottom, .Height = 36}
+        Me.btnOK = New Button With {.Name = "btnOK", .Text = "Apply", .Location = New Point(456, 6), .Anchor = AnchorStyles.Top Or AnchorStyles.Right}
+        Me.btnCancel = New Button With {.Name = "btnCancel", .Text = "Close", .DialogResult = DialogResult.Cancel, .Location = New Point(537, 6), .Anchor = AnchorStyles.Top Or AnchorStyles.Right}
+        Me.pnlButtons.Controls.AddRange(New Control() {Me.btnOK, Me.btnCancel})
+        Me.Controls.Add(Me.gridAuthor)
+        Me.Controls.Add(Me.pnlButtons)
+        Me.CancelButton = Me.btnCancel
+        Me.ClientSize = New Size(624, 361)
+        Me.Name = "frmTargetsList"
+        Me.StartPosition = FormStartPosition.CenterParent
+        Me.Text = "Targets"
+    End Sub
+    Friend WithEvents gridAuthor As DataGridView
+    Friend WithEvents pnlButtons As Panel
+    Friend WithEvents btnOK As Button
+    Friend WithEvents btnCancel As Button
+End Class

@@ -1,0 +1,3 @@
+Public Class frmWidgets
+
+End Class
