@@ -113,7 +113,13 @@ Namespace TrueVision3D
         Public Function CreateMeshBuilder(Optional name As String = "") As TVMesh
             Dim mesh As New TVMesh
             mesh.SetMeshName(name)
+            _TVMesh.Live.Add(mesh)
             Return mesh
+        End Function
+
+        ''' <summary>The live mesh of that name, Nothing when there is none.</summary>
+        Public Function GetMesh(name As String) As TVMesh
+            Return _TVMesh.Live.Find(Function(m) m.GetMeshName() = name)
         End Function
 
         ''' <summary>Nothing is drawn, so nothing can be hit: the result holds no collision.</summary>
@@ -143,6 +149,7 @@ Namespace TrueVision3D
     End Class
 
     Public Class _TVMesh
+        Friend Shared ReadOnly Live As New List(Of TVMesh)
         Private name As String = ""
         Private enabled As Boolean = True
         Private position, rotation As D3DVECTOR
@@ -170,6 +177,7 @@ Namespace TrueVision3D
         Public Sub Destroy()
             enabled = False
             vertices.Clear()
+            Live.Remove(Me)
         End Sub
 
         Public Sub SetPosition(x As Single, y As Single, z As Single)
@@ -264,6 +272,7 @@ Namespace TrueVision3D
             Dim copy As TVMesh = CType(MemberwiseClone(), TVMesh)
             copy.name = newName
             copy.vertices = New List(Of D3DVECTOR)(vertices)
+            Live.Add(copy)
             Return copy
         End Function
     End Class
