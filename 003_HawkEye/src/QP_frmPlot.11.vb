@@ -454,7 +454,7 @@ Partial Public Class QP_frmPlot
         SETBUTCOLOR(N)
         ' Runs after the layout so the rebuilt 3D container stays on top.
         PBList(3).BringToFront()
-        GC.Collect()
+        System.GC.Collect()
         HeaderPic.Refresh()
     End Sub
 

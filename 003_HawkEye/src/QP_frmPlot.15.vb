@@ -119,7 +119,7 @@ Partial Public Class QP_frmPlot
 
     Private Sub QP_frmPlot_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
         TC_Normal_Mesh.Enable(False)
-        GC.Collect()
+        System.GC.Collect()
     End Sub
 
     Public Function SetscaleIndex(ByRef Sender As Object, ByVal value As Single) As Integer

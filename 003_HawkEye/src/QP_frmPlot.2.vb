@@ -96,7 +96,7 @@ Partial Public Class QP_frmPlot
             If data1 Is Nothing OrElse data1.Length = 0 Then ReadDefaultHawkPlot(FilePath, data1)
             If data1 Is Nothing OrElse data1.Length = 0 Then MasterReset()
             If Not (data1 Is Nothing OrElse data1.Length = 0) Then
-                Fs.Write(data1, 0, data1.Length - 1)
+                Fs.Write(data1, 0, data1.Length)
                 Fs.Close()
                 Try
                     fileStream = New FileStream(strFile, FileMode.Open)
