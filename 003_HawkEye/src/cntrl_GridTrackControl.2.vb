@@ -215,6 +215,8 @@ RedrawCurve:
                                                             ' empty Catch below swallows that along with any
                                                             ' tick error.
                                                             g.DrawLines(pen, pb)
+                                                        Case Else
+                                                            g.DrawLines(pen, pb)
                                                     End Select
 
                                                     ' The clip is cleared so left-side ticks 10 px
@@ -491,6 +493,8 @@ RedrawCurve:
                                                             Catch EX As Exception
                                                                 LogException(EX)
                                                             End Try
+                                                        Case Else
+                                                            g.DrawLines(pen, pb)
                                                     End Select
                                                     ' A pass that finds any value past RightVal sets
                                                     ' drawingnow, which moves LogLogicOffset from 0 to 1

@@ -352,7 +352,7 @@ Partial Public Class cntrl_GridTrackControl
         DIsposeOverlay()
     End Sub
     Sub DIsposeOverlay()
-
+        If Overlay IsNot Nothing Then Overlay.Dispose() : Overlay = Nothing
     End Sub
     Private Sub ToolStripButton1_MouseHover(sender As Object, e As EventArgs)
         DIsposeOverlay()
