@@ -11,7 +11,6 @@ Imports GemBox.Spreadsheet.ExportToImage
 Imports Microsoft.Win32
 Imports SharpDX
 Imports Surveys.Utils
-Imports Xceed.Grid
 Imports Xceed.Grid.Collections
 Imports Xceed.Grid.Cells
 Imports Xceed.SmartUI.Controls.Popup

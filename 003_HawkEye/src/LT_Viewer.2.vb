@@ -9,7 +9,6 @@ Imports Microsoft.Reporting.WinForms
 Imports WInteract = WinSurvWPF.WinOperations.Interacting
 Imports WOper = WinSurvWPF.WinOperations.Operations
 Imports WinSurvWPF
-Imports Xceed.Grid
 Imports CoolSoft.NumericUpDownEx.VB
 
 Partial Module LT_Viewer
