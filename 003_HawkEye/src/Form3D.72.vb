@@ -12,7 +12,7 @@ Partial Public Class Form3D
 
 #Region "Datagrid data lookup routines"
 
-    Private Sub CtrlCOMMANDLINE1_CheckCommand(ByVal strCommand As String)
+    Private Sub CtrlCOMMANDLINE1_CheckCommand(ByVal strCommand As String) Handles CtrlCOMMANDLINE1.CheckCommand
         Dim intCommaIndex As Integer
         Dim intColonIndex As Integer
         Dim strToken As String

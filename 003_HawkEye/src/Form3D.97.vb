@@ -441,7 +441,7 @@ NewVirtualCurve:
     End Sub
 
     ''' <summary>
-    ''' Loads the critical points of InCurve into Simulator.InDrillCurve. Returns False for a
+    ''' Loads the critical points of InCurve into Drill_Simulator.InDrillCurve. Returns False for a
     ''' missing curve, fewer than two stations, or any exception.
     ''' </summary>
     Public Function BuildCPForDrillCurve(ByVal InCurve As XSurv) As Boolean
@@ -474,12 +474,12 @@ NewVirtualCurve:
 
             Dim Count As Integer = PointCurve.XSurvey.Count - 1
 
-            ' With a single point, Simulator.InDrillCurve is left as it was, yet the function
+            ' With a single point, Drill_Simulator.InDrillCurve is left as it was, yet the function
             ' still returns True.
             If Count > 0 Then
                 ' ReDim discards earlier contents. Row order is MD, Inc, Azm, TVD, NS, EW, DLS,
                 ' TFA, with one column per station.
-                ReDim Simulator.InDrillCurve(7, Count)
+                ReDim Drill_Simulator.InDrillCurve(7, Count)
 
                 For i As Integer = 0 To PointCurve.XSurvey.Count - 1
                     With PointCurve.XSurvey(i)
@@ -492,14 +492,14 @@ NewVirtualCurve:
                             End If
                         End If
 
-                        Simulator.InDrillCurve(0, i) = .MD
-                        Simulator.InDrillCurve(1, i) = .Inc
-                        Simulator.InDrillCurve(2, i) = .Azm
-                        Simulator.InDrillCurve(3, i) = .TVD
-                        Simulator.InDrillCurve(4, i) = .NS
-                        Simulator.InDrillCurve(5, i) = .EW
-                        Simulator.InDrillCurve(6, i) = .DLS
-                        Simulator.InDrillCurve(7, i) = .TFA
+                        Drill_Simulator.InDrillCurve(0, i) = .MD
+                        Drill_Simulator.InDrillCurve(1, i) = .Inc
+                        Drill_Simulator.InDrillCurve(2, i) = .Azm
+                        Drill_Simulator.InDrillCurve(3, i) = .TVD
+                        Drill_Simulator.InDrillCurve(4, i) = .NS
+                        Drill_Simulator.InDrillCurve(5, i) = .EW
+                        Drill_Simulator.InDrillCurve(6, i) = .DLS
+                        Drill_Simulator.InDrillCurve(7, i) = .TFA
                     End With
                 Next
 

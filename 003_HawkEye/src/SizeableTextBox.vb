@@ -1,5 +1,6 @@
 Imports System
 Imports System.ComponentModel
+Namespace Global.NAVManager
 ''' <summary>
 ''' Re-exposes AutoSize, which TextBox hides, so the designer shows it and saves it.
 ''' </summary>
@@ -25,3 +26,4 @@ Public Class SizeableTextBox
     ''' </summary>
     Public Property TagTwo As String
 End Class
+End Namespace

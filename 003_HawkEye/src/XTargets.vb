@@ -1,0 +1,240 @@
+Imports TrueVision3D
+Imports DxVBLibA
+
+''' <summary>How a record is to be written back to the RT server (the codes of AddUpdateDelete_Target).</summary>
+Public Enum UpsertAction
+    None = 0
+    Add = 1
+    Update = 2
+    Delete = 3
+End Enum
+
+''' <summary>
+''' One target of the project: its TARGETS row, its outline (TARGPOLY points or the shape's own
+''' outline) and the meshes that show it in the 3D scene (field units times 0.05, x = NS,
+''' y = -TVD, z = -EW).
+''' </summary>
+Public Class XTarget
+    Public TargetInfo As Dataset_Target.TARGETSRow
+    Public Index As Integer
+    Public TargetMesh As TVMesh
+    Public TarTextMesh As TVMesh
+    Public PointsTable As DataTable
+    Public PolySides As Integer
+    Public IsDeleted As Boolean
+    Public TargetUid As String = ""
+    Public Action As UpsertAction
+    Public mvarXVertex() As D3DVECTOR
+    Public mvarXBottomVertex() As D3DVECTOR
+    Public XVSPMarks, YVSPMarks, XTopViewMarks, YTopViewMarks As Single
+    ''' <summary>The TARG_ID, kept so that it can be read after the row is deleted.</summary>
+    Public ReadOnly TargID As Integer
+
+    Public Sub New(ByVal Row As Dataset_Target.TARGETSRow, ByVal Index As Integer, ByVal OriginEasting As Double, ByVal OriginNorthing As Double, ByVal CreateMesh As Boolean)
+        TargetInfo = Row
+        Me.Index = Index
+        TargID = Row.TARG_ID
+        PolySides = Row.Polysides
+        LoadData()
+        If CreateMesh Then
+            TargetMesh = Scene.CreateMeshBuilder("Target" & Index)
+            BuildTargetMesh(TargetMesh, Row, PointsTable)
+            TarTextMesh = CreateTarTextMesh()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Reads the target's TARGPOLY points (in ORDER) from the 3D form's data set, or from the
+    ''' database when the data set holds none, and rebuilds its outline.
+    ''' </summary>
+    Public Sub LoadData()
+        Dim poly As DataTable = LT_Viewer.frm3D.DataSet_Target.TARGPOLY
+        PointsTable = poly.Clone
+        For Each r As DataRow In poly.Select("[TARG ID] = " & TargetInfo.TARG_ID, "ORDER")
+            PointsTable.ImportRow(r)
+        Next
+        If PointsTable.Rows.Count = 0 Then LT_Viewer.frm3D.TARGPOLYTableAdapter.FillByTargIDAsc(PointsTable, TargetInfo.TARG_ID)
+        BuildVertices()
+    End Sub
+
+    ''' <summary>Top and bottom outline of the target in field units (x = NS, y = TVD, z = EW).</summary>
+    Private Sub BuildVertices()
+        Dim t As Dataset_Target.TARGETSRow = TargetInfo
+        Dim pts As New List(Of PointF)
+        Select Case t.SHAPE.ToUpper
+            Case "CIRCLE", "ELLIPSE"
+                Dim a As Double = If(t.SHAPE.ToUpper = "CIRCLE", t.Circle_Diameter, t.Side_A) / 2
+                Dim b As Double = If(t.SHAPE.ToUpper = "CIRCLE", t.Circle_Diameter, t.Side_B) / 2
+                For k As Integer = 0 To 35
+                    pts.Add(New PointF(a * Math.Sin(k * Math.PI / 18), b * Math.Cos(k * Math.PI / 18)))
+                Next
+            Case "RECTANGLE", "LITH"
+                For Each s As Integer() In {New Integer() {-1, -1}, New Integer() {1, -1}, New Integer() {1, 1}, New Integer() {-1, 1}}
+                    pts.Add(New PointF(s(0) * t.Side_A / 2, s(1) * t.Side_B / 2))
+                Next
+            Case Else
+                For Each r As DataRow In PointsTable.Rows
+                    pts.Add(New PointF(CSng(r("X Point")), CSng(r("Y Point"))))
+                Next
+                If pts.Count = 0 Then pts.Add(New PointF(0, 0))
+        End Select
+        Dim rot As Double = t.Rotation * Math.PI / 180
+        ReDim mvarXVertex(pts.Count - 1)
+        ReDim mvarXBottomVertex(pts.Count - 1)
+        For k As Integer = 0 To pts.Count - 1
+            Dim ew As Double = t.EW + t.Xoffset + pts(k).X * Math.Cos(rot) + pts(k).Y * Math.Sin(rot)
+            Dim ns As Double = t.NS + t.Yoffset - pts(k).X * Math.Sin(rot) + pts(k).Y * Math.Cos(rot)
+            mvarXVertex(k) = New D3DVECTOR With {.x = ns, .y = t.TVD - t.TVD_Offset, .z = ew}
+            mvarXBottomVertex(k) = New D3DVECTOR With {.x = ns, .y = t.TVD - t.TVD_Offset + t.Thickness, .z = ew}
+        Next
+    End Sub
+
+    ''' <summary>Places, turns, colours and names the mesh after the row and its outline.</summary>
+    Public Sub BuildTargetMesh(ByVal Mesh As TVMesh, ByVal Row As Dataset_Target.TARGETSRow, ByVal Points As DataTable)
+        If Mesh Is Nothing Then Exit Sub
+        TargetInfo = Row
+        PointsTable = Points
+        BuildVertices()
+        Mesh.SetMeshName("Target" & Index)
+        Mesh.Tag = CStr(Row.TARG_ID)
+        Mesh.SetColor(Row.Color)
+        SetTargetPosition(Mesh, Row.Side_B, Row.Side_A, 0)
+        Mesh.Enable(Row.Visible AndAlso Not IsDeleted)
+    End Sub
+
+    ''' <summary>
+    ''' Moves the mesh to the target's position. Mode 1 (target planes) sets the plane's strike and
+    ''' dip; otherwise the mesh keeps its direction and only the dip of the row is applied.
+    ''' </summary>
+    Public Sub SetTargetPosition(ByVal Mesh As TVMesh, ByVal SideB As Double, ByVal SideA As Double, ByVal Mode As Integer)
+        If Mesh Is Nothing Then Exit Sub
+        With TargetInfo
+            Mesh.SetPosition(CSng((.NS + .Yoffset) * 0.05), CSng(-(.TVD - .TVD_Offset) * 0.05), CSng(-(.EW + .Xoffset) * 0.05))
+            Mesh.ScaleMesh(CSng(Math.Max(SideA, 1) * 0.05), 1, CSng(Math.Max(SideB, 1) * 0.05))
+            If Mode = 1 Then
+                Mesh.SetRotation(0, CSng(.RKB_DIRECTION), CSng(-.RKB_DIP))
+            Else
+                Mesh.SetRotation(0, CSng(.Rotation), CSng(-.RKB_DIP))
+            End If
+        End With
+    End Sub
+
+    ''' <summary>The label mesh above the target, named after it.</summary>
+    Public Function CreateTarTextMesh() As TVMesh
+        If TarTextMesh IsNot Nothing Then TarTextMesh.Destroy()
+        Dim m As TVMesh = Scene.CreateMeshBuilder("TargetText" & Index)
+        m.Tag = TargetInfo.NAME
+        With TargetInfo
+            m.SetPosition(CSng((.NS + .Yoffset) * 0.05), CSng(-(.TVD - .TVD_Offset - .Thickness) * 0.05), CSng(-(.EW + .Xoffset) * 0.05))
+            m.Enable(.Visible AndAlso Not IsDeleted)
+        End With
+        Return m
+    End Function
+
+    ''' <summary>Vertical section of the target along the VSP angle of the 3D form.</summary>
+    Public Sub CalculateVS()
+        Dim a As Double = LT_Viewer.frm3D.updVSPAngle.Value * Math.PI / 180
+        TargetInfo.VS = TargetInfo.NS * Math.Cos(a) + TargetInfo.EW * Math.Sin(a)
+    End Sub
+
+    ''' <summary>Makes this the first target of the projections; Rebuild recalculates projections 5 and 6.</summary>
+    Public Sub SetAsTarget1(ByVal Rebuild As Boolean)
+        With ClassProjection
+            .Target_1 = TargetInfo.TARG_ID
+            .Tar1TVD = TargetInfo.TVD
+            .Tar1NS = TargetInfo.NS
+            .Tar1EW = TargetInfo.EW
+        End With
+        If Rebuild Then
+            LT_Viewer.frm3D.CreateXProjections(5, False, -1000, 0, 0, 0, 0, 0, False, True)
+            LT_Viewer.frm3D.CreateXProjections(6, False, -1000, 0, 0, 0, 0, 0, False, True)
+        End If
+    End Sub
+
+    ''' <summary>Makes this the second target of the projections; Rebuild recalculates projection 6.</summary>
+    Public Sub SetAsTarget2(ByVal Rebuild As Boolean)
+        With ClassProjection
+            .Target_2 = TargetInfo.TARG_ID
+            .Tar2TVD = TargetInfo.TVD
+            .Tar2NS = TargetInfo.NS
+            .Tar2EW = TargetInfo.EW
+        End With
+        If Rebuild Then LT_Viewer.frm3D.CreateXProjections(6, False, -1000, 0, 0, 0, 0, 0, False, True)
+    End Sub
+End Class
+
+''' <summary>
+''' The project's targets, by 1-based position (a number) or by TARG_ID (a string key).
+''' FirstIndex and SecondIndex hold the TARG_IDs of the first and second targets (0 for none).
+''' </summary>
+Public Class XTargets
+    Private ReadOnly List As New List(Of XTarget)
+    Private ReadOnly Keys As New Dictionary(Of String, XTarget)
+    Public FirstIndex As Integer
+    Public SecondIndex As Integer
+
+    Default Public ReadOnly Property Item(ByVal Key As Object) As XTarget
+        Get
+            If TypeOf Key Is String Then
+                Dim x As XTarget = Nothing
+                Keys.TryGetValue(CStr(Key), x)
+                Return x
+            End If
+            Dim i As Integer = CInt(Key)
+            If i < 1 OrElse i > List.Count Then Return Nothing
+            Return List(i - 1)
+        End Get
+    End Property
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return List.Count
+        End Get
+    End Property
+
+    Public Function IsContain(ByVal Key As Object) As Boolean
+        Return Keys.ContainsKey(CStr(Key))
+    End Function
+
+    Public Sub Add(ByVal Target As XTarget, ByVal Key As String)
+        List.Add(Target)
+        Keys(Key) = Target
+    End Sub
+
+    Public Function SearchByName(ByVal Name As String) As XTarget
+        Return List.FirstOrDefault(Function(x) Not x.IsDeleted AndAlso x.TargetInfo.RowState <> DataRowState.Deleted AndAlso x.TargetInfo.RowState <> DataRowState.Detached AndAlso x.TargetInfo.NAME = Name)
+    End Function
+
+    ''' <summary>Removes every target and destroys its meshes.</summary>
+    Public Sub ClearTargets()
+        For Each x As XTarget In List
+            If x.TargetMesh IsNot Nothing Then x.TargetMesh.Destroy()
+            If x.TarTextMesh IsNot Nothing Then x.TarTextMesh.Destroy()
+        Next
+        List.Clear()
+        Keys.Clear()
+        FirstIndex = 0
+        SecondIndex = 0
+    End Sub
+End Class
+
+Partial Public Class Form3D
+    ''' <summary>The TARGETS row of the target being edited from the target list.</summary>
+    Private ReadOnly Property TargetListRow As Dataset_Target.TARGETSRow
+        Get
+            Return XTARGETS(IndTarget).TargetInfo
+        End Get
+    End Property
+
+    ''' <summary>Loads the project's targets and their outlines and builds XTARGETS from them, one per row.</summary>
+    Public Sub BuildXTargets(ByVal ProjectID As Integer)
+        TARGETSTableAdapter1.FillByProjectID(DataSet_Target.TARGETS, ProjectID)
+        If XTARGETS Is Nothing Then XTARGETS = New XTargets Else XTARGETS.ClearTargets()
+        For i As Integer = 0 To DataSet_Target.TARGETS.Rows.Count - 1
+            Dim row As Dataset_Target.TARGETSRow = DataSet_Target.TARGETS.Rows(i)
+            XTARGETS.Add(New XTarget(row, i + 1, CurProject.OriginEasting, CurProject.OriginNorthing, True), CStr(row.TARG_ID))
+        Next
+        maxTargetWin3D = XTARGETS.Count
+        ReDim Preserve chkBoxTargets(maxTargetWin3D)
+    End Sub
+End Class
