@@ -62,6 +62,7 @@ CREATE TABLE [dbo].[Slots] (
     [TypeSlot] INT NULL,
     [welluid] NVARCHAR(MAX) NULL,
     [wellboreuid] NVARCHAR(MAX) NULL,
+    [Convergence] NVARCHAR(MAX) NULL,
     CONSTRAINT [PK_Slots] PRIMARY KEY ([Slot_ID])
 );
 GO
