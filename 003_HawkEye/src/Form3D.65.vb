@@ -423,7 +423,7 @@ Partial Public Class Form3D
 
     Public Sub UpdateTargetToServer(ByVal TargetUid As Object)
         ' The Field viewer never queues targets for upload.
-        If intViewer = CommonHawkeyeClasses.TypeUsage.Field Then Exit Sub
+        If intViewer = TypeUsage.Field Then Exit Sub
         ' A target with no uid (DBNull) is not queued.
         If Not Convert.IsDBNull(TargetUid) Then
             Dim strTargetUid As String = TargetUid.ToString()
