@@ -291,7 +291,7 @@ Partial Public Class Dataset_Target
     Public Class tblBHAitemsDataTable
         Inherits TypedDataTable(Of DataRow)
         Public Sub New()
-            MyBase.New("tblBHAitems", "BHAItemID+:i,Job no ID:s,BHA #:i,Item No:i,Serial Number:s,Description:s")
+            MyBase.New("tblBHAitems", "BHAItemID+:i,Job no ID:s,BHA #:i,Item No:i,Serial Number:s,Description:s,ID:d,OD:d,Length:d")
         End Sub
     End Class
 

@@ -295,6 +295,9 @@ CREATE TABLE [dbo].[tblBHAitems] (
     [Item No] INT NULL,
     [Serial Number] NVARCHAR(MAX) NULL,
     [Description] NVARCHAR(MAX) NULL,
+    [ID] FLOAT NULL,
+    [OD] FLOAT NULL,
+    [Length] FLOAT NULL,
     CONSTRAINT [PK_tblBHAitems] PRIMARY KEY ([BHAItemID])
 );
 GO
@@ -497,6 +500,11 @@ GO
 CREATE TABLE [dbo].[tblJobPumpsHydraulics] (
     [PumpID] INT IDENTITY(1,1) NOT NULL,
     [Job ID] NVARCHAR(MAX) NULL,
+    [Cylinders] INT NULL,
+    [Liner] FLOAT NULL,
+    [Rod] FLOAT NULL,
+    [Stroke] FLOAT NULL,
+    [Efficiency] FLOAT NULL,
     CONSTRAINT [PK_tblJobPumpsHydraulics] PRIMARY KEY ([PumpID])
 );
 GO
