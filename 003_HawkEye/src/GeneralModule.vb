@@ -379,14 +379,6 @@ Public Module GeneralModule
         Return String.Join(vbCrLf, lines)
     End Function
 
-    ''' <summary>The text with every character that a file name can't hold replaced by "_".</summary>
-    Public Function CheckValidFileName(ByVal Name As String) As String
-        For Each c As Char In Path.GetInvalidFileNameChars
-            Name = Name.Replace(c, "_"c)
-        Next
-        Return Name
-    End Function
-
     ''' <summary>
     ''' Adds Item to a delimited list (blnAdd) when it is not in it yet, or takes it out. Item carries
     ''' the delimiter at both ends, so a list "`a`b`" holds "`a`" and "`b`".
@@ -470,14 +462,6 @@ Public Module GeneralModule
     ''' <summary>Asks the main timer to render the 3D view on its next tick.</summary>
     Public Sub ActivateRenderTV()
         blnActivateRenderTV = True
-    End Sub
-
-    ''' <summary>Shows a state on a button or label: its text, its colour and, on a button, an image (none when Nothing).</summary>
-    Public Sub ChangeButtonProperties(ByVal Target As Control, ByVal Text As String, ByVal BackColor As Color, Optional ByVal Picture As Image = Nothing)
-        If Target Is Nothing Then Return
-        Target.Text = Text
-        Target.BackColor = BackColor
-        If TypeOf Target Is ButtonBase Then CType(Target, ButtonBase).Image = Picture
     End Sub
 
     ''' <summary>

@@ -299,7 +299,7 @@ Partial Module LT_Viewer
                     Try
                         ' This call has its own Try, so a failure while applying other users'
                         ' changes is logged here without reaching the outer handler.
-                        ProcessOtherUserChangedData()
+                        frm3D.ProcessOtherUserChangedData()
                     Catch ex As Exception
                         LogException(ex, "", "")
                     End Try

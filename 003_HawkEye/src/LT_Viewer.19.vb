@@ -124,11 +124,11 @@ Partial Module LT_Viewer
                                                         "", "targets", ""), WITSML_1_3_1_1.obj_targets)
                     ' The bracketed uid selects the target on the server. The last argument is
                     ' False for an add and True for an update.
-                    LoadTargetFromTargetList(oTargets, False)
+                    LoadTargetFromTargetList_Modified(oTargets, False)
                 Case "target updated"
                     Dim oTargets = CType(GetDataFromServer(strBoreUid, intBoreID, strSurveyUid,
                                                         "", "targets", ""), WITSML_1_3_1_1.obj_targets)
-                    LoadTargetFromTargetList(oTargets, True)
+                    LoadTargetFromTargetList_Modified(oTargets, True)
                 Case "target deleted"
                     Dim count As Integer = frm3D.XTARGETS.Count
                     For idx As Integer = 1 To count

@@ -10,8 +10,8 @@ Namespace Global.Surveys
     <Serializable()>
     Public Class Survey
         Private Shared ReadOnly Cols() As String = Split("MD Inc Azm TVD EW NS VS Closure ClDir TF Turn Build DLS Comment Type AbsoluteTVD " &
-            "Covar11 Covar22 Covar33 Covar12 Covar13 Covar23 TFA Easting Northing LR UD IndexOfAnno Leg SurvTie Phi SubSea vtuN vtuE " &
-            "MajorSigma MinorSigma vtuD HasChange XVSPMarks Number Latitude Longitude BHAno LatitudeDMS LongitudeDMS AzmTN EWTN NSTN Distance " &
+            "Covar11 Covar22 Covar33 Covar12 Covar13 Covar23 TFA Easting Northing LeftorRight Upordown IndexOfAnno Leg SurvTie Phi SubSea vtuN vtuE " &
+            "MajorSigma MinorSigma vtuD HasChange XVSPMarks Count Latitude Longitude BHAno LatitudeDMS LongitudeDMS AzmTN EWTN NSTN Distance " &
             "YVSPMarks XTopViewMarks YTopViewMarks" & Space(14) & "MajorAxis MinorAxis" & Space(10) & "CourseLength", " ")
 
         Public Property MD As Double
@@ -39,8 +39,8 @@ Namespace Global.Surveys
         Public Property TFA As Double
         Public Property Easting As Double
         Public Property Northing As Double
-        Public Property LR As Double
-        Public Property UD As Double
+        Public Property LeftorRight As Double
+        Public Property Upordown As Double
         Public Property IndexOfAnno As Object = -1
         Public Property Leg As Object = 0
         Public Property SurvTie As String = ""
@@ -53,7 +53,7 @@ Namespace Global.Surveys
         Public Property vtuD As Double
         Public Property HasChange As Boolean
         Public Property XVSPMarks As Object = 10
-        Public Property Number As Integer
+        Public Property Count As Integer
         Public Property Latitude As Double
         Public Property Longitude As Double
         Public Property BHAno As Object = 0
@@ -103,6 +103,24 @@ Namespace Global.Surveys
             Next
             Return arr
         End Function
+
+        Public Sub New(ByVal Source As Survey)
+            Me.New(Source.ToArray())
+        End Sub
+
+        ''' <summary>The closure distance.</summary>
+        Public ReadOnly Property Cl As Double
+            Get
+                Return Closure
+            End Get
+        End Property
+
+        ''' <summary>The station's columns joined by "|".</summary>
+        Public ReadOnly Property RawData As String
+            Get
+                Return String.Join("|", ToArray())
+            End Get
+        End Property
 
         Public Function Clone() As Survey
             Return New Survey(ToArray())

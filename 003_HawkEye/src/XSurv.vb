@@ -1,5 +1,6 @@
 Option Explicit On
-Imports Surveys
+
+Namespace Global.Surveys
 
 ''' <summary>
 ''' A curve in memory: its stations (XSurvey) and the well, slot, reference and display data the
@@ -93,16 +94,79 @@ Public Class XSurv
     Public Property LookAtProjection As String = ""
     Public Property ProjectionString As String = ""
     Public Property LithDirection As Double
+    Public Property IsDeleted As Boolean
+    Public Property IsAdded As Boolean
+    Public Property UpdatedOnServer As Boolean
+    Public Property ListBHANo As String
+    Public Property CheckBoxCurve As Xceed.SmartUI.Controls.OptionList.CheckBoxNode
+    Public Property SlideTag As New Dictionary(Of Double, List(Of String))
+    Public Property Slide3D As New Dictionary(Of Double, List(Of TrueVision3D.TVMesh))
+    Public Property tbldata As DataTable
+    Public Property CasingSizes As String = ""
+    ''' <summary>Extents of the stations in the 3D frame: X north, Y TVD, Z west (-EW); VS on the section.</summary>
+    Public Property MinX As Double
+    Public Property MaxX As Double
+    Public Property MinY As Double
+    Public Property MaxY As Double
+    Public Property MinZ As Double
+    Public Property MaxZ As Double
+    Public Property MinVS As Double
+    Public Property MaxVS As Double
 
     ''' <summary>Appends a station; Xsurveycalculation computes its position.</summary>
     Public Sub AddRow(ByVal MD As Double, ByVal Inc As Double, ByVal Azm As Double, ByVal BHAno As Object, ByVal Type As String,
                       Optional ByVal Comment As String = "", Optional ByVal SurvTie As String = "")
+        InsertRow(XSurvey.Count, MD, Inc, Azm, BHAno, Type, Comment, SurvTie)
+    End Sub
+
+    ''' <summary>Inserts a station at Index; the stations after it are renumbered.</summary>
+    Public Sub InsertRow(ByVal Index As Integer, ByVal MD As Double, ByVal Inc As Double, ByVal Azm As Double, ByVal BHAno As Object, ByVal Type As String,
+                         Optional ByVal Comment As String = "", Optional ByVal SurvTie As String = "")
         Dim s As New Survey(MD, Inc, Azm, Comment, Type)
         s.BHAno = If(BHAno, 0)
         s.SurvTie = SurvTie
-        s.Number = XSurvey.Count
-        XSurvey.Add(s)
+        XSurvey.Insert(Index, s)
+        For i As Integer = Index To XSurvey.Count - 1
+            XSurvey(i).Count = i + 1
+        Next
         IsModified = True
+    End Sub
+
+    ''' <summary>Target becomes a copy of this curve's settings, and of its stations when blnWithStations.</summary>
+    Public Sub CopyProperties(ByRef Target As XSurv, ByVal blnWithStations As Boolean)
+        Target = DirectCast(MemberwiseClone(), XSurv)
+        Target.XSurvey = New SurveyCollection
+        If blnWithStations Then XSurvey.Copy(Target.XSurvey)
+    End Sub
+
+    ''' <summary>Inserts a station where its MD belongs.</summary>
+    Public Sub InsertRowWithoutIndex(ByVal MD As Double, ByVal Inc As Double, ByVal Azm As Double, ByVal BHAno As Object, ByVal Type As String,
+                                     Optional ByVal Comment As String = "")
+        Dim i As Integer = 0
+        Do While i < XSurvey.Count AndAlso XSurvey(i).MD < MD
+            i += 1
+        Loop
+        InsertRow(i, MD, Inc, Azm, BHAno, Type, Comment)
+    End Sub
+
+    ''' <summary>An inclination-only tool measures no azimuth: such a station keeps the azimuth of the one above.</summary>
+    Public Sub CheckIncOnlyTool()
+        For i As Integer = 1 To XSurvey.Count - 1
+            If XSurvey(i).Type IsNot Nothing AndAlso XSurvey(i).Type.ToUpper.Replace("-", " ").Replace("_", " ").Contains("INC ONLY") Then
+                XSurvey(i).Azm = XSurvey(i - 1).Azm
+            End If
+        Next
+    End Sub
+
+    ''' <summary>Puts the stations into tbldata, one row each.</summary>
+    Public Sub GetDataFortbldata()
+        tbldata = New DataTable("tbldata")
+        For Each c As String In {"MD", "Inc", "Azm", "TVD", "NS", "EW", "VS", "DLS"}
+            tbldata.Columns.Add(c, GetType(Double))
+        Next
+        For Each s As Survey In XSurvey
+            tbldata.Rows.Add(s.MD, s.Inc, s.Azm, s.TVD, s.NS, s.EW, s.VS, s.DLS)
+        Next
     End Sub
 
 End Class
@@ -118,22 +182,24 @@ Public Class TARGWELLS
     Inherits List(Of Integer)
 End Class
 
+End Namespace
+
 ''' <summary>
 ''' The loaded curves (CurXSurveys, curXProjections): by key (String, the curve's SurveyID) or by
 ''' position (a number, from 1), like a Visual Basic Collection.
 ''' </summary>
 Public Class XSurvs
     Private ReadOnly Keys As New List(Of String)
-    Private ReadOnly Curves As New List(Of XSurv)
+    Private ReadOnly Curves As New List(Of Surveys.XSurv)
 
-    Default Public ReadOnly Property Item(ByVal Index As Object) As XSurv
+    Default Public ReadOnly Property Item(ByVal Index As Object) As Surveys.XSurv
         Get
             If TypeOf Index Is String Then Return Curves(Keys.IndexOf(Index))
             Return Curves(CInt(Index) - 1)
         End Get
     End Property
 
-    Public ReadOnly Property Items(ByVal Index As Object) As XSurv
+    Public ReadOnly Property Items(ByVal Index As Object) As Surveys.XSurv
         Get
             Return Item(Index)
         End Get
@@ -151,7 +217,7 @@ Public Class XSurvs
         Return CInt(Index) >= 1 AndAlso CInt(Index) <= Curves.Count
     End Function
 
-    Public Sub Add(ByVal Curve As XSurv, ByVal Key As String)
+    Public Sub Add(ByVal Curve As Surveys.XSurv, ByVal Key As String)
         If Keys.Contains(Key) Then Throw New ArgumentException("Key already in the collection: " & Key)
         Keys.Add(Key)
         Curves.Add(Curve)
