@@ -178,8 +178,8 @@ Public Class LT_FirstForm
             LT_Viewer.curJob.wellname = cmbJobList.Text
             LT_Viewer.curJob.wellname = LT_Viewer.curJob.wellname.Trim
 
-            LT_Viewer.curJob.bratafenCustomerName = RT_CustomerName
-            LT_Viewer.curJob.bratafenCustomerID = RT_CustomerID
+            LT_Viewer.curJob.pdtCustomerName = RT_CustomerName
+            LT_Viewer.curJob.pdtCustomerID = RT_CustomerID
 
             Select Case LT_Viewer.curJob.welluid
                 Case "PRIRIREX-Test1", "PRIRIREX-Test2", "PRIRIREX-Test3"
@@ -187,14 +187,14 @@ Public Class LT_FirstForm
                     RT_CustomerName = "BRATAFEN"
                     RT_CustomerID = 1
 
-                    LT_Viewer.curJob.bratafenCustomerName = RT_CustomerName
-                    LT_Viewer.curJob.bratafenCustomerID = RT_CustomerID
+                    LT_Viewer.curJob.pdtCustomerName = RT_CustomerName
+                    LT_Viewer.curJob.pdtCustomerID = RT_CustomerID
                 Case "bafbb90d-e03b-4378-8100-8a40ebe85156"
                     RT_CustomerName = "BRATAFEN"
                     RT_CustomerID = 1
 
-                    LT_Viewer.curJob.bratafenCustomerName = RT_CustomerName
-                    LT_Viewer.curJob.bratafenCustomerID = RT_CustomerID
+                    LT_Viewer.curJob.pdtCustomerName = RT_CustomerName
+                    LT_Viewer.curJob.pdtCustomerID = RT_CustomerID
                 Case "645a44e7-e4ac-4a23-91e2-1f98e462ea05"
                     LT_Viewer.SecondWelluid = "W-7334077"
                     LT_Viewer.SecondWellboreuid = "B-7334077"
@@ -258,7 +258,7 @@ Public Class LT_FirstForm
 
                 If LT_Viewer.ConnectedToSQL Then
                     Dim sqlComm As New SqlCommand(setstring, SqlConnect)
-                    sqlComm.Parameters.AddWithValue("@Company", CStr(LT_Viewer.curJob.bratafenCustomerID))
+                    sqlComm.Parameters.AddWithValue("@Company", CStr(LT_Viewer.curJob.pdtCustomerID))
                     sqlComm.Parameters.AddWithValue("@Job", If(LT_Viewer.curJob.welluid, ""))
 
                     Dim sqlRead As SqlDataReader = sqlComm.ExecuteReader

@@ -3,11 +3,6 @@ Imports System.Data.SqlClient
 
 Partial Module LT_Viewer
 
-    Partial Public Structure JobInformation
-        Public bratafenCustomerName As String
-        Public bratafenCustomerID As Integer
-    End Structure
-
     ' Last pressure and flow seen on and off bottom; -9999.25 is the null value.
     Public FlowRateOnBottom As Single = -9999.25
     Public FlowRateOffBottom As Single = -9999.25
