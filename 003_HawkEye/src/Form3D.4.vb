@@ -332,6 +332,7 @@ Partial Public Class Form3D
 
             ChangeSplashScreenText("Setting 3D view ...")
             TrueVision3D_Stuffs.TVEngineSettings(Me, Picture0)
+            CreateSceneObjects()
             If blnDebugVariable Then GetInterval("TVEngineSettings", dtUnitLoad, tLastVariable)
 
             ChangeSplashScreenText("Create Cursors ...")
