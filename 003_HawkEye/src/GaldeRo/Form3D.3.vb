@@ -156,7 +156,7 @@ Partial Public Class Form3D
     End Sub
 
     'Added to show About Screen
-    Private Sub AboutGaldeRo_Click(sender As Object, e As EventArgs) Handles AboutGaldeRo.Click
+    Private Sub AboutGaldeRo_Click(sender As Object, e As EventArgs) Handles AboutHawkEye.Click
         frmAbout.ShowDialog(Me)
 
     End Sub
