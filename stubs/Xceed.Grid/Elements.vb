@@ -217,7 +217,14 @@ Namespace Xceed.Grid
                     mCells = New CellList
                     If G IsNot Nothing Then
                         For Each c In G.Columns
-                            Dim cell = NewCell() : cell.Col = c : cell.Row = Me : mCells.Add(cell)
+                            Dim cell As Cell
+                            If G.DataRowTemplate Is Me Then
+                                If c.T Is Nothing Then c.T = New DataCell
+                                cell = c.T
+                            Else
+                                cell = NewCell()
+                            End If
+                            cell.Col = c : cell.Row = Me : mCells.Add(cell)
                         Next
                     End If
                 End If
