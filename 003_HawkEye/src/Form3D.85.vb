@@ -10,7 +10,6 @@ Imports Xceed.Grid.Editors
 Imports Microsoft.VisualBasic
 Imports Steema.TeeChart
 Imports Steema.TeeChart.Styles
-Imports Interop.Excel
 Imports System.ComponentModel
 
 Partial Public Class Form3D

@@ -12,7 +12,6 @@ Imports System.Web
 Imports Ab3d.Utilities
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports NAVmanager
-Imports Interop
 
 Partial Module LT_Viewer
 
