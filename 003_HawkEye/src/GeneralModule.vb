@@ -68,7 +68,7 @@ Public Module GeneralModule
     Public Latency As Double = 3
     Public KeyID As Integer
     Public objWells As WITSML_1_3_1_1.obj_wells
-    Public Overlay As Bitmap
+    Public Overlay As LT_LogOverlay
     Public NumBitmaps As Integer
 #End Region
 

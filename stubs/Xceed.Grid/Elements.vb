@@ -564,6 +564,11 @@ Namespace Xceed.Grid
         Public Sub New(fieldName As String)
             mField = fieldName
         End Sub
+        ''' An unbound column whose cells hold values of dataType.
+        Public Sub New(fieldName As String, dataType As Type)
+            mField = fieldName : Me.DataType = dataType
+        End Sub
+        Public ReadOnly Property DataType As Type
         Public ReadOnly Property FieldName As String
             Get
                 Return mField
