@@ -122,7 +122,7 @@ Partial Public Class Form3D
             End If
         End If
 
-        If frmRICHINFO.Visible Then
+        If RICHINFO.Visible Then
             Proximity.scanCriticaPoints()
         End If
 

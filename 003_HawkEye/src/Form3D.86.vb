@@ -17,7 +17,7 @@ Partial Public Class Form3D
 #Region "old reporting"
 
     ''' <summary>
-    ''' Hides the compound projection form. It also hides frmRICHINFO while the report is shown,
+    ''' Hides the compound projection form. It also hides RICHINFO while the report is shown,
     ''' then restores that form's earlier visibility.
     ''' </summary>
     Public Sub RunReportViewer(Optional ByVal CurveID As Int32 = 0)
@@ -28,10 +28,10 @@ Partial Public Class Form3D
                 frmCompoundProjection.Visible = False
             End If
 
-            Dim frmRICHINFOvisible As Boolean = frmRICHINFO.Visible
-            frmRICHINFO.Visible = False
+            Dim frmRICHINFOvisible As Boolean = RICHINFO.Visible
+            RICHINFO.Visible = False
             ShowReportForm(CurveID)
-            frmRICHINFO.Visible = frmRICHINFOvisible
+            RICHINFO.Visible = frmRICHINFOvisible
 
         Catch ex As Exception
             LogException(ex, "", "")
