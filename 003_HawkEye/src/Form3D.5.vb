@@ -42,7 +42,7 @@ Partial Public Class Form3D
             Dim endSurvey As Double = gridMY.DataRows(rowIndex).Cells("EndSurvey").Value
 
             Dim path As String = ""
-            If CheckFolderPath("C:\HawkEye\NAV\", LT_Viewer.curJob.wellname, path) Then
+            If QuickSurveyCalculator.CheckFolderPath("C:\HawkEye\NAV\", LT_Viewer.curJob.wellname, path) Then
                 ' Survey depths are rounded to whole numbers with CInt for the file name, e.g.
                 ' start 1000.4 and end 1500.6 give "1000_1501.csv".
                 Dim filename As String = path & "\" & CInt(start) & "_" & CInt(endSurvey) & ".csv"
