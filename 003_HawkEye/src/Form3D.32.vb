@@ -302,7 +302,7 @@ Partial Public Class Form3D
 				If UserBuild <= RMIN Then
 					UserBuild = RMIN
 					Dim Temp As String = "The DLS value defined is lower than the initial DLS value to reach the BUR target," & vbCrLf & _
-										 "the minimum possible build value " & frmMain.formatnumber(RMIN) & " is considered."
+										 "the minimum possible build value " & FormatNumber(RMIN) & " is considered."
 				End If
 			End If
 			If UserBuild >= MaxSlantBuild Then

@@ -23,7 +23,7 @@ Partial Public Class Form3D
             Try
                 ' Depth rows are filled only when no curve query is running and earlier curve data
                 ' is valid.
-                If blnQueryingWFCurveData = False AndAlso HaveValidWFCurveData AndAlso GetNewestSURFDepthLogForWFCurveData Then
+                If blnQueryingWFCurveData = False AndAlso HaveValidWFCurveData AndAlso GetNewestDepthLogForWFCurveData Then
                     Dim kRow = FillDepthDataForLASFile(bhalog, SD, FileIndex.CurrentDepthndx)
 
                     If kRow > 0 Then

@@ -231,7 +231,7 @@ Partial Public Class Form3D
                     ' When the call does not come from the main form, it comes from the quick-plot
                     ' form, so QP_frmPlot must exist here.
                     If FromMainform = False Then
-                        QP_frmPlot.PControls.Item(1).Image = My.Resources._48x48ModeP
+                        QP_frmPlot.PControls(1).Image = My.Resources._48x48ModeP
                     End If
 
                     ' Bit-to-sensor and Multinudge are offered only while the work curve is
@@ -267,7 +267,7 @@ Partial Public Class Form3D
                     btnWorkPlanBottom.BackgroundImage = My.Resources._32x32_Work
 
                     If FromMainform = False Then
-                        QP_frmPlot.PControls.Item(1).Image = My.Resources._48x48ModeW
+                        QP_frmPlot.PControls(1).Image = My.Resources._48x48ModeW
                     End If
 
                     BittoSensor.Visible = True

@@ -80,7 +80,7 @@ Partial Module LT_Viewer
                     End If
                 Case "trajectory updated"
                     'Reload the changed well path from the server.
-                    Dim cuog As XSurvey
+                    Dim cuog As XSurv
                     Dim iCuogID As Integer = 0
                     Dim count As Integer = CurXSurveys.Count
                     ' CurXSurveys is indexed from 1. iCuogID stays 0 when no survey has this
@@ -106,7 +106,7 @@ Partial Module LT_Viewer
                     End If
                 Case "trajectory deleted"
                     'Delete current trajectory from the grid.
-                    Dim cuog As XSurvey
+                    Dim cuog As XSurv
                     Dim iCuogID As Integer = 0
 
                     Dim count As Integer = CurXSurveys.Count
