@@ -9,4 +9,7 @@ Public Class InfoStation
     Public Property TVD As Double
     Public Property NS As Double
     Public Property EW As Double
+    Public Property DLS As Double
+    Public Property TFO As Double
+    Public Property Subsea As Double
 End Class

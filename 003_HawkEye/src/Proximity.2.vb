@@ -42,7 +42,7 @@ Partial Public Module Proximity
                 Dim f As Double = fa / (fa - fb)
                 Dim dn As Double = a.NS + f * (b.NS - a.NS) - p.NS, de As Double = a.EW + f * (b.EW - a.EW) - p.EW, dv As Double = a.TVD + f * (b.TVD - a.TVD) - p.TVD
                 Dim m As New mindist With {.distance = Math.Sqrt(dn * dn + de * de + dv * dv), .MDFrom = p.MD, .MDTo = a.MD + f * (b.MD - a.MD),
-                                           .Fromcurve = RefCurve, .ToCurve = id, .TypeDist = Kind, .UD_NorthRef = dn, .LR_NorthRef = de}
+                                           .Fromcurve = RefCurve, .ToCurve = id, .TypeDist = Kind, .UD_NorthRef = dn, .LR_NorthRef = de, .FromInc = p.Inc, .FromAzm = p.Azm}
                 If m.distance > MaxScale Then Continue For
                 If Kind = "Normal" Then
                     Dim i As Double = p.Inc * DTR, az As Double = p.Azm * DTR

@@ -16,7 +16,7 @@ Public Module Proximity
 
     ''' <summary>A least distance: the offset from the point on the curve measured (MDFrom) to the other (MDTo), high side (ud) and right (lr).</summary>
     Public Class mindist
-        Public distance, ud, lr, MDFrom, MDTo, Angle, SP As Double
+        Public distance, ud, lr, MDFrom, MDTo, Angle, SP, FromInc, FromAzm As Double
         Public UD_NorthRef, LR_NorthRef, Rot_NorthRef, MajorAxis, MinorAxis, RotMaj As Double
         Public Fromcurve, ToCurve, intColor As Integer
         Public TypeDist As String = ""

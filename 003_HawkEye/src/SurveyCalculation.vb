@@ -82,6 +82,9 @@ Partial Module GeneralModule
             .NS = p.NS + sn : .EW = p.EW + se : .TVD = p.TVD + sd
             .Inc = If(blnFindAzm, inc, p.Inc)
             .Azm = If(blnFindAzm, azm, p.Azm)
+            Dim q As Survey = XSurvey(Math.Min(Index + 1, XSurvey.Count - 1))
+            .DLS = q.DLS : .TFO = q.TF
+            .Subsea = .TVD - If(Curve Is Nothing, 0, Curve.Subsea)
         End With
     End Sub
 

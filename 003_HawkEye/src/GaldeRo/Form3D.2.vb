@@ -315,7 +315,7 @@ Partial Public Class Form3D
             If Not File.Exists(DriveName + "GaldeRo\InstallFiles\AdbeRdr811_en_US.exe") Then
                 OpenfrmProgress("Downloading Adobe Reader, it may take about 15 minutes " & _
                          "depending on Internet speed, please wait ...", True)
-                DownloadFile("GaldeRo_Download" & "\", DriveName + "GaldeRo\InstallFiles\", "AdbeRdr811_en_US.exe")
+                GiveMsg.DownloadFile("GaldeRo_Download" & "\", DriveName + "GaldeRo\InstallFiles\", "AdbeRdr811_en_US.exe")
             End If
 
             If File.Exists(DriveName + "GaldeRo\InstallFiles\AdbeRdr811_en_US.exe") Then
