@@ -480,10 +480,7 @@ Partial Public Class Form3D
                 End Select
             Next
             If IsDBNull(p("Project_Name")) Then BigArr(Index, 6) = "[PROJECT] has no project name." : Return -1
-            ds.tblProjects.Rows.Add(p)
-            Dim ta As New Dataset_TargetTableAdapters.tblProjectsTableAdapter
-            ta.Connection = New SqlConnection(Connect)
-            ta.Update(ds.tblProjects)
+            SaveSheetRow(New Dataset_TargetTableAdapters.tblProjectsTableAdapter, p, Connect)
             Return p("ProjectID")
         Catch ex As Exception
             LogException(ex, "AddNewProject", Connect)
