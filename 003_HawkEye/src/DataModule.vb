@@ -1,7 +1,7 @@
 Option Strict Off
 
 ''' <summary>Shared 3D state of the hard lines and error ellipsoids, and the closure (polar) form of local offsets.</summary>
-Public Module DataModule
+Partial Public Module DataModule
     Public HardLinesIDs As String = ""
     Public blnMovableTVDForHardLine As Boolean = True
     Public blnShow3DObjectForHardLine As Boolean

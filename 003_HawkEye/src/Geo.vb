@@ -228,6 +228,22 @@ Namespace Global.Geo_Hawk
             Return (dl * Math.Sin(phi) * (1 + dl * dl * Math.Cos(phi) ^ 2 * (1 + 3 * c + 2 * c * c) / 3)) / DTR
         End Function
 
+        ''' <summary>
+        ''' Map coordinates of the current grid point (Grid_Northing_Y/Grid_Easting_X), in the input unit unless blnGridUnit,
+        ''' taken from the user's map origin (MapX, MapY) when UsingUserInput; the grid and map names and the convergence at the
+        ''' point. Returns them as one line, "" when the project has no projection.
+        ''' </summary>
+        Public Function GetMapCoordinates(ByRef Northing As String, ByRef Easting As String, ByRef GridName As String, ByRef MapName As String,
+                                          ByRef AnglePoint As String, ByVal blnGridUnit As Boolean) As String
+            Dim k As Double = If(blnGridUnit, 1, InternalConversion)
+            Northing = Format(Grid_Northing_Y / k - If(UsingUserInput, MapY, 0), "0.00")
+            Easting = Format(Grid_Easting_X / k - If(UsingUserInput, MapX, 0), "0.00")
+            GridName = Proj_System : MapName = Proj_Group
+            AnglePoint = Format(Convergence, "0.0000") & Chr(176)
+            If Proj_Group = "" OrElse UCase(Proj_Group) = "NONE" Then Return ""
+            Return MapName & " " & GridName & ": N " & Northing & "  E " & Easting & "  Grid Convergence " & AnglePoint
+        End Function
+
         Public Shared Function DMStoDecimal(ByVal Deg As Double, ByVal Min As Double, ByVal Sec As Double) As Double
             Return Math.Sign(If(Deg = 0, 1, Deg)) * (Math.Abs(Deg) + Min / 60 + Sec / 3600)
         End Function

@@ -69,7 +69,8 @@ Public Module Proximity
 
     ''' <summary>
     ''' The nearest point of a curve's stations (north, east, TVD) to a point: MD, distance and
-    ''' the offset of the point from it, high side (ud up) and right (lr), with their sign turned.
+    ''' the offset of the point from it, high side (ud up) and right (lr), with their sign turned,
+    ''' and the point on the curve (ToVector, x east, y TVD, z north).
     ''' </summary>
     Public Function NearestOnStations(ByVal sv As SurveyCollection, ByVal NS As Double, ByVal EW As Double, ByVal TVD As Double) As mindist
         Dim best As New mindist With {.distance = Double.MaxValue}
@@ -87,6 +88,7 @@ Public Module Proximity
                 best.ud = -(dn * Math.Cos(inc) * Math.Cos(azm) + de * Math.Cos(inc) * Math.Sin(azm) - dv * Math.Sin(inc))
                 best.lr = -(-dn * Math.Sin(azm) + de * Math.Cos(azm))
                 best.UD_NorthRef = dn : best.LR_NorthRef = de
+                best.ToVector = New D3DVECTOR With {.x = CSng(EW - de), .y = CSng(TVD - dv), .z = CSng(NS - dn)}
             End If
         Next
         Return best

@@ -32,4 +32,35 @@ Partial Public Class QuickSurveyCalculator
         If Mode <> LastMode AndAlso List IsNot Nothing AndAlso Index > 0 AndAlso Index < List.Count Then DeltaHLRotToSlide = List(Index).Hookload - List(Index - 1).Hookload
         LastMode = Mode
     End Sub
+
+    ''' <summary>The toolface (0..360) of the turn from (Inc1, Azm1) to (Inc2, Azm2): 0 builds, 90 turns right.</summary>
+    Public Shared Function CourseTF(ByVal Inc1 As Double, ByVal Azm1 As Double, ByVal Inc2 As Double, ByVal Azm2 As Double) As Double
+        Dim dAzm As Double = NormalizeAzmSim(Azm2 - Azm1 + 180) - 180
+        Return NormalizeAzmSim(Math.Atan2(dAzm * Math.Sin((Inc1 + Inc2) / 2 * DTR), Inc2 - Inc1) / DTR)
+    End Function
+
+    ''' <summary>The mean of the values present (above -999) of the points, else Given.</summary>
+    Private Shared Function Mean(ByVal Points As IEnumerable(Of clsQuickSurvey), ByVal Value As Func(Of clsQuickSurvey, Double), Optional ByVal Given As Double = -9999.95) As Double
+        Dim v = Points.Select(Value).Where(Function(x) x > -999).ToList
+        Return If(v.Count > 0, v.Average, Given)
+    End Function
+
+    ''' <summary>
+    ''' The averages of the drilling data logged since the last survey at MD (the history points
+    ''' deeper than MD), sliding and rotating apart; False when there is none.
+    ''' </summary>
+    Public Shared Function GetAvgValuesForSurveysAnalysis(ByVal MD As Double, ByRef SlideRPM As Double, ByRef SlideTorque As Double, ByRef SlideWOB As Double,
+                                                          ByRef RotateRPM As Double, ByRef RotateTorque As Double, ByRef RotateWOB As Double, ByRef DataCount As Integer,
+                                                          ByRef SlideROP As Double, ByRef RotateROP As Double, ByRef FlowRate As Double,
+                                                          ByRef DeltaHLConnection As Double, ByRef DeltaHLRotToSlide As Double) As Boolean
+        Dim pts = HistoryVirtSurveys.Where(Function(p) p.MD > MD).ToList
+        DataCount = pts.Count
+        If DataCount = 0 Then Return False
+        Dim sl = pts.Where(Function(p) p.SurveyMode = clsQuickSurvey.Survgenmode.Slide).ToList, rt = pts.Except(sl).ToList
+        SlideRPM = Mean(sl, Function(p) p.RPM) : SlideTorque = Mean(sl, Function(p) p.Torque) : SlideWOB = Mean(sl, Function(p) p.WOB) : SlideROP = Mean(sl, Function(p) p.ROP)
+        RotateRPM = Mean(rt, Function(p) p.RPM) : RotateTorque = Mean(rt, Function(p) p.Torque) : RotateWOB = Mean(rt, Function(p) p.WOB) : RotateROP = Mean(rt, Function(p) p.ROP)
+        FlowRate = Mean(pts, Function(p) p.FlowRate)
+        DeltaHLConnection = VC_DeltaHLConnection : DeltaHLRotToSlide = VC_DeltaHLRotToSlide
+        Return True
+    End Function
 End Class

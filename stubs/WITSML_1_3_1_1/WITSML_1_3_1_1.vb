@@ -171,6 +171,13 @@ Namespace HawkEye
             <XmlAttribute> Public uid As String
         End Class
 
+        ''' <summary>A vertical datum of the well: code KB, RB, RT, DF, GL, SL ..., elevation above its reference.</summary>
+        <XmlType([Namespace]:=NS)> Public Class cs_wellDatum
+            Public name, code As String
+            Public elevation As wellVerticalDepthCoord
+            <XmlAttribute> Public uid As String
+        End Class
+
         <XmlType([Namespace]:=NS)> Public Class cs_projectionx
             Public nameCRS As wellKnownNameStruct
         End Class
@@ -193,6 +200,8 @@ Namespace HawkEye
 
         <XmlType([Namespace]:=NS)> Public Class obj_well
             Public name As String
+            <XmlElement("wellDatum")> Public wellDatum As cs_wellDatum()
+            Public groundElevation As wellVerticalDepthCoord
             <XmlElement("wellLocation")> Public wellLocation As cs_location()
             <XmlElement("wellCRS")> Public wellCRS As cs_wellCRS()
             Public commonData As cs_commonData
