@@ -142,6 +142,8 @@ Partial Public Class Form3D
             COMPASSTargetsXML(maxStruct, n)
             CompassLeaseHardLinesXML(maxStruct, n)
             CompassAnnotationsXML()
+            COMPASSCasingsXML(a)
+            COMPASSFormationXML(a)
             Return 0
         Catch ex As Exception
             LogException(ex, "GetCompassDataFromTransferFile", XMLFilePath)
