@@ -2,7 +2,7 @@ Namespace Global.HawkEyeCommandline
     ''' <summary>
     ''' The command line under the 3D view. A line naming an object type (TARGET, WELLPATH,
     ''' STRUCTURE, SLOT, JOB, PROJECT, TARGETPLANE, OBJECT) adds the parameter type "&lt;#TYPE&gt;" and
-    ''' raises CheckCommand with the tokens entered so far, joined by "|"; the host puts the
+    ''' raises CheckCommand with the tokens entered so far and "TYPE:", joined by "|"; the host puts the
     ''' choices in arrObject and they are listed for picking. "OPTION:x" sets strSelectedOption;
     ''' any other line ("T1:name,...") is kept as a token. Escape clears the command.
     ''' </summary>
@@ -51,7 +51,7 @@ Namespace Global.HawkEyeCommandline
                     ReDim Preserve Typearray(Parmcnt - 1)
                     Typearray(Parmcnt - 1) = "<#" & line.ToUpper & ">"
                     arrObject = {}
-                    RaiseEvent CheckCommand(String.Join("|", Tokens))
+                    RaiseEvent CheckCommand(String.Join("|", Tokens.Concat({line.ToUpper & ":"})))
                     lstChoices.Items.Clear()
                     lstChoices.Items.AddRange(arrObject.Where(Function(s) s IsNot Nothing).ToArray)
                 Else

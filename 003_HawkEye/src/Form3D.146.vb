@@ -54,7 +54,7 @@ Partial Public Class Form3D
     End Function
 
     ''' <summary>The stations of a survey list file, down to MaxMD, replace those of curve CurveID.</summary>
-    Private Function OverwriteDataToThisCurve(ByVal CurveID As Integer, ByVal FilePath As String, ByVal MaxMD As Double) As Boolean
+    Private Function OverwriteDataToThisCurve(ByVal CurveID As Object, ByVal FilePath As String, ByVal MaxMD As Double) As Boolean
         If Not CurXSurveys.IsContain(CStr(CurveID)) OrElse Not File.Exists(FilePath) Then Return False
         Dim x As New XSurv, tie As Boolean
         SearchTieInAndFillData(File.ReadAllLines(FilePath), x, tie, True, 1000000)

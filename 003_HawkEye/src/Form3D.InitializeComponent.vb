@@ -191,10 +191,15 @@ Partial Public Class Form3D
         Return panel
     End Function
 
-    ' Buttons, boxes, pages and menu items that no line gives a caption show their name.
+    ' Buttons, boxes, pages and menu items that no line gives a caption show their name in words: "rbAddSurvey" shows "Add Survey".
+    Private Shared Function Caption(name As String) As String
+        name = System.Text.RegularExpressions.Regex.Replace(name, "^[a-z]+\d*(?=[A-Z])|_\d+$", "").Replace("_", " ")
+        Return System.Text.RegularExpressions.Regex.Replace(name, "(?<=[a-z0-9])(?=[A-Z])|(?<=[A-Z])(?=[A-Z][a-z])", " ")
+    End Function
+
     Private Shared Sub NameCaptions(ctl As Control)
         For Each c As Control In ctl.Controls
-            If c.Text = "" AndAlso (TypeOf c Is ButtonBase OrElse TypeOf c Is TabPage) Then c.Text = c.Name
+            If c.Text = "" AndAlso (TypeOf c Is ButtonBase OrElse TypeOf c Is TabPage) Then c.Text = Caption(c.Name)
             If TypeOf c Is ToolStrip Then NameCaptions(CType(c, ToolStrip).Items)
             NameCaptions(c)
         Next
@@ -203,7 +208,7 @@ Partial Public Class Form3D
 
     Private Shared Sub NameCaptions(items As ToolStripItemCollection)
         For Each it As ToolStripItem In items
-            If it.Text = "" AndAlso TypeOf it Is ToolStripMenuItem Then it.Text = it.Name
+            If it.Text = "" AndAlso TypeOf it Is ToolStripMenuItem Then it.Text = Caption(it.Name)
             If TypeOf it Is ToolStripMenuItem Then NameCaptions(CType(it, ToolStripMenuItem).DropDownItems)
         Next
     End Sub
@@ -1119,8 +1124,8 @@ Partial Public Class Form3D
         Me.cmbWellList = New ComboBox With {.Name = "cmbWellList"}
         Me.Gamma = New GroupBox With {.Name = "Gamma"}
         Me.Timer16 = New Timer(components)
-        Me.trbZoomFactor = New TrackBar With {.Name = "trbZoomFactor"}
-        Me.trbTranslucency = New TrackBar With {.Name = "trbTranslucency"}
+        Me.trbZoomFactor = New TrackBar With {.Name = "trbZoomFactor", .Minimum = 1, .Maximum = 100}
+        Me.trbTranslucency = New TrackBar With {.Name = "trbTranslucency", .Maximum = 100}
         Me.grpHardLeaseLines = New FlowLayoutPanel With {.Name = "grpHardLeaseLines"}
         Me.Panel40 = New Panel With {.Name = "Panel40"}
         Me.Label100 = New Label With {.Name = "Label100"}
@@ -1534,6 +1539,11 @@ Partial Public Class Form3D
         Me.RTMode.Controls.AddRange({Me.grpRT, Me.grpRTConfig, Me.rbRTSettings, Me.rbPlayback, Me.pnlRTSettings, Me.pnlRTPlayback})
         Me.FlowLayoutHelp.Dock = DockStyle.Fill : Me.rbHelpTab.Controls.Add(Me.FlowLayoutHelp)
         Me.FlowLayoutHelp.Controls.AddRange({Me.Quickstart, Me.Usersguide, Me.TutorialVideos, Me.AboutHawkEye})
+        For Each pnl As Panel In {Me.FlowLayoutHome, Me.FlowLayoutPanel1, Me.FlowLayoutPanel2, Me.grpSpecialTools, Me.FlowLayoutWP, Me.RTMode, Me.FlowLayoutHelp}
+            pnl.AutoScroll = True
+            For Each c As Control In pnl.Controls : If TypeOf c Is ButtonBase Then c.AutoSize = True
+            Next
+        Next
         ' The proximity data set: the ladder plot rows and the proximity list that gridProximity shows.
         Me.tblLadderPlot.Columns.AddRange({Me.CurveID, Me.Dist, Me.Curvename, Me.Criticality, Me.ErrorSigma, Me.ToMD, Me.Sigma1, Me.Sigma2, Me.Rad1, Me.Rad2, Me.SepFactor, Me.SigmaSurf, Me.CurveColor, Me.NS1, Me.EW1, Me.TVD1, Me.NS2, Me.EW2, Me.TVD2})
         For Each f In {"MD", "INC1", "AZM1", "INC2", "AZM2", "NSUD", "EWLR"}
@@ -1670,6 +1680,7 @@ Partial Public Class Form3D
         Me.rbPlayback.Controls.AddRange({Me.PBMoveBackward, Me.PBPlay, Me.PBPause, Me.PBMoveForward, Me.rbPBStartDate, Me.cmbSpeed, Me.DateTimePicker1})
         For Each grp As FlowLayoutPanel In {Me.rbGrpCurves, Me.rbGrpTarget, Me.rbGrpLeaseHardLine, Me.rbGrpEditors, Me.rbGrpGeodetics, Me.FlowLayoutHome, Me.grpWellDisplay, Me.grpLabels, Me.grpProjections, Me.grpUncertaintyOptions, Me.grpSpecialTools, Me.grpRT, Me.rbRTSettings, Me.rbPlayback}
             grp.AutoSize = True : grp.AutoSizeMode = AutoSizeMode.GrowAndShrink : grp.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+            For Each c As Control In grp.Controls : c.AutoSize = True : Next
         Next
         Me.ContextMenuForGrid.Items.AddRange({Me.mnuGridManager, Me.mnuShowBHADetail, Me.AddSurvey, Me.InsertSurvey, Me.DeleteSurvey, Me.GenerateReport, Me.ResetColumns, Me.mnuSurveyGridSep})
         Me.ContextMenuSlotNode.Items.AddRange({Me.mnuSetReferenceSlot, Me.mnuPasteCopiedCurve, Me.mnuEditSlotData, Me.mnuRetrieveRealTimeCurve, Me.mnuSlotTargetsList, Me.mnuAddNewWell, Me.mnuDeleteThisSlot, Me.SepDeleteSlot})

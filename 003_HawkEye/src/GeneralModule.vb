@@ -82,9 +82,10 @@ Public Module GeneralModule
     Public DrillCurve As XSurv
     Public VirtualCurve As XSurv
     Public CustomProjCurve As New XSurv
-    Public indexWorkCurve As Integer = -1
-    Public indexProposalCurve As Integer = -1
-    Public indexCurrentCurve As Integer = -1
+    ' The SurveyIDs of the work, proposal and current curves, held as text: CurXSurveys(indexWorkCurve) finds the curve by its key.
+    Public indexWorkCurve As String = "-1"
+    Public indexProposalCurve As String = "-1"
+    Public indexCurrentCurve As String = "-1"
     Public CurContextCurve As Integer = -1
     Public curIndexCurveType As Integer
     Public indexCurveTypeInDataGrid As Integer

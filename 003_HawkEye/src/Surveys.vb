@@ -17,6 +17,15 @@ Namespace Global.Surveys
         Public Property MD As Double
         Public Property Inc As Double
         Public Property Azm As Double
+        ''' <summary>The azimuth as the survey grid shows and edits it.</summary>
+        Public Property AZMDisplay As String
+            Get
+                Return Azm.ToString
+            End Get
+            Set(value As String)
+                If IsNumeric(value) Then Azm = CDbl(value)
+            End Set
+        End Property
         Public Property TVD As Double
         Public Property EW As Double
         Public Property NS As Double

@@ -164,9 +164,7 @@ Public Class clsDDPolicy
         ' earlier check.
         Locount = 0
         HiCount = 0
-        ' The flag arrays hold seven slots, so CurrentConstraints must hold no more than seven
-        ' entries, or these loops index past the arrays.
-        For n = 0 To CurrentConstraints.Count - 1
+        For n = 0 To 6
             LowConstrFlags(n) = False
             HighConstrFlags(n) = False
         Next
@@ -216,7 +214,7 @@ Public Class clsDDPolicy
 
             End Select
         Next
-        For n = 0 To CurrentConstraints.Count - 1
+        For n = 0 To 6
             If LowConstrFlags(n) = True Then Locount += 1
             If HighConstrFlags(n) = True Then HiCount += 1
         Next
@@ -323,7 +321,7 @@ Public Class clsDDPolicy
 
                     End Select
 
-                    Return "Suggesting Slide"
+                    Return If(CheckonStatus, "Suggesting Slide")
                 End If
             Case 1
                 If currentMD >= EndMD Then
