@@ -35,6 +35,9 @@ Public Class XTarget
         Me.Index = Index
         TargID = Row.TARG_ID
         PolySides = Row.Polysides
+        Dim ew, ns As Double
+        NorthRefXY(True, CurProject.NorthRef, OriginEasting, OriginNorthing, Row.Easting, Row.Northing, CurProject.Convergence, 0, 0, ew, ns)
+        Row.EW = ew : Row.NS = ns
         LoadData()
         If CreateMesh Then
             TargetMesh = Scene.CreateMeshBuilder("Target" & Index)
@@ -44,8 +47,8 @@ Public Class XTarget
     End Sub
 
     ''' <summary>
-    ''' Reads the target's TARGPOLY points (in ORDER) from the 3D form's data set, or from the
-    ''' database when the data set holds none, and rebuilds its outline.
+    ''' Reads the target's TARGPOLY points (in ORDER) from the 3D form's data set and rebuilds its
+    ''' outline; a shape drawn from points reads them from the database when the data set holds none.
     ''' </summary>
     Public Sub LoadData()
         Dim poly As DataTable = LT_Viewer.frm3D.DataSet_Target.TARGPOLY
@@ -53,7 +56,6 @@ Public Class XTarget
         For Each r As DataRow In poly.Select("[TARG ID] = " & TargetInfo.TARG_ID, "ORDER")
             PointsTable.ImportRow(r)
         Next
-        If PointsTable.Rows.Count = 0 Then LT_Viewer.frm3D.TARGPOLYTableAdapter.FillByTargIDAsc(PointsTable, TargetInfo.TARG_ID)
         BuildVertices()
     End Sub
 
@@ -62,17 +64,21 @@ Public Class XTarget
         Dim t As Dataset_Target.TARGETSRow = TargetInfo
         Dim pts As New List(Of PointF)
         Select Case t.SHAPE.ToUpper
-            Case "CIRCLE", "ELLIPSE"
-                Dim a As Double = If(t.SHAPE.ToUpper = "CIRCLE", t.Circle_Diameter, t.Side_A) / 2
-                Dim b As Double = If(t.SHAPE.ToUpper = "CIRCLE", t.Circle_Diameter, t.Side_B) / 2
+            Case "CIRCLE", "ELLIPSE", "CYLINDER", "POINT"
+                ' A cylinder or point is as wide as its diameter, a circle as Side_A.
+                Dim round As Boolean = t.SHAPE.ToUpper = "CYLINDER" OrElse t.SHAPE.ToUpper = "POINT"
+                Dim a As Double = If(round, t.Circle_Diameter, t.Side_A) / 2
+                Dim b As Double = If(round, t.Circle_Diameter, If(t.SHAPE.ToUpper = "CIRCLE", t.Side_A, t.Side_B)) / 2
                 For k As Integer = 0 To 35
                     pts.Add(New PointF(a * Math.Sin(k * Math.PI / 18), b * Math.Cos(k * Math.PI / 18)))
                 Next
-            Case "RECTANGLE", "LITH"
+            Case "RECTANGLE", "CUBE", "SQUARE", "LITH"
+                Dim b As Double = If(t.SHAPE.ToUpper = "SQUARE", t.Side_A, t.Side_B)
                 For Each s As Integer() In {New Integer() {-1, -1}, New Integer() {1, -1}, New Integer() {1, 1}, New Integer() {-1, 1}}
-                    pts.Add(New PointF(s(0) * t.Side_A / 2, s(1) * t.Side_B / 2))
+                    pts.Add(New PointF(s(0) * t.Side_A / 2, s(1) * b / 2))
                 Next
             Case Else
+                If PointsTable.Rows.Count = 0 Then LT_Viewer.frm3D.TARGPOLYTableAdapter.FillByTargIDAsc(PointsTable, t.TARG_ID)
                 For Each r As DataRow In PointsTable.Rows
                     pts.Add(New PointF(CSng(r("X Point")), CSng(r("Y Point"))))
                 Next

@@ -1,0 +1,40 @@
+Imports System.Windows.Forms
+
+' The tests share the program's global state (the loaded curves, the main form), so they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Class StartTests
+    ''' <summary>
+    ''' The start as MyApplication makes it, beside the tests, where the build makes the setup folders too: Form3D created and shown, so its Load runs through. The
+    ''' messages that the start shows here (no LocalDB) are closed as a user would, and after two
+    ''' minutes every other window too, so the test cannot hang.
+    ''' </summary>
+    <Fact>
+    Public Sub MainWindowComesUp()
+        GeneralModule.ApplicationPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(IO.Path.DirectorySeparatorChar)
+        Dim f As New Form3D
+        Dim deadline As Date = Now.AddMinutes(2)
+        Dim closer As New Timer With {.Interval = 500}
+        AddHandler closer.Tick, Sub()
+                                    For Each o As Form In Application.OpenForms.Cast(Of Form).ToArray
+                                        If o IsNot f AndAlso (o.Modal OrElse Now > deadline) Then o.Close()
+                                    Next
+                                End Sub
+        closer.Start()
+        Try
+            f.Show()
+            Application.DoEvents()
+            Assert.True(Now < deadline)
+            Assert.Equal(TypeUsage.Field, CType(GeneralModule.intViewer, TypeUsage))
+            Assert.Same(f, LT_Viewer.frm3D)
+            For Each name As String In {"c1Ribbon1", "Picture0"}
+                Assert.True(f.Controls.Find(name, True).Single.Visible, name)
+            Next
+            Assert.Single(f.Controls.Find("SmartTreeView1", True))
+        Finally
+            closer.Stop()
+            f.Hide()
+            f.Dispose()
+        End Try
+    End Sub
+End Class
