@@ -41,7 +41,7 @@ Partial Public Class Form3D
     Public DrillerMaxCurSPTime, DrillerMaxNextSPTime, LastTimeDrillerConfirmed, DrillerMaxBackboneTime, LastBackboneTime, CurrentTimeForLog As Date
     Public constProjectionString, PrefixGCurve, LastDDMessage, curSteemaChartSettings, GaugeImagePath, TCImagePath, PreviousTargetName, prefixTargetFromWP As String
     Public VSPTenFileLocation, TopViewTenFileLocation, VSPDefaultTenFileLocation, TopViewDefaultTenFileLocation, SurveyToolsList, PreWits0_rec1, NewSlotName, CopiedCurveType As String
-    Public SlotOpenArray(), ColumnSetting_Planning(), HeadCol_Planning(), GridSetting_Planning() As String
+    Public SlotOpenArray(), ColumnSetting_Planning(49), HeadCol_Planning(49), GridSetting_Planning(9) As String
     Public ArrSurvey(,), arrAnno(,) As String
     Public vtCollidedPosition, CamChaseLookat As D3DVECTOR
     Public curCursorPoint As Point

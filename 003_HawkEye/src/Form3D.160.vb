@@ -36,11 +36,6 @@ Partial Public Class Form3D
     ''' <summary>The east and west labels of the grid walls, shown opposite to each other.</summary>
     Public Text3DEastPos(100), Text3DWestPos(100) As TrueVision3D.TVMesh
 
-    Private Sub BindWellPlanning(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
-        TblWellPlanningBindingSource.DataSource = DataSet_Target
-        TblWellPlanningBindingSource.DataMember = "tblWellPlanning"
-    End Sub
-
     Private Sub scrDiameter_Scroll(ByVal sender As Object, ByVal e As ScrollEventArgs) Handles scrDiameter.Scroll
         WellDiameter = scrDiameter.Value
         ChangeWellDiameter(WellDiameter)

@@ -52,7 +52,8 @@ Partial Public Class Form3D
         LT_Viewer.CheckSecurity(3, blnFieldOnly)
         grpWellPlanningMode.Visible = Not blnFieldOnly
         grpWellPlanning.Visible = Not blnFieldOnly AndAlso indexProposalCurve <> -1
-        EnableWellPlanningControls(indexProposalCurve <> -1)
+        EnableWellPlanningControls(indexProposalCurve = -1)
+        If indexProposalCurve <> -1 Then LoadWellPlanning(indexProposalCurve)
     End Sub
 
     ''' <summary>

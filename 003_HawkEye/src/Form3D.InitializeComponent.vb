@@ -1695,6 +1695,7 @@ Partial Public Class Form3D
         Me.ContextMenuForField.Items.AddRange({Me.mnuEmptyPaste, Me.mnuDeleteThisField, Me.mnuTreePaste})
         Me.mnuPrimary.Items.AddRange({Me.rbNewProjectWizard, Me.ToolStripSeparator9, Me.NewDatabase, Me.OpenDatabases, Me.OpenHawkDB, Me.OpenWinserveDB, Me.OpenCompassDB, Me.rbBackupDB, Me.rbSaveAsNewFile, Me.MergeHawkeyeDatabases, Me.ToolStripSeparator12, Me.saveasexportproject, Me.SaveCurrentProject, Me.ExportoWinserve, Me.SendToServer, Me.ToolStripSeparator13, Me.ExportCurrentCurve, Me.ExportCurrentToCSV, Me.ImportSAYfile, Me.ImportTextFiles, Me.ImportCOMPASSTextFile, Me.ToolStripSeparator14, Me.rbRecentProjects, Me.rbRecentFiles, Me.ToolStripSeparator19, Me.Saveandexit})
         Me.mnuEllipsoidMode.Items.AddRange({Me.None, Me.Ellipsoid, Me.EllipsoidWireCyl, Me.WireCylinder, Me.EllipSolidCyl, Me.EllipSolidWireCyl, Me.AllSolidCylinders})
+        For i As Integer = 0 To Me.mnuEllipsoidMode.Items.Count - 1 : Me.mnuEllipsoidMode.Items(i).Tag = i + 1 : Next
         Me.mnuISCWSADisplays.Items.AddRange({Me.rbISCWSASigma, Me.chkShowEllipsoid, Me.chkShow3DAxes, Me.chkLDEllipses, Me.chkShowSightPlane, Me.chkWithPedalCurves, Me.chkShowEllipsoidCompCurve, Me.chkShowNE, Me.tsLblSigma, Me.chkShowHL})
         Me.ContextMenuForTL.Items.AddRange({Me.mnuEditPropCurveTL, Me.mnuProposalSetTL, Me.mnuDeleteTL})
         Me.ContextMenuForRoot.Items.AddRange({Me.mnuAddNewField})

@@ -51,6 +51,8 @@ Partial Module GeneralModule
                 End If
             End If
         Next
+        Curve.MinX = S.Min(Function(v) v.NS) : Curve.MaxX = S.Max(Function(v) v.NS) : Curve.MinY = S.Min(Function(v) v.TVD) : Curve.MaxY = S.Max(Function(v) v.TVD)
+        Curve.MinZ = S.Min(Function(v) -v.EW) : Curve.MaxZ = S.Max(Function(v) -v.EW) : Curve.MinVS = S.Min(Function(v) v.VS) : Curve.MaxVS = S.Max(Function(v) v.VS)
         If blnFlagModified Then Curve.IsModified = True
     End Sub
 

@@ -128,7 +128,7 @@ Public Class GraphSettings
     Public PropThickness As Single = 3, CurveThickness As Single = 2, AxesThickness As Single = 3
     Public HMinorGrid As Boolean = True, HMajorGrid As Boolean = True, MajorMinor As Boolean = True
     Public VMinorGrid As Boolean = True, VMajorGrid As Boolean = True, VMajorMinor As Boolean = True
-    Public XYOFFPT As New PointF(0.5, 0.5), VertOffPt As New PointF(0.5, 0.1), GXY_offpt As Point
+    Public XYOFFPT As New PointF(0.5, 0.5), VertOffPt As New PointF(0.1, 0.9), GXY_offpt As Point
     Public FrequencyCode As FrequencyCode = FrequencyCode.Smart
     Public DefComAnchor As TypeAnchor = TypeAnchor.Logical
     Public LabelsSettings As String

@@ -75,10 +75,13 @@ Public Module LT_LogModule
         Do While F.CurveData.Count <= 200
             F.CurveData.Add(New LT_Curve With {.TrackSettings = New LT_LogTrackSettings})
         Loop
-        If Names IsNot Nothing Then
-            For k As Integer = 0 To Math.Min(Names.GetUpperBound(0), 200)
-                F.CurveData(k).TrackSettings.Mnemonic = Names(k)
-                F.CurveData(k).Mnemonic = Names(k)
+        ' Column k holds the channel Names(Index(k)); a column mapped to no channel (index 0 past the time column) has no name.
+        Dim Index() As Integer = {LT_Viewer.arrTimeIndex, LT_Viewer.arrSurfDepthIndex, LT_Viewer.arrDepthIndex, Nothing, LT_Viewer.arrTimeIndex2}(Ndx)
+        If Names IsNot Nothing AndAlso Index IsNot Nothing Then
+            For k As Integer = 0 To Math.Min(Index.GetUpperBound(0), 200)
+                Dim Name As String = If((k = 0 OrElse Index(k) > 0) AndAlso Index(k) <= Names.GetUpperBound(0), Names(Index(k)), Nothing)
+                F.CurveData(k).TrackSettings.Mnemonic = Name
+                F.CurveData(k).Mnemonic = Name
             Next
         End If
         Select Case Mode

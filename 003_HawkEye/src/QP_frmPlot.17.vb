@@ -360,10 +360,10 @@ Partial Public Class QP_frmPlot
         Return New PointF(CSng(Size.Width / 2 * Abs(Sin(a))), CSng(Size.Height / 2 * Abs(Cos(a))))
     End Function
 
-    ''' <summary>The smallest standard scale at or above a value.</summary>
+    ''' <summary>The smallest standard scale at or above a value; for a negative value -S the scale above S, the auto fit's step back.</summary>
     Public Function GetClosestScale_Modified(ByVal Value As Single) As Single
         For Each s In Scales
-            If s >= Value Then Return s
+            If s >= Value AndAlso s > -Value Then Return s
         Next
         Return Scales(Scales.GetUpperBound(0))
     End Function

@@ -2,14 +2,16 @@ Imports System.Reflection
 
 ''' <summary>
 ''' Edits the plain settings (numbers, switches, names, colours) of the calling form's graphics: for
-''' the quick plot, MyGraphs and its colours.
+''' the quick plot, MyGraphs and its colours; for Form3D, the charts' label switches kept in strChartsSettings.
 ''' </summary>
 Public Class frmGraphicProperties
     Public strCallingForm As String = ""
     Private Settings As New List(Of KeyValuePair(Of Object, FieldInfo))
+    Private ReadOnly ChartSwitches() As String = {"blnShowSlotNames", "blnShowCasingsLabels", "blnShowLinks", "blnShowProjComments", "blnShowTargetFlag", "ShowCurvesCriticality"}
 
-    Private Sub AddSettings(ByVal target As Object)
+    Private Sub AddSettings(ByVal target As Object, Optional ByVal names() As String = Nothing)
         For Each f As FieldInfo In target.GetType.GetFields(BindingFlags.Public Or BindingFlags.Instance)
+            If names IsNot Nothing AndAlso Array.IndexOf(names, f.Name) < 0 Then Continue For
             If Not (f.FieldType.IsPrimitive OrElse f.FieldType Is GetType(String) OrElse f.FieldType Is GetType(Color)) Then Continue For
             Dim value As Object = f.GetValue(target)
             Dim i As Integer = gridProperties.Rows.Add(f.Name, If(TypeOf value Is Color, "", value))
@@ -22,10 +24,13 @@ Public Class frmGraphicProperties
     End Sub
 
     Private Sub frmGraphicProperties_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        If strCallingForm = "QuickPlot" Then
-            AddSettings(MyGraphs)
-            AddSettings(MyGraphs.colors)
-        End If
+        Select Case strCallingForm
+            Case "QuickPlot"
+                AddSettings(MyGraphs)
+                AddSettings(MyGraphs.colors)
+            Case "Form3D"
+                AddSettings(frm3D, ChartSwitches)
+        End Select
     End Sub
 
     Private Sub gridProperties_CellDoubleClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles gridProperties.CellDoubleClick
@@ -51,6 +56,9 @@ Public Class frmGraphicProperties
             Catch ex As Exception When TypeOf ex Is FormatException OrElse TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
             End Try
         Next
+        If strCallingForm <> "Form3D" Then Exit Sub
+        strChartsSettings = String.Join("|", ChartSwitches.Select(Function(n) n & "=" & CStr(GetType(Form3D).GetField(n).GetValue(frm3D))))
+        SaveSetting(strAppName, "Chart2D", "strChartsSettings", strChartsSettings)
     End Sub
 
 End Class

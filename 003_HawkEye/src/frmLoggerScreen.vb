@@ -60,6 +60,6 @@ Public Class frmLoggerScreen
             pnlChannels.Controls.Add(New LT_cntrl_ParmDisplay With {.Tag = p(0) & "|" & p(1), .ControlIndex = CInt(p(2)), .Location = New Point(0, Y)})
         Next
         pnlChannels.Parent.Height = pnlChannels.Controls.Count * RowHeight
-        If CurrentLASProject.ProjectDataFiles.Count > 0 Then HawkeyeLog.ToolStripDropDownButton2.DropDownItems("mnuTemplate1").PerformClick()
+        If LT_Viewer.curJob.timeloguid <> "" Then HawkeyeLog.ToolStripDropDownButton2.DropDownItems("mnuTemplate1").PerformClick()
     End Sub
 End Class

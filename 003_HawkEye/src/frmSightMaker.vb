@@ -34,7 +34,7 @@ Friend Class frmSightMaker
             Me.SuspendLayout()
             GetSettings()
 
-            Using fontt As New Font("Tahoma", 10, FontStyle.Bold, GraphicsUnit.Point, 1)
+            Dim fontt As New Font("Tahoma", 10, FontStyle.Bold, GraphicsUnit.Point, 1)
 
                 ComboBox1.Font = fontt
 
@@ -45,7 +45,6 @@ Friend Class frmSightMaker
                     ComboBox1.Items.Add(Format(valueLoop * 0.5, "0.0"))
                 Next valueLoop
 
-            End Using
 
             ' Only the field viewer edits the local value. Other viewers show the envelope value
             ' read-only.

@@ -4,9 +4,13 @@ Public Class frmStructure
     Private ta As New Dataset_TargetTableAdapters.StructTableAdapter
 
     Private Sub frmStructure_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        ta.FillByProjectID(ds.Struct, CurProject.Project_ID)
-        gridStructures.DataSource = ds.Struct
-        gridStructures.Columns("Struct_ID").ReadOnly = True
+        Try
+            ta.FillByProjectID(ds.Struct, CurProject.Project_ID)
+            gridStructures.DataSource = ds.Struct
+            gridStructures.Columns("Struct_ID").ReadOnly = True
+        Catch ex As Exception
+            LogException(ex, "", "")
+        End Try
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click

@@ -13,7 +13,7 @@ Public Class PlotTests
         Return bmp
     End Function
 
-    ''' <summary>The quick plot opens on the main form's curves (no project settings: factory settings) and paints the red well NE of the plan origin.</summary>
+    ''' <summary>The quick plot opens on the main form's curves (no project settings: factory settings) and paints the red well NE of the plan origin; the section's Auto fits the section to it.</summary>
     <Fact>
     Public Sub QuickPlotDrawsTheCurveInPlan()
         GeneralModule.LENUNIT = True
@@ -21,7 +21,7 @@ Public Class PlotTests
         Using f As New Form3D
             LT_Viewer.frm3D = f
             TVEngineSettings(f, f.Picture0)
-            CurXSurveys.Clear()
+            CurXSurveys.Clear() : CurProject = New clsProject
             Dim c As New XSurv With {.Curvename = "Work", .LineColor = -Color.Red.ToArgb}
             c.AddRow(0, 0, 0, 0, "") : c.AddRow(500, 0, 0, 0, "") : c.AddRow(700, 20, 45, 0, "")
             Xsurveycalculation(0, c, 2, False, False)
@@ -36,8 +36,48 @@ Public Class PlotTests
                     Assert.Contains(True, From dx In Enumerable.Range(-2, 5) From dy In Enumerable.Range(-2, 5) Select IsRed(xy.GetPixel(x + dx, y + dy)))
                     Assert.False(IsRed(xy.GetPixel(CInt(xy.Width / 2 - s.EW / 2 * k), y)))
                 End Using
+                ' Auto (its question closed) fits the section to the well: the axis at the next 1000 below it, the well drawn above the axis.
+                Dim closer As New Timer With {.Interval = 300}
+                AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(o) o.Modal AndAlso o IsNot qp).ToList.ForEach(Sub(o) o.Close())
+                closer.Start() : qp.btnVertAuto.PerformClick() : closer.Stop()
+                Assert.Equal(1000.0, MyGraphs.MaxTVD)
+                Using vs As Bitmap = Snap(qp.VertsecPic)
+                    Dim y As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y + (c.XSurvey(1).TVD - MyGraphs.MaxTVD) * MyGraphs.Vscaler)
+                    Assert.Contains(True, From dx In Enumerable.Range(-2, 5) Select IsRed(vs.GetPixel(CInt(vs.Width * MyGraphs.VertOffPt.X) + dx, y)))
+                End Using
                 qp.Close()
             End Using
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' The logger screen of a job opens on its time log of the day (the day file in the job folder, columns mapped by BuildTS):
+    ''' at 06:30 the depth (1030 on 1000-1120) is drawn blue at a quarter of the linear track, the WOB (32.5 on 10-40) red at three quarters.
+    ''' </summary>
+    <Fact>
+    Public Sub LogViewerDrawsTheTimeLogOfTheDay()
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath, "logtrack" & Guid.NewGuid.ToString("N")), rows As New List(Of String)
+        For t As Integer = 0 To 120
+            rows.Add(Format(Today.AddHours(6).AddMinutes(t), "yyyy-MM-ddTHH:mm:ss") & "Z," & (1000 + t) & "," & Str(40 - t / 4).Trim)
+        Next
+        Dim log As New WITSML_1_3_1_1.obj_logs With {.log = {New WITSML_1_3_1_1.obj_log With {.logData = rows.ToArray,
+            .logCurveInfo = {"TIME", "DEPTH", "WOB"}.Select(Function(m) New WITSML_1_3_1_1.cs_logCurveInfo With {.mnemonic = m, .uid = m}).ToArray}}}
+        IO.Directory.CreateDirectory(IO.Path.Combine(dir, "TL1"))
+        IO.File.WriteAllText(IO.Path.Combine(dir, "TL1", Format(Today, "yyyy_MM_dd") & ".xml"), SerializeObject(log, log.GetType))
+        Using f As New Form3D
+            LT_Viewer.frm3D = f : LT_Viewer.FolderRTJob = dir
+            LT_Viewer.curJob.timeloguid = "TL1" : LT_Viewer.curJob.arrTime = {"TIME", "DEPTH", "BITDEPTH", "FLOW", "WOB"}
+            BuildTS(log)
+            InitLoggerScreen("")
+            Using LoggerScreen
+                LoggerScreen.Show()
+                HawkeyeLog.CurrentLogViewPB.Refresh()
+                Dim bmp As Bitmap = HawkeyeLog.MyBMP, y As Integer = CInt(6.5 * HawkeyeLog.PixelsperInch * 3600 / HawkeyeLog.SecondsperInch)
+                Assert.Equal({"DEPTH", "WOB"}, HawkeyeLog.CurrentLogDefinition.TracksCollection(1).LogTrackSettings.Select(Function(s) s.Mnemonic))
+                Assert.Contains(True, From dx In Enumerable.Range(-2, 5) From dy In Enumerable.Range(-2, 5) Let c = bmp.GetPixel(155 + dx, y + dy) Select c.B > 200 AndAlso c.R < 80)
+                Assert.Contains(True, From dx In Enumerable.Range(-2, 5) From dy In Enumerable.Range(-2, 5) Select IsRed(bmp.GetPixel(305 + dx, y + dy)))
+            End Using
+        End Using
+        LT_Viewer.curJob = New LT_Viewer.JobInformation : IO.Directory.Delete(dir, True)
     End Sub
 End Class

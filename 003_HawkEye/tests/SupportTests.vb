@@ -4,10 +4,18 @@ Imports System.Windows.Forms
 Imports Surveys
 
 Public Class SupportTests
+    Implements IDisposable
+    Private frm As Form3D
+
+    ''' <summary>The test's main form goes with its timers, so none of them runs into the next test.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If frm IsNot Nothing Then frm.Dispose()
+    End Sub
+
     ''' <summary>A new main form with one computed curve (SurveyID 1, slot 7) as the current curve.</summary>
-    Private Shared Function MainFormWithCurve(ParamArray Stations As Double()()) As Form3D
+    Private Function MainFormWithCurve(ParamArray Stations As Double()()) As Form3D
         GeneralModule.LENUNIT = True
-        Dim frm As New Form3D
+        frm = New Form3D
         GetType(Form3D).Assembly.GetType("HawkEye.LT_Viewer").GetField("frm3D").SetValue(Nothing, frm)
         CurProject = New clsProject With {.LastDrillingSite = 7, .LastStructure = 3}
         Dim c As New XSurv With {.SurveyID = "1", .Curvename = "Plan A", .SlotID = 7}
