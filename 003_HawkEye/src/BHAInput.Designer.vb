@@ -9,7 +9,7 @@ Partial Class BHAInput
         Me.tabBHA = New TabPage With {.Name = "tabBHA", .Text = "BHA"}
         Me.gridJob = New DataGridView With {.Name = "gridJob", .Dock = DockStyle.Fill}
         Me.gridBHA = New DataGridView With {.Name = "gridBHA", .Dock = DockStyle.Fill}
-        Me.pnlButtons = New Panel With {.Name = "pnlButtons", .Dock = DockStyle.Bottom, .Height = 36}
+        Me.pnlButtons = New Panel With {.Name = "pnlButtons", .Dock = DockStyle.Bottom, .Size = New Size(624, 36)}
         Me.btnOK = New Button With {.Name = "btnOK", .Text = "OK", .Location = New Point(456, 6), .Anchor = AnchorStyles.Top Or AnchorStyles.Right}
         Me.btnCancel = New Button With {.Name = "btnCancel", .Text = "Cancel", .DialogResult = DialogResult.Cancel, .Location = New Point(537, 6), .Anchor = AnchorStyles.Top Or AnchorStyles.Right}
         Me.tabJobInfo.Controls.Add(Me.gridJob)

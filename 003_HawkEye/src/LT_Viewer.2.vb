@@ -67,7 +67,7 @@ Partial Module LT_Viewer
     End Function
 
     ''' <summary>
-    ''' Fills WellListTable from a named preset ("DemoJob", "RTLocalDB", "NOV-Test1",
+    ''' Fills WellListTable from a named preset ("DemoJob", "RTLocalDB", "PRIRIREX-Test1",
     ''' "HawkEyeRTNav") or, for any other value, from a packed string. The table is created on first
     ''' use.
     ''' </summary>
@@ -130,13 +130,13 @@ Partial Module LT_Viewer
             End With
 
             WellListTable.Rows.Add(tmpRow)
-        ElseIf outString = "NOV-Test1" Then
+        ElseIf outString = "PRIRIREX-Test1" Then
 
             tmpRow = WellListTable.NewRow
 
             With tmpRow
-                .Item("WellUid") = "NOV-Test1"
-                .Item("WellName") = "NOV-Test1"
+                .Item("WellUid") = "PRIRIREX-Test1"
+                .Item("WellName") = "PRIRIREX-Test1"
                 .Item("url") = "https://witsml.welldata.net/witsml/wmls.asmx"
                 .Item("username") = "UserName"
                 .Item("password") = "PS"

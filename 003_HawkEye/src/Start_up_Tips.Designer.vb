@@ -8,9 +8,9 @@ Partial Class Start_up_Tips
         Me.btnPrevious = New Button With {.Name = "btnPrevious", .Text = "< &Previous", .Location = New Point(390, 410), .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
         Me.btnNext = New Button With {.Name = "btnNext", .Text = "&Next >", .Location = New Point(471, 410), .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
         Me.btnClose = New Button With {.Name = "btnClose", .Text = "&Close", .DialogResult = DialogResult.Cancel, .Location = New Point(555, 410), .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
+        Me.ClientSize = New Size(640, 443)
         Me.Controls.AddRange(New Control() {Me.PictureBox1, Me.btnPrevious, Me.btnNext, Me.btnClose})
         Me.CancelButton = Me.btnClose
-        Me.ClientSize = New Size(640, 443)
         Me.Name = "Start_up_Tips"
         Me.StartPosition = FormStartPosition.CenterScreen
         Me.Text = "Start-up Tips"

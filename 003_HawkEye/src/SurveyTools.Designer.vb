@@ -5,7 +5,7 @@ Partial Class SurveyTools
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.gridTools = New DataGridView With {.Name = "gridTools", .Dock = DockStyle.Fill, .AllowUserToAddRows = False}
-        Me.pnlButtons = New Panel With {.Name = "pnlButtons", .Dock = DockStyle.Bottom, .Height = 36}
+        Me.pnlButtons = New Panel With {.Name = "pnlButtons", .Dock = DockStyle.Bottom, .Size = New Size(624, 36)}
         Me.btnOK = New Button With {.Name = "btnOK", .Text = "OK", .Location = New Point(456, 6), .Anchor = AnchorStyles.Top Or AnchorStyles.Right}
         Me.btnCancel = New Button With {.Name = "btnCancel", .Text = "Close", .DialogResult = DialogResult.Cancel, .Location = New Point(537, 6), .Anchor = AnchorStyles.Top Or AnchorStyles.Right}
         Me.pnlButtons.Controls.AddRange(New Control() {Me.btnOK, Me.btnCancel})

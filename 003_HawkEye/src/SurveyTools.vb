@@ -6,7 +6,7 @@ Public Class SurveyTools
         gridTools.DataSource = LT_Viewer.frm3D.ISCWSADataSet.TOOLDESCRIPTION
     End Sub
 
-    Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
+    Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click, btnCancel.Click
         Me.Close()
     End Sub
 

@@ -5,7 +5,7 @@ Partial Class frmGraphicProperties
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.gridProperties = New DataGridView With {.Name = "gridProperties", .AllowUserToAddRows = False, .AllowUserToDeleteRows = False, .RowHeadersVisible = False, .Dock = DockStyle.Fill}
-        Me.pnlButtons = New Panel With {.Name = "pnlButtons", .Dock = DockStyle.Bottom, .Height = 36}
+        Me.pnlButtons = New Panel With {.Name = "pnlButtons", .Dock = DockStyle.Bottom, .Size = New Size(364, 36)}
         Me.btnOK = New Button With {.Name = "btnOK", .Text = "OK", .DialogResult = DialogResult.OK, .Location = New Point(196, 6), .Anchor = AnchorStyles.Top Or AnchorStyles.Right}
         Me.btnCancel = New Button With {.Name = "btnCancel", .Text = "Cancel", .DialogResult = DialogResult.Cancel, .Location = New Point(277, 6), .Anchor = AnchorStyles.Top Or AnchorStyles.Right}
         Me.gridProperties.Columns.Add("Property", "Property")

@@ -5,7 +5,7 @@ Partial Class frmTextViewer
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.LASDATA = New TextBox With {.Name = "LASDATA", .Multiline = True, .ScrollBars = ScrollBars.Both, .WordWrap = False, .Dock = DockStyle.Fill, .Font = New Font("Courier New", 9.0!)}
-        Me.pnlButtons = New Panel With {.Name = "pnlButtons", .Dock = DockStyle.Bottom, .Height = 36}
+        Me.pnlButtons = New Panel With {.Name = "pnlButtons", .Dock = DockStyle.Bottom, .Size = New Size(624, 36)}
         Me.CSVPANEL = New Panel With {.Name = "CSVPANEL", .Location = New Point(0, 0), .Size = New Size(260, 36)}
         Me.lblHeaderLines = New Label With {.Name = "lblHeaderLines", .Text = "Header lines to skip:", .Location = New Point(8, 10), .Size = New Size(120, 20)}
         Me.txtHeaderLines = New TextBox With {.Name = "txtHeaderLines", .Text = "0", .Location = New Point(130, 7), .Size = New Size(40, 20)}
