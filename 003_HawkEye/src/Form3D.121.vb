@@ -246,11 +246,11 @@ Partial Public Class Form3D
     ''' <summary>Shows or hides the ISCWSA cylinders of one curve (well id) or all (-1), up to LastStation; no arguments apply the current settings.</summary>
     Public Sub ToggleISCWSACylinders(Optional ByVal blnShow As Boolean = False, Optional ByVal Mode As Integer = -1, Optional ByVal WellID As Integer = -1, Optional ByVal LastStation As Integer = 50000)
         If Mode = -1 Then Mode = intEllipseMode : blnShow = blnShowEllipses
-        Dim only As Integer = If(WellID <> -1 AndAlso CurXSurveys.IsContain(WellID), CurXSurveys(CStr(WellID)).IndexCurve, -1)
+        Dim only As Integer = If(WellID <> -1 AndAlso CurXSurveys.IsContain(CStr(WellID)), CurXSurveys(CStr(WellID)).IndexCurve, -1)
         For c As Integer = 0 To HLAEllipMesh.GetUpperBound(1)
             If only <> -1 AndAlso c <> only Then Continue For
             For s As Integer = 0 To HLAEllipMesh.GetUpperBound(0)
-                If HLAEllipMesh(s, c) IsNot Nothing Then HLAEllipMesh(s, c).Enable(blnShow AndAlso Mode <> 0 AndAlso s <= LastStation)
+                If HLAEllipMesh(s, c) IsNot Nothing Then HLAEllipMesh(s, c).Enable(blnShow AndAlso Mode > 1 AndAlso s <= LastStation)
             Next
         Next
         ActivateRenderTV()

@@ -211,10 +211,9 @@ Public Class XSurvs
         End Get
     End Property
 
+    ''' <summary>Whether a curve has this key: callers ask with the curve's SurveyID, as text or as a number.</summary>
     Public Function IsContain(ByVal Index As Object) As Boolean
-        If Index Is Nothing Then Return False
-        If TypeOf Index Is String Then Return Keys.Contains(Index)
-        Return CInt(Index) >= 1 AndAlso CInt(Index) <= Curves.Count
+        Return Index IsNot Nothing AndAlso Keys.Contains(CStr(Index))
     End Function
 
     Public Sub Add(ByVal Curve As Surveys.XSurv, ByVal Key As String)

@@ -36,9 +36,8 @@ Public Class SurveysTests
         curves.Add(New XSurv With {.Curvename = "B"}, "4")
         Assert.Equal("B", curves("4").Curvename)
         Assert.Equal("A", curves(1).Curvename)
-        Assert.True(curves.IsContain(2))
-        Assert.False(curves.IsContain(3))
-        Assert.False(curves.IsContain("2"))
+        Assert.True(curves.IsContain(4))
+        Assert.False(curves.IsContain(2))
         Assert.Throws(Of ArgumentException)(Sub() curves.Add(New XSurv, "4"))
     End Sub
 
