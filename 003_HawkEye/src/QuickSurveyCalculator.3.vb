@@ -2,9 +2,10 @@ Option Explicit On
 
 Partial Public Class QuickSurveyCalculator
     ''' <summary>
-    ''' The drill mode at point Index of List (1 slide, 0 rotate) from the surface RPM, torque and ROP
-    ''' of the points up to it and the current values: the averages come back, and the rotating or
-    ''' sliding averages of the mode found; the hookload changes over the window and at a change of mode.
+    ''' The drill mode at point Index of List (1 slide, 0 rotate): sliding when the current RPM is at most
+    ''' half the rotating one. The averages of the surface RPM, torque and ROP of the points up to it and
+    ''' the current values come back, and the rotating or sliding averages of the mode found; the
+    ''' hookload changes over the window and at a change of mode.
     ''' </summary>
     Public Shared Sub SearchDrillMode(ByVal List As List(Of clsQuickSurvey), ByRef Mode As Integer, ByVal Index As Integer, ByVal MD As Double,
                                       ByVal RPM As Double, ByVal Torque As Double, ByVal ROP As Double, ByRef AvgRPM As Double, ByRef AvgTorque As Double,
@@ -23,7 +24,7 @@ Partial Public Class QuickSurveyCalculator
             DeltaHLConnection = List(Index).Hookload - List(first).Hookload
         End If
         AvgRPM /= n : AvgTorque /= n : AvgROP /= n
-        Mode = If(AvgRPM <= 0.5 * Math.Max(PreAvgRotRPM, maxRPM), 1, 0)
+        Mode = If(RPM <= 0.5 * Math.Max(PreAvgRotRPM, maxRPM), 1, 0)
         If Mode = 1 Then
             PreAvgSlideRPM = AvgRPM : PreAvgSlideTorque = AvgTorque : PreAvgSlideROP = AvgROP
         Else
