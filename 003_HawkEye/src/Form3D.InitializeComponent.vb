@@ -1592,7 +1592,7 @@ Partial Public Class Form3D
         Me.GridWellData.Dock = DockStyle.Fill : Me.SurveysContainer.Panel2.Controls.Add(Me.GridWellData) : Me.GridWellData.ContextMenuStrip = Me.ContextMenuForGrid
         Me.GridWellData.BeginInit()
         Me.GridWellData.DataRowTemplate = Me.dataRowTemplate2 : Me.GridWellData.DataRowTemplateStyles.Add(Me.dataRowStyle1)
-        Me.GridWellData.FixedHeaderRows.Add(Me.TextRow1) : Me.GridWellData.FixedHeaderRows.Add(Me.ColumnManagerRow1) : Me.GridWellData.FixedHeaderRows.Add(Me.InsertionRow1)
+        Me.GridWellData.FixedHeaderRows.Add(Me.TextRow1) : Me.GridWellData.FixedHeaderRows.Add(Me.ColumnManagerRow2) : Me.GridWellData.FixedHeaderRows.Add(Me.InsertionRow1)
         Me.GridWellData.EndInit()
         Me.gridMY.Dock = DockStyle.Fill : Me.TabMY.Controls.Add(Me.gridMY)
         Me.gridMY.BeginInit()
@@ -1603,7 +1603,7 @@ Partial Public Class Form3D
         Me.gridMY.FixedHeaderRows.Add(Me.ColumnManagerRow4) : Me.gridMY.FixedHeaderRows.Add(Me.InsertionRow3)
         Me.cellDataRow2dbl3 = Me.DataRow2.Cells("dbl3")
         Me.gridMY.EndInit()
-        Me.GridControl1.FixedHeaderRows.Add(Me.ColumnManagerRow2)
+        Me.GridControl1.FixedHeaderRows.Add(Me.ColumnManagerRow1)
         Me.splitProximity.Dock = DockStyle.Fill : Me.tabProximity.Controls.Add(Me.splitProximity)
         Me.picProximity.Dock = DockStyle.Fill : Me.splitProximity.Panel1.Controls.Add(Me.picProximity)
         Me.PnlProximity.Dock = DockStyle.Fill : Me.splitProximity.Panel2.Controls.Add(Me.PnlProximity)

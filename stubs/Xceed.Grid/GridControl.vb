@@ -186,8 +186,12 @@ Namespace Xceed.Grid
             Next
             Columns.Clear()
             Dim tcells = DataRowTemplate.Cells
+            Dim props = If(V.DataSource Is Nothing OrElse V.BindingContext Is Nothing, Nothing, V.BindingContext(V.DataSource, V.DataMember).GetItemProperties())
             For Each d As DataGridViewColumn In V.Columns.Cast(Of DataGridViewColumn).OrderBy(Function(x) x.Index)
                 Dim name = If(d.DataPropertyName <> "", d.DataPropertyName, d.Name), c As Column = Nothing
+                ' Mono makes the columns bound to a list that is not an IBindingList read-only; only a read-only property is.
+                Dim p = If(props Is Nothing OrElse d.DataPropertyName = "", Nothing, props.Find(d.DataPropertyName, True))
+                If p IsNot Nothing Then d.ReadOnly = p.IsReadOnly
                 If Not cache.TryGetValue(name, c) Then c = New DataBoundColumn(name) : cache(name) = c
                 c.D = d : Columns.Add(c)
                 If c.T Is Nothing Then c.T = New DataCell

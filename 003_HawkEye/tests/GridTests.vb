@@ -1,0 +1,70 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Surveys
+
+''' <summary>The well-data grid of Form3D, set up as the start sets it, showing the curve chosen in the tree.</summary>
+Public Class GridTests
+    ''' <summary>Form3D with its engine and grid as Form3D_Load sets them up, in an open project, showing a vertical curve with stations at 0, 1000 and 2000 ft.</summary>
+    Private Shared Function ShowCurve(ByRef v As DataGridView) As Form3D
+        GeneralModule.LENUNIT = True
+        intViewer = TypeUsage.Field
+        CurXSurveys.Clear() : CurProject = New clsProject
+        indexWorkCurve = -1 : indexProposalCurve = -1 : indexCurrentCurve = -1
+        Dim f As New Form3D, empty As New XSurv
+        TVEngineSettings(f, f.Picture0) : f.CreateSceneObjects()
+        empty.AddRow(0, 0, 0, 0, "", "", "")
+        f.GridWellData.DataSource = empty.XSurvey
+        f.FormatGrid(True, "")
+        Dim c As New XSurv With {.Curvename = "Work", .SurveyType = "SURVEY", .ListBHANo = "", .Well_ID = 1, .IndexCurve = 1}
+        c.AddRow(0, 0, 0, 0, "") : c.AddRow(1000, 0, 0, 0, "") : c.AddRow(2000, 0, 0, 0, "")
+        Xsurveycalculation(0, c, 2, False, False)
+        c.IsModified = False
+        CurXSurveys.Add(c, "1")
+        indexWorkCurve = 1
+        f.FillGrids(1)
+        v = f.GridWellData.Controls.OfType(Of DataGridView).First(Function(g) g.DataSource Is c.XSurvey)
+        v.CreateControl()
+        Return f
+    End Function
+
+    ''' <summary>The user clicks the cell, types Text and presses Enter; False when the grid keeps the edit open.</summary>
+    Private Shared Function Edit(ByVal v As DataGridView, ByVal Row As Integer, ByVal Field As String, ByVal Text As String) As Boolean
+        Dim col As Integer = v.Columns(Field).Index
+        v.CurrentCell = v.Rows(Row).Cells(col)
+        GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(v, {New DataGridViewCellEventArgs(col, Row)})
+        v.BeginEdit(True)
+        v.EditingControl.Text = Text
+        Return v.EndEdit()
+    End Function
+
+    ''' <summary>An Inc typed at 1000 ft goes into the curve, which is recalculated from there to its end, in the grid too.</summary>
+    <Fact>
+    Public Sub EditedIncRecalculatesTheCurve()
+        Dim v As DataGridView = Nothing
+        Using f As Form3D = ShowCurve(v)
+            Assert.True(Edit(v, 1, "Inc", "10"))
+            Dim c As XSurv = CurXSurveys("1")
+            Assert.Equal(10, c.XSurvey(1).Inc)
+            Assert.Equal(994.93, c.XSurvey(1).TVD, 2)
+            Assert.Equal(174.09, c.XSurvey(2).NS, 2)
+            Assert.Equal(174.09, CDbl(f.GridWellData.DataRows(2).Cells("NS").Value), 2)
+            Assert.True(c.IsModified)
+        End Using
+    End Sub
+
+    ''' <summary>An MD outside its neighbours' and an Inc over 180 are refused with the row's error, the edit kept open and the curve unchanged.</summary>
+    <Fact>
+    Public Sub OutOfRangeEditsAreRefused()
+        Dim v As DataGridView = Nothing
+        Using f As Form3D = ShowCurve(v)
+            Assert.False(Edit(v, 1, "MD", "2500"))
+            Assert.StartsWith("MD must be within the range : 0.00 < MD < 2000.00.", f.GridWellData.DataRows(1).ErrorDescription)
+            v.CancelEdit() : v.EndEdit()
+            Assert.False(Edit(v, 1, "Inc", "200"))
+            Assert.StartsWith("Inc value must be in range", f.GridWellData.DataRows(1).ErrorDescription)
+            Assert.Equal(1000, CurXSurveys("1").XSurvey(1).MD)
+            Assert.Equal(0, CurXSurveys("1").XSurvey(1).Inc)
+            Assert.False(CurXSurveys("1").IsModified)
+        End Using
+    End Sub
+End Class
