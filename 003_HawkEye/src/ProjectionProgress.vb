@@ -1,9 +1,4 @@
+''' <summary>The projections' progress window: the same window as ProgressInfo.</summary>
 Public Class ProjectionProgress
-
-    ' The OK button is shown once the work has finished; it only closes the message.
-    Private Sub btnOKProgress_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOKProgress.Click
-        Me.TopMost = False
-        Me.Hide()
-    End Sub
-
+    Inherits ProgressInfo
 End Class
