@@ -83,8 +83,8 @@ Partial Public Module Proximity
             For k As Integer = Math.Max(0, StartStation) To ref.XSurvey.Count - 1
                 Dim s As Survey = ref.XSurvey(k)
                 Dim hs As Boolean = s.Inc >= MagnetictoHighSide
-                Dim m As mindist = Measure(s.NS, s.EW, s.TVD - ref.Subsea, If(hs, s.Inc, 0), If(hs, s.Azm, 0), s, off, r1, r2)
-                Dim near As Survey = off.XSurvey.OrderBy(Function(x) Math.Abs(x.MD - m.MDTo)).First
+                Dim near As Survey = Nothing
+                Dim m As mindist = Measure(s.NS, s.EW, s.TVD - ref.Subsea, If(hs, s.Inc, 0), If(hs, s.Azm, 0), s, off, r1, r2, near)
                 Dim row As DataRow = tbl.NewRow
                 row("MD") = s.MD : row("Dist") = m.distance : row("CurveID") = off.Well_ID : row("ToMD") = m.MDTo
                 row("ErrorSigma") = Sigma2D : row("Sigma1") = r1 : row("Sigma2") = r2 : row("SepFactor") = m.SP
@@ -141,7 +141,7 @@ Partial Public Module DataModule
         If f Is Nothing OrElse Not CurXSurveys.IsContain(CStr(indexCurrentCurve)) Then Exit Sub
         Dim p As InfoStation = f.curPoint, sub0 As Double = CurXSurveys(CStr(indexCurrentCurve)).Subsea
         Dim hs As Boolean = p.Inc > MagnetictoHighSide
-        Dim i As Double = If(hs, p.Inc, 0) * Math.PI / 180, a As Double = If(hs, p.Azm, 0) * Math.PI / 180
+        Dim inc As Double = If(hs, p.Inc, 0), azm As Double = If(hs, p.Azm, 0)
         Const R As Double = 512, Px As Integer = 512
         Dim k As Single = CSng(Px / (2 * R))
         If String.IsNullOrEmpty(f.TCImagePath) Then f.TCImagePath = IO.Path.Combine(IO.Path.GetTempPath(), "HawkEyeTC.bmp")
@@ -159,8 +159,9 @@ Partial Public Module DataModule
                     For Each s As Surveys.Survey In off.XSurvey
                         Dim dn As Double = s.NS - p.NS, de As Double = s.EW - p.EW, dv As Double = (s.TVD - off.Subsea) - (p.TVD - sub0)
                         If dn * dn + de * de + dv * dv <= R * R Then
-                            Dim ud As Double = dn * Math.Cos(i) * Math.Cos(a) + de * Math.Cos(i) * Math.Sin(a) - dv * Math.Sin(i)
-                            pts.Add(New PointF(CSng(Px / 2 + (-dn * Math.Sin(a) + de * Math.Cos(a)) * k), CSng(Px / 2 - ud * k)))
+                            Dim ud, lr As Double
+                            GetHighSideRight(dn, de, dv, inc, azm, ud, lr)
+                            pts.Add(New PointF(CSng(Px / 2 + lr * k), CSng(Px / 2 - ud * k)))
                         End If
                         If pts.Count > 0 AndAlso (dn * dn + de * de + dv * dv > R * R OrElse s Is off.XSurvey(off.XSurvey.Count - 1)) Then
                             If pts.Count > 1 Then g.DrawLines(pen, pts.ToArray) Else g.FillEllipse(pen.Brush, pts(0).X - 3, pts(0).Y - 3, 6, 6)

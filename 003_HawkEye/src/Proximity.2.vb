@@ -46,9 +46,7 @@ Partial Public Module Proximity
                                            .Fromcurve = RefCurve, .ToCurve = id, .TypeDist = Kind, .UD_NorthRef = dn, .LR_NorthRef = de, .FromInc = p.Inc, .FromAzm = p.Azm}
                 If m.distance > MaxScale Then Continue For
                 If Kind = "Normal" Then
-                    Dim i As Double = p.Inc * DTR, az As Double = p.Azm * DTR
-                    m.ud = dn * Math.Cos(i) * Math.Cos(az) + de * Math.Cos(i) * Math.Sin(az) - dv * Math.Sin(i)
-                    m.lr = -dn * Math.Sin(az) + de * Math.Cos(az)
+                    GetHighSideRight(dn, de, dv, p.Inc, p.Azm, m.ud, m.lr)
                 Else
                     m.ud = dn : m.lr = de
                 End If
@@ -63,22 +61,20 @@ Partial Public Module Proximity
     ''' The least distance from a point (north, east, TVD less Subsea) to a curve: the offset to it
     ''' high side (ud) and right (lr) of a hole at Inc/Azm (north and east at 0/0), ToVector on the
     ''' same datum, the ellipsoid radii on the line of station RefSt (R1) and of the curve's nearest
-    ''' station (R2), and their separation factor (SP, 1000000 with no error).
+    ''' station (R2, that station in Near), and their separation factor (SP, 1000000 with no error).
     ''' </summary>
     Private Function Measure(ByVal PN As Double, ByVal PE As Double, ByVal PV As Double, ByVal Inc As Double, ByVal Azm As Double, ByVal RefSt As Survey,
-                             ByVal off As XSurv, ByRef R1 As Double, ByRef R2 As Double) As mindist
+                             ByVal off As XSurv, ByRef R1 As Double, ByRef R2 As Double, Optional ByRef Near As Survey = Nothing) As mindist
         Dim m As mindist = NearestOnStations(off.XSurvey, PN, PE, PV + off.Subsea)
         m.ToVector.y -= CSng(off.Subsea)
         Dim dn As Double = -m.UD_NorthRef, de As Double = -m.LR_NorthRef, dv As Double = m.ToVector.y - PV
-        Dim i As Double = Inc * DTR, a As Double = Azm * DTR
-        m.ud = dn * Math.Cos(i) * Math.Cos(a) + de * Math.Cos(i) * Math.Sin(a) - dv * Math.Sin(i)
-        m.lr = -dn * Math.Sin(a) + de * Math.Cos(a)
+        GetHighSideRight(dn, de, dv, Inc, Azm, m.ud, m.lr)
         m.UD_NorthRef = dn : m.LR_NorthRef = de : m.FromInc = Inc : m.FromAzm = Azm
         m.From = New D3DVECTOR With {.x = CSng(PE), .y = CSng(PV), .z = CSng(PN)}
         m.ToCurve = off.Well_ID : m.intColor = off.LineColor
-        Dim near As Survey = off.XSurvey.OrderBy(Function(x) Math.Abs(x.MD - m.MDTo)).First
+        Near = off.XSurvey.OrderBy(Function(x) Math.Abs(x.MD - m.MDTo)).First
         Dim d As Double = Math.Max(m.distance, 0.000001)
-        R1 = EllipsoidRadius(RefSt, dn / d, de / d, dv / d) : R2 = EllipsoidRadius(near, dn / d, de / d, dv / d)
+        R1 = EllipsoidRadius(RefSt, dn / d, de / d, dv / d) : R2 = EllipsoidRadius(Near, dn / d, de / d, dv / d)
         m.SP = If(R1 + R2 = 0, 1000000, m.distance / (R1 + R2))
         Return m
     End Function

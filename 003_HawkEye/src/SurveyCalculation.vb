@@ -107,6 +107,17 @@ Partial Module GeneralModule
         OutEW = EW + UD * Math.Cos(i) * Math.Sin(a) + LR * Math.Cos(a)
     End Sub
 
+    ''' <summary>
+    ''' The offset (DN north, DE east, DV down) seen from a hole at Inc/Azm: UD above it (high side)
+    ''' and LR right of it; the inverse of GetOffsetCoordinates.
+    ''' </summary>
+    Public Sub GetHighSideRight(ByVal DN As Double, ByVal DE As Double, ByVal DV As Double, ByVal Inc As Double, ByVal Azm As Double,
+                                ByRef UD As Double, ByRef LR As Double)
+        Dim i As Double = Inc * RadPerDeg, a As Double = Azm * RadPerDeg
+        UD = DN * Math.Cos(i) * Math.Cos(a) + DE * Math.Cos(i) * Math.Sin(a) - DV * Math.Sin(i)
+        LR = -DN * Math.Sin(a) + DE * Math.Cos(a)
+    End Sub
+
     ''' <summary>DLS of the arc that leaves point 1 along (Inc, Azm) and passes through point 2.</summary>
     Public Function GetRMinFromCoordinates(ByVal TVD1 As Double, ByVal NS1 As Double, ByVal EW1 As Double, ByVal Inc As Double, ByVal Azm As Double,
                                            ByVal TVD2 As Double, ByVal NS2 As Double, ByVal EW2 As Double) As Double
