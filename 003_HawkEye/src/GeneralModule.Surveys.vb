@@ -35,8 +35,7 @@ Partial Module GeneralModule
                 b.DLS = If(cl > 0, dl / d2r / cl * unit, 0)
                 b.Build = If(cl > 0, (b.Inc - a.Inc) / cl * unit, 0)
                 b.Turn = If(cl > 0, turn / cl * unit, 0)
-                Dim tf As Double = Math.Atan2(Math.Sin(i2) * Math.Sin(dA), Math.Sin(i2) * Math.Cos(i1) * Math.Cos(dA) - Math.Cos(i2) * Math.Sin(i1)) / d2r
-                b.TF = If(dl < 0.0000001, 0, If(tf < 0, tf + 360, tf))
+                b.TF = If(dl < 0.0000001, 0, QuickSurveyCalculator.CourseTF(a.Inc, a.Azm, b.Inc, b.Azm))
             End If
             If blnFull Then
                 Dim ns As Double = b.NS - slotNS, ew As Double = b.EW - slotEW

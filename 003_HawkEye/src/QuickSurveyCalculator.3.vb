@@ -36,8 +36,8 @@ Partial Public Class QuickSurveyCalculator
 
     ''' <summary>The toolface (0..360) of the turn from (Inc1, Azm1) to (Inc2, Azm2): 0 builds, 90 turns right.</summary>
     Public Shared Function CourseTF(ByVal Inc1 As Double, ByVal Azm1 As Double, ByVal Inc2 As Double, ByVal Azm2 As Double) As Double
-        Dim dAzm As Double = NormalizeAzmSim(Azm2 - Azm1 + 180) - 180
-        Return NormalizeAzmSim(Math.Atan2(dAzm * Math.Sin((Inc1 + Inc2) / 2 * DTR), Inc2 - Inc1) / DTR)
+        Dim i1 As Double = Inc1 * DTR, i2 As Double = Inc2 * DTR, dA As Double = (Azm2 - Azm1) * DTR
+        Return NormalizeAzmSim(Math.Atan2(Math.Sin(i2) * Math.Sin(dA), Math.Sin(i2) * Math.Cos(i1) * Math.Cos(dA) - Math.Cos(i2) * Math.Sin(i1)) / DTR)
     End Function
 
     ''' <summary>The mean of the values present (above -999) of the points, else Given.</summary>
