@@ -56,14 +56,18 @@ Public Class PlotTests
     ''' </summary>
     <Fact>
     Public Sub LogViewerDrawsTheTimeLogOfTheDay()
-        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath, "logtrack" & Guid.NewGuid.ToString("N")), rows As New List(Of String)
-        For t As Integer = 0 To 120
-            rows.Add(Format(Today.AddHours(6).AddMinutes(t), "yyyy-MM-ddTHH:mm:ss") & "Z," & (1000 + t) & "," & Str(40 - t / 4).Trim)
-        Next
-        Dim log As New WITSML_1_3_1_1.obj_logs With {.log = {New WITSML_1_3_1_1.obj_log With {.logData = rows.ToArray,
-            .logCurveInfo = {"TIME", "DEPTH", "WOB"}.Select(Function(m) New WITSML_1_3_1_1.cs_logCurveInfo With {.mnemonic = m, .uid = m}).ToArray}}}
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath, "logtrack" & Guid.NewGuid.ToString("N")), log As WITSML_1_3_1_1.obj_logs = Nothing
         IO.Directory.CreateDirectory(IO.Path.Combine(dir, "TL1"))
-        IO.File.WriteAllText(IO.Path.Combine(dir, "TL1", Format(Today, "yyyy_MM_dd") & ".xml"), SerializeObject(log, log.GetType))
+        ' The viewer opens on the day it is made: today's file and, should midnight pass before it is made, tomorrow's.
+        For Each day As Date In {Today, Today.AddDays(1)}
+            Dim rows As New List(Of String)
+            For t As Integer = 0 To 120
+                rows.Add(Format(day.AddHours(6).AddMinutes(t), "yyyy-MM-ddTHH:mm:ss") & "Z," & (1000 + t) & "," & Str(40 - t / 4).Trim)
+            Next
+            log = New WITSML_1_3_1_1.obj_logs With {.log = {New WITSML_1_3_1_1.obj_log With {.logData = rows.ToArray,
+                .logCurveInfo = {"TIME", "DEPTH", "WOB"}.Select(Function(m) New WITSML_1_3_1_1.cs_logCurveInfo With {.mnemonic = m, .uid = m}).ToArray}}}
+            IO.File.WriteAllText(IO.Path.Combine(dir, "TL1", Format(day, "yyyy_MM_dd") & ".xml"), SerializeObject(log, log.GetType))
+        Next
         Using f As New Form3D
             LT_Viewer.frm3D = f : LT_Viewer.FolderRTJob = dir
             LT_Viewer.curJob.timeloguid = "TL1" : LT_Viewer.curJob.arrTime = {"TIME", "DEPTH", "BITDEPTH", "FLOW", "WOB"}
