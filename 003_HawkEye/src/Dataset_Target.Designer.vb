@@ -182,7 +182,7 @@ Partial Public Class Dataset_Target
         Inherits TypedDataTable(Of SlotsRow)
         Public Sub New()
             MyBase.New("Slots", "Slot_ID+:i,Struct_ID:i,Slot_Name:s,Easting:d,Northing:d,North_Offset:d,East_Offset:d,ELEVATION:d," &
-                       "Elevation_Referenced_to:i,GEOMAGNETICS:s,dbl1:d,bln1:b,TypeSlot:i,welluid:s,wellboreuid:s,Convergence:s", Function(b) New SlotsRow(b))
+                       "Elevation_Referenced_to:i,GEOMAGNETICS:s,dbl1:d,bln1:b,TypeSlot:i,welluid:s,wellboreuid:s,Convergence:s,Computers_Slot_Name:s", Function(b) New SlotsRow(b))
         End Sub
         Public Function FindBySLOT_ID(ByVal SLOT_ID As Integer) As SlotsRow
             Return FindRow(SLOT_ID)
@@ -248,7 +248,7 @@ Partial Public Class Dataset_Target
         Inherits TypedDataTable(Of DataRow)
         Public Sub New()
             MyBase.New("WinSURV3DSettings", "ProjectID*:i,IndexWorkCurve:i,IndexProposalCurve:i,OpenedStructures:s,OpenedSlots:s," &
-                       "OpenedCurves:s,CameraSetup:s,Field3:s")
+                       "OpenedCurves:s,CameraSetup:s,Field3:s,OpenTargets:s")
         End Sub
     End Class
 
