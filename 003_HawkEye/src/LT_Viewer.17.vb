@@ -372,7 +372,7 @@ Partial Module LT_Viewer
                 If trajectory.trajectoryStation(trajectory.trajectoryStation.Count - 1).md.Value < trajectory.trajectoryStation(0).md.Value Then SourceStatus = False
                 If IsPlaybackMode = False Then
                     If UseLocalServer_RT = True Then
-                        ' Local server and playback start up to two stations before StationIndex.
+                        ' Local server and playback load the stations up to two before StationIndex.
                         ' With 10 stations, StationIndex 9 gives 9, 8 gives 7 and 5 gives 3.
                         If StationIndex = trajectory.trajectoryStation.Count - 1 Then
                             FirstID = StationIndex
@@ -382,7 +382,7 @@ Partial Module LT_Viewer
                             FirstID = StationIndex - 2
                         End If
                     Else
-                        ' A remote server only contributes the last station.
+                        ' A remote server's stations are all loaded.
                         FirstID = trajectory.trajectoryStation.Count - 1
                     End If
                 Else

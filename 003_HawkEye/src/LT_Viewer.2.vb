@@ -111,7 +111,7 @@ Partial Module LT_Viewer
             With tmpRow
                 .Item("WellUid") = "bafbb90d-e03b-4378-8100-8a40ebe85156"
                 .Item("WellName") = "Test Job - Simulator"
-                .Item("url") = "https://witsml.welldata.net/witsml/wmls.asmx"
+                .Item("url") = GetSetting(strAppName, "WITSML", "StoreURL", "https://witsml.welldata.net/witsml/wmls.asmx")
                 .Item("username") = "demowitsml"
                 .Item("password") = "<witsml-password>"
                 .Item("servername") = "DemoServer"
@@ -137,7 +137,7 @@ Partial Module LT_Viewer
             With tmpRow
                 .Item("WellUid") = "PRIRIREX-Test1"
                 .Item("WellName") = "PRIRIREX-Test1"
-                .Item("url") = "https://witsml.welldata.net/witsml/wmls.asmx"
+                .Item("url") = GetSetting(strAppName, "WITSML", "StoreURL", "https://witsml.welldata.net/witsml/wmls.asmx")
                 .Item("username") = "UserName"
                 .Item("password") = "PS"
                 .Item("servername") = "ServerName"
@@ -159,12 +159,12 @@ Partial Module LT_Viewer
             With tmpRow
                 .Item("WellUid") = "bafbb90d-e03b-4378-8100-8a40ebe85156"
                 .Item("WellName") = "Test Job - Simulator"
-                .Item("url") = "https://witsml.welldata.net/witsml/wmls.asmx"
+                .Item("url") = GetSetting(strAppName, "WITSML", "StoreURL", "https://witsml.welldata.net/witsml/wmls.asmx")
                 .Item("username") = "demowitsml"
                 .Item("password") = "<witsml-password>"
                 .Item("servername") = "DemoServer"
                 .Item("SQLName") = "SQLServerExpress"
-                .Item("Address") = "10.0.0.202"
+                .Item("Address") = GetSetting(strAppName, "Database", "RTServerAddress", "10.0.0.202")
                 .Item("DatabaseID") = "HawkEyeRTNav"
                 .Item("SQLUS") = "sa"
                 .Item("SQLPS") = "<sql-password>"

@@ -250,11 +250,11 @@ Partial Module LT_Viewer
         Next
     End Sub
 
-    ''' <summary>Adds the trajectory's stations from FirstID on to the curve; a station at the curve's last MD replaces its angles.</summary>
-    Public Sub GetRTSurveysFromWITSMLServer(ByVal CurveID As Integer, ByVal trajectory As WITSML_1_3_1_1.obj_trajectory, ByVal FirstID As Integer)
+    ''' <summary>Adds the trajectory's stations up to LastIndex to the curve, as GetRTSurveysFromSurconServer does; a station at the curve's last MD replaces its angles.</summary>
+    Public Sub GetRTSurveysFromWITSMLServer(ByVal CurveID As Integer, ByVal trajectory As WITSML_1_3_1_1.obj_trajectory, ByVal LastIndex As Integer)
         If Not CurXSurveys.IsContain(CurveID) OrElse trajectory.trajectoryStation Is Nothing Then Exit Sub
         Dim C As Surveys.SurveyCollection = CurXSurveys(CStr(CurveID)).XSurvey
-        For i As Integer = Math.Max(FirstID, 0) To trajectory.trajectoryStation.Count - 1
+        For i As Integer = 0 To Math.Min(LastIndex, trajectory.trajectoryStation.Count - 1)
             With trajectory.trajectoryStation(i)
                 If .md Is Nothing OrElse .incl Is Nothing OrElse .azi Is Nothing Then Continue For
                 Dim lastMD As Double = If(C.Count > 0, C(C.Count - 1).MD, -1)

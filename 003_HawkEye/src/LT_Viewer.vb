@@ -616,7 +616,7 @@ Partial Module LT_Viewer
     Private FirstTimeRunGetMessages As Boolean = True
 
 #Region "New Information from 2nd server for data reconcilliation"
-    Public SecondURL As String = "https://interact.slb.com/Witsml/Store/Store.asmx"
+    Public SecondURL As String = GetSetting(strAppName, "WITSML", "SecondURL", "https://interact.slb.com/Witsml/Store/Store.asmx")
     Public SecondUN As String = "witsml_user"
     Public SecondPS As String = "YOUR_PASSWORD"
     Public SecondWelluid As String = ""
