@@ -56,7 +56,7 @@ Partial Public Class Form3D
                 End If
 
                 ' Image.FromFile keeps the bitmap file locked until the image is disposed.
-                sender.Image = Image.FromFile(ApplicationPath & "\" & "Textures" & "\" & CurTarget.Texture_Name)
+                sender.Image = Image.FromFile((ApplicationPath & "\" & "Textures" & "\" & CurTarget.Texture_Name).Replace("\"c, Path.DirectorySeparatorChar))
                 EDITTARGETGROUP.Tag = True
 
 

@@ -274,7 +274,7 @@ Partial Public Class Form3D
   End Sub
 
   Private Sub BHAInput_Click(sender As System.Object, e As System.EventArgs) Handles BHAInput.Click
-    Me.BHAInput.Show()
+    My.Forms.BHAInput.Show()
   End Sub
 
   Private Sub btnSaveTL_Click(sender As System.Object, e As System.EventArgs)

@@ -146,8 +146,10 @@ Partial Module GeneralModule
             For j As Integer = 0 To 1
                 Dim p As Integer = If(Pat.Length > j AndAlso IsNumeric(Pat(j)), CInt(Pat(j)), j)
                 Dim Tex As String = If(p >= 2, Setting("picTex" & (p - 2), ""), "")
+                ' As in the sight editor, a texture not set or gone is the default one.
+                If p >= 2 AndAlso Not IO.File.Exists(Tex) Then Tex = ApplicationPath & "\Textures\greenbrown.bmp"
                 If Tex <> "" AndAlso IO.File.Exists(Tex) Then
-                    Brushes(j) = New TextureBrush(Drawing.Image.FromFile(Tex))
+                    Brushes(j) = New TextureBrush(Drawing.Image.FromFile(Tex.Replace("\"c, IO.Path.DirectorySeparatorChar)))
                 Else
                     Brushes(j) = New SolidBrush(Col("lblColor" & (p Mod 2)))
                 End If

@@ -134,7 +134,7 @@ Friend Class Textures
             If Microsoft.VisualBasic.Right(tmp_Path, 1) <> "\" Then tmp_Path = tmp_Path & "\"
             Dim searchFile As String = tmp_Path & File1.Items(File1.SelectedIndex)
             If FromTextureForm Then
-                Dim imgTest As Image = Image.FromFile(searchFile)
+                Dim imgTest As Image = Image.FromFile(searchFile.Replace("\"c, Path.DirectorySeparatorChar))
                 ' A texture needs even width and height, each at most 1024: 512x256 passes, while
                 ' 1024x1023 and 2048x2048 fail.
                 If imgTest.Width Mod 2 = 0 AndAlso imgTest.Height Mod 2 = 0 AndAlso imgTest.Width <= 1024 AndAlso imgTest.Height <= 1024 Then
@@ -250,7 +250,7 @@ Friend Class Textures
         Dim Xscale, Yscale As Short
         Xscale = PixelsToTwipsX(Image1.Width)
         Yscale = PixelsToTwipsY(Image1.Height)
-        Dim Pic As Image = Image.FromFile(Filename)
+        Dim Pic As Image = Image.FromFile(Filename.Replace("\"c, Path.DirectorySeparatorChar))
         ' For wide pictures the height is derived from the width. E.g. a 65x50 box with a 256x128
         ' picture becomes about 65x32, moved down by about 9 px.
         If (Pic.Width >= Pic.Height) Then 'tries to scale prportional to set pic's width
@@ -271,7 +271,7 @@ Friend Class Textures
             Image1.Top = TwipsToPixelsY(PixelsToTwipsY(Image1.Top) + (Yscale - PixelsToTwipsY(Image1.Height)) / 2)
         End If
         Pic = Nothing
-        Image1.Image = Image.FromFile(Filename)
+        Image1.Image = Image.FromFile(Filename.Replace("\"c, Path.DirectorySeparatorChar))
         On Error GoTo 0
     End Sub
 
@@ -344,7 +344,7 @@ Friend Class Textures
             End If
 
             If FromTextureForm Then
-                Dim imgTest As Image = Image.FromFile(txrToCopy)
+                Dim imgTest As Image = Image.FromFile(txrToCopy.Replace("\"c, Path.DirectorySeparatorChar))
                 If imgTest.Width Mod 2 = 0 AndAlso imgTest.Height Mod 2 = 0 AndAlso imgTest.Width <= 1024 AndAlso imgTest.Height <= 1024 Then
                     'good image
                     Label2.Text = ""

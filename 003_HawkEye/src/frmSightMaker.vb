@@ -211,7 +211,7 @@ Friend Class frmSightMaker
                 strPicTex0Temp = ApplicationPath & "\Textures\greenbrown.bmp"
             End If
 
-            picTex0.Image = Image.FromFile(strPicTex0Temp)
+            picTex0.Image = Image.FromFile(strPicTex0Temp.Replace("\"c, IO.Path.DirectorySeparatorChar))
             ' Tag keeps the path so SaveSettings and the texture picker can use it.
             picTex0.Tag = strPicTex0Temp
 
@@ -227,7 +227,7 @@ Friend Class frmSightMaker
                 strPicTex1Temp = ApplicationPath & "\Textures\greenbrown.bmp"
             End If
 
-            picTex1.Image = Image.FromFile(strPicTex1Temp)
+            picTex1.Image = Image.FromFile(strPicTex1Temp.Replace("\"c, IO.Path.DirectorySeparatorChar))
             picTex1.Tag = strPicTex1Temp
 
             colPattern.Clear()
@@ -478,7 +478,7 @@ Friend Class frmSightMaker
             If Picture_Renamed.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                 Picture_Renamed.Focus()
                 Picture_Renamed.TopMost = True
-                sender.Image = Image.FromFile(Picture_Renamed.picturePath)
+                sender.Image = Image.FromFile(Picture_Renamed.picturePath.Replace("\"c, IO.Path.DirectorySeparatorChar))
                 sender.tag = Picture_Renamed.picturePath
 
                 ' The sender's name picks the texture key, matching lblColor_Click.
