@@ -6,7 +6,7 @@ SET NOCOUNT ON;
 GO
 
 
--- Project template Database\RTStandard.hawkeye.mdf, copied for each project (GeneralModule.ConnectString): Dataset_Target
+-- Database: project
 
 CREATE TABLE [dbo].[AnnotationForCurves] (
     [AnnotationID] INT IDENTITY(1,1) NOT NULL,
@@ -510,7 +510,7 @@ CREATE TABLE [dbo].[tblJobPumpsHydraulics] (
 GO
 
 
--- Real-time server database (GeneralModule.RTConnect): RTDataSet
+-- Database: realtime
 
 CREATE TABLE [dbo].[NavSurveysAnalysis] (
     [ID] NVARCHAR(100) NOT NULL,
@@ -560,7 +560,7 @@ CREATE TABLE [dbo].[NavSurveysAnalysis] (
 GO
 
 
--- ISCWSA.mdf beside HawkEye.exe and in InstallFiles (ISCWSADataSet)
+-- Database: iscwsa
 
 CREATE TABLE [dbo].[TOOLDESCRIPTION] (
     [ToolName] NVARCHAR(100) NOT NULL,
@@ -568,3 +568,6 @@ CREATE TABLE [dbo].[TOOLDESCRIPTION] (
     CONSTRAINT [PK_TOOLDESCRIPTION] PRIMARY KEY ([ToolName])
 );
 GO
+
+
+-- Database: utm
