@@ -22,7 +22,7 @@ Partial Public Class Form3D
     Public Sight(1) As TVMesh
     Public PlansMesh(1000, 50) As TVMesh
     Public xMDLSCurv, CritPtsDrillCurve, PartCurve As XSurv
-    Public PlansCurve As SurveyCollection
+    Public PlansCurve As New SurveyCollection
     Public arrGCurve As New List(Of GCurve), arrGCurveID(100), arrGFromCurveID(100) As Integer
     Public VSPProjAnno(1000), TopViewProjAnno(1000), SlotAnnoTopView() As Steema.TeeChart.Tools.Annotation
     Public VSPAnnotations(,), TopViewAnnotations(,) As Steema.TeeChart.Tools.Annotation

@@ -20,8 +20,8 @@ Public Module GeneralModule
     Public User As New UserRights
     Public DebugMode As Boolean = Debugger.IsAttached
     Public ShowException As Boolean = Debugger.IsAttached
-    ''' <summary>Prefix of a LocalDB connection string; the caller appends the .mdf path.</summary>
-    Public strSQLLocalDB As String = "Data Source=" & GetSetting(strAppName, "Database", "LocalDB", "(LocalDB)\MSSQLLocalDB") & ";Integrated Security=True;Connect Timeout=30;AttachDbFilename="
+    ''' <summary>Prefix of a LocalDB connection string (the setting holds its server and sign-in part); the caller appends the .mdf path.</summary>
+    Public strSQLLocalDB As String = GetSetting(strAppName, "Database", "LocalDB", "Data Source=(LocalDB)\MSSQLLocalDB;Integrated Security=True") & ";Connect Timeout=30;AttachDbFilename="
     ''' <summary>Prefix of an ODBC connection string to an Access file; the caller appends the path.</summary>
     Public connToWS2 As String = "Driver={Microsoft Access Driver (*.mdb)};Dbq="
     Public ConnectString As String = ""
