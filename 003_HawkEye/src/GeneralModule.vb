@@ -76,7 +76,7 @@ Public Module GeneralModule
     Public CurXSurveys As New XSurvs
     Public curXProjections As New XSurvs
     Public curXCasings As New XSurvs
-    Public ClassProjection As clsProjection
+    Public ClassProjection As New clsProjection
     Public xScratchcurve As New XSurv
     Public TargetCurve As XSurv
     Public DrillCurve As XSurv

@@ -30,9 +30,8 @@ Public Class DatabaseTests
             closer.Start()
             Using f As New Form3D
                 GetType(Form3D).Assembly.GetType("HawkEye.LT_Viewer").GetField("frm3D").SetValue(Nothing, f)
-                f.currentFillNode = New Node("Temp")                ' as the form's Load leaves it, with the 3D engine and the projections
+                f.currentFillNode = New Node("Temp")                ' as the form's Load leaves it, with the 3D engine
                 TVEngineSettings(f, f.Controls.Find("Picture0", True).Single)
-                f.InitializeClsProjection("")
                 f.RootFilePath = Path.Combine(GeneralModule.ApplicationPath, "Database", "Standard.hawkeye.mdf")
                 Dim file As String = Path.Combine(folder, "Alpha.HawkEye.mdf")
                 GetType(Form3D).GetMethod("GetDefaultDataFile", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {file})

@@ -134,11 +134,10 @@ Public Class Server
         Return file
     End Function
 
-    ''' <summary>A Windows path as this machine has it, as MONO_IOMAP does: / for \, no drive, names matched without case.</summary>
+    ''' <summary>A Windows path as this machine has it, as MONO_IOMAP does: / for \, names matched without case.</summary>
     Public Shared Function LocalPath(ByVal p As String) As String
         If Path.DirectorySeparatorChar = "\"c Then Return Path.GetFullPath(p)
         p = p.Replace("\"c, "/"c)
-        If p.Length >= 2 AndAlso p(1) = ":"c Then p = p.Substring(2)
         p = Path.GetFullPath(p)
         If File.Exists(p) OrElse Directory.Exists(p) Then Return p
         Dim result As String = "/"
