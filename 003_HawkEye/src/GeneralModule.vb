@@ -40,6 +40,7 @@ Public Module GeneralModule
 
 #Region "RT / NAV login"
     Public UserID As String = ""
+    Public UserPS As String = ""
     Public RT_CustomerID As Integer = -1
     Public RT_CustomerName As String = ""
     Public RT_UserRole As String = ""

@@ -4,7 +4,6 @@ Imports System.Net.Sockets
 Partial Public Class LT_FirstForm
     ''' <summary>Last login is offered again while debugging.</summary>
     Private ReadOnly DebuggingRT As Boolean = DebugMode
-    Private UserPS As String = ""
     ''' <summary>Hole depth the demo job starts at; -9999.95 while none is given.</summary>
     Private StartHoleDepthDemoNAV As Double = -9999.95
 
