@@ -16,6 +16,7 @@ Public Class Session
     Private Tran As SqliteConnection
     <ThreadStatic> Friend Shared Current As Session
     Public Const DateFormat As String = "yyyy-MM-dd HH:mm:ss.fff"
+    Private Shared ReadOnly KeptDate As New Regex("^\d{4}-\d{2}-\d{2} \d{2}:\d{2}:\d{2}\.\d{3}$")
 
     Public Sub New(ByVal owner As Server)
         Me.Owner = owner
@@ -281,7 +282,7 @@ Public Class Session
         End Select
     End Sub
 
-    ''' <summary>An expression's type from its values: INT while they fit, FLOAT, NVARCHAR, ...</summary>
+    ''' <summary>An expression's type from its values: INT while they fit, FLOAT, DATETIME, NVARCHAR, ...</summary>
     Private Shared Sub InferKind(ByVal c As ResultColumn, ByVal values As List(Of Object))
         c.Kind = SqlKind.Int
         If values.Count = 0 Then Exit Sub
@@ -293,7 +294,8 @@ Public Class Session
             c.Kind = SqlKind.VarBinary
         ElseIf values.All(Function(v) TypeOf v Is Boolean) Then
             c.Kind = SqlKind.Bit
-        ElseIf values.All(Function(v) TypeOf v Is Date) Then
+        ElseIf values.All(Function(v) TypeOf v Is Date OrElse (TypeOf v Is String AndAlso KeptDate.IsMatch(CStr(v)))) Then
+            ' MAX of a DATETIME column and the like: the dates as this stand-in keeps them
             c.Kind = SqlKind.DateTime
         Else
             c.Kind = SqlKind.NVarChar

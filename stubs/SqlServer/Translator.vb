@@ -1,7 +1,7 @@
 ' Stand-in for SQL Server (see Server.vb): turns the T-SQL that HawkEye and its schema script send into
 ' SQLite's dialect, only where the two differ: N'' literals, dbo., TOP, SCOPE_IDENTITY/@@IDENTITY, ISNULL,
 ' CONVERT and CAST to dates, NVARCHAR(MAX), IDENTITY columns, INFORMATION_SCHEMA.TABLES,
-' sys.master_files and OPENDATASOURCE. Batches are split at GO lines and at semicolons.
+' sys.master_files, OPENDATASOURCE, and dates written out in literals. Batches are split at GO lines and semicolons.
 Imports System.Text
 Imports System.Text.RegularExpressions
 
@@ -171,6 +171,12 @@ Public Class Translator
             ElseIf k.Is("SCOPE_IDENTITY") OrElse k.Is("@@IDENTITY") Then
                 If k.Is("@@IDENTITY") Then t.Insert(i + 1, New Tok(TokKind.Word, "()"))
                 k.Text = "last_insert_rowid"
+            ElseIf k.Kind = TokKind.Str AndAlso DateLiteral.IsMatch(k.Text) Then
+                ' A date and time written out compares with the dates kept as text, as SQL Server compares datetimes.
+                Dim d As Date
+                If Date.TryParse(k.Text.Trim("'"c), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then
+                    k.Text = "'" & d.ToString(Session.DateFormat, Globalization.CultureInfo.InvariantCulture) & "'"
+                End If
             ElseIf k.Is("ISNULL") Then
                 k.Text = "IFNULL"
             ElseIf (k.Is("CONVERT") OrElse k.Is("CAST")) AndAlso n < t.Count AndAlso t(n).Is("(") Then
@@ -220,6 +226,7 @@ Public Class Translator
         Return i
     End Function
 
+    Private Shared ReadOnly DateLiteral As New Regex("^'\d{4}-\d{2}-\d{2}[T ]\d{2}:\d{2}(:\d{2}(\.\d{1,7})?)?'$")
     Private Shared ReadOnly DateTypes As String() = {"DATETIME", "DATE", "SMALLDATETIME", "DATETIME2"}
 
     ''' <summary>
