@@ -14,20 +14,21 @@ Public Class DatabaseTests
         Dim folder As String = Path.Combine(Path.GetTempPath, "HawkEyeDatabaseTests" & Guid.NewGuid.ToString("N"))
         Dim server As SqlServer.Server = SqlServer.Server.Start(0, folder)
         Dim saved As String = strSQLLocalDB
+        Dim lastFile As String = GetSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath", "")   ' File > New keeps the new file's path there
+        ' A message box would wait for a click: it is closed, and its caption and text kept for the assertion below.
+        Dim shown As New List(Of String)
+        Dim closer As New Timer With {.Interval = 200}
+        AddHandler closer.Tick, Sub()
+                                    For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToArray
+                                        Dim fi = o.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                        shown.Add(o.Text & If(fi Is Nothing, "", ": " & CStr(fi.GetValue(o)))) : o.Close()
+                                    Next
+                                End Sub
+        closer.Start()
         Try
             strSQLLocalDB = "Data Source=127.0.0.1," & server.Port & ";User ID=hawkeye;Password=hawkeye;Connect Timeout=30;AttachDbFilename="
             GeneralModule.ApplicationPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar)
             intViewer = TypeUsage.Field
-            ' A message box would wait for a click: it is closed, and its caption kept for the assertion below.
-            Dim shown As New List(Of String)
-            Dim closer As New Timer With {.Interval = 200}
-            AddHandler closer.Tick, Sub()
-                                        For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToArray
-                                            Dim fi = o.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                                            shown.Add(o.Text & If(fi Is Nothing, "", ": " & CStr(fi.GetValue(o)))) : o.Close()
-                                        Next
-                                    End Sub
-            closer.Start()
             Using f As New Form3D
                 GetType(Form3D).Assembly.GetType("HawkEye.LT_Viewer").GetField("frm3D").SetValue(Nothing, f)
                 f.currentFillNode = New Node("Temp")                ' as the form's Load leaves it, with the 3D engine
@@ -43,10 +44,11 @@ Public Class DatabaseTests
                 Assert.Equal("Alpha", field.Text)
                 Assert.Equal({"Alpha"}, field.Items.Cast(Of Node).Select(Function(n) n.Text).ToArray)
             End Using
-            closer.Stop()
             Assert.True(shown.Count = 0, String.Join(vbLf, shown))
         Finally
+            closer.Stop()
             strSQLLocalDB = saved
+            If lastFile <> "" Then SaveSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath", lastFile) Else DeleteSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath")
             Data.SqlClient.SqlConnection.ClearAllPools()
             server.Stop()
             Directory.Delete(folder, True)
