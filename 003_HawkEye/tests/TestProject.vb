@@ -20,6 +20,8 @@ Friend NotInheritable Class TestProject
     ''' <summary>The button (its text without the ampersand, e.g. "Yes") that answers the next modal windows.</summary>
     Public Answer As String
     Private ReadOnly SavedConnection As String = strSQLLocalDB
+    ''' <summary>File > New and Open keep the file's path in this setting, which the next start reads: it is put back.</summary>
+    Private ReadOnly LastFile As String = GetSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath", "")
     Private WithEvents Closer As New Timer With {.Interval = 200}
 
     Public Sub New()
@@ -63,6 +65,7 @@ Friend NotInheritable Class TestProject
         Closer.Stop()
         Form.Dispose()
         strSQLLocalDB = SavedConnection
+        If LastFile <> "" Then SaveSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath", LastFile) Else DeleteSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath")
         Data.SqlClient.SqlConnection.ClearAllPools()
         Server.Stop()
         Try
