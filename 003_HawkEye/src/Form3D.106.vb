@@ -109,7 +109,10 @@ Partial Public Class Form3D
         Next
     End Sub
 
-    ''' <summary>The open project's saved view: its WinSURV3DSettings row (made with empty lists when missing) alone in DataSet_Target, read into CurProject.</summary>
+    ''' <summary>
+    ''' The open project's saved view: its WinSURV3DSettings row (made with empty lists when missing, its last structure
+    ''' open where it has one, the camera on no curve) alone in DataSet_Target, read into CurProject.
+    ''' </summary>
     Private Sub GetProjectSettings()
         Dim ta As New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter
         Dim t As DataTable = DataSet_Target.WinSURV3DSettings
@@ -119,7 +122,7 @@ Partial Public Class Form3D
         Next
         t.AcceptChanges()
         If t.Rows.Count = 0 Then
-            t.Rows.Add(CurProject.Project_ID, -1, -1, "~", "~", "~", "", "")
+            t.Rows.Add(CurProject.Project_ID, -1, -1, If(CurProject.LastStructure > 0, CStr(CurProject.LastStructure), "~"), "~", "~", "0|0|0|0|0|0|0.85|-1.32|200|0|0|0", "")
             ta.Update(t)
         End If
         Dim r As DataRow = t.Rows(0)

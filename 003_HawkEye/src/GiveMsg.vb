@@ -52,7 +52,8 @@ Public Class GiveMsg
 
     ''' <summary>
     ''' Builds RTConnect for a job's SQL Server (Address: a server name or a "Data Source=..." part;
-    ''' DatabaseID: a database name or an .mdf file; user "empty": Windows sign-in) and tells
+    ''' DatabaseID: a database name or an .mdf file; user "empty": Windows sign-in, unless the address names
+    ''' its own user) and tells
     ''' whether it opens.
     ''' </summary>
     Public Shared Function CalculateWeight(ByVal Address As String, ByVal SQLUser As String, ByVal SQLPassword As String, ByVal DatabaseID As String) As Boolean
@@ -65,7 +66,7 @@ Public Class GiveMsg
             End If
             If DatabaseID.EndsWith(".mdf", StringComparison.OrdinalIgnoreCase) Then b.AttachDBFilename = DatabaseID Else b.InitialCatalog = DatabaseID
             If SQLUser = "" OrElse SQLUser = "empty" Then
-                b.IntegratedSecurity = True
+                If b.UserID = "" Then b.IntegratedSecurity = True
             Else
                 b.UserID = SQLUser
                 b.Password = SQLPassword

@@ -18,11 +18,18 @@ Partial Public Class LT_FirstForm
         Return ""
     End Function
 
-    ''' <summary>True when a TCP connection to the server's port opens within 3 seconds.</summary>
+    ''' <summary>
+    ''' True when the server answers: a TCP connection to its port (the one after a comma in Address, else Port)
+    ''' opens within 3 seconds. Address is a server or a connection string; LocalDB is on this computer.
+    ''' </summary>
     Private Function TestForServer(ByVal Address As String, ByVal Port As Integer) As Boolean
         Try
+            If Address.Contains("=") Then Address = New Data.SqlClient.SqlConnectionStringBuilder(Address).DataSource
+            If Address.StartsWith("(LocalDB)", StringComparison.OrdinalIgnoreCase) Then Return True
+            Dim parts() As String = Address.Split(","c)
+            If parts.Length > 1 AndAlso IsNumeric(parts(1)) Then Port = CInt(parts(1))
             Using c As New TcpClient
-                Return c.ConnectAsync(CStr(Address).Split(","c, "\"c)(0).Trim, Port).Wait(3000) AndAlso c.Connected
+                Return c.ConnectAsync(parts(0).Split("\"c)(0).Trim, Port).Wait(3000) AndAlso c.Connected
             End Using
         Catch ex As Exception
             LogException(ex, "TestForServer", "")

@@ -590,6 +590,9 @@ Partial Module LT_Viewer
                     End If
                 End If
 
+                ' A new job has no message saved yet: it is read from the WITSML objects, as an
+                ' unreadable message is.
+                If strCDATA = "" AndAlso ConnectedToWITSML Then Return ReadWITSMLObjects(objWells, WellUid)
                 If strCDATA <> "" Then
                     Dim origFormat As String = strCDATA
                     Dim strTmp As String = ""

@@ -116,13 +116,14 @@ Partial Module LT_Viewer
                 .Item("password") = "<witsml-password>"
                 .Item("servername") = "DemoServer"
                 .Item("SQLName") = "LocalDB"
-                .Item("Address") = "Data Source=(LocalDB)\v11.0;"
+                ' The LocalDB server of the LocalDB setting, and its file under the drive's HawkEye folder.
+                .Item("Address") = strSQLLocalDB
                 ' DebugMode picks a separate database file, so runs from the IDE do not touch the
                 ' normal data file.
                 If DebugMode Then
-                    .Item("DatabaseID") = "C:\HawkEye\Data\RunningIDE\RTLocal.hawkeye.mdf"
+                    .Item("DatabaseID") = DriveName & "HawkEye\Data\RunningIDE\RTLocal.hawkeye.mdf"
                 Else
-                    .Item("DatabaseID") = "C:\HawkEye\Data\RTLocal.hawkeye.mdf"
+                    .Item("DatabaseID") = DriveName & "HawkEye\Data\RTLocal.hawkeye.mdf"
                 End If
                 .Item("SQLUS") = "empty"
                 .Item("SQLPS") = "empty"

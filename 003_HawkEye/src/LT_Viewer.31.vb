@@ -49,8 +49,8 @@ Partial Module LT_Viewer
 
     ''' <summary>
     ''' Opens the job chosen at login: the WITSML server, the job folder, and the working file,
-    ''' which is made from the template and filled from the server the first time (the local
-    ''' server starts as the template). False when the job could not be loaded.
+    ''' which is made from the template (GetGeneralSettings has copied it already) and filled from
+    ''' the servers (the local server starts as the template). False when the job could not be loaded.
     ''' </summary>
     Public Function LaunchRT() As Boolean
         Try
@@ -59,13 +59,8 @@ Partial Module LT_Viewer
             If UseLocalServer_RT AndAlso Not File.Exists(LocalServerPath) Then File.Copy(DefaultRTPath, LocalServerPath)
             HawkEyeFilePath = WorkingRTFile
             ConnectString = strSQLLocalDB & WorkingRTFile
-            If Not File.Exists(WorkingRTFile) Then
-                File.Copy(DefaultRTPath, WorkingRTFile, True)
-                Return GetDataForWorkingJob(curJob.welluid)
-            End If
-            Dim strCDATA As String = ""
-            LoadCriticalDataForJob(curJob.welluid, strCDATA, False)
-            Return True
+            If Not File.Exists(WorkingRTFile) Then File.Copy(DefaultRTPath, WorkingRTFile, True)
+            Return GetDataForWorkingJob(curJob.welluid)
         Catch ex As Exception
             LogException(ex)
             If DebugMode Then MessageBox.Show(ex.Message & vbNewLine & ex.StackTrace, "LaunchRT")
@@ -271,10 +266,11 @@ Partial Module LT_Viewer
         Next
     End Sub
 
-    ''' <summary>The curve's formation layers read back from the store's formation markers (see AddUpdateLayers), in place of its rows.</summary>
-    Public Sub GetLithologyData(ByVal WellID As Integer)
+    ''' <summary>The curve's formation layers read back from the store's formation markers of its wellbore (see AddUpdateLayers), in place of its rows.</summary>
+    Public Sub GetLithologyData(ByVal WellID As Integer, Optional ByVal WellUid As String = Nothing, Optional ByVal WellboreUid As String = Nothing)
         Try
-            Dim markers As WITSML_1_3_1_1.obj_formationMarkers = GetDataFromServer(CurXSurveys(CStr(WellID)).WellUid, CurXSurveys(CStr(WellID)).WellboreUid, "", "", "formationMarkers", "")
+            If WellUid Is Nothing Then WellUid = CurXSurveys(CStr(WellID)).WellUid : WellboreUid = CurXSurveys(CStr(WellID)).WellboreUid
+            Dim markers As WITSML_1_3_1_1.obj_formationMarkers = GetDataFromServer(WellUid, WellboreUid, "", "", "formationMarkers", "")
             If markers Is Nothing OrElse markers.formationMarker Is Nothing Then Exit Sub
             Dim t As DataTable = frm3D.DataSet_Target.tblWellpathFormation
             frm3D.TblWellpathFormationTableAdapter.Connection.ConnectionString = ConnectString
@@ -301,10 +297,11 @@ Partial Module LT_Viewer
         End Try
     End Sub
 
-    ''' <summary>The curve's casings read back from the store's wellbore geometry (see AddUpdateACasing), in place of its rows.</summary>
-    Public Sub GetCasingsData(ByVal WellID As Integer)
+    ''' <summary>The curve's casings read back from the store's wellbore geometry of its wellbore (see AddUpdateACasing), in place of its rows.</summary>
+    Public Sub GetCasingsData(ByVal WellID As Integer, Optional ByVal WellUid As String = Nothing, Optional ByVal WellboreUid As String = Nothing)
         Try
-            Dim geoms As WITSML_1_3_1_1.obj_wbGeometrys = GetDataFromServer(CurXSurveys(CStr(WellID)).WellUid, CurXSurveys(CStr(WellID)).WellboreUid, "", "", "wbGeometrys", "")
+            If WellUid Is Nothing Then WellUid = CurXSurveys(CStr(WellID)).WellUid : WellboreUid = CurXSurveys(CStr(WellID)).WellboreUid
+            Dim geoms As WITSML_1_3_1_1.obj_wbGeometrys = GetDataFromServer(WellUid, WellboreUid, "", "", "wbGeometrys", "")
             If geoms Is Nothing OrElse geoms.wbGeometry Is Nothing Then Exit Sub
             Dim t As DataTable = frm3D.DataSet_Target.tblWellPathCasing
             frm3D.TblWellPathCasingTableAdapter.Connection.ConnectionString = ConnectString
@@ -337,25 +334,35 @@ Partial Module LT_Viewer
     End Sub
 
     ''' <summary>
-    ''' Makes a path under the reference slot for each trajectory of wellbore wbCount and loads its
-    ''' stations; the first wellbore that has trajectories becomes indvalidwellbore.
+    ''' Makes a well path in the well's slot for each trajectory of wellbore wbCount, with the
+    ''' trajectory's uids and stations, and the wellbore's formation layers and casings from the store;
+    ''' the first wellbore that has trajectories becomes indvalidwellbore.
     ''' </summary>
     Public Sub GetWellboreAndTrajectory(ByVal wellbores As WITSML_1_3_1_1.obj_wellbores, ByVal wbCount As Integer, ByVal convergence As Double)
         Dim wb As WITSML_1_3_1_1.obj_wellbore = wellbores.wellbore(wbCount)
         Dim trajs As WITSML_1_3_1_1.obj_trajectorys = GetDataFromServer(wb.uidWell, wb.uid, "", "", "trajectorys_test", "")
         If trajs Is Nothing OrElse trajs.trajectory Is Nothing OrElse trajs.trajectory.Count = 0 Then Exit Sub
         If indvalidwellbore = -1 Then indvalidwellbore = wbCount
+        Dim SlotID As Integer = colWells.GetWellWithWellUid(wb.uidWell).SlotID
         For Each tr As WITSML_1_3_1_1.obj_trajectory In trajs.trajectory
             Dim SurveyType As String = If(tr.commonData IsNot Nothing AndAlso tr.commonData.itemState = WITSML_1_3_1_1.ItemState.actual, "SURVEY", "PROPOSAL")
-            Dim CurveID As Integer = frm3D.AddNewWellPath(0, 0, 0, CurProject.CurSlotReference, CurProject.GeoMagnetics, SurveyType, False, tr.name, -Color.Blue.ToArgb, curJob.JobNo, False, -9999.9999, 0, 0, " ", 0.0000001, -9999.9999, 0, 0, 0, True, False)
-            If Not CurXSurveys.IsContain(CurveID) Then Continue For
-            With CurXSurveys(CStr(CurveID))
-                .WellUid = wb.uidWell
-                .WellboreUid = wb.uid
-                .WellboreName = wb.name
-                .TrajUid = tr.uid
-            End With
-            LoadNewestSurveysForTraj(CurveID, tr, True)
+            Dim CurveID As Integer = frm3D.AddNewWellPath(0, 0, 0, SlotID, CurProject.GeoMagnetics, SurveyType, False, tr.name, -Color.Blue.ToArgb, curJob.JobNo, False, -9999.9999, 0, 0, " ", 0.0000001, -9999.9999, 0, 0, 0, True, False)
+            If CurveID <= 0 Then Continue For
+            Dim ds As New Dataset_Target
+            frm3D.SurvinfoTableAdapter.FillByWellID(ds.survinfo, CurveID)
+            ds.survinfo.Rows(0)("text1") = wb.uid
+            ds.survinfo.Rows(0)("trajectoryuid") = tr.uid
+            frm3D.SurvinfoTableAdapter.Update(ds.survinfo)
+            For Each st As WITSML_1_3_1_1.cs_trajectoryStation In If(tr.trajectoryStation, {})
+                If st.md Is Nothing OrElse st.incl Is Nothing OrElse st.azi Is Nothing Then Continue For
+                Dim r As System.Data.DataRow = ds.SURVEYS.NewRow
+                r("Well_ID") = CurveID : r("MD") = st.md.Value : r("Inc") = st.incl.Value : r("AZIMUTH") = st.azi.Value
+                r("Type") = DefaultSurveyTool : r("Comment") = " " : r("Date") = Now
+                ds.SURVEYS.Rows.Add(r)
+            Next
+            frm3D.SURVEYSTableAdapter.Update(ds.SURVEYS)
+            GetLithologyData(CurveID, wb.uidWell, wb.uid)
+            GetCasingsData(CurveID, wb.uidWell, wb.uid)
         Next
     End Sub
 

@@ -1,0 +1,152 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+
+''' <summary>
+''' A real-time job brought up as HawkEye RT / NAV brings it up at its start, on the stand-ins: the SQL Server
+''' (stubs/SqlServer, its HawkEyeRTNav catalog made from the schema's realtime section, strSQLLocalDB pointed at it),
+''' the WITSML store (stubs/WitsmlStore, holding the well of Store as a user's data) and the sign-in page
+''' (stubs/SignInPage, user "dd1", password "secret", whose job points at the store and the server; the setting
+''' RT/SignInPage is pointed at it and put back). SignIn runs LT_FirstForm as the user does; Load runs the job's part
+''' of Form3D_Load (the working file copied from the template, LT_Viewer.LaunchRT, ProcessInputFormatChanged).
+''' Message boxes are closed as they come up, their texts kept in Shown.
+''' </summary>
+Friend NotInheritable Class RTJobFixture
+    Implements IDisposable
+
+    Public Const WellUid As String = "W-RT1", WellboreUid As String = "B-RT1", TrajectoryUid As String = "T-RT1"
+    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath, "HawkEyeRT" & Guid.NewGuid.ToString("N"))
+    Public ReadOnly Sql As SqlServer.Server
+    Public ReadOnly Store As Net.HttpListener
+    Public ReadOnly StoreUrl, SqlAddress As String
+    Public ReadOnly Form As Form3D
+    Public ReadOnly Shown As New List(Of String)
+    Private ReadOnly Page As Net.HttpListener
+    Private ReadOnly SavedConnection As String = strSQLLocalDB, SavedPage As String = GetSetting(strAppName, "RT", "SignInPage", "")
+    Private WithEvents Closer As New Timer With {.Interval = 100}
+
+    ''' <summary>The job's well in the store: wellbore, trajectory of three stations, target, formation, casing and a time log.</summary>
+    Public Shared ReadOnly StoreFiles As New Dictionary(Of String, String) From {
+        {"well/W-RT1", "<well uid=""W-RT1""><name>Rtload 1H</name></well>"},
+        {"wellbore/W-RT1/B-RT1", "<wellbore uidWell=""W-RT1"" uid=""B-RT1""><nameWell>Rtload 1H</nameWell><name>Original hole</name></wellbore>"},
+        {"trajectory/W-RT1/B-RT1/T-RT1", "<trajectory uidWell=""W-RT1"" uidWellbore=""B-RT1"" uid=""T-RT1""><nameWell>Rtload 1H</nameWell><name>MWD</name>" &
+            "<trajectoryStation uid=""S0""><md uom=""ft"">0</md><incl uom=""dega"">0</incl><azi uom=""dega"">0</azi></trajectoryStation>" &
+            "<trajectoryStation uid=""S1""><md uom=""ft"">1000</md><incl uom=""dega"">2.5</incl><azi uom=""dega"">45</azi></trajectoryStation>" &
+            "<trajectoryStation uid=""S2""><md uom=""ft"">2000</md><incl uom=""dega"">10</incl><azi uom=""dega"">50</azi></trajectoryStation>" &
+            "<commonData><itemState>actual</itemState></commonData></trajectory>"},
+        {"target/W-RT1/B-RT1/TG-1", "<target uidWell=""W-RT1"" uidWellbore=""B-RT1"" uid=""TG-1""><name>Landing</name><dispNsCenter uom=""ft"">300</dispNsCenter>" &
+            "<dispEwCenter uom=""ft"">350</dispEwCenter><tvd uom=""ft"">5000</tvd><thickAbove uom=""ft"">10</thickAbove><thickBelow uom=""ft"">10</thickBelow>" &
+            "<dip uom=""dega"">0</dip><strike uom=""dega"">0</strike><lenMajorAxis uom=""ft"">100</lenMajorAxis><widMinorAxis uom=""ft"">50</widMinorAxis>" &
+            "<typeTargetScope>ellipsoid</typeTargetScope><location uid=""loc-1""><localX uom=""ft"">350</localX><localY uom=""ft"">300</localY></location></target>"},
+        {"formationMarker/W-RT1/B-RT1/FM-1", "<formationMarker uidWell=""W-RT1"" uidWellbore=""B-RT1"" uid=""FM-1""><name>Austin Chalk</name>" &
+            "<tvdPrognosed uom=""ft"">4500</tvdPrognosed><thicknessBed uom=""ft"">200</thicknessBed><nameFormation>Chalk</nameFormation></formationMarker>"},
+        {"wbGeometry/W-RT1/B-RT1/G-1", "<wbGeometry uidWell=""W-RT1"" uidWellbore=""B-RT1"" uid=""G-1""><name>Casing</name><wbGeometrySection uid=""C1"">" &
+            "<typeHoleCasing>casing</typeHoleCasing><mdTop uom=""ft"">0</mdTop><mdBottom uom=""ft"">1500</mdBottom><idSection uom=""in"">8.835</idSection>" &
+            "<odSection uom=""in"">9.625</odSection><wtPerLen uom=""lbm/ft"">40</wtPerLen><diaDrift uom=""in"">9.625</diaDrift></wbGeometrySection></wbGeometry>"},
+        {"log/W-RT1/B-RT1/L-TIME", "<log uidWell=""W-RT1"" uidWellbore=""B-RT1"" uid=""L-TIME""><name>Time 5s</name><indexType>date time</indexType>" &
+            "<indexCurve columnIndex=""1"">TIME</indexCurve>" &
+            String.Concat({"TIME|s", "DEPT|ft", "BDEP|ft", "WOB|klbf"}.Select(Function(c, i) "<logCurveInfo uid=""" & c.Split("|"c)(0) & """><mnemonic>" & c.Split("|"c)(0) &
+                "</mnemonic><unit>" & c.Split("|"c)(1) & "</unit><columnIndex>" & (i + 1) & "</columnIndex></logCurveInfo>")) &
+            "<logData><data>2024-05-01T10:00:00.000Z,1990,1985,12.5</data><data>2024-05-01T10:00:05.000Z,1991,1986,12.6</data></logData></log>"}}
+
+    Public Sub New(Optional ByVal Viewer As TypeUsage = TypeUsage.RTViewer)
+        Directory.CreateDirectory(Folder)
+        GeneralModule.ApplicationPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar)
+        DefaultRTPath = Path.Combine(GeneralModule.ApplicationPath, "Database", "Standard.hawkeye")
+        Sql = SqlServer.Server.Start(0, Path.Combine(Folder, "sql"))
+        SqlServer.Server.Make(Path.Combine(Folder, "sql", "HawkEyeRTNav.mdf"), Path.Combine(GeneralModule.ApplicationPath, "Database", "HawkEyeSchema.sql"), "realtime")
+        SqlAddress = "127.0.0.1," & Sql.Port
+        strSQLLocalDB = "Data Source=" & SqlAddress & ";User ID=hawkeye;Password=hawkeye;Connect Timeout=30;AttachDbFilename="
+        For Each f In StoreFiles
+            Dim file As String = Path.Combine(Folder, "witsml", f.Key & ".xml")
+            Directory.CreateDirectory(Path.GetDirectoryName(file))
+            Dim x = XElement.Parse(f.Value)
+            For Each e In x.DescendantsAndSelf
+                e.Name = XNamespace.Get("http://www.witsml.org/schemas/131") + e.Name.LocalName
+            Next
+            x.Save(file)
+        Next
+        Dim port As Integer = FreePort()
+        Store = WitsmlStore.Store.Start(port, Path.Combine(Folder, "witsml"))
+        StoreUrl = "http://127.0.0.1:" & port & "/witsml/wmls.asmx"
+        Dim job As String = String.Join(",", {"welluid|W-RT1", "wellname|Rtload 1H", "url|" & StoreUrl, "username|wits", "password|witspw", "servername|Stand-in store",
+            "sqlname|SQLServer", "address|" & SqlAddress, "databaseid|HawkEyeRTNav", "sqlus|sa", "sqlps|sqlpw", "status|Active"}.Select(Function(p) """" & p.Replace("|", """:""") & """"))
+        File.WriteAllText(Path.Combine(Folder, "signin.json"), "[{""user"":""dd1"",""password"":""secret"",""customerId"":7,""customerName"":""Acme Drilling"",""role"":3,""jobs"":[{" & job & "}]}]")
+        port = FreePort()
+        Page = SignInPage.Page.Start(port, Path.Combine(Folder, "signin.json"))
+        SaveSetting(strAppName, "RT", "SignInPage", "http://127.0.0.1:" & port & "/")
+        intViewer = Viewer
+        Form = New Form3D
+        LT_Viewer.frm3D = Form
+        Form.currentFillNode = New Xceed.SmartUI.Controls.TreeView.Node("Temp")
+        TVEngineSettings(Form, Form.Picture0)
+        Form.CreateSceneObjects()
+        Closer.Start()
+    End Sub
+
+    Private Shared Function FreePort() As Integer
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        FreePort = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+    End Function
+
+    ''' <summary>Signs in on LT_FirstForm as the user does and views the job of the list (the first one); returns the form's message.</summary>
+    Public Function SignIn(ByVal User As String, ByVal Password As String, Optional ByVal ServerAddress As String = "") As String
+        Using f As New LT_FirstForm
+            f.Show()
+            f.txtID.Text = User
+            f.txtPS.Text = Password
+            f.txtSQLServerAddr.Text = ServerAddress
+            f.btnLogin.PerformClick()
+            If f.cmbJobList.Items.Count > 0 Then
+                f.cmbJobList.SelectedIndex = 0
+                f.btnView.PerformClick()
+            End If
+            Return f.lblMessage.Text
+        End Using
+    End Function
+
+    ''' <summary>The job's part of Form3D_Load in RT / NAV: the working file made from the template, the job loaded, the tree filled. False when LaunchRT fails.</summary>
+    Public Function Load() As Boolean
+        LT_Viewer.GetViewerSettings()
+        GeneralModule.User.SetUserProperties()
+        File.Copy(DefaultRTPath, WorkingRTFile, True)
+        HawkEyeFilePath = WorkingRTFile
+        If Not LT_Viewer.LaunchRT() Then Return False
+        Form.ProcessInputFormatChanged(True, "")
+        Return True
+    End Function
+
+    Private Sub Closer_Tick(sender As Object, e As EventArgs) Handles Closer.Tick
+        For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType.Name = "MessageBoxForm").ToArray
+            Dim fi = o.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Shown.Add(o.Text & If(fi Is Nothing, "", ": " & CStr(fi.GetValue(o))))
+            o.Close()
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Closer.Stop()
+        Form.Dispose()
+        intViewer = TypeUsage.Field
+        LT_Viewer.ConnectedToWITSML = False
+        LT_Viewer.ConnectedToSQL = False
+        strSQLLocalDB = SavedConnection
+        SaveSetting(strAppName, "RT", "SignInPage", SavedPage)
+        Data.SqlClient.SqlConnection.ClearAllPools()
+        Page.Close()
+        Store.Close()
+        Sql.Stop()
+        For Each f As String In {WorkingRTFile, LT_Viewer.FolderRTJob}
+            Try
+                If File.Exists(f) Then File.Delete(f) Else If f <> "" AndAlso Directory.Exists(f) Then Directory.Delete(f, True)
+            Catch ex As IOException
+            End Try
+        Next
+        Try
+            Directory.Delete(Folder, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+End Class

@@ -1,0 +1,82 @@
+Imports System.Data.SqlClient
+Imports System.IO
+Imports Surveys
+Imports Xceed.SmartUI.Controls.TreeView
+
+''' <summary>The real-time and NAV viewers' jobs on the stand-ins (RTJobFixture): sign-in, loading a job from the WITSML store and the SQL Server, the SurCon feed, edits pushed back.</summary>
+Public Class RTJobTests
+
+    ''' <summary>The first column of each row the query returns, joined by "|" where a row has more.</summary>
+    Private Shared Function Rows(ByVal Connect As String, ByVal Sql As String) As String()
+        Dim found As New List(Of String)
+        Using con As New SqlConnection(Connect), cmd As New SqlCommand(Sql, con)
+            con.Open()
+            Using r = cmd.ExecuteReader
+                While r.Read
+                    found.Add(String.Join("|", Enumerable.Range(0, r.FieldCount).Select(Function(i) Convert.ToString(r(i), Globalization.CultureInfo.InvariantCulture))))
+                End While
+            End Using
+        End Using
+        Return found.ToArray
+    End Function
+
+    Private Shared Function Texts(ByVal Items As Xceed.SmartUI.SmartItemCollection) As IEnumerable(Of String)
+        Return Items.Cast(Of Xceed.SmartUI.SmartItem).SelectMany(Function(n) {n.Text}.Concat(Texts(n.Items)))
+    End Function
+
+    ''' <summary>
+    ''' Job 54: the preset ways reach the SQL Server: user-dd at the address the user types, user "local" at the
+    ''' LocalDB setting's server and the RTLocal file in the drive's HawkEye folder; a wrong password is refused.
+    ''' </summary>
+    <Fact>
+    Public Sub PresetSignInsReachTheServer()
+        Dim drive As String = DriveName
+        Using j As New RTJobFixture
+            Try
+                LT_Viewer.ConnectedToSQL = False
+                Assert.Equal("", j.SignIn("user-dd", "any", j.SqlAddress))
+                Assert.True(LT_Viewer.ConnectedToSQL)
+                Dim b As New SqlConnectionStringBuilder(RTConnect)
+                Assert.Equal({j.SqlAddress, "HawkEyeRTNav", "sa"}, {b.DataSource, b.InitialCatalog, b.UserID})
+                Assert.Equal({"PRIRIREX-Test1", "DD"}, {LT_Viewer.curJob.welluid, RT_UserRole})
+
+                DriveName = j.Folder & Path.DirectorySeparatorChar
+                Dim file As String = Path.Combine(j.Folder, "HawkEye", "Data", "RTLocal.hawkeye.mdf")
+                Directory.CreateDirectory(Path.GetDirectoryName(file))
+                SqlServer.Server.Make(file, Path.Combine(ApplicationPath, "Database", "HawkEyeSchema.sql"), "realtime")
+                LT_Viewer.ConnectedToSQL = False
+                Assert.Equal("", j.SignIn("local", "local"))
+                Assert.True(LT_Viewer.ConnectedToSQL)
+                b = New SqlConnectionStringBuilder(RTConnect)
+                Assert.Equal({j.SqlAddress, "hawkeye", file}, {b.DataSource, b.UserID, SqlServer.Server.LocalPath(b.AttachDBFilename)})
+                Assert.Equal({"bafbb90d-e03b-4378-8100-8a40ebe85156", "1"}, {LT_Viewer.curJob.welluid, CStr(RT_CustomerID)})
+
+                Assert.Equal("Invalid username or password.", j.SignIn("local", "wrong"))
+            Finally
+                DriveName = drive
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 55: a job signed in on the web page is loaded as the RT viewer's start loads it: the working file made from
+    ''' the template holds the store's well, its trajectory's stations, target, formation and casing, the tree shows
+    ''' them, and the server keeps the job's UniqueJob and JobData rows with its wellbore and time log.
+    ''' </summary>
+    <Fact>
+    Public Sub JobLoadsFromTheStoreAndTheServer()
+        Using j As New RTJobFixture
+            Assert.Equal("", j.SignIn("dd1", "secret"))
+            Assert.True(LT_Viewer.ConnectedToWITSML AndAlso LT_Viewer.ConnectedToSQL)
+            Assert.True(j.Load())
+            Assert.Equal({"W-RT1.hawkeye.mdf", "WITSML", "WITSML", "Rtload 1H", "Rtload 1H", "MWD", "Landing (5000.00)"}, Texts(j.Form.SmartTreeView1.Items))
+            Dim c As XSurv = CurXSurveys(1)
+            Assert.Equal({"MWD", "B-RT1", "T-RT1"}, {c.Curvename, c.WellboreUid, c.TrajUid})
+            Assert.Equal({0, 0, 0, 1000, 2.5, 45, 2000, 10, 50}, c.XSurvey.Cast(Of Survey).SelectMany(Function(s) {s.MD, s.Inc, s.Azm}))
+            Assert.Equal({"Austin Chalk|4500|4700"}, Rows(ConnectString, "SELECT Name, [Top], Bottom FROM tblWellpathFormation WHERE Struct_ID = 1"))
+            Assert.Equal({"0|1500|9.625"}, Rows(ConnectString, "SELECT [Top Depth], [Set Depth], OD FROM tblWellPathCasing WHERE Well_ID = 1"))
+            Assert.Equal({"W-RT1"}, Rows(RTConnect, "SELECT Job FROM UniqueJob WHERE Company = '7'"))
+            Assert.Equal({"B-RT1|L-TIME"}, Rows(RTConnect, "SELECT workingWbUID, WorkingTimeLog FROM JobData"))
+        End Using
+    End Sub
+End Class
