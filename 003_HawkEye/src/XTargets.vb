@@ -34,6 +34,7 @@ Public Class XTarget
         TargetInfo = Row
         Me.Index = Index
         TargID = Row.TARG_ID
+        TargetUid = (Row("Field3") & "").Trim
         PolySides = Row.Polysides
         Dim ew, ns As Double
         NorthRefXY(True, CurProject.NorthRef, OriginEasting, OriginNorthing, Row.Easting, Row.Northing, CurProject.Convergence, 0, 0, ew, ns)

@@ -19,7 +19,7 @@ Friend NotInheritable Class RTJobFixture
     Public ReadOnly Sql As SqlServer.Server
     Public ReadOnly Store As Net.HttpListener
     Public ReadOnly StoreUrl, SqlAddress As String
-    Public ReadOnly Form As Form3D
+    Public Form As Form3D
     Public ReadOnly Shown As New List(Of String)
     Private ReadOnly Page As Net.HttpListener
     Private ReadOnly SavedConnection As String = strSQLLocalDB, SavedPage As String = GetSetting(strAppName, "RT", "SignInPage", "")
@@ -76,12 +76,19 @@ Friend NotInheritable Class RTJobFixture
         Page = SignInPage.Page.Start(port, Path.Combine(Folder, "signin.json"))
         SaveSetting(strAppName, "RT", "SignInPage", "http://127.0.0.1:" & port & "/")
         intViewer = Viewer
+        Restart()
+        Closer.Start()
+    End Sub
+
+    ''' <summary>A new main form, as the program's next start makes it (the job's globals stay as they are).</summary>
+    Public Sub Restart()
+        If Form IsNot Nothing Then Form.Dispose()
+        CurXSurveys.Clear()
         Form = New Form3D
         LT_Viewer.frm3D = Form
         Form.currentFillNode = New Xceed.SmartUI.Controls.TreeView.Node("Temp")
         TVEngineSettings(Form, Form.Picture0)
         Form.CreateSceneObjects()
-        Closer.Start()
     End Sub
 
     Private Shared Function FreePort() As Integer
@@ -117,6 +124,11 @@ Friend NotInheritable Class RTJobFixture
         Form.ProcessInputFormatChanged(True, "")
         Return True
     End Function
+
+    ''' <summary>Clicks a control of the form, which is not shown (PerformClick needs it visible): its Click handlers run.</summary>
+    Public Shared Sub Click(ByVal Control As Control)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Control, {EventArgs.Empty})
+    End Sub
 
     Private Sub Closer_Tick(sender As Object, e As EventArgs) Handles Closer.Tick
         For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType.Name = "MessageBoxForm").ToArray

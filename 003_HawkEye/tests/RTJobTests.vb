@@ -79,4 +79,32 @@ Public Class RTJobTests
             Assert.Equal({"B-RT1|L-TIME"}, Rows(RTConnect, "SELECT workingWbUID, WorkingTimeLog FROM JobData"))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Job 63: the loaded job's target moved and Save Data reach the job's store (the target's new depth, under its uid)
+    ''' and its server (the job's tables and its message); the job then loads from the server's message with the store
+    ''' out of reach.
+    ''' </summary>
+    <Fact>
+    Public Sub SavedEditsReachTheStoreAndTheServer()
+        Using j As New RTJobFixture
+            j.SignIn("dd1", "secret")
+            Assert.True(j.Load())
+            j.Form.XTARGETS(1).TargetInfo.TVD = 5100
+            RTJobFixture.Click(j.Form.mnuSaveData)
+            Dim stored = XElement.Load(Path.Combine(j.Folder, "witsml", "target", "W-RT1", "B-RT1", "TG-1.xml"))
+            Assert.Equal("5100", stored.Elements.First(Function(e) e.Name.LocalName = "tvd").Value)
+            Dim saved As String = Rows(RTConnect, "SELECT BigStr FROM JobData").Single
+            Assert.StartsWith("<![CDATA[", saved)
+            Assert.Single(Rows(RTConnect, "SELECT ID FROM TablesTrack WHERE targets IS NOT NULL AND survinfo IS NOT NULL"))
+
+            j.Store.Close()
+            j.Restart()
+            j.SignIn("dd1", "secret")
+            Assert.False(LT_Viewer.ConnectedToWITSML)
+            Assert.True(j.Load())
+            Assert.Equal({"W-RT1.hawkeye.mdf", "WITSML", "WITSML", "Rtload 1H", "Rtload 1H", "MWD", "Landing (5100.00)"}, Texts(j.Form.SmartTreeView1.Items))
+            Assert.Equal(3, CurXSurveys(1).XSurvey.Count)
+        End Using
+    End Sub
 End Class
