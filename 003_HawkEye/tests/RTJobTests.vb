@@ -107,4 +107,38 @@ Public Class RTJobTests
             Assert.Equal(3, CurXSurveys(1).XSurvey.Count)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Job 57 in HawkEye NAV: the job's working trajectory is its SurCon server, whose settings the server keeps
+    ''' (WriteToSurconServerSettings); the job loaded again reads them, and the work curve that takes the job's
+    ''' trajectory (as Retrieve Real Time Curve gives it) takes the SurCon stand-in's stations.
+    ''' </summary>
+    <Fact>
+    Public Sub NavJobTakesItsSurconServerFromTheServer()
+        Dim data As String = Path.GetTempFileName()
+        File.WriteAllText(data, "[{""wellboreId"":""WB-7"",""surveys"":[{""md"":0,""inc"":0,""azi"":0},{""md"":1000,""inc"":2.5,""azi"":45},{""md"":2100,""inc"":12,""azi"":52}]}]")
+        Dim port As Integer = New Random().Next(20000, 40000)
+        Dim surcon = SurConServer.SurConServer.Start(port, data, "dd", "secret")
+        Try
+            Using j As New RTJobFixture(TypeUsage.NAV)
+                j.SignIn("dd1", "secret")
+                Assert.True(j.Load())
+                LT_Viewer.WriteToSurconServerSettings("WB-7", "{""Url"":""http://127.0.0.1:" & port & "/wellbores"",""UN"":""dd"",""PD"":""secret"",""wellboreId"":""WB-7""}")
+                LT_Viewer.UpdateAzureJobData(LT_Viewer.curJob.wbuid, "-1", "", "", LT_Viewer.curJob.timeloguid, "", False, False)
+                NAVSurconWellbore = New NAV_SurconWellbore
+                j.Restart()
+                j.SignIn("dd1", "secret")
+                Assert.True(j.Load())
+                Assert.Equal({"-1", "WB-7", "dd"}, {LT_Viewer.curJob.trajuid, LT_Viewer.curJob.wellboreIdOnSurcon, NAVSurconWellbore.UN})
+                CurXSurveys(indexWorkCurve).TrajUid = LT_Viewer.curJob.trajuid
+                LT_Viewer.CheckTrajChanged()
+                j.Form.UpdateTrajectory()
+                Assert.Equal({0, 0, 0, 1000, 2.5, 45, 2100, 12, 52}, CurXSurveys(indexWorkCurve).XSurvey.Cast(Of Survey).SelectMany(Function(s) {s.MD, s.Inc, s.Azm}))
+            End Using
+        Finally
+            NAVSurconWellbore = New NAV_SurconWellbore
+            surcon.Close()
+            File.Delete(data)
+        End Try
+    End Sub
 End Class

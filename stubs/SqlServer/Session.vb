@@ -415,3 +415,12 @@ Public Class PathCollation
         Return String.Compare(param1.Replace("\"c, "/"c), param2.Replace("\"c, "/"c), StringComparison.OrdinalIgnoreCase)
     End Function
 End Class
+
+''' <summary>Text compares as SQL Server's default collation compares it: any case, trailing spaces left out.</summary>
+<SqliteFunction(Name:="SQLTEXT", FuncType:=FunctionType.Collation)>
+Public Class TextCollation
+    Inherits SqliteFunction
+    Public Overrides Function Compare(ByVal param1 As String, ByVal param2 As String) As Integer
+        Return String.Compare(param1.TrimEnd(" "c), param2.TrimEnd(" "c), StringComparison.OrdinalIgnoreCase)
+    End Function
+End Class

@@ -326,7 +326,7 @@ Public Class Translator
         Dim type As String = Unquote(m.Groups("type").Value).ToUpperInvariant
         Dim args As String = Regex.Replace(m.Groups("args").Value, "\bMAX\b", "-1", RegexOptions.IgnoreCase)
         Dim rest As String = Regex.Replace(m.Groups("rest").Value, "\bIDENTITY\s*(\([^)]*\))?", "", RegexOptions.IgnoreCase)
-        Dim collate As String = If(TextType(type) IsNot Nothing AndAlso Not type.Contains("BINARY"), " COLLATE NOCASE", "")
+        Dim collate As String = If(TextType(type) IsNot Nothing AndAlso Not type.Contains("BINARY"), " COLLATE SQLTEXT", "")
         Return m.Groups("name").Value & " " & type & args & collate & rest
     End Function
 
