@@ -537,8 +537,8 @@ Partial Public Class Form3D
             Exit Sub
         End If
 
-        ' The job's targets and casings go to its WITSML store, then everything to its SQL Server.
-        If LT_Viewer.ConnectedToWITSML Then SaveToServer()
+        ' The job's targets and the current curve's casings go to its WITSML store, then everything to its SQL Server.
+        If LT_Viewer.ConnectedToWITSML AndAlso CurXSurveys.IsContain(indexCurrentCurve) Then SaveToServer()
         SaveEverthingToSQLServerForRT()
     End Sub
 #End Region

@@ -25,6 +25,8 @@ Public Class LT_FirstForm
             End If
 
             lblMessage.Text = ""
+            ' The SQL Server of the user-... sign-ins: the setting the job presets read, by default the address the form holds.
+            txtSQLServerAddr.Text = GetSetting(strAppName, "Database", "RTServerAddress", txtSQLServerAddr.Text)
             TBoxes = {txtID, txtPS, txtStartHD}
             OnOffPanel1(False)
             blnLoading = False

@@ -591,8 +591,13 @@ Partial Module LT_Viewer
                 End If
 
                 ' A new job has no message saved yet: it is read from the WITSML objects, as an
-                ' unreadable message is.
-                If strCDATA = "" AndAlso ConnectedToWITSML Then Return ReadWITSMLObjects(objWells, WellUid)
+                ' unreadable message is; a well the store lacks is first initialized there when the
+                ' user agrees.
+                If strCDATA = "" AndAlso ConnectedToWITSML Then
+                    Dim known As WITSML_1_3_1_1.obj_wells = GetDataFromServer(WellUid, "", "", "", "wells", "")
+                    If (known Is Nothing OrElse known.well Is Nothing) AndAlso Not ProcessNoWellData() Then Return False
+                    Return ReadWITSMLObjects(objWells, WellUid)
+                End If
                 If strCDATA <> "" Then
                     Dim origFormat As String = strCDATA
                     Dim strTmp As String = ""

@@ -74,9 +74,9 @@ Friend NotInheritable Class RTJobFixture
         File.WriteAllText(Path.Combine(Folder, "signin.json"), "[{""user"":""dd1"",""password"":""secret"",""customerId"":7,""customerName"":""Acme Drilling"",""role"":3,""jobs"":[{" & job & "}]}]")
         port = FreePort()
         Page = SignInPage.Page.Start(port, Path.Combine(Folder, "signin.json"))
-        SaveSetting(strAppName, "RT", "SignInPage", "http://127.0.0.1:" & port & "/")
         intViewer = Viewer
         Restart()
+        SaveSetting(strAppName, "RT", "SignInPage", "http://127.0.0.1:" & port & "/")
         Closer.Start()
     End Sub
 
