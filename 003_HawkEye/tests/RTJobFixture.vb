@@ -5,24 +5,26 @@ Imports System.Windows.Forms
 ''' <summary>
 ''' A real-time job brought up as HawkEye RT / NAV brings it up at its start, on the stand-ins: the SQL Server
 ''' (stubs/SqlServer, its HawkEyeRTNav catalog made from the schema's realtime section, strSQLLocalDB pointed at it),
-''' the WITSML store (stubs/WitsmlStore, holding the well of Store as a user's data) and the sign-in page
+''' the WITSML store (stubs/WitsmlStore, holding the well of StoreFiles as a user's data) and the sign-in page
 ''' (stubs/SignInPage, user "dd1", password "secret", whose job points at the store and the server; the setting
 ''' RT/SignInPage is pointed at it and put back). SignIn runs LT_FirstForm as the user does; Load runs the job's part
 ''' of Form3D_Load (the working file copied from the template, LT_Viewer.LaunchRT, ProcessInputFormatChanged).
-''' Message boxes are closed as they come up, their texts kept in Shown.
+''' Message boxes are answered with Answer or closed as they come up, their texts kept in Shown.
 ''' </summary>
 Friend NotInheritable Class RTJobFixture
     Implements IDisposable
 
-    Public Const WellUid As String = "W-RT1", WellboreUid As String = "B-RT1", TrajectoryUid As String = "T-RT1"
     Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath, "HawkEyeRT" & Guid.NewGuid.ToString("N"))
     Public ReadOnly Sql As SqlServer.Server
     Public ReadOnly Store As Net.HttpListener
     Public ReadOnly StoreUrl, SqlAddress As String
     Public Form As Form3D
     Public ReadOnly Shown As New List(Of String)
+    ''' <summary>The button (its text without the ampersand, e.g. "Yes") that answers the next message boxes; else they are closed.</summary>
+    Public Answer As String
     Private ReadOnly Page As Net.HttpListener
     Private ReadOnly SavedConnection As String = strSQLLocalDB, SavedPage As String = GetSetting(strAppName, "RT", "SignInPage", "")
+    Private ReadOnly SavedGlobals() As String = {RTConnect, ConnectString, HawkEyeFilePath, WorkingRTFile}
     Private WithEvents Closer As New Timer With {.Interval = 100}
 
     ''' <summary>The job's well in the store: wellbore, trajectory of three stations, target, formation, casing and a time log.</summary>
@@ -134,7 +136,8 @@ Friend NotInheritable Class RTJobFixture
         For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType.Name = "MessageBoxForm").ToArray
             Dim fi = o.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             Shown.Add(o.Text & If(fi Is Nothing, "", ": " & CStr(fi.GetValue(o))))
-            o.Close()
+            Dim b As Button = o.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text.Replace("&", "") = Answer)
+            If b IsNot Nothing Then b.PerformClick() Else o.Close()
         Next
     End Sub
 
@@ -156,6 +159,9 @@ Friend NotInheritable Class RTJobFixture
             Catch ex As IOException
             End Try
         Next
+        RTConnect = SavedGlobals(0) : ConnectString = SavedGlobals(1) : HawkEyeFilePath = SavedGlobals(2) : WorkingRTFile = SavedGlobals(3)
+        LT_Viewer.curJob = New LT_Viewer.JobInformation
+        CurrentLASProject = New LT_LASProject
         Try
             Directory.Delete(Folder, True)
         Catch ex As IOException

@@ -1,12 +1,11 @@
 Imports System.Data.SqlClient
 Imports System.IO
 Imports Surveys
-Imports Xceed.SmartUI.Controls.TreeView
 
 ''' <summary>The real-time and NAV viewers' jobs on the stand-ins (RTJobFixture): sign-in, loading a job from the WITSML store and the SQL Server, the SurCon feed, edits pushed back.</summary>
 Public Class RTJobTests
 
-    ''' <summary>The first column of each row the query returns, joined by "|" where a row has more.</summary>
+    ''' <summary>The rows the query returns, each its columns joined by "|".</summary>
     Private Shared Function Rows(ByVal Connect As String, ByVal Sql As String) As String()
         Dim found As New List(Of String)
         Using con As New SqlConnection(Connect), cmd As New SqlCommand(Sql, con)
@@ -140,5 +139,22 @@ Public Class RTJobTests
             surcon.Close()
             File.Delete(data)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Job 64 at a job's first load: the store lacks the job's well, the user agrees to initialize it, and the store
+    ''' gets the well and its default wellbore, which the working file's tree then shows.
+    ''' </summary>
+    <Fact>
+    Public Sub JobMissingFromTheStoreIsInitializedThere()
+        Using j As New RTJobFixture
+            Directory.Delete(Path.Combine(j.Folder, "witsml"), True)
+            j.SignIn("dd1", "secret")
+            j.Answer = "Yes"
+            Assert.True(j.Load())
+            Assert.Contains(j.Shown, Function(m) m.StartsWith("No Well Data"))
+            Assert.True(File.Exists(Path.Combine(j.Folder, "witsml", "wellbore", "W-RT1", LT_Viewer.DefaultWellboreUid & ".xml")))
+            Assert.Equal({"W-RT1.hawkeye.mdf", "WITSML", "WITSML", "Rtload 1H", "Rtload 1H"}, Texts(j.Form.SmartTreeView1.Items))
+        End Using
     End Sub
 End Class
