@@ -3,8 +3,9 @@ Option Strict Off
 ''' <summary>The COMPASS transfer file (.edm.xml) as read for the import, and the work tables the import fills.</summary>
 Partial Public Class Form3D
     Private XMLDataset As DataSet
-    ''' <summary>(column, row) tables of the import: projects, sites, wells (slots), well paths, targets, target-well links, polylines.</summary>
-    Private CompasstblProjects(,), CompassStruct(,), CompassSlots(,), CompassSurvinfo(,), CompassTargets(,), CompassWellTargets(,), CompassPolylines(,) As Object
+    ''' <summary>(column, row) tables of the import: projects, sites, wells (slots), well paths (text, "~$" marking one left out), targets, target-well links, polylines.</summary>
+    Private CompasstblProjects(,), CompassStruct(,), CompassSlots(,), CompassTargets(,), CompassWellTargets(,), CompassPolylines(,) As Object
+    Private CompassSurvinfo(,) As String
 
     ''' <summary>
     ''' Loads the transfer file into XMLDataset, lists its wells in ListOfWell and sizes the work tables

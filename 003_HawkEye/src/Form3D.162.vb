@@ -155,8 +155,20 @@ Partial Public Class Form3D
         Next
     End Sub
 
-    ''' <summary>With no curve in the project, curve 1 at the project origin holding one vertical station.</summary>
+    ''' <summary>
+    ''' The curves when none is remembered as open: the project's first survey and first proposal curve become the work
+    ''' and plan curves; with no curve in the project, curve 1 at the project origin holding one vertical station.
+    ''' </summary>
     Public Sub CreateDefaultXSurveys()
+        If CurXSurveys.Count > 0 Then
+            indexWorkCurve = -1 : indexProposalCurve = -1
+            For i As Integer = 1 To CurXSurveys.Count
+                If indexWorkCurve = -1 AndAlso CurXSurveys(i).SurveyType = "SURVEY" Then indexWorkCurve = CurXSurveys(i).SurveyID
+                If indexProposalCurve = -1 AndAlso CurXSurveys(i).SurveyType = "PROPOSAL" Then indexProposalCurve = CurXSurveys(i).SurveyID
+            Next
+            indexCurrentCurve = If(indexWorkCurve <> -1, indexWorkCurve, indexProposalCurve)
+            Exit Sub
+        End If
         Dim curve As New XSurv
         InitiliazeXCurve(curve, CurProject.OriginEasting, CurProject.OriginNorthing, CurProject.OriginEasting, CurProject.OriginNorthing,
                          CurProject.NorthRef, 0, -Color.Blue.ToArgb, 0, 0, 0, 0, 0, 0, 0, 0, CurProject.RefTVDToMSL, "Default", 0)

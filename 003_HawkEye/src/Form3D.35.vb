@@ -37,8 +37,8 @@ Partial Public Class Form3D
         Dim ts As DateTime = Now
         Try
             survinfoTableAdapter.Connection.ConnectionString = ConnectString
-            ' Each Fill empties survinfo first, so the table holds only what the latest Fill
-            ' loaded plus rows added after it.
+            ' Each Fill empties survinfo first, so each well path's row is saved before the
+            ' next well path's lookup.
             survinfoTableAdapter.ClearBeforeFill = True
 
             If countField >= 0 Then
@@ -220,7 +220,8 @@ Partial Public Class Form3D
                         ' below yields a row.
                         surveyRow.Item("Wellpath_NAME") = "~$"
                         Dim scenarioQuery = From SC In ScenarioTable, DA In DatumTable
-                                            Where SC.Item("well_id") = DA.Item("well_id") _
+                                            Where SC.Item("well_id") = TempWellID AndAlso SC.Item("wellbore_id") = TempWellBoreID _
+                                                AndAlso SC.Item("well_id") = DA.Item("well_id") _
                                                 AndAlso SC.Item("wellbore_id") = DA.Item("wellbore_id") _
                                                 AndAlso SC.Item("survey_program_id") = DA.Item("survey_program_id")
                                             Select scenario_id = SC.Item("scenario_id"), scenario_name = SC.Item("name"), datum_id = DA.Item("datum_id"), datum_elevation = DA.Item("datum_elevation"), datum_name = DA.Item("datum_name")
@@ -267,6 +268,7 @@ Partial Public Class Form3D
                         If surveyexist = False Then
                             CompassDataset.survinfo.Rows.Add(surveyRow)
                         End If
+                        survinfoTableAdapter.Update(CompassDataset.survinfo)
                         ' The combined key is needed after the save to read back the database
                         ' Well_ID.
                         CompassSurvinfo(1, i) = TheWell_Combined_Name

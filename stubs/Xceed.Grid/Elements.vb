@@ -208,8 +208,16 @@ Namespace Xceed.Grid
     ''' A row made of one cell per column.
     Public MustInherit Class CellRow
         Inherits Row
+        Implements ISupportInitialize
         Private mCells As CellList
         Private mError As String = ""
+
+        ''' The designer's brackets around a row's set-up (a data row template or column manager row): at the end its settings go to its grid row.
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+            Apply()
+        End Sub
 
         Public ReadOnly Property Cells As CellList
             Get

@@ -514,6 +514,14 @@ INSERT INTO [dbo].[tblDatabaseVersion] ([Version], [Field1], [Field2]) VALUES
     (1, NULL, NULL);
 GO
 
+-- The default lithologies (family DEFAULT) that imported formations are drawn with, in order; DEFAULT last.
+INSERT INTO [dbo].[tblLithology] ([LithologyName], [Family], [Description], [ImageFile]) VALUES
+    ('SANDSTONE', 'DEFAULT', 'Sandstone', 'SANDSTONE'),
+    ('SHALE', 'DEFAULT', 'Shale', 'SHALE'),
+    ('LIMESTONE', 'DEFAULT', 'Limestone', 'LIMESTONE'),
+    ('DEFAULT', 'DEFAULT', 'Default', 'DEFAULT');
+GO
+
 
 -- Database: realtime -- real-time server database (GeneralModule.RTConnect, AzureConnect)
 SET NOCOUNT ON;

@@ -1,0 +1,193 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xceed.SmartUI.Controls.TreeView
+
+''' <summary>
+''' The desktop planner's wizard and imports on a project file of the SQL Server stand-in (TestProject): the new project
+''' wizard, the COMPASS transfer file, the .SAY file, the CSV export by report template and survey lists pasted from the
+''' clipboard, each started where the user starts it and read back from the file.
+''' </summary>
+Public Class ImportTests
+    ''' <summary>
+    ''' While Job runs, the modal windows that come up are handed to Answer (filled in and closed by it when it knows
+    ''' them); the others are closed as the fixture closes them, their text kept in Shown.
+    ''' </summary>
+    Private Shared Sub WithDialogs(ByVal p As TestProject, ByVal Answer As Func(Of Form, Boolean), ByVal Job As Action)
+        Dim fixture As Timer = CType(GetType(TestProject).GetField("_Closer", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(p), Timer)
+        Dim mine As New Timer With {.Interval = 100}
+        AddHandler mine.Tick, Sub()
+                                  For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible).ToArray
+                                      If Not Answer(f) Then p.Shown.Add(f.Text) : f.Close()
+                                  Next
+                              End Sub
+        fixture.Stop() : mine.Start()
+        Try
+            Job()
+        Finally
+            mine.Dispose() : fixture.Start()
+        End Try
+    End Sub
+
+    ''' <summary>The controls of a window, at every depth.</summary>
+    Private Shared Function Parts(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Parts(x)))
+    End Function
+
+    ''' <summary>A file dialog titled Title answered as a user does: FilePath typed as its file name, then Open or Save.</summary>
+    Private Shared Function FileDialog(ByVal f As Form, ByVal Title As String, ByVal FilePath As String) As Boolean
+        If f.Text <> Title Then Return False
+        Parts(f).OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = FilePath
+        Parts(f).OfType(Of Button).First(Function(b) {"Open", "Save"}.Contains(b.Text.Replace("&", ""))).PerformClick()
+        Return True
+    End Function
+
+    ''' <summary>The rows of a table of the open project file.</summary>
+    Private Shared Function Rows(ByVal Table As String) As DataRow()
+        Dim t As New DataTable
+        Using da As New SqlClient.SqlDataAdapter("SELECT * FROM [" & Table & "]", ConnectString)
+            da.Fill(t)
+        End Using
+        Return t.Select
+    End Function
+
+    ''' <summary>
+    ''' File > New Project Wizard: a new field and project typed in, the job given in Job Information and the origin in
+    ''' the geodetics; OK saves the field, the project with its geodetics, the job, a structure and slot named after the
+    ''' project with a survey and a proposal curve of that job, and the tree shows them.
+    ''' </summary>
+    <Fact>
+    Public Sub NewProjectWizardSavesFieldProjectAndJob()
+        Using p As New TestProject
+            p.Open("Alpha")
+            p.Form.ShowProjectWizard()
+            Dim w As ProjectWizard = Application.OpenForms.OfType(Of ProjectWizard).Single
+            w.cmbField.Text = "North Field"
+            w.Project_NameTextBox.Text = "Pad A"
+            WithDialogs(p, Function(f)
+                               If TypeOf f Is JobInformation Then
+                                   Dim j As JobInformation = CType(f, JobInformation)
+                                   j.Job_IDComboBox.Text = "JOB-7" : j.CompanyTextBox.Text = "Acme Oil" : j.Rig_NameTextBox.Text = "Rig 12"
+                                   j.btnOK.PerformClick()
+                               ElseIf f.Text = "Project geodetics" Then
+                                   Dim g As DataGridView = Parts(f).OfType(Of DataGridView).Single
+                                   For Each r As DataGridViewRow In g.Rows
+                                       If CStr(r.Cells(0).Value) = "Grid X (easting)" Then r.Cells(1).Value = "500000"
+                                       If CStr(r.Cells(0).Value) = "Grid Y (northing)" Then r.Cells(1).Value = "3000000"
+                                   Next
+                                   CType(f, Form).AcceptButton.PerformClick()
+                               Else
+                                   Return False
+                               End If
+                               Return True
+                           End Function,
+                        Sub()
+                            w.btnJobInformation.PerformClick()
+                            w.btnSetProjectGeodetics.PerformClick()
+                            w.btnOK.PerformClick()
+                        End Sub)
+            Assert.True(p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+            Dim field As DataRow = Rows("WinField").Single(Function(r) CStr(r("Field_Name")) = "North Field")
+            Dim project As DataRow = Rows("tblProjects").Single(Function(r) CStr(r("Project_Name")) = "Pad A")
+            Assert.Equal(field("Field_ID"), project("FieldID"))
+            Assert.Equal({"500000", "3000000"}, CStr(project("GEOMAGNETICS")).Split("|"c).Skip(5).Take(2))
+            Dim job As DataRow = Rows("tblJOB").Single
+            Assert.Equal({"JOB-7", "Acme Oil", "Rig 12"}, {job("Job ID"), job("Company"), job("Rig Name")})
+            Dim struct As DataRow = Rows("Struct").Single(Function(r) CStr(r("Structure_Name")) = "Pad A")
+            Dim slot As DataRow = Rows("Slots").Single(Function(r) r("Struct_ID").Equals(struct("Struct_ID")))
+            Dim curves = Rows("survinfo").Where(Function(r) r("Slot_ID").Equals(slot("Slot_ID")))
+            Assert.Equal({"PROPOSAL|JOB-7", "SURVEY|JOB-7"}, curves.Select(Function(r) r("SurveyType") & "|" & r("JobNO")).OrderBy(Function(s) s))
+            Dim node As Node = p.Root.Items.Cast(Of Node).Single(Function(n) n.Text = "North Field")
+            Assert.Equal({"Pad A"}, node.Items.Cast(Of Node).Select(Function(n) n.Text))
+            Assert.Equal({"Actual", "Plan"}, Enumerable.Range(1, CurXSurveys.Count).Select(Function(k) CurXSurveys(k).Curvename).OrderBy(Function(n) n))
+        End Using
+    End Sub
+
+    ''' <summary>An element of a transfer file with the attributes given as name, value pairs.</summary>
+    Private Shared Function E(ByVal Name As String, ByVal ParamArray a() As Object) As XElement
+        Return New XElement(Name, Enumerable.Range(0, a.Length \ 2).Select(Function(i) New XAttribute(CStr(a(2 * i)), a(2 * i + 1))))
+    End Function
+
+    ''' <summary>
+    ''' A COMPASS transfer file of one project and site (WGS 84 / UTM 15N) with wells W1 and W2 50 ft apart, each with a
+    ''' definitive survey to 2000 ft, a scenario and datum; W1's scenario has a 9 5/8" casing set at 1500 ft and two
+    ''' formations. Returns the file's text.
+    ''' </summary>
+    Private Shared Function TransferFile() As String
+        Dim x As New XElement("EXPORT", New XAttribute("version", "5000"),
+            E("CD_PROJECT", "project_id", "P1", "project_name", "Gulf Field", "geo_system_id", "WGS84-UTM-15N", "elevation", "0"),
+            E("CD_SITE", "site_id", "S1", "project_id", "P1", "site_name", "Pad 1", "geo_latitude", "29.5", "geo_longitude", "-93.2"))
+        For Each w In {({"W1", "0"}), ({"W2", "50"})}
+            Dim id As String = w(0)
+            x.Add(E("CD_WELL", "well_id", id, "site_id", "S1", "well_common_name", "Well " & id, "slot_ew", w(1), "slot_ns", "0"),
+                  E("CD_WELLBORE", "well_id", id, "wellbore_id", "B" & id, "wellbore_name", "Wellbore " & id),
+                  E("CD_SURVEY_HEADER", "well_id", id, "wellbore_id", "B" & id, "survey_header_id", "SH" & id, "phase", "ACTUAL", "tie_on_depth", "0"),
+                  E("CD_SURVEY_PROGRAM", "well_id", id, "wellbore_id", "B" & id, "def_survey_header_id", "H" & id, "survey_header_id", "SH" & id, "sequence_no", "0", "survey_program_id", "SP" & id),
+                  E("CD_SCENARIO", "well_id", id, "wellbore_id", "B" & id, "survey_program_id", "SP" & id, "scenario_id", "SC" & id, "name", "Plan 1", "phase", "ACTUAL", "def_survey_header_id", "H" & id),
+                  E("CD_DATUM", "well_id", id, "wellbore_id", "B" & id, "survey_program_id", "SP" & id, "datum_id", "D" & id, "datum_elevation", "25", "datum_name", "RKB"))
+            For Each s In {({0, 0, 0}), ({1000, 0, 0}), ({2000, 10, 90})}
+                Dim r As Double = s(1) * Math.PI / 180, md As Double = s(0)
+                x.Add(E("CD_DEFINITIVE_SURVEY_STATION", "well_id", id, "wellbore_id", "B" & id, "def_survey_header_id", "H" & id, "sequence_no", md / 1000, "md", md, "inclination", s(1), "azimuth", s(2),
+                        "offset_east", If(md > 1000, 1000 / r * (1 - Math.Cos(r)), 0), "offset_north", 0, "tvd", If(md > 1000, 1000 + 1000 / r * Math.Sin(r), md),
+                        "covariance_xx", 1, "covariance_yy", 1, "covariance_zz", 1, "covariance_xy", 0, "covariance_xz", 0, "covariance_yz", 0))
+            Next
+        Next
+        x.Add(E("CD_ASSEMBLY", "assembly_id", "SCW1", "assembly_size", "9.625", "md_assembly_base", "1500"),
+              E("CD_CASE", "case_id", "C1"),
+              E("CD_SCENARIO_FORMATION_LINK", "sce_record_id", "SCW1"),
+              E("CD_WELLBORE_FORMATION", "wellbore_formation_id", "F1", "sce_record_id", "SCW1", "formation_name", "Frio", "prognosed_tvd", "800", "sequence_no", "1"),
+              E("CD_WELLBORE_FORMATION", "wellbore_formation_id", "F2", "sce_record_id", "SCW1", "formation_name", "Yegua", "prognosed_tvd", "1800", "sequence_no", "2"))
+        Return x.ToString
+    End Function
+
+    ''' <summary>
+    ''' File > Open Compass DB: the transfer file picked in the file dialog, checked, filtered around well W1 (W2 within the
+    ''' distance given), written as a field and project with the site's structure, a slot a well with its curve of three
+    ''' stations, W1's casing and formations; the project then opens with those curves.
+    ''' </summary>
+    <Fact>
+    Public Sub CompassTransferFileImportsWellsCasingsAndFormations()
+        Dim utm As String = Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
+        Using p As New TestProject
+            p.Open("Alpha")
+            Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = Path.Combine(p.Folder, "UTM_HAWKEYE.mdf")
+            File.Copy(Path.Combine(GeneralModule.ApplicationPath, "InstallFiles", "UTM_HAWKEYE.mdf"), Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath)
+            Dim edm As String = Path.Combine(p.Folder, "Gulf.edm.xml")
+            File.WriteAllText(edm, TransferFile)
+            Try
+                WithDialogs(p, Function(f)
+                                   If TypeOf f Is frmFilterCompass Then
+                                       CType(f, frmFilterCompass).cmbMaxDist.Text = "1000" : CType(f, frmFilterCompass).txtSP.Text = "0"
+                                       CType(f, frmFilterCompass).btnOK.PerformClick()
+                                   ElseIf f.Text = "Select the referenced well" Then
+                                       Parts(f).OfType(Of ListBox).Single.SelectedIndex = 0
+                                       f.AcceptButton.PerformClick()
+                                   Else
+                                       Return FileDialog(f, "Import COMPASS Transfer File", edm)
+                                   End If
+                                   Return True
+                               End Function,
+                            Sub() p.Form.OpenCompassDB.PerformClick())
+            Finally
+                Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = utm
+            End Try
+            Assert.True(p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+            Dim project As DataRow = Rows("tblProjects").Single(Function(r) CStr(r("Project_Name")) = "Gulf Field")
+            Assert.StartsWith("|UTM-WGS84|WGS84-UTM-15N|", CStr(project("GEOMAGNETICS")))
+            Dim struct As DataRow = Rows("Struct").Single(Function(r) CStr(r("Structure_Name")) = "Pad 1")
+            Dim slots = Rows("Slots").Where(Function(r) r("Struct_ID").Equals(struct("Struct_ID"))).OrderBy(Function(r) CStr(r("Slot_Name"))).ToArray
+            Assert.Equal({"Well W1", "Well W2"}, slots.Select(Function(r) CStr(r("Slot_Name"))))
+            Assert.Equal(50, CDbl(slots(1)("East_Offset")) - CDbl(slots(0)("East_Offset")), 3)
+            Dim curves = Rows("survinfo").Where(Function(r) slots.Any(Function(s) s("Slot_ID").Equals(r("Slot_ID")))).ToArray
+            Assert.Equal({"Wellbore W1 - Plan 1", "Wellbore W2 - Plan 1"}, curves.Select(Function(r) CStr(r("Wellpath_NAME"))).OrderBy(Function(s) s))
+            Dim w1 As Object = curves.Single(Function(r) CStr(r("Wellpath_NAME")).StartsWith("Wellbore W1"))("Well_ID")
+            Assert.Equal({0.0, 1000, 2000}, Rows("SURVEYS").Where(Function(r) r("Well_ID").Equals(w1)).Select(Function(r) Math.Round(CDbl(r("MD")), 1)).OrderBy(Function(d) d))
+            Dim casing As DataRow = Rows("tblWellPathCasing").Single
+            Assert.Equal({CStr(w1), "9 5/8", "1500"}, {CStr(casing("Well_ID")), CStr(casing("Size")), CStr(Math.Round(CDbl(casing("Set Depth")), 1))})
+            Assert.Equal({"Frio|700|800|SANDSTONE", "Yegua|800|1800|SHALE"}, Rows("tblWellpathFormation").Where(Function(r) r("Struct_ID").Equals(w1)).
+                         OrderBy(Function(r) CDbl(r("Bottom"))).Select(Function(r) r("Name") & "|" & Math.Round(CDbl(r("Top")), 1) & "|" & Math.Round(CDbl(r("Bottom")), 1) & "|" & r("Pattern")))
+            Assert.Equal({"Wellbore W1 - Plan 1", "Wellbore W2 - Plan 1"}, Enumerable.Range(1, CurXSurveys.Count).Select(Function(k) CurXSurveys(k).Curvename).OrderBy(Function(s) s))
+            Assert.Equal(2000, CurXSurveys(CStr(w1)).XSurvey.Last.MD, 1)
+        End Using
+    End Sub
+End Class
