@@ -123,7 +123,7 @@ Partial Public Class Form3D
             Dim t As New Dataset_Target.survinfoDataTable, r As DataRow = t.NewRow
             Dim plan As Boolean = CStr(SheetValue(d, "Survey", "TYPE")).ToUpper.StartsWith("P")
             r("Slot_ID") = PastedParentID(Index, "[SLOT/SITE]", CurProject.CurSlotReference) : r("Wellpath_NAME") = SheetValue(d, "Well " & (Index + 1), "NAME")
-            r("SurveyType") = If(plan, "PROPOSAL", "SURVEY") : r("JobNO") = SheetValue(d, " ", "JOB") : r("Feet/Meters") = If(LENUNIT, "Feet", "Meters")
+            r("SurveyType") = If(plan, "PROPOSAL", "SURVEY") : r("JobNO") = SheetValue(d, " ", "JOB") : r("Feet/Meters") = If(LENUNIT, -1, 0)
             r("TIE_IN_TVD") = SheetValue(d, 0, "TIE", "TVD") : r("TIE_IN_NS") = SheetValue(d, 0, "TIE", "NS") : r("TIE_IN_EW") = SheetValue(d, 0, "TIE", "EW")
             r("VSP") = SheetValue(d, 0, "VS") : r("AutoCadColor") = If(plan, -Color.Blue.ToArgb, -Color.Red.ToArgb) : r("LineType") = 0
             r("DisplayFlags") = -1 : r("Label_Flags") = -1 : r("Method_of_Calculation") = 0 : r("NorthReference") = CurProject.NorthRef

@@ -275,9 +275,7 @@ Partial Public Class Form3D
             'Read the file
             Dim strLine As String
             With My.Computer.FileSystem
-                ' Upper-casing the path does not change the result on the Windows file system,
-                ' which is case-insensitive.
-                If .FileExists(strTemplate.ToUpper) Then
+                If .FileExists(strTemplate) Then
                     reader = .OpenTextFileReader(strTemplate)
                 Else
                     Exit Sub
@@ -306,7 +304,7 @@ Partial Public Class Form3D
             exLAS.ExportColumns(CurXSurveys(indexCurrentCurve), strOut, IndexSelectedHeader, CurSelectedArray, True)
             Dim newFm As New frmTextViewer
             With My.Computer.FileSystem
-                If .FileExists(strOut.ToUpper) Then
+                If .FileExists(strOut) Then
                     reader = .OpenTextFileReader(strOut)
                 Else
                     Exit Sub

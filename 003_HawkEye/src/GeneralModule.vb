@@ -369,15 +369,18 @@ Public Module GeneralModule
         End Try
     End Sub
 
-    ''' <summary>Reads lines up to a line holding only "~" and returns them joined.</summary>
+    ''' <summary>
+    ''' Reads lines up to a marker line starting with "~" (a report template's "~L" and "~C") and returns them joined;
+    ''' "-999" when the text ends without one.
+    ''' </summary>
     Public Function ReadToTild(ByVal Reader As TextReader) As String
         Dim lines As New List(Of String)
         Dim line As String = Reader.ReadLine
-        Do While line IsNot Nothing AndAlso line.Trim <> "~"
+        Do While line IsNot Nothing AndAlso Not line.StartsWith("~")
             lines.Add(line)
             line = Reader.ReadLine
         Loop
-        Return String.Join(vbCrLf, lines)
+        Return If(line Is Nothing, "-999", String.Join(vbCrLf, lines))
     End Function
 
     ''' <summary>

@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
+Imports Surveys
 Imports Xceed.SmartUI.Controls.TreeView
 
 ''' <summary>
@@ -34,9 +35,9 @@ Public Class ImportTests
         Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Parts(x)))
     End Function
 
-    ''' <summary>A file dialog titled Title answered as a user does: FilePath typed as its file name, then Open or Save.</summary>
+    ''' <summary>A file dialog titled Title ("" for any) answered as a user does: FilePath typed as its file name, then Open or Save.</summary>
     Private Shared Function FileDialog(ByVal f As Form, ByVal Title As String, ByVal FilePath As String) As Boolean
-        If f.Text <> Title Then Return False
+        If Title <> "" AndAlso f.Text <> Title OrElse Not Parts(f).OfType(Of Button).Any(Function(b) {"Open", "Save"}.Contains(b.Text.Replace("&", ""))) Then Return False
         Parts(f).OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = FilePath
         Parts(f).OfType(Of Button).First(Function(b) {"Open", "Save"}.Contains(b.Text.Replace("&", ""))).PerformClick()
         Return True
@@ -188,6 +189,115 @@ Public Class ImportTests
                          OrderBy(Function(r) CDbl(r("Bottom"))).Select(Function(r) r("Name") & "|" & Math.Round(CDbl(r("Top")), 1) & "|" & Math.Round(CDbl(r("Bottom")), 1) & "|" & r("Pattern")))
             Assert.Equal({"Wellbore W1 - Plan 1", "Wellbore W2 - Plan 1"}, Enumerable.Range(1, CurXSurveys.Count).Select(Function(k) CurXSurveys(k).Curvename).OrderBy(Function(s) s))
             Assert.Equal(2000, CurXSurveys(CStr(w1)).XSurvey.Last.MD, 1)
+        End Using
+    End Sub
+
+    ''' <summary>The MDs of a curve's SURVEYS rows in the open file, in order.</summary>
+    Private Shared Function StationsOf(ByVal WellID As Object) As Double()
+        Return Rows("SURVEYS").Where(Function(r) CStr(r("Well_ID")) = CStr(WellID)).Select(Function(r) CDbl(r("MD"))).OrderBy(Function(d) d).ToArray
+    End Function
+
+    ''' <summary>
+    ''' A survey list copied from a spreadsheet (a header line, then MD, Inc, Azm) and pasted from the survey grid's menu:
+    ''' over the work curve (once the overwrite is agreed), as a new curve of the slot, and as a new curve in a new slot.
+    ''' Each curve's stations are then the list's, in the file.
+    ''' </summary>
+    <Fact>
+    Public Sub SurveyListPastedOverACurveAsANewCurveAndInANewSlot()
+        Using p As New TestProject
+            p.Open("Alpha")
+            Clipboard.SetText("MD" & vbTab & "Inc" & vbTab & "Azm" & vbCrLf & "0" & vbTab & "0" & vbTab & "0" & vbCrLf &
+                              "1000" & vbTab & "0" & vbTab & "0" & vbCrLf & "1500" & vbTab & "15" & vbTab & "45" & vbCrLf)
+            Dim work As Object = indexWorkCurve, name As String = ""
+            WithDialogs(p, Function(f)
+                               If TypeOf f Is AddNewWellPath Then
+                                   If name <> "" Then CType(f, AddNewWellPath).txtName.Text = name
+                                   CType(f, AddNewWellPath).btnOK.PerformClick()
+                               ElseIf TypeOf f Is frmSlotEditor Then
+                                   With CType(f, frmSlotEditor)
+                                       .txtName.Text = "Slot B" : .txtEasting.Text = "100" : .txtNorthing.Text = "200" : .btnOK.PerformClick()
+                                   End With
+                               ElseIf Parts(f).OfType(Of Button).Any(Function(b) b.Text.Replace("&", "") = "Yes") Then
+                                   p.Shown.Add(f.Text)
+                                   Parts(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "Yes").PerformClick()
+                               Else
+                                   Return False
+                               End If
+                               Return True
+                           End Function,
+                        Sub()
+                            p.Form.FillGrids(work)                     ' the work curve shown in the survey grid, as a click on it shows it
+                            p.Form.ProcessClipboardData(p.Form.ContextMenuGridFunctions)
+                            p.Form.mnuPasteList.PerformClick()
+                            name = "Pasted"
+                            p.Form.mnuCreateCurveFromList.PerformClick()
+                            name = "Pasted in B"
+                            p.Form.mnuAddNewCurveInNewSlot.PerformClick()
+                        End Sub)
+            Assert.Equal({strProgramName}, p.Shown)
+            Assert.Equal({0.0, 1000, 1500}, StationsOf(work))
+            Dim curves = Rows("survinfo")
+            Dim pasted As DataRow = curves.Single(Function(r) CStr(r("Wellpath_NAME")) = "Pasted")
+            Assert.Equal(CurXSurveys(CStr(work)).SlotID, CInt(pasted("Slot_ID")))
+            Assert.Equal({0.0, 1000, 1500}, StationsOf(pasted("Well_ID")))
+            Assert.Equal(1500, CurXSurveys(CStr(pasted("Well_ID"))).XSurvey.Last.MD)
+            Dim slot As DataRow = Rows("Slots").Single(Function(r) CStr(r("Slot_Name")) = "Slot B")
+            Dim inB As DataRow = curves.Single(Function(r) CStr(r("Wellpath_NAME")) = "Pasted in B")
+            Assert.Equal(slot("Slot_ID"), inB("Slot_ID"))
+            Assert.Equal({0.0, 1000, 1500}, StationsOf(inB("Well_ID")))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' File > Export Current To CSV: the work curve (stations at 0, 1000 and 1500 ft, building to 15° toward 45°) written
+    ''' to the CSV file given, in the columns of the report template the program ships (default.fmt, copied as
+    ''' ReportTemplate.fmt), with their headings, and shown in the text viewer.
+    ''' </summary>
+    <Fact>
+    Public Sub CurrentCurveExportedToCsvByTheReportTemplate()
+        Using p As New TestProject
+            p.Open("Alpha")
+            Dim c As XSurv = CurXSurveys(CStr(indexCurrentCurve))
+            c.XSurvey.Clear() : c.AddRow(0, 0, 0, 0, "") : c.AddRow(1000, 0, 0, 0, "") : c.AddRow(1500, 15, 45, 0, "")
+            Xsurveycalculation(0, c, 2, False, False)
+            Dim csv As String = Path.Combine(p.Folder, "Work.csv"), shown As String = ""
+            WithDialogs(p, Function(f)
+                               If TypeOf f Is frmTextViewer Then
+                                   shown = CType(f, frmTextViewer).LASDATA.Text : f.Close()
+                                   Return True
+                               End If
+                               Return FileDialog(f, "", csv)
+                           End Function,
+                        Sub() p.Form.ExportCurrentToCSV.PerformClick())
+            Assert.True(p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+            Dim lines() As String = File.ReadAllLines(csv)
+            Assert.Equal("Measured Depth,INC,AZM,TVD,NS,EW,VS,DLS,Comment", lines(0))
+            Assert.Equal(4, lines.Length)
+            Dim last() As Double = lines(3).Split(","c).Take(8).Select(Function(v) Math.Round(Double.Parse(v, Globalization.CultureInfo.InvariantCulture), 6)).ToArray
+            Dim s As Survey = c.XSurvey(2)
+            Assert.Equal({1500, 15, 45, s.TVD, s.NS, s.EW, s.VS, s.DLS}.Select(Function(v) Math.Round(v, 6)), last)
+            Assert.True(s.NS > 40 AndAlso Math.Abs(s.NS - s.EW) < 0.001)
+            Assert.Equal(lines, shown.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' File > Import SAY File: a WinSERVE .SAY survey list (its title line naming the curve, then numbered MD, Inc, Azm
+    ''' stations) becomes a new survey curve of the current slot, in the file and among the loaded curves.
+    ''' </summary>
+    <Fact>
+    Public Sub SayFileBecomesASurveyCurveOfTheSlot()
+        Using p As New TestProject
+            p.Open("Alpha")
+            Dim say As String = Path.Combine(p.Folder, "Well 7.say")
+            File.WriteAllLines(say, {"Well 7 MWD", "    1       0.00    0.00    0.00", "    2     800.00    2.50  120.00", "    3    1600.00    8.00  135.50"})
+            WithDialogs(p, Function(f) FileDialog(f, "Import .SAY File", say), Sub() p.Form.ImportSAYfile.PerformClick())
+            Assert.True(p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+            Dim curve As DataRow = Rows("survinfo").Single(Function(r) CStr(r("Wellpath_NAME")) = "Well 7 MWD")
+            Assert.Equal({"SURVEY", CStr(CurProject.CurSlotReference)}, {CStr(curve("SurveyType")), CStr(curve("Slot_ID"))})
+            Dim st = Rows("SURVEYS").Where(Function(r) r("Well_ID").Equals(curve("Well_ID"))).OrderBy(Function(r) CDbl(r("MD"))).ToArray
+            Assert.Equal({"0|0|0", "800|2.5|120", "1600|8|135.5"}, st.Select(Function(r) CDbl(r("MD")) & "|" & CDbl(r("Inc")) & "|" & CDbl(r("AZIMUTH"))))
+            Assert.Equal(1600, CurXSurveys(CStr(curve("Well_ID"))).XSurvey.Last.MD)
         End Using
     End Sub
 End Class
