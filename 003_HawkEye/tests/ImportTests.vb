@@ -43,6 +43,14 @@ Public Class ImportTests
         Return True
     End Function
 
+    ''' <summary>The fixture's project file Alpha opened as at the program's start, with no project open before it.</summary>
+    Private Shared Function Opened() As TestProject
+        CurProject = Nothing
+        Dim p As New TestProject
+        p.Open("Alpha")
+        Return p
+    End Function
+
     ''' <summary>The rows of a table of the open project file.</summary>
     Private Shared Function Rows(ByVal Table As String) As DataRow()
         Dim t As New DataTable
@@ -59,8 +67,7 @@ Public Class ImportTests
     ''' </summary>
     <Fact>
     Public Sub NewProjectWizardSavesFieldProjectAndJob()
-        Using p As New TestProject
-            p.Open("Alpha")
+        Using p As TestProject = Opened()
             p.Form.ShowProjectWizard()
             Dim w As ProjectWizard = Application.OpenForms.OfType(Of ProjectWizard).Single
             w.cmbField.Text = "North Field"
@@ -149,8 +156,7 @@ Public Class ImportTests
     <Fact>
     Public Sub CompassTransferFileImportsWellsCasingsAndFormations()
         Dim utm As String = Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
-        Using p As New TestProject
-            p.Open("Alpha")
+        Using p As TestProject = Opened()
             Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = Path.Combine(p.Folder, "UTM_HAWKEYE.mdf")
             File.Copy(Path.Combine(GeneralModule.ApplicationPath, "InstallFiles", "UTM_HAWKEYE.mdf"), Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath)
             Dim edm As String = Path.Combine(p.Folder, "Gulf.edm.xml")
@@ -204,8 +210,7 @@ Public Class ImportTests
     ''' </summary>
     <Fact>
     Public Sub SurveyListPastedOverACurveAsANewCurveAndInANewSlot()
-        Using p As New TestProject
-            p.Open("Alpha")
+        Using p As TestProject = Opened()
             Clipboard.SetText("MD" & vbTab & "Inc" & vbTab & "Azm" & vbCrLf & "0" & vbTab & "0" & vbTab & "0" & vbCrLf &
                               "1000" & vbTab & "0" & vbTab & "0" & vbCrLf & "1500" & vbTab & "15" & vbTab & "45" & vbCrLf)
             Dim work As Object = indexWorkCurve, name As String = ""
@@ -255,8 +260,7 @@ Public Class ImportTests
     ''' </summary>
     <Fact>
     Public Sub CurrentCurveExportedToCsvByTheReportTemplate()
-        Using p As New TestProject
-            p.Open("Alpha")
+        Using p As TestProject = Opened()
             Dim c As XSurv = CurXSurveys(CStr(indexCurrentCurve))
             c.XSurvey.Clear() : c.AddRow(0, 0, 0, 0, "") : c.AddRow(1000, 0, 0, 0, "") : c.AddRow(1500, 15, 45, 0, "")
             Xsurveycalculation(0, c, 2, False, False)
@@ -287,8 +291,7 @@ Public Class ImportTests
     ''' </summary>
     <Fact>
     Public Sub SayFileBecomesASurveyCurveOfTheSlot()
-        Using p As New TestProject
-            p.Open("Alpha")
+        Using p As TestProject = Opened()
             Dim say As String = Path.Combine(p.Folder, "Well 7.say")
             File.WriteAllLines(say, {"Well 7 MWD", "    1       0.00    0.00    0.00", "    2     800.00    2.50  120.00", "    3    1600.00    8.00  135.50"})
             WithDialogs(p, Function(f) FileDialog(f, "Import .SAY File", say), Sub() p.Form.ImportSAYfile.PerformClick())
