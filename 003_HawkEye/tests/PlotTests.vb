@@ -26,7 +26,7 @@ Public Class PlotTests
             c.AddRow(0, 0, 0, 0, "") : c.AddRow(500, 0, 0, 0, "") : c.AddRow(700, 20, 45, 0, "")
             Xsurveycalculation(0, c, 2, False, False)
             CurXSurveys.Add(c, "1")
-            indexWorkCurve = 1 : indexCurrentCurve = 1
+            indexWorkCurve = 1 : indexCurrentCurve = 1 : indexProposalCurve = -1
             Using qp As New QP_frmPlot
                 qp.Show()
                 Using xy As Bitmap = Snap(qp.XYPLOTPic)
