@@ -43,24 +43,6 @@ Public Class ImportTests
         Return True
     End Function
 
-    ''' <summary>
-    ''' The fixture's project file Alpha opened as at the program's start, with no project open before it; when done, the
-    ''' program's project state is left as before any project was open.
-    ''' </summary>
-    Private NotInheritable Class Opened
-        Implements IDisposable
-        Public ReadOnly P As New TestProject
-        Public Sub New()
-            CurProject = Nothing
-            P.Open("Alpha")
-        End Sub
-        Public Sub Dispose() Implements IDisposable.Dispose
-            P.Dispose()
-            CurProject = Nothing : CurXSurveys.Clear() : Lithology_Data = Nothing : ConnectString = ""
-            indexWorkCurve = -1 : indexProposalCurve = -1 : indexCurrentCurve = -1
-        End Sub
-    End Class
-
     ''' <summary>The rows of a table of the open project file.</summary>
     Private Shared Function Rows(ByVal Table As String) As DataRow()
         Dim t As New DataTable
@@ -77,8 +59,8 @@ Public Class ImportTests
     ''' </summary>
     <Fact>
     Public Sub NewProjectWizardSavesFieldProjectAndJob()
-        Using o As New Opened
-            Dim p As TestProject = o.P
+        Using p As New TestProject
+            p.Open("Alpha")
             p.Form.ShowProjectWizard()
             Dim w As ProjectWizard = Application.OpenForms.OfType(Of ProjectWizard).Single
             w.cmbField.Text = "North Field"
@@ -167,8 +149,8 @@ Public Class ImportTests
     <Fact>
     Public Sub CompassTransferFileImportsWellsCasingsAndFormations()
         Dim utm As String = Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
-        Using o As New Opened
-            Dim p As TestProject = o.P
+        Using p As New TestProject
+            p.Open("Alpha")
             Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = Path.Combine(p.Folder, "UTM_HAWKEYE.mdf")
             File.Copy(Path.Combine(GeneralModule.ApplicationPath, "InstallFiles", "UTM_HAWKEYE.mdf"), Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath)
             Dim edm As String = Path.Combine(p.Folder, "Gulf.edm.xml")
@@ -222,8 +204,8 @@ Public Class ImportTests
     ''' </summary>
     <Fact>
     Public Sub SurveyListPastedOverACurveAsANewCurveAndInANewSlot()
-        Using o As New Opened
-            Dim p As TestProject = o.P
+        Using p As New TestProject
+            p.Open("Alpha")
             Clipboard.SetText("MD" & vbTab & "Inc" & vbTab & "Azm" & vbCrLf & "0" & vbTab & "0" & vbTab & "0" & vbCrLf &
                               "1000" & vbTab & "0" & vbTab & "0" & vbCrLf & "1500" & vbTab & "15" & vbTab & "45" & vbCrLf)
             Dim work As Object = indexWorkCurve, name As String = ""
@@ -273,8 +255,8 @@ Public Class ImportTests
     ''' </summary>
     <Fact>
     Public Sub CurrentCurveExportedToCsvByTheReportTemplate()
-        Using o As New Opened
-            Dim p As TestProject = o.P
+        Using p As New TestProject
+            p.Open("Alpha")
             Dim c As XSurv = CurXSurveys(CStr(indexCurrentCurve))
             c.XSurvey.Clear() : c.AddRow(0, 0, 0, 0, "") : c.AddRow(1000, 0, 0, 0, "") : c.AddRow(1500, 15, 45, 0, "")
             Xsurveycalculation(0, c, 2, False, False)
@@ -305,8 +287,8 @@ Public Class ImportTests
     ''' </summary>
     <Fact>
     Public Sub SayFileBecomesASurveyCurveOfTheSlot()
-        Using o As New Opened
-            Dim p As TestProject = o.P
+        Using p As New TestProject
+            p.Open("Alpha")
             Dim say As String = Path.Combine(p.Folder, "Well 7.say")
             File.WriteAllLines(say, {"Well 7 MWD", "    1       0.00    0.00    0.00", "    2     800.00    2.50  120.00", "    3    1600.00    8.00  135.50"})
             WithDialogs(p, Function(f) FileDialog(f, "Import .SAY File", say), Sub() p.Form.ImportSAYfile.PerformClick())

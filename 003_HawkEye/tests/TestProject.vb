@@ -29,6 +29,7 @@ Friend NotInheritable Class TestProject
         strSQLLocalDB = "Data Source=127.0.0.1," & Server.Port & ";User ID=hawkeye;Password=hawkeye;Connect Timeout=30;AttachDbFilename="
         GeneralModule.ApplicationPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar)
         intViewer = TypeUsage.Field
+        CurProject = Nothing
         Form = New Form3D
         LT_Viewer.frm3D = Form
         Form.currentFillNode = New Node("Temp")
@@ -64,6 +65,9 @@ Friend NotInheritable Class TestProject
     Public Sub Dispose() Implements IDisposable.Dispose
         Closer.Stop()
         Form.Dispose()
+        ' The program's project state as before any project was open, so the next test does not reach for this server.
+        CurProject = Nothing : CurXSurveys.Clear() : Lithology_Data = Nothing : ConnectString = ""
+        indexWorkCurve = -1 : indexProposalCurve = -1 : indexCurrentCurve = -1
         strSQLLocalDB = SavedConnection
         If LastFile <> "" Then SaveSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath", LastFile) Else DeleteSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath")
         Data.SqlClient.SqlConnection.ClearAllPools()
