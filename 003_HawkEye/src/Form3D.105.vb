@@ -265,9 +265,13 @@ Partial Public Class Form3D
         End Try
     End Sub
 
-    ''' <summary>The real-time log viewer of RT/NAV surface mode, made on first use.</summary>
+    ''' <summary>The real-time log viewer (RT/NAV surface mode, RT Log), made on first use; one the job's load made shows its day as the log now holds it.</summary>
     Private Sub ShowLogViewer()
-        If LoggerScreen Is Nothing OrElse LoggerScreen.IsDisposed Then InitLoggerScreen(GetSetting(strAppName, "CompanySettings", "Lastname", ""))
+        If LoggerScreen Is Nothing OrElse LoggerScreen.IsDisposed Then
+            InitLoggerScreen(GetSetting(strAppName, "CompanySettings", "Lastname", ""))
+        ElseIf HawkeyeLog IsNot Nothing Then
+            HawkeyeLog.RefreshTimeLog()
+        End If
         If LoggerScreen Is Nothing Then Exit Sub
         LoggerScreen.Show()
         LoggerScreen.BringToFront()

@@ -63,7 +63,9 @@ Partial Public Class Form3D
     Public blnShowEllipsoidNE, ShowSightPlane, blnGetViewAfterLookAtTarget, blnTransparent, blnUseHighSideForFrame, blnTrueProximity, blnDynamicLithology, blnAutoSave As Boolean
     Public blnShow3DTextForComments, ShowTFPointers, blnChaseCamera, blnShowShadow, blnCurveFromTree, blnShowProjComments, blnShowRig, ShowEllipsoidCompCurve As Boolean
     Public UseLocalDB, blnShowSlotNames, ChartIsDragging, ChartIsScrolling, blnUseMiddle, CurDrillModeChangedByNAV, Form3DLoaded, blnNormalproximity As Boolean
-    Public blnTVDproximity, blnShowFPS, blnShowTargetFlag, blnShowEuclidian, blnShowSplitLithology, RunShineItDll, ProcessingPasteCurve, ShowCurvesCriticality As Boolean
+    Public blnTVDproximity, blnShowFPS, blnShowTargetFlag, blnShowEuclidian, blnShowSplitLithology, ProcessingPasteCurve, ShowCurvesCriticality As Boolean
+    ' The gauges (the ShineIt library) run unless this is turned off.
+    Public RunShineItDll As Boolean = True
     Public blnShowSliding, TarAdjustForTarList, UseInputTangent, blnPic0MouseWheel, blnShowPicLithology, GoodISCWSAConnect, blnAddSideTrackActive, blnAnchorSplitatPt As Boolean
     Public blnCreateBHA, flagEndProgram, HaveInternet, blnShowSurveyMarkers, blnShow3DTextForCasings, blnShow3DTextFor3DAnnotations, JustForCurSlot_Targets, JustThisCurve As Boolean
     Public NextDrillModeChangedByNAV, blnAutoSaving, blnWarningLeaseLine, blnViewTarget, blnHighSide, UseNBRProj, flagGetBackFromTargetEditor, blnLoadingProjectNode As Boolean

@@ -276,7 +276,7 @@ Partial Public Class Form3D
     Private Sub TestCodeWhenPressingPeriod()
         frmGetTimeLog.Show()
     End Sub
-    Private Sub txtMessage_KeyPress(sender As System.Object, e As System.Windows.Forms.KeyPressEventArgs) Handles txtMessage2.KeyPress
+    Private Sub txtMessage_KeyPress(sender As System.Object, e As System.Windows.Forms.KeyPressEventArgs) Handles txtMessage2.KeyPress, txtMessage.KeyPress
         ' Only the Enter key sends a message. The timestamp is stored in UTC.
         If Asc(e.KeyChar) = Keys.Enter Then
             ' One handler serves both message boxes, and the sender's name decides which box's

@@ -46,11 +46,18 @@ Partial Public Class Form3D
         ShowOpenFileDialog(6)
     End Sub
 
+    ' Playback opens on the job's log range (CheckMinMaxCurrentTime) with its controls, which the start leaves disabled.
     Private Sub radPlayback_CheckedChanged(sender As Object, e As EventArgs) Handles radPlayback.CheckedChanged, radRealTime.CheckedChanged
         If Not CType(sender, RadioButton).Checked Then Exit Sub
         IsPlaybackMode = radPlayback.Checked
-        pnlRTPlayback.Enabled = IsPlaybackMode
-        If IsPlaybackMode AndAlso Not blnForm3DLoading Then LT_Viewer.InitializePlaybackMode()
+        rbPlayback.Enabled = IsPlaybackMode
+        DateTimePicker1.Enabled = IsPlaybackMode
+        LT_Viewer.LatestValidDateTime = DefaultDate
+        If IsPlaybackMode AndAlso Not blnForm3DLoading Then
+            CheckMinMaxCurrentTime()
+            LT_Viewer.InitializePlaybackMode()
+            ShowPlaybackTime()
+        End If
     End Sub
 
     ' Playback steps currentTime by speedInterval on each tick of the viewer's timer; a pause steps by 0.
@@ -67,9 +74,22 @@ Partial Public Class Form3D
         Dim stepSeconds As Integer = If(LT_Viewer.speedInterval > 0, LT_Viewer.speedInterval, selectedSpeed)
         If sender Is PBMoveBackward Then stepSeconds = -stepSeconds
         LT_Viewer.currentTime = LT_Viewer.currentTime.AddSeconds(stepSeconds)
-        If LT_Viewer.currentTime < LT_Viewer.minTimeLog Then LT_Viewer.currentTime = LT_Viewer.minTimeLog
-        If LT_Viewer.currentTime > LT_Viewer.maxTimeLog Then LT_Viewer.currentTime = LT_Viewer.maxTimeLog
+        ShowPlaybackTime()
+    End Sub
+
+    ' A date picked moves the playback there; the picker's own updates (blnUpdatingCurrentTime) are left alone.
+    Private Sub DateTimePicker1_ValueChanged(sender As Object, e As EventArgs) Handles DateTimePicker1.ValueChanged
+        If blnUpdatingCurrentTime OrElse Not IsPlaybackMode Then Exit Sub
+        LT_Viewer.currentTime = DateTimePicker1.Value
+        ShowPlaybackTime()
+    End Sub
+
+    ' Shows the time log at currentTime, kept within the log's range, also when it went back: the readouts take any time and the rows are searched again.
+    Private Sub ShowPlaybackTime()
+        CheckMinMaxCurrentTime()
         LT_Viewer.EndSearchLog = False
+        LT_Viewer.ChangeFileTimeLog = True
+        LT_Viewer.LatestValidDateTime = DefaultDate
         LT_Viewer.CheckTrajChanged()
         GetTimeLog()
     End Sub
@@ -94,8 +114,9 @@ Partial Public Class Form3D
         GetBHAData()
     End Sub
 
+    ' The RT log: the log viewer of the job's logs.
     Private Sub rbRTLog_Click(sender As Object, e As EventArgs) Handles rbRTLog.Click
-        frmGetTimeLog.Show()
+        ShowLogViewer()
     End Sub
 
     Private Sub rbSnapShots_Click(sender As Object, e As EventArgs) Handles rbSnapShots.Click

@@ -1536,7 +1536,11 @@ Partial Public Class Form3D
         Me.FlowLayoutWP.Dock = DockStyle.Fill : Me.rbWPTab.Controls.Add(Me.FlowLayoutWP)
         Me.FlowLayoutWP.Controls.AddRange({Me.grpWellPlanningMode, Me.grpWellPlan, Me.grpWellPlanning})
         Me.RTMode.Dock = DockStyle.Fill : Me.rbRTTab.Controls.Add(Me.RTMode)
-        Me.RTMode.Controls.AddRange({Me.grpRT, Me.grpRTConfig, Me.rbRTSettings, Me.rbPlayback, Me.pnlRTSettings, Me.pnlRTPlayback})
+        Me.RTMode.Controls.AddRange({Me.grpRT, Me.grpRTConfig, Me.pnlRTSettings})
+        ' The real-time settings, the playback controls and the RT log sit on pnlRTSettings, which RT and NAV move to the Home tab.
+        For Each pnl As Panel In {Me.pnlRTSettings, Me.pnlRTPlayback} : pnl.AutoSize = True : pnl.AutoSizeMode = AutoSizeMode.GrowAndShrink : Next
+        Me.pnlRTPlayback.Controls.Add(Me.rbPlayback)
+        Me.pnlRTSettings.Controls.Add(Flow(DockStyle.None, Me.rbRTSettings, Me.pnlRTPlayback, Me.rbRTLog))
         Me.FlowLayoutHelp.Dock = DockStyle.Fill : Me.rbHelpTab.Controls.Add(Me.FlowLayoutHelp)
         Me.FlowLayoutHelp.Controls.AddRange({Me.Quickstart, Me.Usersguide, Me.TutorialVideos, Me.AboutHawkEye})
         For Each pnl As Panel In {Me.FlowLayoutHome, Me.FlowLayoutPanel1, Me.FlowLayoutPanel2, Me.grpSpecialTools, Me.FlowLayoutWP, Me.RTMode, Me.FlowLayoutHelp}
@@ -1567,7 +1571,7 @@ Partial Public Class Form3D
         Me.RightTab.Dock = DockStyle.Fill : Me.SixthContainer.Panel2.Controls.Add(Me.RightTab)
         Me.LeftTab.TabPages.AddRange({Me.tabTreeView, Me.TabPage3D, Me.TabPageVSP, Me.TabPageTopView, Me.TabCurves, Me.TabParameters, Me.TabSetPoints, Me.tabDrillerSP, Me.TabPictureBoxes})
         Me.tabTreeView.Text = "Project" : Me.TabPage3D.Text = "3D" : Me.TabPageVSP.Text = "Vertical Section" : Me.TabPageTopView.Text = "Plan View" : Me.TabCurves.Text = "Curves" : Me.TabParameters.Text = "Parameters" : Me.TabSetPoints.Text = "Set Points" : Me.tabDrillerSP.Text = "Driller" : Me.TabPictureBoxes.Text = "Pictures"
-        Me.RightTab.TabPages.AddRange({Me.tab3D_Right, Me.tabVSView_Right, Me.tabTopView_Right, Me.tabSurvey, Me.tabProximity, Me.tabLadderPlot, Me.tabGauges, Me.tabMessages, Me.TabAlert, Me.tabAlertsRT, Me.tabNAVManager, Me.TabMY, Me.tabTF, Me.tabTFEfficiency, Me.tabDrillingSetPts1, Me.tabEDRData})
+        Me.RightTab.TabPages.AddRange({Me.tab3D_Right, Me.tabVSView_Right, Me.tabTopView_Right, Me.tabSurvey, Me.tabProximity, Me.tabLadderPlot, Me.tabGauges, Me.TabAlert, Me.tabAlertsRT, Me.tabNAVManager, Me.TabMY, Me.tabTF, Me.tabTFEfficiency, Me.tabDrillingSetPts1, Me.tabEDRData, Me.tabMessages})
         Me.tab3D_Right.Text = "3D" : Me.tabVSView_Right.Text = "Vertical Section" : Me.tabTopView_Right.Text = "Plan View" : Me.tabSurvey.Text = "Surveys" : Me.tabProximity.Text = "Proximity" : Me.tabLadderPlot.Text = "Ladder Plot" : Me.tabGauges.Text = "Gauges" : Me.tabMessages.Text = "Messages" : Me.TabAlert.Text = "Alerts" : Me.tabAlertsRT.Text = "RT Alerts" : Me.tabNAVManager.Text = "NAV Manager" : Me.TabMY.Text = "Motor Yield" : Me.tabTF.Text = "Tool Face" : Me.tabTFEfficiency.Text = "TF Efficiency" : Me.tabDrillingSetPts1.Text = "Set Points" : Me.tabEDRData.Text = "EDR Data"
         Me.SmartTreeView1.Dock = DockStyle.Fill : Me.tabTreeView.Controls.Add(Me.SmartTreeView1)
         Me.pnlListOfWells.Dock = DockStyle.Top : Me.pnlSortSlots.Dock = DockStyle.Top : Me.tabTreeView.Controls.AddRange({Me.pnlListOfWells, Me.pnlSortSlots})
@@ -1675,7 +1679,7 @@ Partial Public Class Form3D
         Me.grpProjections.Controls.AddRange({Me.BittoSensor, Me.TVD, Me.BOT, Me.Nudge, Me.Multinudge, Me.Slant, Me.Aligned, Me.Horizontal, Me.rbMDProjection, Me.rbAppend})
         Me.grpUncertaintyOptions.Controls.AddRange({Me.IPM, Me.RecalculateModel, Me.rbCalcProximity})
         Me.grpSpecialTools.Controls.AddRange({Me.GoogleEarth, Me.ScratchPad, Me.Interpolation, Me.PresentationPlot, Me.StructureMgr, Me.TorqueandDrag, Me.CommandLine, Me.rbreset3DEngine, Me.rbGCurve, Me.rbGFromCurve, Me.rbGStartMD, Me.rbGDirection, Me.rbGDip, Me.rbGUpDown, Me.rbGCreate, Me.rbGUpdate, Me.rbGDelete})
-        Me.grpRT.Controls.AddRange({Me.rbConfig, Me.rbGetBHA, Me.rbSimulator, Me.rbRTLog})
+        Me.grpRT.Controls.AddRange({Me.rbConfig, Me.rbGetBHA, Me.rbSimulator})
         Me.rbRTSettings.Controls.AddRange({Me.radRealTime, Me.radPlayback, Me.chkKeepLookAtToEnd, Me.chkShowRTSliding})
         Me.rbPlayback.Controls.AddRange({Me.PBMoveBackward, Me.PBPlay, Me.PBPause, Me.PBMoveForward, Me.rbPBStartDate, Me.cmbSpeed, Me.DateTimePicker1})
         For Each grp As FlowLayoutPanel In {Me.rbGrpCurves, Me.rbGrpTarget, Me.rbGrpLeaseHardLine, Me.rbGrpEditors, Me.rbGrpGeodetics, Me.FlowLayoutHome, Me.grpWellDisplay, Me.grpLabels, Me.grpProjections, Me.grpUncertaintyOptions, Me.grpSpecialTools, Me.grpRT, Me.rbRTSettings, Me.rbPlayback}

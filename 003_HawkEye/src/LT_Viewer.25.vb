@@ -202,7 +202,8 @@ Partial Module LT_Viewer
         If log4 Is Nothing Then
             ChangeFileTimeLog = True
         Else
-            Dim myVR As Integer = -1
+            ' With no row later than currentTime (the query's window ends there) the last row is the one.
+            Dim myVR As Integer = log4.log(0).logData.Count - 1
             Dim IACurrentTime As DateTime
             Dim MyCultureInfo As CultureInfo
             MyCultureInfo = New CultureInfo("en-US")
@@ -229,7 +230,7 @@ Partial Module LT_Viewer
                 If logDate > currentTime Then
                     ' Returns the last row at or before currentTime. For rows at 10:00, 10:01 and
                     ' 10:02 with currentTime 10:01:30, the result is 1. It is -1 when the first
-                    ' row is already later or no row is later, and that sets a rescan.
+                    ' row is already later, and that sets a rescan.
                     myVR = i - 1
                     FoundIndTimeLog = myVR
                     Exit For

@@ -60,7 +60,10 @@ Partial Module LT_Viewer
             HawkEyeFilePath = WorkingRTFile
             ConnectString = strSQLLocalDB & WorkingRTFile
             If Not File.Exists(WorkingRTFile) Then File.Copy(DefaultRTPath, WorkingRTFile, True)
-            Return GetDataForWorkingJob(curJob.welluid)
+            If Not GetDataForWorkingJob(curJob.welluid) Then Return False
+            ' The store's well list and the time log's date range are read beside the rest of the start.
+            frm3D.CreateThreadToGetObjWells()
+            Return True
         Catch ex As Exception
             LogException(ex)
             If DebugMode Then MessageBox.Show(ex.Message & vbNewLine & ex.StackTrace, "LaunchRT")

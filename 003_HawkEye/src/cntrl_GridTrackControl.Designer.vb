@@ -7,6 +7,7 @@ Partial Public Class cntrl_GridTrackControl
     Friend WithEvents ToolStripButton1 As ToolStripButton
     Friend WithEvents ToolStripButton9 As ToolStripButton
     Friend WithEvents toolHydraulics As ToolStripButton
+    Friend WithEvents toolDataList As ToolStripButton
     Friend WithEvents butSmoother As ToolStripButton
     Friend WithEvents cmbDepthPage As ToolStripComboBox
     Friend WithEvents CurrentLogViewPB As PictureBox
@@ -31,6 +32,7 @@ Partial Public Class cntrl_GridTrackControl
         ToolStripButton9 = New ToolStripButton("Widgets") With {.Name = "ToolStripButton9"}
         toolHydraulics = New ToolStripButton("Hydraulics") With {.Name = "toolHydraulics"}
         butSmoother = New ToolStripButton("Pumps") With {.Name = "butSmoother"}
+        toolDataList = New ToolStripButton("Data List") With {.Name = "toolDataList"}
         lblDepthRange = New ToolStripLabel With {.Name = "lblDepthRange", .Visible = False}
         cmbDepthPage = New ToolStripComboBox With {.Name = "cmbDepthPage", .Visible = False, .DropDownStyle = ComboBoxStyle.DropDownList}
         CurrentLogViewPB = New PictureBox With {.Name = "CurrentLogViewPB", .Location = New Point(0, 0), .BackColor = Color.White}
@@ -44,7 +46,7 @@ Partial Public Class cntrl_GridTrackControl
             AddHandler Item.Click, AddressOf mnuTemplate_Click
             ToolStripDropDownButton2.DropDownItems.Add(Item)
         Next
-        ToolStrip1.Items.AddRange(New ToolStripItem() {ToolStripDropDownButton2, ToolStripDropDownButton1, ToolStripButton1, ToolStripButton9, toolHydraulics, butSmoother, lblDepthRange, cmbDepthPage})
+        ToolStrip1.Items.AddRange(New ToolStripItem() {ToolStripDropDownButton2, ToolStripDropDownButton1, ToolStripButton1, ToolStripButton9, toolHydraulics, butSmoother, toolDataList, lblDepthRange, cmbDepthPage})
 
         SC.Dock = DockStyle.Fill
         SC.Orientation = Orientation.Horizontal
@@ -64,6 +66,8 @@ Partial Public Class cntrl_GridTrackControl
         AddHandler ToolStripButton9.Click, AddressOf ToolStripButton9_Click
         AddHandler toolHydraulics.Click, AddressOf ToolStripButton9_Click
         AddHandler butSmoother.Click, AddressOf butSmoother_Click
+        ' The job's time and depth log data listed to Excel or CSV, or made into KPI data (frmTimeListDialog).
+        AddHandler toolDataList.Click, Sub() frmTimeListDialog.Show()
         AddHandler CurrentLogViewPB.MouseEnter, AddressOf CurrentLogView_MouseEnter
         AddHandler Me.MouseDown, AddressOf cntrl_GridTrackControl_MouseDown
         AddHandler Me.MouseLeave, AddressOf cntrl_GridTrackControl_MouseLeave

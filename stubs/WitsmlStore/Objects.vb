@@ -43,6 +43,8 @@ Friend Class Objects
             For Each file In Directory.GetFiles(typeDir, "*.xml", SearchOption.AllDirectories).OrderBy(Function(f) f, StringComparer.Ordinal)
                 Dim o = XElement.Load(file)
                 If Not Matches(o, q) Then Continue For
+                ' A log's header answers the range of the rows it holds, also where its file was written by hand.
+                If o.Name.LocalName = "log" Then SetRange(o)
                 Dim found As XElement
                 Select Case returnElements
                     Case "all" : found = New XElement(o)

@@ -1,0 +1,229 @@
+Imports System.Data.SqlClient
+Imports System.Drawing
+Imports System.IO
+Imports System.Reflection
+Imports Surveys
+
+''' <summary>
+''' The real-time viewer's live jobs on a job loaded as the RT start loads it (RTJobFixture): the update loop,
+''' playback, the log viewer and its data list, messages and remarks, the gauges.
+''' </summary>
+Public Class RTLiveTests
+
+    Private Shared ReadOnly Witsml As XNamespace = "http://www.witsml.org/schemas/131"
+
+    ''' <summary>Signs in as dd1 and loads the job, whose time log's channels TIME, DEPT, BDEP, WOB and GTF the server maps (tblLogMaster); the start's read of the log's range is waited for.</summary>
+    Private Shared Sub LoadJob(ByVal j As RTJobFixture)
+        j.SignIn("dd1", "secret")
+        Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("INSERT INTO UniqueJob (ID, Company, Job) VALUES (@ID, '7', 'W-RT1'); " &
+                "INSERT INTO tblLogMaster (ID, wbUID, LogUID, usingUID, strCurveInfos) VALUES (@ID, 'B-RT1', 'L-TIME', 0, @Infos)", con)
+            cmd.Parameters.AddWithValue("@ID", Guid.NewGuid)
+            cmd.Parameters.AddWithValue("@Infos", "`TIME|`DEPT|`BDEP|`|`WOB|`|`|`|`|`|`|`|`GTF")
+            con.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Assert.True(j.Load())
+        j.Form.ThreadObjWells.Join()
+    End Sub
+
+    ''' <summary>
+    ''' The rig's feed into the store's time log L-TIME (its GTF curve added, empty in the rows it held): each row
+    ''' "time,hole depth,bit depth,WOB,GTF", a time of "-20" being 20 seconds before now. Replace drops the rows it held.
+    ''' </summary>
+    Private Shared Sub Feed(ByVal j As RTJobFixture, ByVal Replace As Boolean, ParamArray Rows() As String)
+        Dim file As String = Path.Combine(j.Folder, "witsml", "log", "W-RT1", "B-RT1", "L-TIME.xml")
+        Dim log = XElement.Load(file)
+        If Not log.Elements(Witsml + "logCurveInfo").Any(Function(c) c.@uid = "GTF") Then
+            log.Elements(Witsml + "logCurveInfo").Last.AddAfterSelf(New XElement(Witsml + "logCurveInfo", New XAttribute("uid", "GTF"),
+                New XElement(Witsml + "mnemonic", "GTF"), New XElement(Witsml + "unit", "dega"), New XElement(Witsml + "columnIndex", 5)))
+            For Each d In log.Element(Witsml + "logData").Elements
+                d.Value &= ","
+            Next
+        End If
+        If Replace Then log.Element(Witsml + "logData").RemoveNodes()
+        For Each r As String In Rows
+            Dim v = r.Split(","c)
+            If v(0).StartsWith("-") Then v(0) = Format(Date.UtcNow.AddSeconds(CDbl(v(0))), "yyyy-MM-ddTHH:mm:ss.000Z")
+            log.Element(Witsml + "logData").Add(New XElement(Witsml + "data", String.Join(",", v)))
+        Next
+        log.Save(file)
+    End Sub
+
+    ''' <summary>A second of the job's thread timer (LT_Viewer.RunThread) at the end of its minute, when the trajectory and the time log are read.</summary>
+    Private Shared Sub ThreadTick()
+        LT_Viewer.intTimer1Thread = 59
+        LT_Viewer.OnTimer1ThreadEvent(Nothing, Nothing)
+    End Sub
+
+    ''' <summary>A tick of the form's timer (Timer12), as the running program gets it.</summary>
+    Private Shared Sub Tick(ByVal j As RTJobFixture)
+        GetType(Windows.Forms.Timer).GetMethod("OnTick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(j.Form.Timer12, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>
+    ''' Job 56: while the viewer runs, the time log grows in the store and the trajectory gets a station; a read of the
+    ''' thread timer and a tick of the form's timer show the newest row's hole depth and add the station to the work curve.
+    ''' </summary>
+    <Fact>
+    Public Sub LiveLoopShowsWhatArrivesInTheStore()
+        Using j As New RTJobFixture
+            LoadJob(j)
+            Feed(j, False, "-20,2150,2150,20.5,80", "-10,2151,2151,21,90")
+            Dim traj As String = Path.Combine(j.Folder, "witsml", "trajectory", "W-RT1", "B-RT1", "T-RT1.xml")
+            Dim t = XElement.Load(traj)
+            t.Elements(Witsml + "trajectoryStation").Last.AddAfterSelf(New XElement(Witsml + "trajectoryStation", New XAttribute("uid", "S3"),
+                New XElement(Witsml + "md", New XAttribute("uom", "ft"), 2100), New XElement(Witsml + "incl", New XAttribute("uom", "dega"), 12), New XElement(Witsml + "azi", New XAttribute("uom", "dega"), 52)))
+            t.Save(traj)
+            ThreadTick()
+            Tick(j)
+            Assert.Equal("2151.00", j.Form.txtHoleDepth2.Text)
+            Dim s As Survey = CurXSurveys(indexWorkCurve).XSurvey.Cast(Of Survey).Last
+            Assert.Equal({2100.0, 12, 52}, {s.MD, s.Inc, s.Azm})
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 59: the stored log replayed. Playback starts at the log's first row; Play at one minute a tick moves to the
+    ''' row of 10:01, Pause holds it, a step back returns to 10:00, the date picker goes to 10:02, and Real Time ends it.
+    ''' </summary>
+    <Fact>
+    Public Sub PlaybackReplaysTheStoredLog()
+        Using j As New RTJobFixture
+            Feed(j, False, "2024-05-01T10:01:00.000Z,1995,1995,15,30", "2024-05-01T10:02:00.000Z,2000,1998,16,40", "2024-05-01T10:03:00.000Z,2004,2004,16,50")
+            LoadJob(j)
+            LT_Viewer.currentTime = LT_Viewer.DefaultTime
+            blnForm3DLoading = False
+            Try
+                Dim shown = Function() As String
+                                Tick(j)
+                                Return j.Form.txtHoleDepth2.Text
+                            End Function
+                j.Form.radPlayback.Checked = True
+                Assert.True(IsPlaybackMode AndAlso j.Form.rbPlayback.Enabled)
+                Assert.Equal("1990.00", shown())
+                j.Form.cmbSpeed.Text = "1 min"
+                RTJobFixture.Click(j.Form.PBPlay)
+                ThreadTick()
+                Assert.Equal("1995.00", shown())
+                RTJobFixture.Click(j.Form.PBPause)
+                ThreadTick()
+                Assert.Equal("1995.00", shown())
+                RTJobFixture.Click(j.Form.PBMoveBackward)
+                Assert.Equal("1990.00", shown())
+                CType(j.Form.rbPlayback.Controls("DateTimePicker1"), Windows.Forms.DateTimePicker).Value = New Date(2024, 5, 1, 10, 2, 30, DateTimeKind.Utc).ToLocalTime
+                Assert.Equal("2000.00", shown())
+                j.Form.radRealTime.Checked = True
+                Assert.False(IsPlaybackMode OrElse j.Form.rbPlayback.Enabled)
+            Finally
+                IsPlaybackMode = False
+                blnForm3DLoading = True
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 60: the job's time log of today, fetched day by day by the start's time-log thread, opens in the log viewer
+    ''' that RT Log shows: its first template's track holds the log's channels with the rows' values, and the viewer
+    ''' lists a readout for each mapped channel (the log's DEPT as the hole depth).
+    ''' </summary>
+    <Fact>
+    Public Sub RTLogShowsTheJobsLogInTheLogViewer()
+        Using j As New RTJobFixture
+            Feed(j, True, TodaysRows)
+            LoadJob(j)
+            j.Form.CreateThreadForTimeLog()
+            j.Form.ThreadTime.Join()
+            RTJobFixture.Click(j.Form.rbRTLog)
+            Using LoggerScreen
+                Assert.True(LoggerScreen.Visible)
+                Dim track = HawkeyeLog.CurrentLogDefinition.TracksCollection(1).LogTrackSettings
+                Assert.Equal({"DEPT", "BDEP", "WOB", "GTF"}, track.Select(Function(s) s.Mnemonic))
+                Assert.Equal(Enumerable.Range(0, 12).Select(Function(i) 2150 + i / 2), HawkeyeLog.CurrentDataFile.CurveData(track(0).RTLogCurveInfo).LASCurveData.Select(Function(p) CDbl(p.Value)))
+                Assert.Contains("1|Hole Depth", LoggerScreen.pnlChannels.Controls.Cast(Of Windows.Forms.Control).Select(Function(c) CStr(c.Tag)))
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>Twelve rows of today five seconds apart (from a minute before now, or from just after midnight): hole and bit depth 2150 to 2155.5, WOB 20, GTF 80 to 91.</summary>
+    Private Shared Function TodaysRows() As String()
+        Dim t As Date = Date.Now.AddSeconds(-60)
+        If t.Date < Date.Today Then t = Date.Today.AddSeconds(1)
+        Return Enumerable.Range(0, 12).Select(Function(i) Format(t.AddSeconds(5 * i).ToUniversalTime, "yyyy-MM-ddTHH:mm:ss.000Z") & "," & Str(2150 + i / 2).Trim & "," & Str(2150 + i / 2).Trim & ",20," & (80 + i)).ToArray
+    End Function
+
+    ''' <summary>
+    ''' Job 61: from the log viewer's Data List, today's rows of the job's time log sent to CSV land in the job's CSV
+    ''' folder, one line a row with its depth.
+    ''' </summary>
+    <Fact>
+    Public Sub DataListSendsTheDaysLogToCSV()
+        Using j As New RTJobFixture
+            Feed(j, True, TodaysRows)
+            LoadJob(j)
+            j.Form.CreateThreadForTimeLog()
+            j.Form.ThreadTime.Join()
+            RTJobFixture.Click(j.Form.rbRTLog)
+            Using LoggerScreen
+                HawkeyeLog.toolDataList.PerformClick()
+                Using d As frmTimeListDialog = HawkEye.My.MyProject.Forms.frmTimeListDialog
+                    Assert.True(d.radToday.Checked)
+                    d.btnSendToCSV.PerformClick()
+                End Using
+            End Using
+            Dim files = Directory.GetFiles(Path.Combine(LT_Viewer.FolderRTJob, "CSV"), "*.csv")
+            Dim lines = File.ReadAllLines(Assert.Single(files))
+            Assert.Contains("DEPT", lines(0))
+            Assert.Equal(12, lines.Skip(1).Count(Function(l) l.Contains(",215")))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 62: a remark the rig posts to the store (a WITSML message) and a chat the user sends with Enter both reach
+    ''' the job's server (tblMessage) and, at the timers' next reads, the messages pane.
+    ''' </summary>
+    <Fact>
+    Public Sub MessagesAndRemarksReachThePane()
+        Using j As New RTJobFixture
+            LoadJob(j)
+            Dim file As String = Path.Combine(j.Folder, "witsml", "message", "W-RT1", "B-RT1", "M-1.xml")
+            Directory.CreateDirectory(Path.GetDirectoryName(file))
+            Call New XElement(Witsml + "message", New XAttribute("uidWell", "W-RT1"), New XAttribute("uidWellbore", "B-RT1"), New XAttribute("uid", "M-1"),
+                New XElement(Witsml + "name", "Remark"), New XElement(Witsml + "dTim", Format(Date.UtcNow.AddMinutes(-1), "yyyy-MM-ddTHH:mm:ss.000Z")),
+                New XElement(Witsml + "messageText", "Sliding 30L")).Save(file)
+            blnForm3DLoading = False
+            Try
+                j.Form.cmbMessageSince.SelectedIndex = 2
+                LT_Viewer.Timer_Remarks_Elapsed(Nothing, Nothing)
+                j.Form.txtMessage.Text = "Pumps off at 2150"
+                GetType(Windows.Forms.Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(j.Form.txtMessage, {New Windows.Forms.KeyPressEventArgs(ChrW(13))})
+                Assert.Equal("", j.Form.txtMessage.Text)
+                LT_Viewer.Timer_Chat_Elapsed(Nothing, Nothing)
+                Tick(j)
+                Assert.Contains("Pumps off at 2150", j.Form.txtMessagesList.Text)
+                Assert.Contains("Sliding 30L", j.Form.txtMessagesList.Text)
+            Finally
+                blnForm3DLoading = True
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 65: with the gauges started as the start starts them, the time log's newest toolface (GTF 90) turns the
+    ''' gauge's current-toolface needle to the right.
+    ''' </summary>
+    <Fact>
+    Public Sub GaugeShowsTheLogsToolface()
+        Using j As New RTJobFixture
+            Feed(j, False, "-10,2151,2151,21,90")
+            LoadJob(j)
+            j.Form.CallShineItDll()
+            ThreadTick()
+            Using g As New Bitmap(j.Form.pic2DGauges.Image)
+                Dim r As Integer = g.Width \ 2
+                Dim green = Function(c As Color) c.G > 150 AndAlso c.R < 100 AndAlso c.B < 100
+                Assert.True(green(g.GetPixel(r + r * 6 \ 10, r)))
+                Assert.False(green(g.GetPixel(r, r - r * 6 \ 10)))
+            End Using
+        End Using
+    End Sub
+End Class
