@@ -6,7 +6,8 @@
 ' http://www.witsml.org/schemas/131. A query selects the objects whose uids and set (non-empty)
 ' elements match it and answers the elements it names, or those that OptionsIn returnElements
 ' asks for (all, header-only, id-only); a log's rows are those within the query's startIndex /
-' endIndex or startDateTimeIndex / endDateTimeIndex, at most dataRowCount of them.
+' endIndex or startDateTimeIndex / endDateTimeIndex, at most dataRowCount of them, and its header
+' gives the index range and count of the rows it holds.
 Imports System.Globalization
 Imports System.IO
 
