@@ -24,6 +24,8 @@ Public Class RTLiveTests
         End Using
         Assert.True(j.Load())
         j.Form.ThreadObjWells.Join()
+        ' The reads the live loop skips after a read without rows start at none, as at the program's start.
+        LT_Viewer.CountSkip = 0 : LT_Viewer.CountBadResult = 0
     End Sub
 
     ''' <summary>
