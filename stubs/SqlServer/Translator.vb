@@ -172,9 +172,11 @@ Public Class Translator
                 If k.Is("@@IDENTITY") Then t.Insert(i + 1, New Tok(TokKind.Word, "()"))
                 k.Text = "last_insert_rowid"
             ElseIf k.Kind = TokKind.Str AndAlso DateLiteral.IsMatch(k.Text) Then
-                ' A date and time written out compares with the dates kept as text, as SQL Server compares datetimes.
+                ' A date and time written out compares with the dates kept as text, as SQL Server compares datetimes;
+                ' its milliseconds are kept in 1/300 s as a DATETIME keeps them (and as TDS sends them back).
                 Dim d As Date
                 If Date.TryParse(k.Text.Trim("'"c), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then
+                    d = d.Date.AddMilliseconds(Math.Round(Math.Round(d.TimeOfDay.TotalMilliseconds * 0.3) / 0.3))
                     k.Text = "'" & d.ToString(Session.DateFormat, Globalization.CultureInfo.InvariantCulture) & "'"
                 End If
             ElseIf k.Is("ISNULL") Then
