@@ -338,16 +338,10 @@ Partial Public Class Form3D
         Return True
     End Function
 
-    ''' <summary>The active plan (backbone) as a new NavBackbone row, read back by the NAV viewers.</summary>
+    ''' <summary>The active plan (backbone) as ShootNewBackbone last set it, as a new NavBackbone row, read back by the NAV viewers.</summary>
     Public Sub SaveBackboneToDB()
         Dim now_ As Date = Now
         With curBackbone
-            .MD = APTieMD : .Inc = APTieInc : .Azm = APTieAzm : .TieTVD = APTieTVD : .TieNS = APTieNS : .TieEW = APTieEW
-            .DLS1 = APDLS1 : .DLS2 = APDLS2 : .PreHold = Val(txtNavPreHold.Text) : .Tangent = Val(txtNavTangent.Text)
-            .UpDown = Val(txtTarg1UpDown.Text) : .LeftRight = Val(txtTarg1LeftRight.Text) : .MDonPlan = Val(txtMDonPlan.Text)
-            .TargetTVD = ClassProjection.Tar1TVD : .TargetNS = ClassProjection.Tar1NS : .TargetEW = ClassProjection.Tar1EW
-            .TargetInc = ClassProjection.AlignIncProj : .TargetAzm = ClassProjection.AlignAZMProj
-            If indexWorkCurve <> -1 Then .TargetSubsea = .TargetTVD - CurXSurveys(indexWorkCurve).RefTVDtosubsea
             .ObjID = indexWorkCurve & "_" & LT_Viewer.curJob.timeloguid
             .ProposalID = indexProposalCurve : .AppliedTime = now_ : .AppliedUser = UserID
         End With

@@ -1,5 +1,6 @@
 Imports System.Data.SqlClient
 Imports System.IO
+Imports System.Windows.Forms
 
 ''' <summary>HawkEye NAV's steering tools on a job brought up on the stand-ins (RTJobFixture): set points, motor yield, active plan, control, BHA.</summary>
 Public Class NavToolTests
@@ -51,6 +52,78 @@ Public Class NavToolTests
     End Sub
 
     ''' <summary>
+    ''' Job 67: the DD approves a motor yield of 14°/100 ft; the server keeps it for the work curve, and at the next
+    ''' start (no yield known yet) the virtual curve ties on at the last survey with that yield.
+    ''' </summary>
+    <Fact>
+    Public Sub ApprovedMotorYieldIsTakenAtTheVirtualCurvesTieIn()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Try
+                SignInAs(j, UserRightsEnum.DD)
+                j.Form.txtMYInput.Text = "14"
+                RTJobFixture.Click(j.Form.btnDDApply)
+                Assert.Equal("Approved", j.Form.btnDDApply.Text)
+                Assert.Equal({"1_L-TIME|14|dd1"}, Rows("SELECT ObjID, MotorYield, DDAcct FROM NAVMotorYield"))
+
+                curNAVMotorYield = 0
+                QuickSurveyCalculator.HistoryVirtSurveys.Clear()
+                DoneToLoadVirtualPts = True : HadTieInForVirtualSurveys = False
+                ResetVirtualSurveys(False)
+                Assert.Equal(14, curNAVMotorYield)
+                Assert.Equal({2000.0, 10, 50}, {VirtualCurve.XSurvey(0).MD, VirtualCurve.XSurvey(0).Inc, VirtualCurve.XSurvey(0).Azm})
+            Finally
+                DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False
+                QuickSurveyCalculator.HistoryVirtSurveys.Clear()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 68: with a plan in the store (40° at 45° from 3000 ft) and the virtual curve drilled on 60 ft from the last
+    ''' survey, Create shoots the active plan onto the plan, Send keeps it on the server, and a shot at another DLS is
+    ''' undone back to the plan sent.
+    ''' </summary>
+    <Fact>
+    Public Sub ActivePlanShotSentAndUndone()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Try
+                Dim plan = XElement.Parse("<trajectory uidWell=""W-RT1"" uidWellbore=""B-RT1"" uid=""T-PLAN""><nameWell>Rtload 1H</nameWell><name>Plan 1</name>" &
+                    String.Concat({"0|0|0", "1000|0|45", "3000|40|45", "6000|40|45"}.Select(Function(s, i) "<trajectoryStation uid=""P" & i & """><md uom=""ft"">" & s.Split("|"c)(0) &
+                    "</md><incl uom=""dega"">" & s.Split("|"c)(1) & "</incl><azi uom=""dega"">" & s.Split("|"c)(2) & "</azi></trajectoryStation>")) &
+                    "<commonData><itemState>plan</itemState></commonData></trajectory>")
+                For Each e In plan.DescendantsAndSelf
+                    e.Name = XNamespace.Get("http://www.witsml.org/schemas/131") + e.Name.LocalName
+                Next
+                plan.Save(Path.Combine(j.Folder, "witsml", "trajectory", "W-RT1", "B-RT1", "T-PLAN.xml"))
+                SignInAs(j, UserRightsEnum.DD)
+                Dim f As Form3D = j.Form
+                curNAVMotorYield = 10 : DoneToLoadVirtualPts = True : HadTieInForVirtualSurveys = False
+                QuickSurveyCalculator.HistoryVirtSurveys.Clear()
+                ResetVirtualSurveys(False)
+                f.LoadNewPointForVirtualSurveys(True, 2030, 0, 0, 0, 0, "2024-05-01T10:10:00", True)
+                f.LoadNewPointForVirtualSurveys(True, 2060, 0, 120, 5, 50, "2024-05-01T10:40:00", True)
+                HadTieInForVirtualSurveys = False
+                ResetVirtualSurveys(False)
+
+                f.txtActivePlanDLS.Text = "6"
+                RTJobFixture.Click(f.btnAPCreate)
+                Assert.Equal({"40.0", "45.0"}, {f.targ1INC.Text, f.Targ1AZM.Text})
+                Dim tangent As String = f.txtNavTangent.Text
+                RTJobFixture.Click(f.btnAPSave)
+                Assert.Equal({indexWorkCurve & "_L-TIME|dd1"}, Rows("SELECT objid, DDAcct FROM NavBackbone"))
+                f.txtActivePlanDLS.Text = "9"
+                RTJobFixture.Click(f.btnAPCreate)
+                Assert.NotEqual(tangent, f.txtNavTangent.Text)
+                RTJobFixture.Click(f.btnAPUndo)
+                Assert.Equal({"6", tangent}, {f.txtActivePlanDLS.Text, f.txtNavTangent.Text})
+            Finally
+                DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False
+                QuickSurveyCalculator.HistoryVirtSurveys.Clear()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Job 69: the DD takes control (a NAVActiveDD row, the steering buttons enabled); when another DD takes it
     ''' later, the active-DD poll hands the buttons over.
     ''' </summary>
@@ -73,6 +146,33 @@ Public Class NavToolTests
             Finally
                 LastDDAcct = ""
             End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 70: the BHA of the work curve's last station (BHA 2 of its job: a bit and a motor, 500 gpm from 1500 ft)
+    ''' shown by Get BHA, and the hydraulics window's annular velocity around the motor in the 8.5 in hole.
+    ''' </summary>
+    <Fact>
+    Public Sub BhaOfTheLastStationAndItsHydraulics()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            SignInAs(j, UserRightsEnum.DD)
+            Dim c As Surveys.XSurv = CurXSurveys(CStr(indexWorkCurve))
+            c.XSurvey(c.XSurvey.Count - 1).BHAno = "2"
+            Using con As New SqlConnection(ConnectString), cmd As New SqlCommand("INSERT INTO tblBHAitems ([Job no ID], [BHA #], [Item No], [Serial Number], Description, ID, OD, Length) " &
+                    "VALUES (@j, 2, 1, 'B-1', 'Bit', 0, 8.5, 1), (@j, 2, 2, 'M-7', 'Motor', 5, 6.75, 30); INSERT INTO TBLBHAHYDINPUTS ([Job ID], [BHA #], Depth, Flowrate) VALUES (@j, 2, 1500, 500)", con)
+                cmd.Parameters.AddWithValue("@j", If(c.Jobno, ""))
+                con.Open()
+                cmd.ExecuteNonQuery()
+            End Using
+
+            RTJobFixture.Click(j.Form.rbGetBHA)
+            Assert.Contains(j.Shown, Function(m) m.Contains("BHA No = 2") AndAlso m.Contains("M-7" & vbTab & "Motor") AndAlso m.Contains("1500" & vbTab & "500"))
+            RTJobFixture.Click(j.Form.btnHydraulics)
+            Dim w As Form = Application.OpenForms.Cast(Of Form).Single(Function(x) x.Text = "BHA Hydraulics - flow 500 gpm")
+            Dim grid As DataGridView = w.Controls.OfType(Of DataGridView).Single
+            Assert.Equal({"2", "1969.00", "6.75", "8.5", "459.2"}, grid.Rows(1).Cells.Cast(Of DataGridViewCell).Select(Function(x) CStr(x.Value)))
+            w.Close()
         End Using
     End Sub
 End Class
