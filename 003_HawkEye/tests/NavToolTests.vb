@@ -124,6 +124,39 @@ Public Class NavToolTests
     End Sub
 
     ''' <summary>
+    ''' Job 71: the KPI sheets that NAV's start collects: from the day's time log (as the time-log thread keeps it, its
+    ''' channels those of the job's configuration) the day's KPI sheet and the whole job's, with the channel names, the
+    ''' units, the local log time and the time between rows.
+    ''' </summary>
+    <Fact>
+    Public Sub KpiSheetsOfTheJobsDays()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            SignInAs(j, UserRightsEnum.DD)
+            Dim day As String = Path.Combine(LT_Viewer.FolderRTJob, "L-TIME", "2024_05_01.xml")
+            Directory.CreateDirectory(Path.GetDirectoryName(day))
+            File.WriteAllText(day, "<logs xmlns=""http://www.witsml.org/schemas/131"" version=""1.3.1.1"">" &
+                XElement.Load(Path.Combine(j.Folder, "witsml", "log", "W-RT1", "B-RT1", "L-TIME.xml")).ToString & "</logs>")
+            LT_Viewer.GetCurveInfo("`TIME|`DEPT|`BDEP|`|`WOB", "Time")
+            LT_Viewer.BuildTS(LT_Viewer.GetTimeLogFromFile(New Date(2024, 5, 1), "L-TIME"))
+            LT_Viewer.curMinDate = New Date(2024, 5, 1, 10, 0, 0, DateTimeKind.Utc) : LT_Viewer.curMaxDate = LT_Viewer.curMinDate
+            Dim kpi As String = Path.Combine(ApplicationPath, "KPIData", "Rtload 1H")
+            Try
+                CreateThread_CollectKPIData()
+                ThreadGenerateKPIData.Join()
+                Dim lines() As String = File.ReadAllLines(Path.Combine(kpi, "2024_05_01.csv"))
+                Assert.StartsWith("Log Time,Hole Depth,Bit Depth,WOB,Delta,Survey_Inc,", lines(0))
+                Assert.StartsWith("s,ft,ft,klbf,s,deg,", lines(1))
+                Assert.Equal({Format(New Date(2024, 5, 1, 10, 0, 5, DateTimeKind.Utc).ToLocalTime, "MM/dd/yy hh:mm:ss tt"), "1991", "1986", "12.6", "5"}, lines(4).Split(","c).Take(5))
+                Assert.Equal(lines, File.ReadAllLines(Path.Combine(kpi, "AllDays.csv")))
+            Finally
+                LT_Viewer.TS = New LT_Viewer.TimeLogData : LT_Viewer.arrTimeIndex = Nothing
+                LT_Viewer.curMinDate = Nothing : LT_Viewer.curMaxDate = Nothing
+                Directory.Delete(Path.Combine(ApplicationPath, "KPIData"), True)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Job 69: the DD takes control (a NAVActiveDD row, the steering buttons enabled); when another DD takes it
     ''' later, the active-DD poll hands the buttons over.
     ''' </summary>
