@@ -163,7 +163,15 @@ Public Module GeneralModule
 #End Region
 
 #Region "NAV: virtual curve, motor yield, drilling"
-    Public HistoryVirtSurveys As List(Of clsQuickSurvey)
+    ''' <summary>The virtual survey history: QuickSurveyCalculator's list, under the name the NAV code also uses.</summary>
+    Public Property HistoryVirtSurveys As List(Of clsQuickSurvey)
+        Get
+            Return QuickSurveyCalculator.HistoryVirtSurveys
+        End Get
+        Set(ByVal value As List(Of clsQuickSurvey))
+            QuickSurveyCalculator.HistoryVirtSurveys = value
+        End Set
+    End Property
     Public DepthInterval_NavDataPoints As Integer = 30
     Public curNavHoleDepth As Double = -9999.95
     Public curNAVMotorYield As Double

@@ -98,7 +98,8 @@ Public Class XSurv
     Public Property IsAdded As Boolean
     Public Property UpdatedOnServer As Boolean
     Public Property ListBHANo As String
-    Public Property CheckBoxCurve As Xceed.SmartUI.Controls.OptionList.CheckBoxNode
+    ''' <summary>The curve's node in the tree; not kept when the curve is serialized.</summary>
+    <NonSerialized()> Public CheckBoxCurve As Xceed.SmartUI.Controls.OptionList.CheckBoxNode
     Public Property SlideTag As New Dictionary(Of Double, List(Of String))
     Public Property Slide3D As New Dictionary(Of Double, List(Of TrueVision3D.TVMesh))
     Public Property tbldata As DataTable

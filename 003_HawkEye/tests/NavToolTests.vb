@@ -80,8 +80,8 @@ Public Class NavToolTests
 
     ''' <summary>
     ''' Job 68: with a plan in the store (40° at 45° from 3000 ft) and the virtual curve drilled on 60 ft from the last
-    ''' survey, Create shoots the active plan onto the plan, Send keeps it on the server, and a shot at another DLS is
-    ''' undone back to the plan sent.
+    ''' survey, Create shoots the active plan onto the plan, Send keeps it on the server, a shot at another DLS is
+    ''' undone back to the plan sent, and the drill curve shot onto it is saved with the NAV curves.
     ''' </summary>
     <Fact>
     Public Sub ActivePlanShotSentAndUndone()
@@ -116,6 +116,9 @@ Public Class NavToolTests
                 Assert.NotEqual(tangent, f.txtNavTangent.Text)
                 RTJobFixture.Click(f.btnAPUndo)
                 Assert.Equal({"6", tangent}, {f.txtActivePlanDLS.Text, f.txtNavTangent.Text})
+                f.ShootDrillCurve()
+                RTJobFixture.Click(f.bntSaveVCBCDDCurves)
+                Assert.Equal(DrillCurve.XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD), ReadNAVDrillCurve().XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD))
             Finally
                 DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False
                 QuickSurveyCalculator.HistoryVirtSurveys.Clear()
