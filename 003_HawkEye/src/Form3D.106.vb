@@ -161,6 +161,8 @@ Partial Public Class Form3D
             .Item("OpenedStructures") = st
             .Item("OpenedSlots") = sl
             .Item("OpenedCurves") = cu
+            ' The camera as SearchProjectRecord reads it back: fields 6 to 11 angle, vertical angle, radius, MD, station and curve.
+            If indexCurrentCurve <> -1 Then CurProject.CameraSetup = "0|0|0|0|0|0|" & sngAngle & "|" & sngVerAngle & "|" & sngRadius & "|" & currentMD & "|" & indexCurrentStation & "|" & indexCurrentCurve
             If CurProject.CameraSetup IsNot Nothing Then .Item("CameraSetup") = CurProject.CameraSetup
         End With
         Call New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter().Update(DataSet_Target.WinSURV3DSettings)
@@ -279,7 +281,7 @@ Partial Public Class Form3D
         Dim n As New Node(SlotName)
         n.UseMnemonic = False
         n.Key = "SLO" & SlotID
-        n.Tag = "SLO`" & SlotID & "`" & If(IsDBNull(GeoMagnetics), "", CStr(GeoMagnetics))
+        n.Tag = "SLO`" & SlotID & "`" & If(IsDBNull(GeoMagnetics), "", CStr(GeoMagnetics)) & "`" & (SlotID = RefSlotID)
         n.ToolTipText = SlotID & " | " & Easting.ToString & " | " & Northing.ToString
         n.ImageIndex = 16
         If SlotID = RefSlotID AndAlso BoldTreeviewFont IsNot Nothing Then n.Font = BoldTreeviewFont

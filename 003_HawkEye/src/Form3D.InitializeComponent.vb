@@ -1560,7 +1560,7 @@ Partial Public Class Form3D
         AddHandler Me.gridProximity.CellFormatting, AddressOf gridProximity_CellFormatting
         AddHandler Me.gridProximity.CellContentClick, AddressOf gridProximity_CellContentClick
         Me.SplitContainer1.Location = New Point(0, 120) : Me.SplitContainer1.Size = New Size(1280, 740) : Me.SplitContainer1.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right : Me.SplitContainer1.Panel1Collapsed = True
-        Me.SixthContainer.Dock = DockStyle.Fill : Me.SplitContainer1.Panel2.Controls.Add(Me.SixthContainer)
+        Me.SixthContainer.Dock = DockStyle.Fill : Me.SplitContainer1.Panel2.Controls.Add(Me.SixthContainer) : Me.SixthContainer.Panel1MinSize = 250
         Me.lblMainStatus.Dock = DockStyle.Bottom : Me.SplitContainer1.Panel2.Controls.Add(Me.lblMainStatus)
         Me.CtrlCOMMANDLINE1.Dock = DockStyle.Bottom : Me.CtrlCOMMANDLINE1.Visible = False
         Me.LeftTab.Dock = DockStyle.Fill : Me.SixthContainer.Panel1.Controls.Add(Me.LeftTab)

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Edits a slot: the new slot that Form3D.PrepareDataForNewSlot has just stored (blnAddNewSlot), or
-''' the slot of the selected tree node. On OK curSlotElevation holds the elevation entered; Form3D
-''' then reads which curves to add to a new slot.
+''' the slot of the selected tree node. curSlotElevation holds the slot's elevation (dbl1) before the edit, so
+''' Form3D sees a changed elevation; it then reads which curves to add to a new slot.
 ''' </summary>
 Public Class frmSlotEditor
     Public blnAddNewSlot As Boolean = False
@@ -23,7 +23,9 @@ Public Class frmSlotEditor
             txtName.Text = .Item("Slot_Name").ToString
             txtEasting.Text = .Item("Easting").ToString
             txtNorthing.Text = .Item("Northing").ToString
-            txtElevation.Text = If(IsDBNull(.Item("ELEVATION")), "0", .Item("ELEVATION").ToString)
+            ' The slot's elevation is dbl1; a new slot (dbl1 -9999.9999) starts at the elevation it was made with.
+            curSlotElevation = If(IsDBNull(.Item("dbl1")) OrElse .Item("dbl1") <= -9999, If(IsDBNull(.Item("ELEVATION")), 0, .Item("ELEVATION")), .Item("dbl1"))
+            txtElevation.Text = curSlotElevation.ToString
         End With
         If ForceTurnOffNewCurves Then
             chkAddWorkCurve.Checked = False : chkAddProposalCurve.Checked = False
@@ -39,12 +41,12 @@ Public Class frmSlotEditor
             MessageBox.Show("Please input a name and numeric coordinates.", Me.Text)
             Exit Sub
         End If
-        curSlotElevation = CDbl(txtElevation.Text)
         With ds.Slots.Rows(0)
             .Item("Slot_Name") = txtName.Text.Trim
             .Item("Easting") = CDbl(txtEasting.Text)
             .Item("Northing") = CDbl(txtNorthing.Text)
-            .Item("ELEVATION") = curSlotElevation
+            .Item("ELEVATION") = CDbl(txtElevation.Text)
+            .Item("dbl1") = CDbl(txtElevation.Text)
         End With
         ta.Update(ds.Slots)
         Me.DialogResult = DialogResult.OK

@@ -1,0 +1,287 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xceed.SmartUI
+Imports Xceed.SmartUI.Controls.TreeView
+
+''' <summary>
+''' The desktop planner's project files on the SQL Server stand-in: open, new, backup, export, merge, send to a server,
+''' the project tree and its menus, save and exit, the geodetic database kept at start.
+''' </summary>
+Public Class ProjectFileTests
+
+    ''' <summary>
+    ''' Answers the modal windows of a TestProject as the user would: each window that a queued answer fits gets that
+    ''' answer (fields typed in, a button clicked, a file name chosen); any other is kept in Shown and closed, or answered
+    ''' with the fixture's Answer button. It takes over from the fixture's own closer while it is in use.
+    ''' </summary>
+    Private NotInheritable Class Answers
+        Implements IDisposable
+        Private ReadOnly P As TestProject
+        Private ReadOnly Closer As Timer
+        Private ReadOnly Queue As New List(Of Func(Of Form, Boolean))
+        Private WithEvents Tick As New Timer With {.Interval = 100}
+
+        Public Sub New(ByVal Project As TestProject)
+            P = Project
+            Closer = CType(GetType(TestProject).GetField("_Closer", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(P), Timer)
+            Closer.Stop()
+            Tick.Start()
+        End Sub
+
+        ''' <summary>The next file dialog gets FileName.</summary>
+        Public Sub File(ByVal FileName As String)
+            Queue.Add(Function(f)
+                          Dim d As Object = f.GetType.GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f)
+                          If TypeOf d IsNot FileDialog Then Return False
+                          Dim fd = GetType(FileDialog)
+                          CType(fd.GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(d), ComboBox).Text = FileName
+                          CType(fd.GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(d), Button).PerformClick()
+                          Return True
+                      End Function)
+        End Sub
+
+        ''' <summary>The next window of type FormName gets the texts (control name, text pairs), then its button Click is clicked.</summary>
+        Public Sub Fill(ByVal FormName As String, ByVal Click As String, ByVal ParamArray Texts() As String)
+            Queue.Add(Function(f)
+                          If f.Name <> FormName AndAlso f.GetType.Name <> FormName Then Return False
+                          For i As Integer = 0 To Texts.Length - 1 Step 2
+                              Dim c As Control = f.Controls.Find(Texts(i), True).Single
+                              If TypeOf c Is CheckBox Then CType(c, CheckBox).Checked = CBool(Texts(i + 1)) Else c.Text = Texts(i + 1)
+                          Next
+                          CType(f.Controls.Find(Click, True).Single, Button).PerformClick()
+                          Return True
+                      End Function)
+        End Sub
+
+        Private Sub Tick_Tick(sender As Object, e As EventArgs) Handles Tick.Tick
+            For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible).ToArray
+                Dim a = Queue.FirstOrDefault(Function(q) q(o))
+                If a IsNot Nothing Then Queue.Remove(a) : Continue For
+                Dim fi = o.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                P.Shown.Add(o.Text & If(fi Is Nothing, "", ": " & CStr(fi.GetValue(o))))
+                Dim b As Button = If(P.Answer Is Nothing, Nothing, o.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text.Replace("&", "") = P.Answer))
+                If b IsNot Nothing Then b.PerformClick() Else o.Close()
+            Next
+        End Sub
+
+        ''' <summary>True when every queued answer was used.</summary>
+        Public ReadOnly Property AllUsed As Boolean
+            Get
+                Return Queue.Count = 0
+            End Get
+        End Property
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Tick.Stop()
+            Closer.Start()
+        End Sub
+    End Class
+
+    ''' <summary>The tree under Node, one line a node, indented by depth.</summary>
+    Private Shared Function Tree(ByVal Node As SmartItem, Optional ByVal Depth As Integer = 0) As String
+        Dim s As String = New String(" "c, Depth * 2) & Node.Text & " [" & Convert.ToString(Node.Tag) & "]" & vbLf
+        For Each c As SmartItem In Node.Items
+            s &= Tree(c, Depth + 1)
+        Next
+        Return s
+    End Function
+
+    ''' <summary>The fixture's Open, on a form whose 3D scene also holds the rig that the program's start makes.</summary>
+    Private Shared Function Open(ByVal p As TestProject, ByVal Name As String) As String
+        If p.Form.RigMesh Is Nothing Then p.Form.RigMesh = Scene.CreateMeshBuilder("RigMesh") : p.Form.RigPointer = Scene.CreateMeshBuilder("RigPointer")
+        Return p.Open(Name)
+    End Function
+
+    ''' <summary>A private member of the main form, as its menus and start reach it.</summary>
+    Private Shared Function Run(ByVal f As Form3D, ByVal Name As String, ByVal ParamArray Args() As Object) As Object
+        Return GetType(Form3D).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public).Invoke(f, Args)
+    End Function
+
+    ''' <summary>New from the File menu: the template copied to the name the user gives, and opened with its field and project.</summary>
+    <Fact>
+    Public Sub NewProjectFileFromTheTemplate()
+        Using p As New TestProject, a As New Answers(p)
+            Open(p, "Alpha")
+            Dim beta As String = Path.Combine(p.Folder, "Beta.HawkEye.mdf")
+            a.File(beta)
+            p.Form.NewDatabase.PerformClick()
+            Assert.True(File.Exists(beta))
+            Assert.Equal(beta, HawkEyeFilePath)
+            Assert.Equal("Beta.HawkEye.mdf", p.Root.Text)
+            Assert.Equal("Beta", p.Root.Items(0).Text)
+            Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Open from the ribbon, then from the recent files list and the recent projects list: each opens its file, and the
+    ''' lists show the newest file and project on top.
+    ''' </summary>
+    <Fact>
+    Public Sub OpenFromTheRibbonAndTheRecentLists()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha"), beta As String = Open(p, "Beta")
+            a.File(alpha)
+            p.Form.OpenHawkDB.PerformClick()
+            Assert.Equal("Alpha.HawkEye.mdf", p.Root.Text)
+            Dim files = p.Form.rbRecentFiles.DropDownItems.Cast(Of ToolStripItem).ToArray
+            Assert.Equal({alpha, beta}, files.Take(2).Select(Function(i) i.Text).ToArray)
+            files(1).PerformClick()
+            Assert.Equal("Beta.HawkEye.mdf", p.Root.Text)
+            Assert.Equal(beta, p.Form.rbRecentFiles.DropDownItems(0).Text)
+            Dim projects = p.Form.rbRecentProjects.DropDownItems.Cast(Of ToolStripItem).ToArray
+            Assert.Equal({"Beta", "Alpha"}, projects.Take(2).Select(Function(i) i.Text).ToArray)
+            projects(1).PerformClick()
+            Assert.Equal(alpha, HawkEyeFilePath)
+            Assert.Equal("Alpha.HawkEye.mdf", p.Root.Text)
+            Assert.Equal("Alpha", CurProject.Project_Name)
+            Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+        End Using
+    End Sub
+
+    ''' <summary>The first column of Query's rows in the project file FileName, read through the stand-in.</summary>
+    Private Shared Function Column(ByVal FileName As String, ByVal Query As String) As String()
+        Using con As New Data.SqlClient.SqlConnection(strSQLLocalDB & FileName), cmd As New Data.SqlClient.SqlCommand(Query, con)
+            con.Open()
+            Dim l As New List(Of String)
+            Using r = cmd.ExecuteReader
+                While r.Read
+                    l.Add(Convert.ToString(r(0)))
+                End While
+            End Using
+            Return l.ToArray
+        End Using
+    End Function
+
+    ''' <summary>Merge from the File menu: the fields and projects of a second file are added to the open one and shown.</summary>
+    <Fact>
+    Public Sub MergeASecondProjectFile()
+        Using p As New TestProject, a As New Answers(p)
+            Dim beta As String = Open(p, "Beta"), alpha As String = Open(p, "Alpha")
+            a.File(beta)
+            p.Form.MergeHawkeyeDatabases.PerformClick()
+            Assert.Equal({"1 project(s) merged into the current file."}, p.Shown.Select(Function(s) s.Substring(s.IndexOf(":") + 2)).ToArray)
+            Assert.Equal({"Alpha", "Beta"}, Column(alpha, "SELECT Project_Name FROM tblProjects ORDER BY Project_Name"))
+            Assert.Equal({"Alpha", "Beta"}, Column(alpha, "SELECT Field_Name FROM WinField ORDER BY Field_Name"))
+            Assert.Equal({"Alpha", "Beta"}, p.Root.Items.Cast(Of SmartItem).Select(Function(n) n.Text).OrderBy(Function(t) t).ToArray)
+            Assert.True(a.AllUsed)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Back up, save as and export from the File menu, on a file that holds two projects (merged in): the backup and the
+    ''' new file hold both, the export only the open one; the open file stays open.
+    ''' </summary>
+    <Fact>
+    Public Sub BackUpSaveAsAndExport()
+        Using p As New TestProject, a As New Answers(p)
+            Dim beta As String = Open(p, "Beta"), alpha As String = Open(p, "Alpha")
+            a.File(beta)
+            p.Form.MergeHawkeyeDatabases.PerformClick()
+            p.Form.rbBackupDB.PerformClick()
+            Dim backup As String = Directory.GetFiles(p.Folder, "Alpha_*.HawkEye.mdf").Single
+            Assert.Matches("Alpha_\d{8}_\d{4}\.HawkEye\.mdf$", backup)
+            Dim copy As String = Path.Combine(p.Folder, "Copy.HawkEye.mdf"), export As String = Path.Combine(p.Folder, "Export.HawkEye.mdf")
+            a.File(copy)
+            p.Form.rbSaveAsNewFile.PerformClick()
+            a.File(export)
+            p.Form.SaveCurrentProject.PerformClick()
+            Assert.Equal({"Alpha", "Beta"}, Column(backup, "SELECT Project_Name FROM tblProjects ORDER BY Project_Name"))
+            Assert.Equal({"Alpha", "Beta"}, Column(copy, "SELECT Project_Name FROM tblProjects ORDER BY Project_Name"))
+            Assert.Equal({"Alpha"}, Column(export, "SELECT Project_Name FROM tblProjects"))
+            Assert.Equal({"Alpha"}, Column(export, "SELECT Field_Name FROM WinField"))
+            Assert.Equal({"Alpha"}, Column(export, "SELECT Structure_Name FROM Struct"))
+            Assert.Equal(alpha, HawkEyeFilePath)
+            Assert.True(a.AllUsed)
+            Assert.Equal({"Successfully back up current database file to " & backup, "Successfully saved current data file to " & copy,
+                          "Successfully exported current project to " & export}, p.Shown.Skip(1).Select(Function(s) s.Substring(s.IndexOf(":") + 2)).ToArray)
+        End Using
+    End Sub
+
+    ''' <summary>Node and every node under it.</summary>
+    Private Shared Iterator Function All(ByVal Node As SmartItem) As IEnumerable(Of SmartItem)
+        Yield Node
+        For Each c As SmartItem In Node.Items
+            For Each d In All(c)
+                Yield d
+            Next
+        Next
+    End Function
+
+    ''' <summary>The user opens Node (its + clicked): the program fills it, then it shows its items.</summary>
+    Private Shared Sub Expand(ByVal Node As SmartItem)
+        GetType(SmartItem).GetMethod("OnExpandedChanging", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Node, Nothing)
+        Node.Expanded = True
+    End Sub
+
+    ''' <summary>The user right-clicks Node and picks the menu item Item of the menu the program gives it.</summary>
+    Private Shared Sub Menu(ByVal p As TestProject, ByVal Node As SmartItem, ByVal Item As String)
+        p.Form.SmartTreeView1.ContextMenuStrip = Nothing
+        Run(p.Form, "SmartTreeView1_ItemMouseDown", p.Form.SmartTreeView1, New SmartItemMouseEventArgs(Node, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)))
+        CType(p.Form.SmartTreeView1.ContextMenuStrip.Items(Item), ToolStripMenuItem).PerformClick()
+    End Sub
+
+    ''' <summary>The node of the tree whose text is Text (and, with Kind, whose tag starts so).</summary>
+    Private Shared Function Find(ByVal p As TestProject, ByVal Text As String, Optional ByVal Kind As String = "") As SmartItem
+        Return All(p.Root).First(Function(n) n.Text = Text AndAlso Convert.ToString(n.Tag).StartsWith(Kind))
+    End Function
+
+    ''' <summary>
+    ''' The open file gets structure Pad B (E 1000, N 2000) from the project's menu, then slot B-1 (E 1010, N 2020) in it from
+    ''' the structure's menu, with a survey curve and a plan.
+    ''' </summary>
+    Private Shared Sub AddPadB(ByVal p As TestProject, ByVal a As Answers)
+        a.Fill("frmStructEditor", "btnOK", "txtName", "Pad B", "txtEasting", "1000", "txtNorthing", "2000", "txtElevation", "10")
+        Menu(p, Find(p, "Alpha", "PRO"), "mnuProCreateNewStruct")
+        Expand(Find(p, "Pad B", "STR"))
+        a.Fill("frmSlotEditor", "btnOK", "txtName", "B-1", "txtEasting", "1010", "txtNorthing", "2020", "txtSurveyCurveName", "B-1 Survey", "txtPropCurveName", "B-1 Plan")
+        Menu(p, Find(p, "Pad B", "STR"), "mnuAddNewSlot")
+    End Sub
+
+    ''' <summary>The user opens every closed node of the tree, the new ones too.</summary>
+    Private Shared Sub ExpandAll(ByVal p As TestProject)
+        Do
+            Dim closed = All(p.Root).Where(Function(n) n.Items.Count = 1 AndAlso n.Items(0).Text = "" AndAlso n.Items(0).Items.Count = 0).ToArray
+            If closed.Length = 0 Then Exit Do
+            For Each n In closed
+                Expand(n)
+            Next
+        Loop
+    End Sub
+
+    ''' <summary>The tree as the user reads it: one line a node, "kind name", indented by depth.</summary>
+    Private Shared Function Outline(ByVal p As TestProject) As String
+        Return String.Join(vbLf, From n In All(p.Root) Let d = Depth(n) Select New String(" "c, d * 2) & Convert.ToString(n.Tag).Split("`"c)(0) & " " & n.Text)
+    End Function
+
+    Private Shared Function Depth(ByVal n As SmartItem) As Integer
+        Return If(n.ParentItem Is Nothing, 0, 1 + Depth(n.ParentItem))
+    End Function
+
+    ''' <summary>
+    ''' The project tree filled from the file: a structure and a slot with its curves made through the tree's menus, then
+    ''' the file opened again: the field, project, structures, slots, curves and targets come back from it, and a right click
+    ''' on each kind of node gives that kind's menu.
+    ''' </summary>
+    <Fact>
+    Public Sub TheTreeShowsTheFile()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha")
+            AddPadB(p, a)
+            p.Form.OpenHawkEyeFile(alpha)
+            ExpandAll(p)
+            Assert.Equal(String.Join(vbLf, "ROO Alpha.HawkEye.mdf", "  FIE Alpha", "    PRO Alpha", "      STR Alpha", "        SLO Alpha",
+                                     "          CUR Default", "          CUR Plan", "          TAL Alpha Target (5000.00)", "      STR Pad B",
+                                     "        SLO B-1", "          CUR B-1 Survey", "          CUR B-1 Plan", "        SLO Default Slot",
+                                     "          CUR Actual", "          CUR Plan"), Outline(p))
+            Assert.Equal({"1010", "2020"}, Column(alpha, "SELECT Easting FROM Slots WHERE Slot_Name = 'B-1' UNION ALL SELECT Northing FROM Slots WHERE Slot_Name = 'B-1'"))
+            For Each k In {New With {.Node = Find(p, "Alpha", "PRO"), .Menu = p.Form.ContextMenuForProject}, New With {.Node = Find(p, "Pad B", "STR"), .Menu = p.Form.ContextMenuForStruct},
+                           New With {.Node = Find(p, "B-1", "SLO"), .Menu = p.Form.ContextMenuSlotNode}, New With {.Node = Find(p, "B-1 Survey", "CUR"), .Menu = p.Form.ContextMenuForWorkCurve}}
+                Run(p.Form, "SmartTreeView1_ItemMouseDown", p.Form.SmartTreeView1, New SmartItemMouseEventArgs(k.Node, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)))
+                Assert.Same(k.Menu, p.Form.SmartTreeView1.ContextMenuStrip)
+            Next
+            Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+        End Using
+    End Sub
+End Class
