@@ -22,6 +22,8 @@ Public Class AddNewWellPath
         cmbSlot.DisplayMember = "Slot_Name"
         cmbSlot.ValueMember = "Slot_ID"
         cmbSlot.DataSource = ds.Slots
+        ' Without a given slot, the slot whose menu was used (the selected slot node), else the reference slot.
+        If InputSlotID = -1 AndAlso selectedNode IsNot Nothing AndAlso CStr(selectedNode.Tag).StartsWith("SLO") Then InputSlotID = CInt(CStr(selectedNode.Tag).Split("`"c)(1))
         cmbSlot.SelectedValue = If(InputSlotID = -1, CInt(CurProject.CurSlotReference), InputSlotID)
         If blnAddNewCurve Then
             txtName.Text = "Curve" & CStr(CurXSurveys.Count + 1)
@@ -40,6 +42,7 @@ Public Class AddNewWellPath
             NewCurveID = LT_Viewer.frm3D.AddNewWellPath(TieInNS, TieInEW, TieInTVD, SlotID, CurProject.GeoMagnetics, IIf(radSurvey.Checked, "SURVEY", "PROPOSAL"), False,
                                                         txtName.Text.Trim, IIf(radSurvey.Checked, -Color.Blue.ToArgb, -Color.Red.ToArgb), " ", blnFirst,
                                                         IIf(blnFirst, FirstMD, -9999.9999), FirstInc, FirstAzm, " ", 0.0000001, -9999.9999, 0, 0, 0, True, True)
+            If NewCurveID <> -1 Then LT_Viewer.frm3D.GetInputFromWinsurv3D_UsingXSurv(CurProject.Project_ID, NewCurveID, True, True, False, True, False)
         ElseIf CurXSurveys.IsContain(CStr(CurContextCurve)) Then
             With CurXSurveys(CStr(CurContextCurve))
                 .Curvename = txtName.Text.Trim

@@ -12,8 +12,14 @@ Partial Public Class Form3D
     Public strRecentFiles As String = "", strRecentProjects As String = ""
     Public WinSURV3DOpenNode As String = "~|~", HawkeyeOpenedFieldAndProject As String = ""
     Public DefaultStructID, DefaultSlotID, DefaultWorkID, DefaultProposalID As Integer
-    Public SlotTable As DataTable
     Public NormalTreeviewFont, BoldTreeviewFont As Font
+
+    ''' <summary>The slots of the open project as last read (DataSet_Target.Slots): the plan view labels them.</summary>
+    Public ReadOnly Property SlotTable As DataTable
+        Get
+            Return DataSet_Target.Slots
+        End Get
+    End Property
 
     ''' <summary>
     ''' Connects to the project file of ConnectString and rebuilds the tree: the fields, then the field
@@ -131,7 +137,7 @@ Partial Public Class Form3D
         If Not IsDBNull(r("CameraSetup")) Then CurProject.CameraSetup = r("CameraSetup")
     End Sub
 
-    ''' <summary>The open project's row of tblProjects takes CurProject's last structure, slot, plot and geodetics.</summary>
+    ''' <summary>The open project's row of tblProjects takes CurProject's last structure, slot, plot and geodetics (its north reference and reference TVD are the edit dialog's).</summary>
     Private Sub UpdateTblProjects()
         If CurProject Is Nothing Then Exit Sub
         Dim ta As New Dataset_TargetTableAdapters.tblProjectsTableAdapter
@@ -143,8 +149,6 @@ Partial Public Class Form3D
             .Item("LastDrillingSite") = CurProject.CurSlotReference
             .Item("LastPlotName") = CurProject.LastPlotName
             .Item("GEOMAGNETICS") = CurProject.GeoMagnetics
-            .Item("NorthRef") = CurProject.NorthRef
-            .Item("RefTVDToMSL") = CurProject.RefTVDToMSL
             .Item("blnUsingRefSlot") = CurProject.blnUsingRefSlot
         End With
         ta.Update(t)
@@ -281,7 +285,8 @@ Partial Public Class Form3D
         Dim n As New Node(SlotName)
         n.UseMnemonic = False
         n.Key = "SLO" & SlotID
-        n.Tag = "SLO`" & SlotID & "`" & If(IsDBNull(GeoMagnetics), "", CStr(GeoMagnetics)) & "`" & (SlotID = RefSlotID)
+        ' SLO`id`geodetics`reference slot`easting`northing (the distance sort reads the position)
+        n.Tag = "SLO`" & SlotID & "`" & If(IsDBNull(GeoMagnetics), "", CStr(GeoMagnetics)) & "`" & (SlotID = RefSlotID) & "`" & If(IsDBNull(Easting), 0, Easting) & "`" & If(IsDBNull(Northing), 0, Northing)
         n.ToolTipText = SlotID & " | " & Easting.ToString & " | " & Northing.ToString
         n.ImageIndex = 16
         If SlotID = RefSlotID AndAlso BoldTreeviewFont IsNot Nothing Then n.Font = BoldTreeviewFont
@@ -421,6 +426,12 @@ Partial Public Class Form3D
                 sr("Type") = DefaultSurveyTool : sr("Comment") = Comment : sr("Date") = Now
                 ds.SURVEYS.Rows.Add(sr)
             Next
+            ' A pasted curve (ProcessingPasteCurve) is a copy of the copied curve's stations.
+            If ProcessingPasteCurve AndAlso CurXSurveys.IsContain(CStr(CopiedCurveID)) Then
+                For Each s As Surveys.Survey In CurXSurveys(CStr(CopiedCurveID)).XSurvey
+                    ds.SURVEYS.Rows.Add(Nothing, WellID, s.MD, s.Inc, s.Azm, Val(s.BHAno), s.Type, s.Comment, Now)
+                Next
+            End If
             If ds.SURVEYS.Rows.Count > 0 Then Call New Dataset_TargetTableAdapters.SURVEYSTableAdapter().Update(ds.SURVEYS)
             Return WellID
         Catch ex As Exception

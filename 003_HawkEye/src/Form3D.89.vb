@@ -105,12 +105,12 @@ Partial Public Class Form3D
 
                     Dim NewRow As DataRow = Slot_Sort_Table.NewRow
                     NewRow(0) = NodeToFill.Items(i).Key.ToString
-                    If ParsedString.GetUpperBound(0) >= 4 Then
-                        ' Field index 4 of the backtick-separated tag is read as a number together
-                        ' with the project origin. A tag with fewer than five fields gets distance
-                        ' 0, so that slot sorts first.
+                    If ParsedString.GetUpperBound(0) >= 5 Then
+                        ' Fields 4 and 5 of the backtick-separated tag are the slot's easting and
+                        ' northing; the distance is taken from the project origin. A tag without
+                        ' them gets distance 0, so that slot sorts first.
                         NewRow(1) = Sqrt((CurProject.OriginEasting - CDbl(ParsedString(4))) ^ 2 +
-                                                 (CurProject.OriginNorthing) ^ 2)
+                                                 (CurProject.OriginNorthing - CDbl(ParsedString(5))) ^ 2)
                     Else
                         NewRow(1) = 0
                     End If

@@ -77,6 +77,7 @@ Partial Public Class Form3D
     Friend WithEvents mnuProTreeShowTDrag As ToolStripMenuItem
     Friend WithEvents mnuPropSepTD As ToolStripMenuItem
     Friend WithEvents mnuProTreeCopy As ToolStripMenuItem
+    Friend WithEvents mnuWorkTreeCopy As ToolStripMenuItem
     Friend WithEvents mnu2CutFromHere As ToolStripMenuItem
     Friend WithEvents mnu2AddAnno As ToolStripMenuItem
     Friend WithEvents mnu2CreateTargetPlane As ToolStripMenuItem
@@ -1419,6 +1420,7 @@ Partial Public Class Form3D
         Me.mnuProTreeShowTDrag = New ToolStripMenuItem With {.Name = "mnuProTreeShowTDrag"}
         Me.mnuPropSepTD = New ToolStripMenuItem With {.Name = "mnuPropSepTD"}
         Me.mnuProTreeCopy = New ToolStripMenuItem With {.Name = "mnuProTreeCopy"}
+        Me.mnuWorkTreeCopy = New ToolStripMenuItem With {.Name = "mnuWorkTreeCopy"}
         Me.mnu2CutFromHere = New ToolStripMenuItem With {.Name = "mnu2CutFromHere"}
         Me.mnu2AddAnno = New ToolStripMenuItem With {.Name = "mnu2AddAnno"}
         Me.mnu2CreateTargetPlane = New ToolStripMenuItem With {.Name = "mnu2CreateTargetPlane"}
@@ -1686,7 +1688,7 @@ Partial Public Class Form3D
         Me.ContextMenuSlotNode.Items.AddRange({Me.mnuSetReferenceSlot, Me.mnuPasteCopiedCurve, Me.mnuEditSlotData, Me.mnuRetrieveRealTimeCurve, Me.mnuSlotTargetsList, Me.mnuAddNewWell, Me.mnuDeleteThisSlot, Me.SepDeleteSlot})
         Me.ContextMenuForTargets.Items.AddRange({Me.mnuTarGo, Me.mnuTarFirst, Me.mnuTarSecond, Me.mnuTarDelete, Me.mnuAdjustTarget, Me.mnuTargetHide, Me.mnuTarClone, Me.mnuSetasHorzTarget, Me.mnuEditHardLeaseLine, Me.mnuAddHardLine, Me.mnuAddLeaseLine, Me.mnuEdit3DTargFont, Me.mnuTargetsList, Me.mnuProjAddHardLine, Me.mnuProjAddLeaseLine, Me.mnuStructAddHardLine, Me.mnuStructAddLeaseLine, Me.mnuOnOffCrossHair})
         Me.ContextMenuForProject.Items.AddRange({Me.mnuProCreateNewStruct, Me.mnuAddCurrentStructure, Me.mnuToggleAllStruct, Me.MoveThisProject, Me.mnuCallGeoDetics, Me.mnuEditProject, Me.mnuDeleteThisProject, Me.ToolStripSeparator1})
-        Me.ContextMenuForWorkCurve.Items.AddRange({Me.mnuWorkSet, Me.mnuDeleteWorkCurve, Me.mnuAddWorkSurvey, Me.mnuWorkLithology, Me.mnuWorkCasing, Me.mnuWorkJob, Me.mnuEditWorkCurve, Me.mnuWorkTreeSurveyReport, Me.mnuClearComments, Me.mnuWorkTA, Me.mnuWorkClearComments, Me.mnuSendToSlideSheet, Me.mnuWorkSaveProjection, Me.mnuWorkPaste, Me.mnuWorkAppend, Me.mnuWorkSepTD})
+        Me.ContextMenuForWorkCurve.Items.AddRange({Me.mnuWorkSet, Me.mnuDeleteWorkCurve, Me.mnuAddWorkSurvey, Me.mnuWorkLithology, Me.mnuWorkCasing, Me.mnuWorkJob, Me.mnuEditWorkCurve, Me.mnuWorkTreeSurveyReport, Me.mnuClearComments, Me.mnuWorkTA, Me.mnuWorkClearComments, Me.mnuSendToSlideSheet, Me.mnuWorkSaveProjection, Me.mnuWorkPaste, Me.mnuWorkAppend, Me.mnuWorkSepTD, Me.mnuWorkTreeCopy})
         Me.ContextMenuForWayPoint.Items.AddRange({Me.txtRow1, Me.txtRow2, Me.txtRow3, Me.txtRow4, Me.txtRow5, Me.txtRow6, Me.txtRow7, Me.txtRow8, Me.txtRow9, Me.mnuNormalSight, Me.mnuTVDSight, Me.mnuSightEditor, Me.mnuHideSight, Me.mnuShowCurrentSight, Me.mnuPutInCenter, Me.mnuSetAsWayPoint, Me.mnuSaveAsPermTarget})
         Me.ContextMenuForProjections.Items.AddRange({Me.tolProjSet, Me.mnuAnnoOnOff, Me.mnuDeleteAnnotation, Me.mnuAnnoEdit, Me.tolProjShowSurveyReport, Me.mnuProjMakeTargetPlane, Me.tolSetAsNewProposal})
         Me.ContextMenuForStruct.Items.AddRange({Me.mnuEditStruct, Me.mnuAddNewSlot, Me.mnuStructLithology, Me.mnuRemoveStructure, Me.OnOffAllCurvesInSlot, Me.mnuToggleAllSlots, Me.mnuOnOffAllCurves, Me.mnuOnOffAllTargets, Me.mnuStructTargetList, Me.mnuStructureManager, Me.mnuToggleLithilogy, Me.mnuShowLithology, Me.SepAddSlot, Me.SepRemoveFromProject, Me.SepStructHardLeaseLine})
@@ -1806,6 +1808,7 @@ Partial Public Class Form3D
             AddHandler btn.Click, AddressOf ProjectionTools_Click
         Next
         AddHandler Me.mnuProTreeCopy.Click, AddressOf mnuPro3DCopy_Click
+        AddHandler Me.mnuWorkTreeCopy.Click, AddressOf mnuPro3DCopy_Click
         AddHandler Me.mnuPasteList.Click, AddressOf mnuPasteList_Click
         AddHandler Me.mnuAddNewCurveInNewSlot.Click, AddressOf mnuAddNewCurveInNewSlot_Click
         AddHandler Me.mnuCreateCurveFromList.Click, AddressOf mnuCreateCurveFromList_Click

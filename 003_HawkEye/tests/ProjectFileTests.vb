@@ -20,6 +20,7 @@ Public Class ProjectFileTests
         Private ReadOnly P As TestProject
         Private ReadOnly Closer As Timer
         Private ReadOnly Queue As New List(Of Func(Of Form, Boolean))
+        Private ReadOnly Done As New HashSet(Of Form)
         Private WithEvents Tick As New Timer With {.Interval = 100}
 
         Public Sub New(ByVal Project As TestProject)
@@ -36,7 +37,8 @@ Public Class ProjectFileTests
                           If TypeOf d IsNot FileDialog Then Return False
                           Dim fd = GetType(FileDialog)
                           CType(fd.GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(d), ComboBox).Text = FileName
-                          CType(fd.GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(d), Button).PerformClick()
+                          Dim b As Button = CType(fd.GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(d), Button)
+                          f.BeginInvoke(Sub() b.PerformClick())
                           Return True
                       End Function)
         End Sub
@@ -47,21 +49,23 @@ Public Class ProjectFileTests
                           If f.Name <> FormName AndAlso f.GetType.Name <> FormName Then Return False
                           For i As Integer = 0 To Texts.Length - 1 Step 2
                               Dim c As Control = f.Controls.Find(Texts(i), True).Single
-                              If TypeOf c Is CheckBox Then CType(c, CheckBox).Checked = CBool(Texts(i + 1)) Else c.Text = Texts(i + 1)
+                              If TypeOf c Is CheckBox OrElse TypeOf c Is RadioButton Then CallByName(c, "Checked", CallType.Let, CBool(Texts(i + 1))) Else c.Text = Texts(i + 1)
                           Next
-                          CType(f.Controls.Find(Click, True).Single, Button).PerformClick()
+                          Dim b As Button = CType(f.Controls.Find(Click, True).Single, Button)
+                          f.BeginInvoke(Sub() b.PerformClick())
                           Return True
                       End Function)
         End Sub
 
         Private Sub Tick_Tick(sender As Object, e As EventArgs) Handles Tick.Tick
-            For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible).ToArray
+            For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso Not Done.Contains(x)).ToArray
+                Done.Add(o)
                 Dim a = Queue.FirstOrDefault(Function(q) q(o))
                 If a IsNot Nothing Then Queue.Remove(a) : Continue For
                 Dim fi = o.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 P.Shown.Add(o.Text & If(fi Is Nothing, "", ": " & CStr(fi.GetValue(o))))
                 Dim b As Button = If(P.Answer Is Nothing, Nothing, o.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text.Replace("&", "") = P.Answer))
-                If b IsNot Nothing Then b.PerformClick() Else o.Close()
+                If b IsNot Nothing Then o.BeginInvoke(Sub() b.PerformClick()) Else o.BeginInvoke(Sub() o.Close())
             Next
         End Sub
 
@@ -239,10 +243,10 @@ Public Class ProjectFileTests
         Menu(p, Find(p, "Pad B", "STR"), "mnuAddNewSlot")
     End Sub
 
-    ''' <summary>The user opens every closed node of the tree, the new ones too.</summary>
+    ''' <summary>The user opens every closed node of the tree that has not been filled, the new ones too.</summary>
     Private Shared Sub ExpandAll(ByVal p As TestProject)
         Do
-            Dim closed = All(p.Root).Where(Function(n) n.Items.Count = 1 AndAlso n.Items(0).Text = "" AndAlso n.Items(0).Items.Count = 0).ToArray
+            Dim closed = All(p.Root).Where(Function(n) Not n.Expanded AndAlso n.Items.Count = 1 AndAlso n.Items(0).Text = "" AndAlso n.Items(0).Items.Count = 0).ToArray
             If closed.Length = 0 Then Exit Do
             For Each n In closed
                 Expand(n)
@@ -275,13 +279,131 @@ Public Class ProjectFileTests
                                      "          CUR Default", "          CUR Plan", "          TAL Alpha Target (5000.00)", "      STR Pad B",
                                      "        SLO B-1", "          CUR B-1 Survey", "          CUR B-1 Plan", "        SLO Default Slot",
                                      "          CUR Actual", "          CUR Plan"), Outline(p))
-            Assert.Equal({"1010", "2020"}, Column(alpha, "SELECT Easting FROM Slots WHERE Slot_Name = 'B-1' UNION ALL SELECT Northing FROM Slots WHERE Slot_Name = 'B-1'"))
+            Assert.Equal({"1010"}, Column(alpha, "SELECT Easting FROM Slots WHERE Slot_Name = 'B-1' AND Northing = 2020"))
             For Each k In {New With {.Node = Find(p, "Alpha", "PRO"), .Menu = p.Form.ContextMenuForProject}, New With {.Node = Find(p, "Pad B", "STR"), .Menu = p.Form.ContextMenuForStruct},
                            New With {.Node = Find(p, "B-1", "SLO"), .Menu = p.Form.ContextMenuSlotNode}, New With {.Node = Find(p, "B-1 Survey", "CUR"), .Menu = p.Form.ContextMenuForWorkCurve}}
                 Run(p.Form, "SmartTreeView1_ItemMouseDown", p.Form.SmartTreeView1, New SmartItemMouseEventArgs(k.Node, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)))
                 Assert.Same(k.Menu, p.Form.SmartTreeView1.ContextMenuStrip)
             Next
             Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Edit project from the project's menu, to true north keeping the curves' azimuths: the project and every curve of it
+    ''' that is loaded take the new north reference in the file, and the project is opened again with it.
+    ''' </summary>
+    <Fact>
+    Public Sub EditProjectRewritesTheNorthReference()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha")
+            AddPadB(p, a)
+            Dim loaded As String = String.Join(",", Enumerable.Range(1, CurXSurveys.Count).Select(Function(i) CurXSurveys(i).Well_ID))
+            Assert.Contains(CStr(Find(p, "B-1 Plan", "CUR").Tag).Split("`"c)(1), loaded.Split(","c))
+            a.Fill("AddNewProject", "btnOK", "txtName", "Alpha East", "chkTrueNorth", "True", "chkKeepCurAzms", "True")
+            Menu(p, Find(p, "Alpha", "PRO"), "mnuEditProject")
+            Assert.Equal({"-1"}, Column(alpha, "SELECT NorthRef FROM tblProjects WHERE Project_Name = 'Alpha East'"))
+            Assert.Equal({"-1"}, Column(alpha, "SELECT DISTINCT NorthReference FROM survinfo WHERE Well_ID IN (" & loaded & ")"))
+            Assert.Equal(-1, CurProject.NorthRef)
+            Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Edit a structure, then take it out of the project from its menu: the file keeps the new name and position, the
+    ''' structure leaves the project (not the field) and its node the tree; the reference structure can not be taken out.
+    ''' </summary>
+    <Fact>
+    Public Sub EditAndRemoveAStructure()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha")
+            AddPadB(p, a)
+            a.Fill("frmStructEditor", "btnOK", "txtName", "Pad C", "txtEasting", "1500")
+            Menu(p, Find(p, "Pad B", "STR"), "mnuEditStruct")
+            Assert.Equal({"1500"}, Column(alpha, "SELECT Struct_Easting FROM Struct WHERE Structure_Name = 'Pad C'"))
+            Menu(p, Find(p, "Alpha", "STR"), "mnuRemoveStructure")
+            p.Answer = "Yes"
+            Menu(p, Find(p, "Pad C", "STR"), "mnuRemoveStructure")
+            Assert.Equal({"Alpha"}, Column(alpha, "SELECT Structure_Name FROM Struct s JOIN tblprojectitems i ON i.StructID = s.Struct_ID"))
+            Assert.Equal({"Alpha", "Pad C"}, Column(alpha, "SELECT Structure_Name FROM Struct ORDER BY Structure_Name"))
+            Assert.Equal({"Alpha"}, All(p.Root).Where(Function(n) CStr(n.Tag).StartsWith("STR")).Select(Function(n) n.Text).ToArray)
+            Assert.Equal(2, p.Shown.Count)
+            Assert.StartsWith("Remove Platform/Pad From Project: This Platform/Pad has the referenced Slot/Wellhead.", p.Shown(0))
+            Assert.True(a.AllUsed)
+        End Using
+    End Sub
+
+    ''' <summary>The Well_ID of the curve node named Name.</summary>
+    Private Shared Function CurveID(ByVal p As TestProject, ByVal Name As String) As Integer
+        Return CInt(CStr(Find(p, Name, "CUR").Tag).Split("`"c)(1))
+    End Function
+
+    ''' <summary>
+    ''' A slot's menu: edit the slot, add a survey and a plan to it, make it the reference slot, paste a copied curve into
+    ''' it, delete another slot: each change is in the file and in the tree.
+    ''' </summary>
+    <Fact>
+    Public Sub SlotMenu()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha")
+            AddPadB(p, a)
+            a.Fill("frmSlotEditor", "btnOK", "txtName", "B-1A", "txtEasting", "1030")
+            Menu(p, Find(p, "B-1", "SLO"), "mnuEditSlotData")
+            Assert.Equal({"B-1A"}, Column(alpha, "SELECT Slot_Name FROM Slots WHERE Easting = 1030 AND Northing = 2020"))
+            ExpandAll(p)
+            a.Fill("AddNewWellPath", "btnOK", "txtName", "B-1A ST")
+            Menu(p, Find(p, "B-1A", "SLO"), "mnuAddNewWell")
+            a.Fill("AddNewWellPath", "btnOK", "txtName", "B-1A Plan 2", "radProposal", "True")
+            Menu(p, Find(p, "B-1A", "SLO"), "mnuAddNewWell")
+            Assert.Equal({"SURVEY", "PROPOSAL"}, Column(alpha, "SELECT SurveyType FROM survinfo WHERE Wellpath_NAME IN ('B-1A ST', 'B-1A Plan 2') ORDER BY Well_ID"))
+            Assert.Equal(1, CurProject.CurSlotReference)
+            Menu(p, Find(p, "B-1A", "SLO"), "mnuSetReferenceSlot")
+            Assert.Equal(3, CurProject.CurSlotReference)
+            Assert.Equal(CurveID(p, "B-1 Survey"), indexWorkCurve)
+            Dim say As String = Path.Combine(p.Folder, "b1.say")
+            File.WriteAllLines(say, {"B-1 MWD", "1 0 0 0", "2 500 3.5 45", "3 1000 12.25 47.5"})
+            SaveSetting(strAppName, "Form3DSettings", "SVYFolder", say)
+            a.File(say)
+            p.Form.ImportSAYfile.PerformClick()
+            Menu(p, Find(p, "B-1 MWD", "CUR"), "mnuWorkTreeCopy")
+            a.Fill("AddNewWellPath", "btnOK", "txtName", "B-1 MWD Copy")
+            Menu(p, Find(p, "Default Slot", "SLO"), "mnuPasteCopiedCurve")
+            Assert.Equal({"0", "500", "1000"}, Column(alpha, "SELECT MD FROM SURVEYS s JOIN survinfo i ON i.Well_ID = s.Well_ID WHERE i.Wellpath_NAME = 'B-1 MWD Copy' ORDER BY MD"))
+            Assert.Equal({"B-1 MWD Copy"}, Find(p, "Default Slot", "SLO").Items.Cast(Of SmartItem).Select(Function(n) n.Text).Where(Function(t) t.Contains("Copy")).ToArray)
+            p.Answer = "Yes"
+            Menu(p, Find(p, "Default Slot", "SLO"), "mnuDeleteThisSlot")
+            Assert.Equal({"Delete Selected Slot"}, p.Shown.Select(Function(t) t.Split(":"c)(0)).ToArray)
+            Assert.Empty(Column(alpha, "SELECT Slot_ID FROM Slots WHERE Slot_Name = 'Default Slot'"))
+            Assert.False(Find(p, "Default Slot", "SLO").Visible)
+            Assert.True(a.AllUsed)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Sort slots by name, then by distance: the slots of each structure are ordered by their names, then by their
+    ''' distance from the project origin (Pad B: B-1 at 1010/2020 lies farther out than Default Slot at 1000/2000).
+    ''' </summary>
+    <Fact>
+    Public Sub SortSlotsByNameAndByDistance()
+        Using p As New TestProject, a As New Answers(p)
+            Open(p, "Alpha")
+            AddPadB(p, a)
+            ExpandAll(p)
+            p.Form.CreateSlot_Sort_Table()
+            Dim loading As Boolean = blnForm3DLoading
+            blnForm3DLoading = False
+            Try
+                Dim slots = Function() Find(p, "Pad B", "STR").Items.Cast(Of SmartItem).Select(Function(n) n.Text).ToArray
+                p.Form.radName.PerformClick()
+                Assert.Equal({"B-1", "Default Slot"}, slots())
+                p.Form.radDistance.PerformClick()
+                Assert.Equal({"Default Slot", "B-1"}, slots())
+                Assert.Equal("Distance", GetSetting(strAppName, "Form3DSettings", "strSortSlot", ""))
+                p.Form.radName.PerformClick()
+                Assert.Equal({"B-1", "Default Slot"}, slots())
+            Finally
+                blnForm3DLoading = loading
+            End Try
         End Using
     End Sub
 End Class
