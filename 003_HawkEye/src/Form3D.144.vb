@@ -49,10 +49,10 @@ Partial Public Class Form3D
     End Sub
 
     ''' <summary>
-    ''' The geodetic string of system SystemID (TBKSYSTEM in UTM_HawkEye): 2 system, 3 zone name, 4 unit, 18 projection, 21-24 and 27-31
+    ''' The geodetic string of system SystemID (TBKSYSTEM in UTM_HawkEye): 2 system, 3 zone name, 4 unit, 18 projection, 19-20 its datum's ellipsoid, 21-24 and 27-31
     ''' the projection's constants; with UseLatLong the position Lat/Lon, with UseGrid East/North. False when the system is not there.
     ''' </summary>
-    Private Function GetGeoFromDB(ByRef GeoString As String, ByVal SystemID As String, ByVal UseLatLong As Boolean, ByVal Lat As Double, ByVal Lon As Double,
+    Friend Function GetGeoFromDB(ByRef GeoString As String, ByVal SystemID As String, ByVal UseLatLong As Boolean, ByVal Lat As Double, ByVal Lon As Double,
                                   ByVal UseGrid As Boolean, ByVal East As Double, ByVal North As Double, ByVal UseZone As Boolean, ByVal ZoneName As String) As Boolean
         Using con As New SqlConnection(strSQLLocalDB & My.Settings.UTM_HAWKEYEFilePath), cmd As New SqlCommand("SELECT * FROM TBKSYSTEM WHERE GEO_SYSTEMID = @id", con)
             cmd.Parameters.AddWithValue("@id", If(SystemID, ""))
@@ -67,6 +67,15 @@ Partial Public Class Form3D
                     p(4) = CStr(r("Linear_Unit")) : p(18) = CStr(r("Projection"))
                     p(21) = f("Lam_Parallel1") : p(22) = f("Lam_Parallel2") : p(23) = f("Lam_LatOrigin") : p(24) = f("Lam_LongOrigin")
                     p(27) = f("TM_OriginLat") : p(28) = f("TM_CentralMeridian") : p(29) = f("False_Easting") : p(30) = f("False_Northing") : p(31) = f("TM_ScaleFactor")
+                    Dim Datum As String = If(IsDBNull(r("Datum")), "", CStr(r("Datum"))).Trim("("c, ")"c)
+                    r.Close()
+                    ' 19 and 20, the ellipsoid (1/f and semi-major axis) of the system's datum.
+                    Using e As New SqlCommand("SELECT l.FLATTENING, l.MAJOR_R FROM tbkDATUMS d JOIN tbkEllipse l ON l.ELLIPSEID = d.ELLIPSE_MODEL WHERE d.DATUMID = @d", con)
+                        e.Parameters.AddWithValue("@d", Datum)
+                        Using er As SqlDataReader = e.ExecuteReader
+                            If er.Read Then p(19) = Str(er(0)).Trim : p(20) = Str(er(1)).Trim
+                        End Using
+                    End Using
                     GeoString = String.Join("|", p)
                 End Using
             Catch ex As Exception

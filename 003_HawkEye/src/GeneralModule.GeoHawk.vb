@@ -25,9 +25,17 @@ Partial Module GeneralModule
             Grid.Columns.Add("Value", "Value")
             Grid.Columns(0).ReadOnly = True
             Grid.Columns(1).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
+            Dim Systems As List(Of String) = CoordinateSystems()
             For i As Integer = 0 To p.Length - 1
                 Dim Show As Boolean = i < GeoFieldNames.Length AndAlso GeoFieldNames(i) <> "" AndAlso (ShowLatLong OrElse i < 7 OrElse i > 12)
                 If Show Then Grid.Rows(Grid.Rows.Add(GeoFieldNames(i), p(i))).Tag = i
+                ' The system is picked from the coordinate systems of UTM_HawkEye.
+                If Show AndAlso i = 2 AndAlso Systems.Count > 0 Then
+                    Dim c As New DataGridViewComboBoxCell
+                    c.Items.AddRange(Systems.Union({If(p(2), "")}).Where(Function(x) x <> "").ToArray)
+                    c.Value = If(p(2) = "", Nothing, p(2))
+                    Grid.Rows(Grid.Rows.Count - 1).Cells(1) = c
+                End If
             Next
             Dim OK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom, .Enabled = Not IsReadOnly}
             F.Controls.Add(Grid)
@@ -35,9 +43,15 @@ Partial Module GeneralModule
             F.AcceptButton = OK
             If F.ShowDialog() <> DialogResult.OK Then Exit Sub
             Grid.EndEdit()
+            Dim OldSystem As String = p(2)
             For Each r As DataGridViewRow In Grid.Rows
                 p(CInt(r.Tag)) = If(r.Cells(1).Value, "").ToString
             Next
+            ' A system picked from the list brings its projection's constants and ellipsoid.
+            If p(2) <> OldSystem AndAlso Systems.Contains(p(2)) AndAlso LT_Viewer.frm3D IsNot Nothing Then
+                Dim g As String = String.Join("|", p)
+                If LT_Viewer.frm3D.GetGeoFromDB(g, p(2), False, 0, 0, False, 0, 0, False, "") Then p = g.Split("|"c)
+            End If
         End Using
         Try
             Dim G As New Geo_Hawk.clsGEOProjection, trs As Boolean
@@ -51,4 +65,23 @@ Partial Module GeneralModule
         End Try
         GeoDetics = String.Join("|", p)
     End Sub
+
+    ''' <summary>The IDs of the coordinate systems in UTM_HawkEye (TBKSYSTEM), in order; none when it can not be read.</summary>
+    Private Function CoordinateSystems() As List(Of String)
+        Dim l As New List(Of String)
+        Using con As New SqlClient.SqlConnection(strSQLLocalDB & My.Settings.UTM_HAWKEYEFilePath), cmd As New SqlClient.SqlCommand("SELECT GEO_SYSTEMID FROM TBKSYSTEM ORDER BY GEO_SYSTEMID", con)
+            Try
+                If OpenSQL_Connection(con) Then
+                    Using r As SqlClient.SqlDataReader = cmd.ExecuteReader
+                        While r.Read
+                            l.Add(CStr(r(0)))
+                        End While
+                    End Using
+                End If
+            Catch ex As Exception
+                LogException(ex, "CoordinateSystems", "")
+            End Try
+        End Using
+        Return l
+    End Function
 End Module

@@ -57,6 +57,15 @@ Public Class ProjectFileTests
                       End Function)
         End Sub
 
+        ''' <summary>The next window titled Title is answered by Answer.</summary>
+        Public Sub [Do](ByVal Title As String, ByVal Answer As Action(Of Form))
+            Queue.Add(Function(f)
+                          If f.Text <> Title Then Return False
+                          Answer(f)
+                          Return True
+                      End Function)
+        End Sub
+
         Private Sub Tick_Tick(sender As Object, e As EventArgs) Handles Tick.Tick
             For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso Not Done.Contains(x)).ToArray
                 Done.Add(o)
@@ -94,6 +103,8 @@ Public Class ProjectFileTests
     ''' <summary>The fixture's Open, on a form whose 3D scene also holds the rig that the program's start makes.</summary>
     Private Shared Function Open(ByVal p As TestProject, ByVal Name As String) As String
         If p.Form.RigMesh Is Nothing Then p.Form.RigMesh = Scene.CreateMeshBuilder("RigMesh") : p.Form.RigPointer = Scene.CreateMeshBuilder("RigPointer")
+        ' A new main window has no project open yet, as at the program's start (not the one of the test before).
+        If p.Form.SmartTreeView1.Items.Count = 0 Then CurProject = Nothing
         Return p.Open(Name)
     End Function
 
@@ -403,6 +414,182 @@ Public Class ProjectFileTests
                 Assert.Equal({"B-1", "Default Slot"}, slots())
             Finally
                 blnForm3DLoading = loading
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Send to server from the File menu, with the server's address in the settings (Database/AzureConnect): the server's
+    ''' database, made from the real-time section of the schema, gets the file's projects with their structures, slots and
+    ''' curves, each under the new numbers of its parent.
+    ''' </summary>
+    <Fact>
+    Public Sub SendTheProjectToAServer()
+        Using p As New TestProject, a As New Answers(p)
+            Open(p, "Alpha")
+            AddPadB(p, a)
+            Assert.Equal(0, SqlServer.Server.Make(Path.Combine(p.Folder, "HawkEyeServer.mdf"), Path.Combine(GeneralModule.ApplicationPath, "Database", "HawkEyeSchema.sql"), "realtime"))
+            Dim server As String = "Data Source=127.0.0.1," & p.Server.Port & ";User ID=hawkeye;Password=hawkeye;Initial Catalog=HawkEyeServer"
+            Dim saved As String = GetSetting(strAppName, "Database", "AzureConnect", "")
+            SaveSetting(strAppName, "Database", "AzureConnect", server)
+            Try
+                p.Form.SendToServer.PerformClick()
+                Dim rows = Function(q As String)
+                               Using con As New Data.SqlClient.SqlConnection(server), cmd As New Data.SqlClient.SqlCommand(q, con)
+                                   con.Open()
+                                   Dim l As New List(Of String)
+                                   Using r = cmd.ExecuteReader
+                                       While r.Read
+                                           l.Add(Convert.ToString(r(0)))
+                                       End While
+                                   End Using
+                                   Return l.ToArray
+                               End Using
+                           End Function
+                Assert.Equal({"Alpha"}, rows("SELECT Project_Name FROM tblProjects"))
+                Assert.Equal({"Alpha", "Pad B"}, rows("SELECT Structure_Name FROM Struct ORDER BY Structure_Name"))
+                Assert.Equal({"Alpha", "B-1", "Default Slot"}, rows("SELECT Slot_Name FROM Slots ORDER BY Slot_Name"))
+                Assert.Equal({"Actual", "B-1 Plan", "B-1 Survey", "Default", "Plan", "Plan"}, rows("SELECT Wellpath_NAME FROM survinfo ORDER BY Wellpath_NAME"))
+                Assert.Equal({"Pad B"}, rows("SELECT s.Structure_Name FROM Struct s JOIN Slots l ON l.Struct_ID = s.Struct_ID WHERE l.Slot_Name = 'B-1'"))
+                Assert.Equal({"Successfully sent data to Azure SQL Server."}, p.Shown.Select(Function(t) t.Substring(t.IndexOf(":") + 2)).ToArray)
+            Finally
+                SaveSetting(strAppName, "Database", "AzureConnect", saved)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Save and exit from the File menu: the settings and the open project's view are kept, and the next start reads them
+    ''' back: the file to open, the recent files and projects, the autosave interval; the file keeps the reference slot.
+    ''' </summary>
+    <Fact>
+    Public Sub SaveAndExitThenStartAgain()
+        Using p As New TestProject, a As New Answers(p)
+            Dim beta As String = Open(p, "Beta"), alpha As String = Open(p, "Alpha")
+            AddPadB(p, a)
+            ExpandAll(p)
+            Menu(p, Find(p, "B-1", "SLO"), "mnuSetReferenceSlot")
+            p.Form.AutoSaveMinutes = 20
+            Assert.NotEqual(IntPtr.Zero, p.Form.Handle)                 ' the main window is up, and its sort read, as after the start
+            p.Form.strSortSlot = GetSetting(strAppName, "Form3DSettings", "strSortSlot", "Name")
+            p.Form.Saveandexit.PerformClick()
+            HawkEyeFilePath = ""
+            Using f As New Form3D
+                Run(f, "GetSavedSettings")
+                Run(f, "GetRecentFilesAndProjects")
+                Run(f, "GetGeneralSettings")
+                Assert.Equal(alpha, HawkEyeFilePath)
+                Assert.Equal({alpha, beta}, f.rbRecentFiles.DropDownItems.Cast(Of ToolStripItem).Take(2).Select(Function(i) i.Text).ToArray)
+                Assert.Equal({"Alpha", "Beta"}, f.rbRecentProjects.DropDownItems.Cast(Of ToolStripItem).Take(2).Select(Function(i) i.Text).ToArray)
+                Assert.Equal(20, f.AutoSaveMinutes)
+            End Using
+            Assert.Equal({"3"}, Column(alpha, "SELECT LastDrillingSite FROM tblProjects"))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Autosave: the interval picked in the 3D Screen ribbon and autosave ticked set the timer and the setting; a curve
+    ''' renamed from its menu reaches the file at the timer's tick, not before.
+    ''' </summary>
+    <Fact>
+    Public Sub AutosaveAtTheIntervalPicked()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha")
+            AddPadB(p, a)
+            ExpandAll(p)
+            p.Form.Set3DScreenRibbonToolBar()
+            Dim loading As Boolean = blnForm3DLoading
+            blnForm3DLoading = False
+            Try
+                p.Form.cmbAutoSaveMinutes.SelectedItem = "2"
+                p.Form.chkAutoSave.Checked = True
+            Finally
+                blnForm3DLoading = loading
+            End Try
+            Assert.Equal("2", GetSetting(strAppName, "Form3DSettings", "AutosaveMinutes", ""))
+            Assert.Equal(120000, p.Form.Timer17.Interval)
+            Assert.True(p.Form.Timer17.Enabled)
+            a.Fill("AddNewWellPath", "btnOK", "txtName", "B-1 Survey Renamed")
+            Menu(p, Find(p, "B-1 Survey", "CUR"), "mnuEditWorkCurve")
+            Dim named = Function() Column(alpha, "SELECT Wellpath_NAME FROM survinfo WHERE Well_ID = " & CurveID(p, "B-1 Survey"))
+            Assert.Equal({"B-1 Survey"}, named())
+            Run(p.Form, "Timer17_Tick", p.Form.Timer17, EventArgs.Empty)
+            Assert.Equal({"B-1 Survey Renamed"}, named())
+            p.Form.Timer17.Stop()
+        End Using
+    End Sub
+
+    ''' <summary>The geodetic database at this test's place (Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath), made as the start makes it.</summary>
+    Private Shared Function GeodeticDatabase(ByVal p As TestProject) As String
+        Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = Path.Combine(p.Folder, "UTM_HAWKEYE.mdf")
+        Run(p.Form, "CheckUTM_HawkEye")
+        Return Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
+    End Function
+
+    ''' <summary>
+    ''' The geodetic database's upkeep at start: a missing UTM_HawkEye file is copied from InstallFiles, then the rows the
+    ''' program keeps there itself (the Magna-Sirgas datum and group, the five Colombian zones) are added, once.
+    ''' </summary>
+    <Fact>
+    Public Sub GeodeticDatabaseKeptAtStart()
+        Dim saved As String = Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
+        Using p As New TestProject
+            Try
+                Dim utm As String = GeodeticDatabase(p)
+                Run(p.Form, "TestConnectionToUTM_HawkEye", DriveName)
+                Run(p.Form, "CheckUTM_HawkEye")
+                Dim count = Function(q As String) Column(utm, q).Single
+                Assert.Equal("5", count("SELECT COUNT(*) FROM TBKSYSTEM WHERE GROUP_ID = 'Magna-Sirgas'"))
+                Assert.Equal("-74.0775079166667", count("SELECT TM_CentralMeridian FROM TBKSYSTEM WHERE GEO_SYSTEMID = 'ColombiaBogotaZone'"))
+                Assert.Equal("(MARCO_GEOCENTRICO_NACIONAL_DE_REFERENCIA)", count("SELECT Datum FROM TBKGROUP WHERE GroupID = 'MAGNA-SIRGAS'"))
+                Assert.Equal("HARN", count("SELECT CALCULATION FROM tbkDATUMS WHERE DATUMID = 'MARCO_GEOCENTRICO_NACIONAL_DE_REFERENCIA'"))
+                Assert.True(CInt(count("SELECT COUNT(*) FROM TBKSYSTEM")) > 100)
+            Finally
+                Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = saved
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The project's geodetics from its menu: the dialog lists the coordinate systems of the geodetic database; a point
+    ''' given by latitude and longitude in UTM zone 31N and in Utah North (Lambert) gets the easting and northing of the
+    ''' IOGP GIGS tests 5101 and 5103 (metres), kept as the project's origin.
+    ''' </summary>
+    <Fact>
+    Public Sub GeodeticsListTheSystemsAndConvert()
+        Dim saved As String = Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
+        Using p As New TestProject, a As New Answers(p)
+            Try
+                Dim alpha As String = Open(p, "Alpha")
+                GeodeticDatabase(p)
+                Dim listed As String() = Nothing
+                For Each k In {New With {.System = "WGS84-UTM-31N", .Lat = "60", .Lon = "5", .E = 611544.042, .N = 6653097.436},
+                               New With {.System = "NAD83-SPCS-4301", .Lat = "41", .Lon = "-110", .E = 626192.266, .N = 1075121.871}}
+                    a.Do("Project geodetics", Sub(f)
+                                                  Dim g As DataGridView = f.Controls.OfType(Of DataGridView).Single
+                                                  Dim cell = Function(i As Integer) g.Rows.Cast(Of DataGridViewRow).Single(Function(r) CInt(r.Tag) = i).Cells(1)
+                                                  listed = CType(cell(2), DataGridViewComboBoxCell).Items.Cast(Of String).ToArray
+                                                  cell(2).Value = k.System
+                                                  For Each v In {({7, k.Lat}), ({8, "0"}), ({9, "0"}), ({10, k.Lon}), ({11, "0"}), ({12, "0"}), ({14, "1"})}
+                                                      cell(CInt(v(0))).Value = v(1)
+                                                  Next
+                                                  Dim ok As Button = f.Controls.OfType(Of Button).Single
+                                                  f.BeginInvoke(Sub() ok.PerformClick())
+                                              End Sub)
+                    Menu(p, Find(p, "Alpha", "PRO"), "mnuCallGeoDetics")
+                    Assert.Contains("WGS84-UTM-31N", listed)
+                    Assert.Contains("NAD83-SPCS-4301", listed)
+                    Assert.Contains("ColombiaBogotaZone", listed)
+                    Dim geo() As String = Column(alpha, "SELECT GEOMAGNETICS FROM tblProjects").Single.Split("|"c)
+                    Assert.Equal(k.System, geo(2))
+                    Assert.Equal(k.E, Val(geo(5)), 2)
+                    Assert.Equal(k.N, Val(geo(6)), 2)
+                    Assert.Equal(k.E, CurProject.OriginEasting, 2)
+                    Assert.Equal(k.N, CurProject.OriginNorthing, 2)
+                Next
+                Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+            Finally
+                Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = saved
             End Try
         End Using
     End Sub
