@@ -295,10 +295,12 @@ Partial Public Class Form3D
         Next
     End Sub
 
-    ''' <summary>Ends the program once the form is closing: the threads and timers stop and the splash goes.</summary>
+    ''' <summary>
+    ''' The main loop's timer stops and the splash goes as the main window closes; its FormClosed then ends the program
+    ''' (Application.Exit here would raise this FormClosing again).
+    ''' </summary>
     Private Sub Main_Quit()
         Timer12.Stop()
         If frmSplashScreen IsNot Nothing AndAlso Not frmSplashScreen.IsDisposed Then frmSplashScreen.Close()
-        If flagEndProgram Then Application.Exit()
     End Sub
 End Class

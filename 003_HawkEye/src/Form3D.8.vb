@@ -234,6 +234,9 @@ Partial Public Class Form3D
 
     Private Sub Form3D_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         Try
+            ' Mono validates every control before a close, Windows only the focused one: the target name box
+            ' stops the close only while it is being edited.
+            If e.Cancel AndAlso Not tbtTargetName.ContainsFocus Then e.Cancel = False
             If Not objDrilling Is Nothing Then
                 ' The envelope form is closed before anything else. DoEvents lets its pending
                 ' close messages run before objDrilling is released.

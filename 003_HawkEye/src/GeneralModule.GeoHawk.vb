@@ -25,20 +25,19 @@ Partial Module GeneralModule
             Grid.Columns.Add("Value", "Value")
             Grid.Columns(0).ReadOnly = True
             Grid.Columns(1).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
-            Dim Systems As List(Of String) = CoordinateSystems()
             For i As Integer = 0 To p.Length - 1
                 Dim Show As Boolean = i < GeoFieldNames.Length AndAlso GeoFieldNames(i) <> "" AndAlso (ShowLatLong OrElse i < 7 OrElse i > 12)
                 If Show Then Grid.Rows(Grid.Rows.Add(GeoFieldNames(i), p(i))).Tag = i
-                ' The system is picked from the coordinate systems of UTM_HawkEye.
-                If Show AndAlso i = 2 AndAlso Systems.Count > 0 Then
-                    Dim c As New DataGridViewComboBoxCell
-                    c.Items.AddRange(Systems.Union({If(p(2), "")}).Where(Function(x) x <> "").ToArray)
-                    c.Value = If(p(2) = "", Nothing, p(2))
-                    Grid.Rows(Grid.Rows.Count - 1).Cells(1) = c
-                End If
             Next
+            ' The system is picked from the coordinate systems of UTM_HawkEye.
+            Dim Systems As List(Of String) = CoordinateSystems()
+            Dim SystemList As New ComboBox With {.Name = "SystemList", .Dock = DockStyle.Top, .DropDownStyle = ComboBoxStyle.DropDownList, .Enabled = Not IsReadOnly}
+            SystemList.Items.AddRange(Systems.ToArray)
+            If Systems.Contains(p(2)) Then SystemList.SelectedItem = p(2)
+            AddHandler SystemList.SelectedIndexChanged, Sub() Grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CInt(r.Tag) = 2).Cells(1).Value = SystemList.SelectedItem
             Dim OK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom, .Enabled = Not IsReadOnly}
             F.Controls.Add(Grid)
+            F.Controls.Add(SystemList)
             F.Controls.Add(OK)
             F.AcceptButton = OK
             If F.ShowDialog() <> DialogResult.OK Then Exit Sub

@@ -430,8 +430,14 @@ Public Module GeneralModule
             Dim kept As String = GetSetting(strAppName, Section, Key, "")
             dlg.InitialDirectory = If(InitDir <> "", InitDir, If(kept <> "", Path.GetDirectoryName(kept), ""))
             If dlg.ShowDialog <> DialogResult.OK Then Return ""
-            If blnSaveFolder Then SaveSetting(strAppName, Section, Key, dlg.FileName)
-            Return dlg.FileName
+            ' Mono adds only the last part of a two-part extension such as "HawkEye.mdf".
+            Dim name As String = dlg.FileName
+            If Not name.EndsWith("." & ext, StringComparison.OrdinalIgnoreCase) Then
+                If name.EndsWith(Path.GetExtension("." & ext), StringComparison.OrdinalIgnoreCase) Then name = name.Substring(0, name.Length - Path.GetExtension("." & ext).Length)
+                name &= "." & ext
+            End If
+            If blnSaveFolder Then SaveSetting(strAppName, Section, Key, name)
+            Return name
         End Using
     End Function
 #End Region

@@ -113,17 +113,17 @@ Public Class ProjectFileTests
         Return GetType(Form3D).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public).Invoke(f, Args)
     End Function
 
-    ''' <summary>New from the File menu: the template copied to the name the user gives, and opened with its field and project.</summary>
+    ''' <summary>New from the File menu: the template copied to the name the user gives (the extension added), and opened with its field and project.</summary>
     <Fact>
     Public Sub NewProjectFileFromTheTemplate()
         Using p As New TestProject, a As New Answers(p)
             Open(p, "Alpha")
-            Dim beta As String = Path.Combine(p.Folder, "Beta.HawkEye.mdf")
-            a.File(beta)
+            a.File(Path.Combine(p.Folder, "Beta"))
             p.Form.NewDatabase.PerformClick()
+            Dim beta As String = Path.Combine(p.Folder, "Beta.Hawkeye.mdf")
             Assert.True(File.Exists(beta))
             Assert.Equal(beta, HawkEyeFilePath)
-            Assert.Equal("Beta.HawkEye.mdf", p.Root.Text)
+            Assert.Equal("Beta.Hawkeye.mdf", p.Root.Text)
             Assert.Equal("Beta", p.Root.Items(0).Text)
             Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
         End Using
@@ -472,7 +472,14 @@ Public Class ProjectFileTests
             p.Form.AutoSaveMinutes = 20
             Assert.NotEqual(IntPtr.Zero, p.Form.Handle)                 ' the main window is up, and its sort read, as after the start
             p.Form.strSortSlot = GetSetting(strAppName, "Form3DSettings", "strSortSlot", "Name")
+            Dim closing As Boolean
+            ' The test host stays: the close stops once the program's closing has run (its FormClosed ends the process).
+            AddHandler p.Form.FormClosing, Sub(o, e)
+                                               closing = Not e.Cancel
+                                               e.Cancel = True
+                                           End Sub
             p.Form.Saveandexit.PerformClick()
+            Assert.True(closing)
             HawkEyeFilePath = ""
             Using f As New Form3D
                 Run(f, "GetSavedSettings")
@@ -568,8 +575,9 @@ Public Class ProjectFileTests
                     a.Do("Project geodetics", Sub(f)
                                                   Dim g As DataGridView = f.Controls.OfType(Of DataGridView).Single
                                                   Dim cell = Function(i As Integer) g.Rows.Cast(Of DataGridViewRow).Single(Function(r) CInt(r.Tag) = i).Cells(1)
-                                                  listed = CType(cell(2), DataGridViewComboBoxCell).Items.Cast(Of String).ToArray
-                                                  cell(2).Value = k.System
+                                                  Dim systems As ComboBox = f.Controls.OfType(Of ComboBox).Single
+                                                  listed = systems.Items.Cast(Of String).ToArray
+                                                  systems.SelectedItem = k.System
                                                   For Each v In {({7, k.Lat}), ({8, "0"}), ({9, "0"}), ({10, k.Lon}), ({11, "0"}), ({12, "0"}), ({14, "1"})}
                                                       cell(CInt(v(0))).Value = v(1)
                                                   Next
