@@ -22,6 +22,8 @@ Public Class AddNewWellPath
         cmbSlot.DisplayMember = "Slot_Name"
         cmbSlot.ValueMember = "Slot_ID"
         cmbSlot.DataSource = ds.Slots
+        ' Without a given slot, the slot whose menu was used (the selected slot node), else the reference slot.
+        If InputSlotID = -1 AndAlso selectedNode IsNot Nothing AndAlso CStr(selectedNode.Tag).StartsWith("SLO") Then InputSlotID = CInt(CStr(selectedNode.Tag).Split("`"c)(1))
         cmbSlot.SelectedValue = If(InputSlotID = -1, CInt(CurProject.CurSlotReference), InputSlotID)
         If blnAddNewCurve Then
             txtName.Text = "Curve" & CStr(CurXSurveys.Count + 1)

@@ -29,15 +29,28 @@ Partial Module GeneralModule
                 Dim Show As Boolean = i < GeoFieldNames.Length AndAlso GeoFieldNames(i) <> "" AndAlso (ShowLatLong OrElse i < 7 OrElse i > 12)
                 If Show Then Grid.Rows(Grid.Rows.Add(GeoFieldNames(i), p(i))).Tag = i
             Next
+            ' The system is picked from the coordinate systems of UTM_HawkEye.
+            Dim Systems As List(Of String) = CoordinateSystems()
+            Dim SystemList As New ComboBox With {.Name = "SystemList", .Dock = DockStyle.Top, .DropDownStyle = ComboBoxStyle.DropDownList, .Enabled = Not IsReadOnly}
+            SystemList.Items.AddRange(Systems.ToArray)
+            If Systems.Contains(p(2)) Then SystemList.SelectedItem = p(2)
+            AddHandler SystemList.SelectedIndexChanged, Sub() Grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CInt(r.Tag) = 2).Cells(1).Value = SystemList.SelectedItem
             Dim OK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom, .Enabled = Not IsReadOnly}
             F.Controls.Add(Grid)
+            F.Controls.Add(SystemList)
             F.Controls.Add(OK)
             F.AcceptButton = OK
             If F.ShowDialog() <> DialogResult.OK Then Exit Sub
             Grid.EndEdit()
+            Dim OldSystem As String = p(2)
             For Each r As DataGridViewRow In Grid.Rows
                 p(CInt(r.Tag)) = If(r.Cells(1).Value, "").ToString
             Next
+            ' A system picked from the list brings its projection's constants and ellipsoid.
+            If p(2) <> OldSystem AndAlso Systems.Contains(p(2)) AndAlso LT_Viewer.frm3D IsNot Nothing Then
+                Dim g As String = String.Join("|", p)
+                If LT_Viewer.frm3D.GetGeoFromDB(g, p(2), False, 0, 0, False, 0, 0, False, "") Then p = g.Split("|"c)
+            End If
         End Using
         Try
             Dim G As New Geo_Hawk.clsGEOProjection, trs As Boolean
@@ -51,4 +64,23 @@ Partial Module GeneralModule
         End Try
         GeoDetics = String.Join("|", p)
     End Sub
+
+    ''' <summary>The IDs of the coordinate systems in UTM_HawkEye (TBKSYSTEM), in order; none when it can not be read.</summary>
+    Private Function CoordinateSystems() As List(Of String)
+        Dim l As New List(Of String)
+        Using con As New SqlClient.SqlConnection(strSQLLocalDB & My.Settings.UTM_HAWKEYEFilePath), cmd As New SqlClient.SqlCommand("SELECT GEO_SYSTEMID FROM TBKSYSTEM ORDER BY GEO_SYSTEMID", con)
+            Try
+                If OpenSQL_Connection(con) Then
+                    Using r As SqlClient.SqlDataReader = cmd.ExecuteReader
+                        While r.Read
+                            l.Add(CStr(r(0)))
+                        End While
+                    End Using
+                End If
+            Catch ex As Exception
+                LogException(ex, "CoordinateSystems", "")
+            End Try
+        End Using
+        Return l
+    End Function
 End Module

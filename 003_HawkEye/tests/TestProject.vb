@@ -69,7 +69,7 @@ Friend NotInheritable Class TestProject
         CurProject = Nothing : CurXSurveys.Clear() : Lithology_Data = Nothing : ConnectString = ""
         indexWorkCurve = -1 : indexProposalCurve = -1 : indexCurrentCurve = -1
         strSQLLocalDB = SavedConnection
-        If LastFile <> "" Then SaveSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath", LastFile) Else DeleteSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath")
+        If LastFile <> "" Then SaveSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath", LastFile) Else If GetSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath") <> "" Then DeleteSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath")
         Data.SqlClient.SqlConnection.ClearAllPools()
         Server.Stop()
         Try

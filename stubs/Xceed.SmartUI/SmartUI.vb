@@ -131,6 +131,8 @@ Namespace Xceed.SmartUI
                 Return TN.IsExpanded
             End Get
             Set(value As Boolean)
+                ' Opening a closed item from code raises ExpandedChanging as a click does (the program fills nodes there).
+                If value AndAlso Not TN.IsExpanded Then OnExpandedChanging()
                 Quiet = True
                 If value Then TN.Expand() Else TN.Collapse()
                 Quiet = False

@@ -1,0 +1,604 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xceed.SmartUI
+Imports Xceed.SmartUI.Controls.TreeView
+
+''' <summary>
+''' The desktop planner's project files on the SQL Server stand-in: open, new, backup, export, merge, send to a server,
+''' the project tree and its menus, save and exit, the geodetic database kept at start.
+''' </summary>
+Public Class ProjectFileTests
+
+    ''' <summary>
+    ''' Answers the modal windows of a TestProject as the user would: each window that a queued answer fits gets that
+    ''' answer (fields typed in, a button clicked, a file name chosen); any other is kept in Shown and closed, or answered
+    ''' with the fixture's Answer button. It takes over from the fixture's own closer while it is in use.
+    ''' </summary>
+    Private NotInheritable Class Answers
+        Implements IDisposable
+        Private ReadOnly P As TestProject
+        Private ReadOnly Closer As Timer
+        Private ReadOnly Queue As New List(Of Func(Of Form, Boolean))
+        Private ReadOnly Done As New HashSet(Of Form)
+        Private WithEvents Tick As New Timer With {.Interval = 100}
+
+        Public Sub New(ByVal Project As TestProject)
+            P = Project
+            Closer = CType(GetType(TestProject).GetField("_Closer", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(P), Timer)
+            Closer.Stop()
+            Tick.Start()
+        End Sub
+
+        ''' <summary>The next file dialog gets FileName.</summary>
+        Public Sub File(ByVal FileName As String)
+            Queue.Add(Function(f)
+                          Dim d As Object = f.GetType.GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f)
+                          If TypeOf d IsNot FileDialog Then Return False
+                          Dim fd = GetType(FileDialog)
+                          CType(fd.GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(d), ComboBox).Text = FileName
+                          Dim b As Button = CType(fd.GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(d), Button)
+                          f.BeginInvoke(Sub() b.PerformClick())
+                          Return True
+                      End Function)
+        End Sub
+
+        ''' <summary>The next window of type FormName gets the texts (control name, text pairs), then its button Click is clicked.</summary>
+        Public Sub Fill(ByVal FormName As String, ByVal Click As String, ByVal ParamArray Texts() As String)
+            Queue.Add(Function(f)
+                          If f.Name <> FormName AndAlso f.GetType.Name <> FormName Then Return False
+                          For i As Integer = 0 To Texts.Length - 1 Step 2
+                              Dim c As Control = f.Controls.Find(Texts(i), True).Single
+                              If TypeOf c Is CheckBox OrElse TypeOf c Is RadioButton Then CallByName(c, "Checked", CallType.Let, CBool(Texts(i + 1))) Else c.Text = Texts(i + 1)
+                          Next
+                          Dim b As Button = CType(f.Controls.Find(Click, True).Single, Button)
+                          f.BeginInvoke(Sub() b.PerformClick())
+                          Return True
+                      End Function)
+        End Sub
+
+        ''' <summary>The next window titled Title is answered by Answer.</summary>
+        Public Sub [Do](ByVal Title As String, ByVal Answer As Action(Of Form))
+            Queue.Add(Function(f)
+                          If f.Text <> Title Then Return False
+                          Answer(f)
+                          Return True
+                      End Function)
+        End Sub
+
+        Private Sub Tick_Tick(sender As Object, e As EventArgs) Handles Tick.Tick
+            For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible AndAlso Not Done.Contains(x)).ToArray
+                Done.Add(o)
+                Dim a = Queue.FirstOrDefault(Function(q) q(o))
+                If a IsNot Nothing Then Queue.Remove(a) : Continue For
+                Dim fi = o.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                P.Shown.Add(o.Text & If(fi Is Nothing, "", ": " & CStr(fi.GetValue(o))))
+                Dim b As Button = If(P.Answer Is Nothing, Nothing, o.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text.Replace("&", "") = P.Answer))
+                If b IsNot Nothing Then o.BeginInvoke(Sub() b.PerformClick()) Else o.BeginInvoke(Sub() o.Close())
+            Next
+        End Sub
+
+        ''' <summary>True when every queued answer was used.</summary>
+        Public ReadOnly Property AllUsed As Boolean
+            Get
+                Return Queue.Count = 0
+            End Get
+        End Property
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Tick.Stop()
+            Closer.Start()
+        End Sub
+    End Class
+
+    ''' <summary>The tree under Node, one line a node, indented by depth.</summary>
+    Private Shared Function Tree(ByVal Node As SmartItem, Optional ByVal Depth As Integer = 0) As String
+        Dim s As String = New String(" "c, Depth * 2) & Node.Text & " [" & Convert.ToString(Node.Tag) & "]" & vbLf
+        For Each c As SmartItem In Node.Items
+            s &= Tree(c, Depth + 1)
+        Next
+        Return s
+    End Function
+
+    ''' <summary>The fixture's Open, on a form whose 3D scene also holds the rig that the program's start makes.</summary>
+    Private Shared Function Open(ByVal p As TestProject, ByVal Name As String) As String
+        If p.Form.RigMesh Is Nothing Then p.Form.RigMesh = Scene.CreateMeshBuilder("RigMesh") : p.Form.RigPointer = Scene.CreateMeshBuilder("RigPointer")
+        ' A new main window has no project open yet, as at the program's start (not the one of the test before).
+        If p.Form.SmartTreeView1.Items.Count = 0 Then CurProject = Nothing
+        Return p.Open(Name)
+    End Function
+
+    ''' <summary>A private member of the main form, as its menus and start reach it.</summary>
+    Private Shared Function Run(ByVal f As Form3D, ByVal Name As String, ByVal ParamArray Args() As Object) As Object
+        Return GetType(Form3D).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public).Invoke(f, Args)
+    End Function
+
+    ''' <summary>New from the File menu: the template copied to the name the user gives (the extension added), and opened with its field and project.</summary>
+    <Fact>
+    Public Sub NewProjectFileFromTheTemplate()
+        Using p As New TestProject, a As New Answers(p)
+            Open(p, "Alpha")
+            a.File(Path.Combine(p.Folder, "Beta"))
+            p.Form.NewDatabase.PerformClick()
+            Dim beta As String = Path.Combine(p.Folder, "Beta.Hawkeye.mdf")
+            Assert.True(File.Exists(beta))
+            Assert.Equal(beta, HawkEyeFilePath)
+            Assert.Equal("Beta.Hawkeye.mdf", p.Root.Text)
+            Assert.Equal("Beta", p.Root.Items(0).Text)
+            Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Open from the ribbon, then from the recent files list and the recent projects list: each opens its file, and the
+    ''' lists show the newest file and project on top.
+    ''' </summary>
+    <Fact>
+    Public Sub OpenFromTheRibbonAndTheRecentLists()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha"), beta As String = Open(p, "Beta")
+            a.File(alpha)
+            p.Form.OpenHawkDB.PerformClick()
+            Assert.Equal("Alpha.HawkEye.mdf", p.Root.Text)
+            Dim files = p.Form.rbRecentFiles.DropDownItems.Cast(Of ToolStripItem).ToArray
+            Assert.Equal({alpha, beta}, files.Take(2).Select(Function(i) i.Text).ToArray)
+            files(1).PerformClick()
+            Assert.Equal("Beta.HawkEye.mdf", p.Root.Text)
+            Assert.Equal(beta, p.Form.rbRecentFiles.DropDownItems(0).Text)
+            Dim projects = p.Form.rbRecentProjects.DropDownItems.Cast(Of ToolStripItem).ToArray
+            Assert.Equal({"Beta", "Alpha"}, projects.Take(2).Select(Function(i) i.Text).ToArray)
+            projects(1).PerformClick()
+            Assert.Equal(alpha, HawkEyeFilePath)
+            Assert.Equal("Alpha.HawkEye.mdf", p.Root.Text)
+            Assert.Equal("Alpha", CurProject.Project_Name)
+            Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+        End Using
+    End Sub
+
+    ''' <summary>The first column of Query's rows in the project file FileName, read through the stand-in.</summary>
+    Private Shared Function Column(ByVal FileName As String, ByVal Query As String) As String()
+        Using con As New Data.SqlClient.SqlConnection(strSQLLocalDB & FileName), cmd As New Data.SqlClient.SqlCommand(Query, con)
+            con.Open()
+            Dim l As New List(Of String)
+            Using r = cmd.ExecuteReader
+                While r.Read
+                    l.Add(Convert.ToString(r(0)))
+                End While
+            End Using
+            Return l.ToArray
+        End Using
+    End Function
+
+    ''' <summary>Merge from the File menu: the fields and projects of a second file are added to the open one and shown.</summary>
+    <Fact>
+    Public Sub MergeASecondProjectFile()
+        Using p As New TestProject, a As New Answers(p)
+            Dim beta As String = Open(p, "Beta"), alpha As String = Open(p, "Alpha")
+            a.File(beta)
+            p.Form.MergeHawkeyeDatabases.PerformClick()
+            Assert.Equal({"1 project(s) merged into the current file."}, p.Shown.Select(Function(s) s.Substring(s.IndexOf(":") + 2)).ToArray)
+            Assert.Equal({"Alpha", "Beta"}, Column(alpha, "SELECT Project_Name FROM tblProjects ORDER BY Project_Name"))
+            Assert.Equal({"Alpha", "Beta"}, Column(alpha, "SELECT Field_Name FROM WinField ORDER BY Field_Name"))
+            Assert.Equal({"Alpha", "Beta"}, p.Root.Items.Cast(Of SmartItem).Select(Function(n) n.Text).OrderBy(Function(t) t).ToArray)
+            Assert.True(a.AllUsed)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Back up, save as and export from the File menu, on a file that holds two projects (merged in): the backup and the
+    ''' new file hold both, the export only the open one; the open file stays open.
+    ''' </summary>
+    <Fact>
+    Public Sub BackUpSaveAsAndExport()
+        Using p As New TestProject, a As New Answers(p)
+            Dim beta As String = Open(p, "Beta"), alpha As String = Open(p, "Alpha")
+            a.File(beta)
+            p.Form.MergeHawkeyeDatabases.PerformClick()
+            p.Form.rbBackupDB.PerformClick()
+            Dim backup As String = Directory.GetFiles(p.Folder, "Alpha_*.HawkEye.mdf").Single
+            Assert.Matches("Alpha_\d{8}_\d{4}\.HawkEye\.mdf$", backup)
+            Dim copy As String = Path.Combine(p.Folder, "Copy.HawkEye.mdf"), export As String = Path.Combine(p.Folder, "Export.HawkEye.mdf")
+            a.File(copy)
+            p.Form.rbSaveAsNewFile.PerformClick()
+            a.File(export)
+            p.Form.SaveCurrentProject.PerformClick()
+            Assert.Equal({"Alpha", "Beta"}, Column(backup, "SELECT Project_Name FROM tblProjects ORDER BY Project_Name"))
+            Assert.Equal({"Alpha", "Beta"}, Column(copy, "SELECT Project_Name FROM tblProjects ORDER BY Project_Name"))
+            Assert.Equal({"Alpha"}, Column(export, "SELECT Project_Name FROM tblProjects"))
+            Assert.Equal({"Alpha"}, Column(export, "SELECT Field_Name FROM WinField"))
+            Assert.Equal({"Alpha"}, Column(export, "SELECT Structure_Name FROM Struct"))
+            Assert.Equal(alpha, HawkEyeFilePath)
+            Assert.True(a.AllUsed)
+            Assert.Equal({"Successfully back up current database file to " & backup, "Successfully saved current data file to " & copy,
+                          "Successfully exported current project to " & export}, p.Shown.Skip(1).Select(Function(s) s.Substring(s.IndexOf(":") + 2)).ToArray)
+        End Using
+    End Sub
+
+    ''' <summary>Node and every node under it.</summary>
+    Private Shared Iterator Function All(ByVal Node As SmartItem) As IEnumerable(Of SmartItem)
+        Yield Node
+        For Each c As SmartItem In Node.Items
+            For Each d In All(c)
+                Yield d
+            Next
+        Next
+    End Function
+
+    ''' <summary>The user opens Node (its + clicked): the program fills it, then it shows its items.</summary>
+    Private Shared Sub Expand(ByVal Node As SmartItem)
+        GetType(SmartItem).GetMethod("OnExpandedChanging", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Node, Nothing)
+        Node.Expanded = True
+    End Sub
+
+    ''' <summary>The user right-clicks Node and picks the menu item Item of the menu the program gives it.</summary>
+    Private Shared Sub Menu(ByVal p As TestProject, ByVal Node As SmartItem, ByVal Item As String)
+        p.Form.SmartTreeView1.ContextMenuStrip = Nothing
+        Run(p.Form, "SmartTreeView1_ItemMouseDown", p.Form.SmartTreeView1, New SmartItemMouseEventArgs(Node, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)))
+        CType(p.Form.SmartTreeView1.ContextMenuStrip.Items(Item), ToolStripMenuItem).PerformClick()
+    End Sub
+
+    ''' <summary>The node of the tree whose text is Text (and, with Kind, whose tag starts so).</summary>
+    Private Shared Function Find(ByVal p As TestProject, ByVal Text As String, Optional ByVal Kind As String = "") As SmartItem
+        Return All(p.Root).First(Function(n) n.Text = Text AndAlso Convert.ToString(n.Tag).StartsWith(Kind))
+    End Function
+
+    ''' <summary>
+    ''' The open file gets structure Pad B (E 1000, N 2000) from the project's menu, then slot B-1 (E 1010, N 2020) in it from
+    ''' the structure's menu, with a survey curve and a plan.
+    ''' </summary>
+    Private Shared Sub AddPadB(ByVal p As TestProject, ByVal a As Answers)
+        a.Fill("frmStructEditor", "btnOK", "txtName", "Pad B", "txtEasting", "1000", "txtNorthing", "2000", "txtElevation", "10")
+        Menu(p, Find(p, "Alpha", "PRO"), "mnuProCreateNewStruct")
+        Expand(Find(p, "Pad B", "STR"))
+        a.Fill("frmSlotEditor", "btnOK", "txtName", "B-1", "txtEasting", "1010", "txtNorthing", "2020", "txtSurveyCurveName", "B-1 Survey", "txtPropCurveName", "B-1 Plan")
+        Menu(p, Find(p, "Pad B", "STR"), "mnuAddNewSlot")
+    End Sub
+
+    ''' <summary>The user opens every closed node of the tree that has not been filled, the new ones too.</summary>
+    Private Shared Sub ExpandAll(ByVal p As TestProject)
+        Do
+            Dim closed = All(p.Root).Where(Function(n) Not n.Expanded AndAlso n.Items.Count = 1 AndAlso n.Items(0).Text = "" AndAlso n.Items(0).Items.Count = 0).ToArray
+            If closed.Length = 0 Then Exit Do
+            For Each n In closed
+                Expand(n)
+            Next
+        Loop
+    End Sub
+
+    ''' <summary>The tree as the user reads it: one line a node, "kind name", indented by depth.</summary>
+    Private Shared Function Outline(ByVal p As TestProject) As String
+        Return String.Join(vbLf, From n In All(p.Root) Let d = Depth(n) Select New String(" "c, d * 2) & Convert.ToString(n.Tag).Split("`"c)(0) & " " & n.Text)
+    End Function
+
+    Private Shared Function Depth(ByVal n As SmartItem) As Integer
+        Return If(n.ParentItem Is Nothing, 0, 1 + Depth(n.ParentItem))
+    End Function
+
+    ''' <summary>
+    ''' The project tree filled from the file: a structure and a slot with its curves made through the tree's menus, then
+    ''' the file opened again: the field, project, structures, slots, curves and targets come back from it, and a right click
+    ''' on each kind of node gives that kind's menu.
+    ''' </summary>
+    <Fact>
+    Public Sub TheTreeShowsTheFile()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha")
+            AddPadB(p, a)
+            p.Form.OpenHawkEyeFile(alpha)
+            ExpandAll(p)
+            Assert.Equal(String.Join(vbLf, "ROO Alpha.HawkEye.mdf", "  FIE Alpha", "    PRO Alpha", "      STR Alpha", "        SLO Alpha",
+                                     "          CUR Actual", "          CUR Plan", "          TAL Alpha Target (5000.00)", "      STR Pad B",
+                                     "        SLO B-1", "          CUR B-1 Survey", "          CUR B-1 Plan", "        SLO Default Slot",
+                                     "          CUR Actual", "          CUR Plan"), Outline(p))
+            Assert.Equal({"1010"}, Column(alpha, "SELECT Easting FROM Slots WHERE Slot_Name = 'B-1' AND Northing = 2020"))
+            For Each k In {New With {.Node = Find(p, "Alpha", "PRO"), .Menu = p.Form.ContextMenuForProject}, New With {.Node = Find(p, "Pad B", "STR"), .Menu = p.Form.ContextMenuForStruct},
+                           New With {.Node = Find(p, "B-1", "SLO"), .Menu = p.Form.ContextMenuSlotNode}, New With {.Node = Find(p, "B-1 Survey", "CUR"), .Menu = p.Form.ContextMenuForWorkCurve}}
+                Run(p.Form, "SmartTreeView1_ItemMouseDown", p.Form.SmartTreeView1, New SmartItemMouseEventArgs(k.Node, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)))
+                Assert.Same(k.Menu, p.Form.SmartTreeView1.ContextMenuStrip)
+            Next
+            Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Edit project from the project's menu, to true north keeping the curves' azimuths: the project and every curve of it
+    ''' that is loaded take the new north reference in the file, and the project is opened again with it.
+    ''' </summary>
+    <Fact>
+    Public Sub EditProjectRewritesTheNorthReference()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha")
+            AddPadB(p, a)
+            Dim loaded As String = String.Join(",", Enumerable.Range(1, CurXSurveys.Count).Select(Function(i) CurXSurveys(i).Well_ID))
+            Assert.Contains(CStr(Find(p, "B-1 Plan", "CUR").Tag).Split("`"c)(1), loaded.Split(","c))
+            a.Fill("AddNewProject", "btnOK", "txtName", "Alpha East", "chkTrueNorth", "True", "chkKeepCurAzms", "True")
+            Menu(p, Find(p, "Alpha", "PRO"), "mnuEditProject")
+            Assert.Equal({"-1"}, Column(alpha, "SELECT NorthRef FROM tblProjects WHERE Project_Name = 'Alpha East'"))
+            Assert.Equal({"-1"}, Column(alpha, "SELECT DISTINCT NorthReference FROM survinfo WHERE Well_ID IN (" & loaded & ")"))
+            Assert.Equal(-1, CurProject.NorthRef)
+            Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Edit a structure, then take it out of the project from its menu: the file keeps the new name and position, the
+    ''' structure leaves the project (not the field) and its node the tree; the reference structure can not be taken out.
+    ''' </summary>
+    <Fact>
+    Public Sub EditAndRemoveAStructure()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha")
+            AddPadB(p, a)
+            a.Fill("frmStructEditor", "btnOK", "txtName", "Pad C", "txtEasting", "1500")
+            Menu(p, Find(p, "Pad B", "STR"), "mnuEditStruct")
+            Assert.Equal({"1500"}, Column(alpha, "SELECT Struct_Easting FROM Struct WHERE Structure_Name = 'Pad C'"))
+            Menu(p, Find(p, "Alpha", "STR"), "mnuRemoveStructure")
+            p.Answer = "Yes"
+            Menu(p, Find(p, "Pad C", "STR"), "mnuRemoveStructure")
+            Assert.Equal({"Alpha"}, Column(alpha, "SELECT Structure_Name FROM Struct s JOIN tblprojectitems i ON i.StructID = s.Struct_ID"))
+            Assert.Equal({"Alpha", "Pad C"}, Column(alpha, "SELECT Structure_Name FROM Struct ORDER BY Structure_Name"))
+            Assert.Equal({"Alpha"}, All(p.Root).Where(Function(n) CStr(n.Tag).StartsWith("STR")).Select(Function(n) n.Text).ToArray)
+            Assert.Equal(2, p.Shown.Count)
+            Assert.StartsWith("Remove Platform/Pad From Project: This Platform/Pad has the referenced Slot/Wellhead.", p.Shown(0))
+            Assert.True(a.AllUsed)
+        End Using
+    End Sub
+
+    ''' <summary>The Well_ID of the curve node named Name.</summary>
+    Private Shared Function CurveID(ByVal p As TestProject, ByVal Name As String) As Integer
+        Return CInt(CStr(Find(p, Name, "CUR").Tag).Split("`"c)(1))
+    End Function
+
+    ''' <summary>
+    ''' A slot's menu: edit the slot, add a survey and a plan to it, make it the reference slot, paste a copied curve into
+    ''' it, delete another slot: each change is in the file and in the tree.
+    ''' </summary>
+    <Fact>
+    Public Sub SlotMenu()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha")
+            AddPadB(p, a)
+            a.Fill("frmSlotEditor", "btnOK", "txtName", "B-1A", "txtEasting", "1030")
+            Menu(p, Find(p, "B-1", "SLO"), "mnuEditSlotData")
+            Assert.Equal({"B-1A"}, Column(alpha, "SELECT Slot_Name FROM Slots WHERE Easting = 1030 AND Northing = 2020"))
+            ExpandAll(p)
+            a.Fill("AddNewWellPath", "btnOK", "txtName", "B-1A ST")
+            Menu(p, Find(p, "B-1A", "SLO"), "mnuAddNewWell")
+            a.Fill("AddNewWellPath", "btnOK", "txtName", "B-1A Plan 2", "radProposal", "True")
+            Menu(p, Find(p, "B-1A", "SLO"), "mnuAddNewWell")
+            Assert.Equal({"SURVEY", "PROPOSAL"}, Column(alpha, "SELECT SurveyType FROM survinfo WHERE Wellpath_NAME IN ('B-1A ST', 'B-1A Plan 2') ORDER BY Well_ID"))
+            Assert.Equal(1, CurProject.CurSlotReference)
+            Menu(p, Find(p, "B-1A", "SLO"), "mnuSetReferenceSlot")
+            Assert.Equal(3, CurProject.CurSlotReference)
+            Assert.Equal(CurveID(p, "B-1 Survey"), indexWorkCurve)
+            Dim say As String = Path.Combine(p.Folder, "b1.say")
+            File.WriteAllLines(say, {"B-1 MWD", "1 0 0 0", "2 500 3.5 45", "3 1000 12.25 47.5"})
+            SaveSetting(strAppName, "Form3DSettings", "SVYFolder", say)
+            a.File(say)
+            p.Form.ImportSAYfile.PerformClick()
+            Menu(p, Find(p, "B-1 MWD", "CUR"), "mnuWorkTreeCopy")
+            a.Fill("AddNewWellPath", "btnOK", "txtName", "B-1 MWD Copy")
+            Menu(p, Find(p, "Default Slot", "SLO"), "mnuPasteCopiedCurve")
+            Assert.Equal({"0", "500", "1000"}, Column(alpha, "SELECT MD FROM SURVEYS s JOIN survinfo i ON i.Well_ID = s.Well_ID WHERE i.Wellpath_NAME = 'B-1 MWD Copy' ORDER BY MD"))
+            Assert.Equal({"B-1 MWD Copy"}, Find(p, "Default Slot", "SLO").Items.Cast(Of SmartItem).Select(Function(n) n.Text).Where(Function(t) t.Contains("Copy")).ToArray)
+            p.Answer = "Yes"
+            Menu(p, Find(p, "Default Slot", "SLO"), "mnuDeleteThisSlot")
+            Assert.Equal({"Delete Selected Slot"}, p.Shown.Select(Function(t) t.Split(":"c)(0)).ToArray)
+            Assert.Empty(Column(alpha, "SELECT Slot_ID FROM Slots WHERE Slot_Name = 'Default Slot'"))
+            Assert.False(Find(p, "Default Slot", "SLO").Visible)
+            Assert.True(a.AllUsed)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Sort slots by name, then by distance: the slots of each structure are ordered by their names, then by their
+    ''' distance from the project origin (Pad B: B-1 at 1010/2020 lies farther out than Default Slot at 1000/2000).
+    ''' </summary>
+    <Fact>
+    Public Sub SortSlotsByNameAndByDistance()
+        Using p As New TestProject, a As New Answers(p)
+            Open(p, "Alpha")
+            AddPadB(p, a)
+            ExpandAll(p)
+            p.Form.CreateSlot_Sort_Table()
+            Dim loading As Boolean = blnForm3DLoading
+            blnForm3DLoading = False
+            Try
+                Dim slots = Function() Find(p, "Pad B", "STR").Items.Cast(Of SmartItem).Select(Function(n) n.Text).ToArray
+                p.Form.radName.PerformClick()
+                Assert.Equal({"B-1", "Default Slot"}, slots())
+                p.Form.radDistance.PerformClick()
+                Assert.Equal({"Default Slot", "B-1"}, slots())
+                Assert.Equal("Distance", GetSetting(strAppName, "Form3DSettings", "strSortSlot", ""))
+                p.Form.radName.PerformClick()
+                Assert.Equal({"B-1", "Default Slot"}, slots())
+            Finally
+                blnForm3DLoading = loading
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Send to server from the File menu, with the server's address in the settings (Database/AzureConnect): the server's
+    ''' database, made from the real-time section of the schema, gets the file's projects with their structures, slots and
+    ''' curves, each under the new numbers of its parent.
+    ''' </summary>
+    <Fact>
+    Public Sub SendTheProjectToAServer()
+        Using p As New TestProject, a As New Answers(p)
+            Open(p, "Alpha")
+            AddPadB(p, a)
+            Assert.Equal(0, SqlServer.Server.Make(Path.Combine(p.Folder, "HawkEyeServer.mdf"), Path.Combine(GeneralModule.ApplicationPath, "Database", "HawkEyeSchema.sql"), "realtime"))
+            Dim server As String = "Data Source=127.0.0.1," & p.Server.Port & ";User ID=hawkeye;Password=hawkeye;Initial Catalog=HawkEyeServer"
+            Dim saved As String = GetSetting(strAppName, "Database", "AzureConnect", "")
+            SaveSetting(strAppName, "Database", "AzureConnect", server)
+            Try
+                p.Form.SendToServer.PerformClick()
+                Dim rows = Function(q As String)
+                               Using con As New Data.SqlClient.SqlConnection(server), cmd As New Data.SqlClient.SqlCommand(q, con)
+                                   con.Open()
+                                   Dim l As New List(Of String)
+                                   Using r = cmd.ExecuteReader
+                                       While r.Read
+                                           l.Add(Convert.ToString(r(0)))
+                                       End While
+                                   End Using
+                                   Return l.ToArray
+                               End Using
+                           End Function
+                Assert.Equal({"Alpha"}, rows("SELECT Project_Name FROM tblProjects"))
+                Assert.Equal({"Alpha", "Pad B"}, rows("SELECT Structure_Name FROM Struct ORDER BY Structure_Name"))
+                Assert.Equal({"Alpha", "B-1", "Default Slot"}, rows("SELECT Slot_Name FROM Slots ORDER BY Slot_Name"))
+                Assert.Equal({"Actual", "Actual", "B-1 Plan", "B-1 Survey", "Plan", "Plan"}, rows("SELECT Wellpath_NAME FROM survinfo ORDER BY Wellpath_NAME"))
+                Assert.Equal({"Pad B"}, rows("SELECT s.Structure_Name FROM Struct s JOIN Slots l ON l.Struct_ID = s.Struct_ID WHERE l.Slot_Name = 'B-1'"))
+                Assert.Equal({"Successfully sent data to Azure SQL Server."}, p.Shown.Select(Function(t) t.Substring(t.IndexOf(":") + 2)).ToArray)
+            Finally
+                SaveSetting(strAppName, "Database", "AzureConnect", saved)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Save and exit from the File menu: the settings and the open project's view are kept, and the next start reads them
+    ''' back: the file to open, the recent files and projects, the autosave interval; the file keeps the reference slot.
+    ''' </summary>
+    <Fact>
+    Public Sub SaveAndExitThenStartAgain()
+        Using p As New TestProject, a As New Answers(p)
+            Dim beta As String = Open(p, "Beta"), alpha As String = Open(p, "Alpha")
+            AddPadB(p, a)
+            ExpandAll(p)
+            Menu(p, Find(p, "B-1", "SLO"), "mnuSetReferenceSlot")
+            p.Form.AutoSaveMinutes = 20
+            Assert.NotEqual(IntPtr.Zero, p.Form.Handle)                 ' the main window is up, and its sort read, as after the start
+            p.Form.strSortSlot = GetSetting(strAppName, "Form3DSettings", "strSortSlot", "Name")
+            Dim closing As Boolean
+            ' The test host stays: the close stops once the program's closing has run (its FormClosed ends the process).
+            AddHandler p.Form.FormClosing, Sub(o, e)
+                                               closing = Not e.Cancel
+                                               e.Cancel = True
+                                           End Sub
+            p.Form.Saveandexit.PerformClick()
+            Assert.True(closing)
+            HawkEyeFilePath = ""
+            Using f As New Form3D
+                Run(f, "GetSavedSettings")
+                Run(f, "GetRecentFilesAndProjects")
+                Run(f, "GetGeneralSettings")
+                Assert.Equal(alpha, HawkEyeFilePath)
+                Assert.Equal({alpha, beta}, f.rbRecentFiles.DropDownItems.Cast(Of ToolStripItem).Take(2).Select(Function(i) i.Text).ToArray)
+                Assert.Equal({"Alpha", "Beta"}, f.rbRecentProjects.DropDownItems.Cast(Of ToolStripItem).Take(2).Select(Function(i) i.Text).ToArray)
+                Assert.Equal(20, f.AutoSaveMinutes)
+            End Using
+            Assert.Equal({"3"}, Column(alpha, "SELECT LastDrillingSite FROM tblProjects"))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Autosave: the interval picked in the 3D Screen ribbon and autosave ticked set the timer and the setting; a curve
+    ''' renamed from its menu reaches the file at the timer's tick, not before.
+    ''' </summary>
+    <Fact>
+    Public Sub AutosaveAtTheIntervalPicked()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha")
+            AddPadB(p, a)
+            ExpandAll(p)
+            p.Form.Set3DScreenRibbonToolBar()
+            Dim loading As Boolean = blnForm3DLoading
+            blnForm3DLoading = False
+            Try
+                p.Form.cmbAutoSaveMinutes.SelectedItem = "2"
+                p.Form.chkAutoSave.Checked = True
+            Finally
+                blnForm3DLoading = loading
+            End Try
+            Assert.Equal("2", GetSetting(strAppName, "Form3DSettings", "AutosaveMinutes", ""))
+            Assert.Equal(120000, p.Form.Timer17.Interval)
+            Assert.True(p.Form.Timer17.Enabled)
+            a.Fill("AddNewWellPath", "btnOK", "txtName", "B-1 Survey Renamed")
+            Menu(p, Find(p, "B-1 Survey", "CUR"), "mnuEditWorkCurve")
+            Dim named = Function() Column(alpha, "SELECT Wellpath_NAME FROM survinfo WHERE Well_ID = " & CurveID(p, "B-1 Survey"))
+            Assert.Equal({"B-1 Survey"}, named())
+            Run(p.Form, "Timer17_Tick", p.Form.Timer17, EventArgs.Empty)
+            Assert.Equal({"B-1 Survey Renamed"}, named())
+            p.Form.Timer17.Stop()
+        End Using
+    End Sub
+
+    ''' <summary>The geodetic database at this test's place (Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath), made as the start makes it.</summary>
+    Private Shared Function GeodeticDatabase(ByVal p As TestProject) As String
+        Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = Path.Combine(p.Folder, "UTM_HAWKEYE.mdf")
+        Run(p.Form, "CheckUTM_HawkEye")
+        Return Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
+    End Function
+
+    ''' <summary>
+    ''' The geodetic database's upkeep at start: a missing UTM_HawkEye file is copied from InstallFiles, then the rows the
+    ''' program keeps there itself (the Magna-Sirgas datum and group, the five Colombian zones) are added, once.
+    ''' </summary>
+    <Fact>
+    Public Sub GeodeticDatabaseKeptAtStart()
+        Dim saved As String = Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
+        Using p As New TestProject
+            Try
+                Dim utm As String = GeodeticDatabase(p)
+                Run(p.Form, "TestConnectionToUTM_HawkEye", DriveName)
+                Run(p.Form, "CheckUTM_HawkEye")
+                Dim count = Function(q As String) Column(utm, q).Single
+                Assert.Equal("5", count("SELECT COUNT(*) FROM TBKSYSTEM WHERE GROUP_ID = 'Magna-Sirgas'"))
+                Assert.Equal("-74.0775079166667", count("SELECT TM_CentralMeridian FROM TBKSYSTEM WHERE GEO_SYSTEMID = 'ColombiaBogotaZone'"))
+                Assert.Equal("(MARCO_GEOCENTRICO_NACIONAL_DE_REFERENCIA)", count("SELECT Datum FROM TBKGROUP WHERE GroupID = 'MAGNA-SIRGAS'"))
+                Assert.Equal("HARN", count("SELECT CALCULATION FROM tbkDATUMS WHERE DATUMID = 'MARCO_GEOCENTRICO_NACIONAL_DE_REFERENCIA'"))
+                Assert.True(CInt(count("SELECT COUNT(*) FROM TBKSYSTEM")) > 100)
+            Finally
+                Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = saved
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The project's geodetics from its menu: the dialog lists the coordinate systems of the geodetic database; a point
+    ''' given by latitude and longitude in UTM zone 31N and in Utah North (Lambert) gets the easting and northing of the
+    ''' IOGP GIGS tests 5101 and 5103 (metres), kept as the project's origin.
+    ''' </summary>
+    <Fact>
+    Public Sub GeodeticsListTheSystemsAndConvert()
+        Dim saved As String = Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
+        Using p As New TestProject, a As New Answers(p)
+            Try
+                Dim alpha As String = Open(p, "Alpha")
+                GeodeticDatabase(p)
+                Dim listed As String() = Nothing
+                For Each k In {New With {.System = "WGS84-UTM-31N", .Lat = "60", .Lon = "5", .E = 611544.042, .N = 6653097.436},
+                               New With {.System = "NAD83-SPCS-4301", .Lat = "41", .Lon = "-110", .E = 626192.266, .N = 1075121.871}}
+                    a.Do("Project geodetics", Sub(f)
+                                                  Dim g As DataGridView = f.Controls.OfType(Of DataGridView).Single
+                                                  Dim cell = Function(i As Integer) g.Rows.Cast(Of DataGridViewRow).Single(Function(r) CInt(r.Tag) = i).Cells(1)
+                                                  Dim systems As ComboBox = f.Controls.OfType(Of ComboBox).Single
+                                                  listed = systems.Items.Cast(Of String).ToArray
+                                                  systems.SelectedItem = k.System
+                                                  For Each v In {({7, k.Lat}), ({8, "0"}), ({9, "0"}), ({10, k.Lon}), ({11, "0"}), ({12, "0"}), ({14, "1"})}
+                                                      cell(CInt(v(0))).Value = v(1)
+                                                  Next
+                                                  Dim ok As Button = f.Controls.OfType(Of Button).Single
+                                                  f.BeginInvoke(Sub() ok.PerformClick())
+                                              End Sub)
+                    Menu(p, Find(p, "Alpha", "PRO"), "mnuCallGeoDetics")
+                    Assert.Contains("WGS84-UTM-31N", listed)
+                    Assert.Contains("NAD83-SPCS-4301", listed)
+                    Assert.Contains("ColombiaBogotaZone", listed)
+                    Dim geo() As String = Column(alpha, "SELECT GEOMAGNETICS FROM tblProjects").Single.Split("|"c)
+                    Assert.Equal(k.System, geo(2))
+                    Assert.Equal(k.E, Val(geo(5)), 2)
+                    Assert.Equal(k.N, Val(geo(6)), 2)
+                    Assert.Equal(k.E, CurProject.OriginEasting, 2)
+                    Assert.Equal(k.N, CurProject.OriginNorthing, 2)
+                Next
+                Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
+            Finally
+                Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = saved
+            End Try
+        End Using
+    End Sub
+End Class
