@@ -109,7 +109,10 @@ Partial Public Class Form3D
         Next
     End Sub
 
-    ''' <summary>The open project's saved view: its WinSURV3DSettings row (made with empty lists when missing) alone in DataSet_Target, read into CurProject.</summary>
+    ''' <summary>
+    ''' The open project's saved view: its WinSURV3DSettings row (made with empty lists when missing, the camera on no
+    ''' curve; a real-time job's last structure open) alone in DataSet_Target, read into CurProject.
+    ''' </summary>
     Private Sub GetProjectSettings()
         Dim ta As New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter
         Dim t As DataTable = DataSet_Target.WinSURV3DSettings
@@ -119,7 +122,7 @@ Partial Public Class Form3D
         Next
         t.AcceptChanges()
         If t.Rows.Count = 0 Then
-            t.Rows.Add(CurProject.Project_ID, -1, -1, "~", "~", "~", "", "")
+            t.Rows.Add(CurProject.Project_ID, -1, -1, If(intViewer <> TypeUsage.Field AndAlso CurProject.LastStructure > 0, CStr(CurProject.LastStructure), "~"), "~", "~", "0|0|0|0|0|0|0.85|-1.32|200|0|0|0", "")
             ta.Update(t)
         End If
         Dim r As DataRow = t.Rows(0)
@@ -150,7 +153,11 @@ Partial Public Class Form3D
         ta.Update(t)
     End Sub
 
-    ''' <summary>The open project's WinSURV3DSettings row takes the work and proposal curves and the open structures, slots and curves.</summary>
+    ''' <summary>
+    ''' The open project's WinSURV3DSettings row takes the work and proposal curves, the open structures, slots and
+    ''' curves, and the view as SearchProjectRecord reads it back: camera and look-at point, then angles, radius, MD,
+    ''' station and curve.
+    ''' </summary>
     Private Sub UpdateWinSURV3DSettings()
         If CurProject Is Nothing OrElse DataSet_Target.WinSURV3DSettings.Rows.Count = 0 Then Exit Sub
         With DataSet_Target.WinSURV3DSettings.Rows(0)
@@ -161,7 +168,8 @@ Partial Public Class Form3D
             .Item("OpenedStructures") = st
             .Item("OpenedSlots") = sl
             .Item("OpenedCurves") = cu
-            If CurProject.CameraSetup IsNot Nothing Then .Item("CameraSetup") = CurProject.CameraSetup
+            CurProject.CameraSetup = String.Join("|", {sngX, sngY, sngZ, lookAtX, lookAtY, lookAtZ, sngAngle, sngVerAngle, sngRadius, currentMD, indexCurrentStation, indexCurrentCurve})
+            .Item("CameraSetup") = CurProject.CameraSetup
         End With
         Call New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter().Update(DataSet_Target.WinSURV3DSettings)
     End Sub
@@ -395,7 +403,7 @@ Partial Public Class Form3D
             r("Wellpath_NAME") = CurveName
             r("SurveyType") = SurveyType.ToUpper
             r("JobNO") = JobNo
-            r("Feet/Meters") = If(LENUNIT, "Feet", "Meters")
+            r("Feet/Meters") = If(LENUNIT, -1, 0)
             r("TIE_IN_NS") = TieNS : r("TIE_IN_EW") = TieEW : r("TIE_IN_TVD") = TieTVD
             r("AutoCadColor") = CurveColor
             r("LineType") = 0

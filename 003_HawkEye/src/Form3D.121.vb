@@ -19,6 +19,7 @@ Partial Public Class Form3D
             m.Enable(blnWallsVisible)
         Next
         LookAtStation = Scene.CreateMeshBuilder("LookAtStation")
+        RigMesh = Scene.CreateMeshBuilder("RigMesh") : RigPointer = Scene.CreateMeshBuilder("RigPointer")
         Sight(0) = Scene.CreateMeshBuilder("Sig0")
         Sight(1) = Scene.CreateMeshBuilder("Sig1")
         FirstCyl = Scene.CreateMeshBuilder("FirstCyl")
@@ -119,7 +120,7 @@ Partial Public Class Form3D
                 For i As Integer = StartIndex To Math.Min(s.Count - 2, StationMesh.GetUpperBound(0))
                     Dim a As Survey = s(i), b As Survey = s(i + 1)
                     If StationMesh(i, idx) Is Nothing Then
-                        StationMesh(i, idx) = If(TemplateStation Is Nothing, Scene.CreateMeshBuilder("Cyl," & i & "," & idx), TemplateStation.DuplicateMesh("Cyl," & i & "," & idx))
+                        StationMesh(i, idx) = If(TemplateStation Is Nothing, Scene.CreateMeshBuilder("Cylinder," & i & "," & idx), TemplateStation.DuplicateMesh("Cylinder," & i & "," & idx))
                     End If
                     Dim len As Double = Math.Sqrt((b.NS - a.NS) ^ 2 + (b.TVD - a.TVD) ^ 2 + (b.EW - a.EW) ^ 2)
                     Dim sceneTVD As Double = -(a.TVD + b.TVD) / 2

@@ -71,9 +71,9 @@ Partial Public Class Form3D
         If Mesh.Tag Is Nothing OrElse Mesh.Tag.Split("|"c).Length < 10 Then Exit Sub
         CollisionCurve = Mesh.Tag.Split("|"c)
         If tmpMouseB2 = 0 OrElse Not CurXSurveys.IsContain(CollisionCurve(9)) Then Exit Sub
-        ' A right click on a curve opens its menu: the work curve's or the proposal's (or target line's).
+        ' A right click on a curve opens its menu, as the tree's does: a survey curve's, or the proposal's (or target line's).
         CurContextCurve = CInt(CollisionCurve(9))
-        If CurContextCurve = indexWorkCurve Then
+        If CurXSurveys(CollisionCurve(9)).SurveyType.ToUpper = "SURVEY" Then
             ContextMenuForWorkCurve.Tag = CurContextCurve
             ResetPopupMenuForWorkCurve(False)
             Picture0.ContextMenuStrip = ContextMenuForWorkCurve

@@ -34,8 +34,9 @@ Partial Public Class Form3D
     End Sub
 
     ''' <summary>
-    ''' Sizes the room to the plotted curves and the targets: Scale is the width of the floor (the
-    ''' largest of the NS and EW spans and the depth, plus a fifth); floor and walls are placed round it.
+    ''' Fits the room to the plotted curves and the targets: Scale is the width of the floor (the largest
+    ''' of the NS and EW spans and the depth, plus a fifth); floor and walls are placed round them. The
+    ''' room itself stays where the scene's world is (its world position of a point is the point).
     ''' </summary>
     Public Sub GetCenterSpace(ByRef Scale As Single)
         Dim minN, maxN, minE, maxE, maxT As Double
@@ -61,7 +62,6 @@ Partial Public Class Form3D
         Dim cN As Single = CSng((minN + maxN) / 2 * 0.05), cE As Single = CSng(-(minE + maxE) / 2 * 0.05)
         Dim half As Single = Scale / 2 * 0.05F, depth As Single = CSng(maxT * 1.1 * 0.05)
         If Room Is Nothing Then Exit Sub
-        Room.SetPosition(cN, -depth / 2, cE) : Room.ScaleMesh(half * 2, depth, half * 2)
         Floor.SetPosition(cN, -depth, cE) : Floor.ScaleMesh(half * 2, 0.01, half * 2)
         NSWall.SetPosition(cN + half, -depth / 2, cE) : NSWall.ScaleMesh(0.01, depth, half * 2)
         SNwall.SetPosition(cN - half, -depth / 2, cE) : SNwall.ScaleMesh(0.01, depth, half * 2)

@@ -1,10 +1,13 @@
 Imports Xceed.SmartUI.Controls.TreeView
 
 Partial Public Class Form3D
-    ''' <summary>Reads the mouse, then runs the input of mode indexMode: 2 strafe and handle keys, 3 survey picking, else zoom and picking.</summary>
+    ''' <summary>
+    ''' Reads the mouse's movement (which turns the view while the left button is held), buttons and wheel, then runs the
+    ''' input of mode indexMode: 2 strafe and handle keys, 3 survey picking, else zoom and picking.
+    ''' </summary>
     Private Sub Check_Input(ByVal indexMode As Short)
         If InputEngine Is Nothing Then Exit Sub
-        InputEngine.GetAbsMouseState(tmpMouseX, tmpMouseY, tmpMouseB1, tmpMouseB2, tmpMouseB3)
+        InputEngine.GetMouseState(tmpMouseX, tmpMouseY, tmpMouseB1, tmpMouseB2, tmpMouseB3, tmpMouseScrollNew)
         Select Case indexMode
             Case 2 : CheckInputMode_2()
             Case 3 : CheckInputMode_3()

@@ -10,15 +10,15 @@ Partial Public Class Form3D
                     ' Only the exact caption "Turn Off This Curve" hides the curve; any other
                     ' caption shows it.
                     If sender.text = "Turn Off This Curve" Then
-                        CurXSurveys(CurContextCurve).CheckBoxCurve.Checked = False
+                        CurXSurveys(CStr(CurContextCurve)).CheckBoxCurve.Checked = False
                     Else
-                        CurXSurveys(CurContextCurve).CheckBoxCurve.Checked = True
+                        CurXSurveys(CStr(CurContextCurve)).CheckBoxCurve.Checked = True
                     End If
                     ActivateRenderTV()
                 Case "OnOffTargetLines"
-                    If CurXSurveys(CurContextCurve).CheckBoxCurve.Items.Count > 0 Then
-                        For i = 0 To CurXSurveys(CurContextCurve).CheckBoxCurve.Items.Count - 1
-                            Dim cbn As Xceed.SmartUI.Controls.OptionList.CheckBoxNode = CurXSurveys(CurContextCurve).CheckBoxCurve.Items.Item(i)
+                    If CurXSurveys(CStr(CurContextCurve)).CheckBoxCurve.Items.Count > 0 Then
+                        For i = 0 To CurXSurveys(CStr(CurContextCurve)).CheckBoxCurve.Items.Count - 1
+                            Dim cbn As Xceed.SmartUI.Controls.OptionList.CheckBoxNode = CurXSurveys(CStr(CurContextCurve)).CheckBoxCurve.Items.Item(i)
                             If Not cbn Is Nothing Then
                                 If cbn.Visible Then
                                     ' Tag 0 means the item currently offers "Show", so visible
@@ -96,7 +96,7 @@ Partial Public Class Form3D
                     ' A curve picked in the tree takes its station and MD from the curve's own
                     ' LookAt values, not from the last 3D collision.
                     If blnCurveFromTree Then
-                        With CurXSurveys(CurContextCurve)
+                        With CurXSurveys(CStr(CurContextCurve))
                             Select Case .SurveyType.ToUpper
                                 Case "SURVEY"
                                     curIndexCurveType = 1
@@ -137,9 +137,9 @@ Partial Public Class Form3D
                     End If
 
                     '*** set z on the slot
-                    Call SearchSlotNode(CurXSurveys(indexCurrentCurve).STRUCTID, CurXSurveys(indexCurrentCurve).SlotID)
+                    Call SearchSlotNode(CurXSurveys(CStr(indexCurrentCurve)).STRUCTID, CurXSurveys(CStr(indexCurrentCurve)).SlotID)
                     Dim curInfoStation = New InfoStation
-                    CalculateCurrentNED(True, (currentMD), CInt(indexCurrentStation), curInfoStation, CurXSurveys(indexCurrentCurve).XSurvey)
+                    CalculateCurrentNED(True, (currentMD), CInt(indexCurrentStation), curInfoStation, CurXSurveys(CStr(indexCurrentCurve)).XSurvey)
                     blnAddSideTrackForCurve = True
                     ' Closes any AddSideTrack form that is already open, so only one is open at a
                     ' time.
@@ -178,7 +178,7 @@ Partial Public Class Form3D
                     End If
 
                     Dim curInfoStation = New InfoStation
-                    CalculateCurrentNED(True, currentMD, indexCurrentStation, curInfoStation, CurXSurveys(indexCurrentCurve).XSurvey)
+                    CalculateCurrentNED(True, currentMD, indexCurrentStation, curInfoStation, CurXSurveys(CStr(indexCurrentCurve)).XSurvey)
                     CutFromHere(indexCurrentCurve, curInfoStation)
                     blnTVDMenuIsClicked = False
                 Case "mnuWorkTreeShowTD", "mnuProTreeShowTDrag"

@@ -85,6 +85,7 @@ Partial Public Class Form3D
     Friend WithEvents mnu2TurnOnComments As ToolStripMenuItem
     Friend WithEvents mnu2AddSideTrack As ToolStripMenuItem
     Friend WithEvents mnu2Hide As ToolStripMenuItem
+    Friend WithEvents mnu2SetColor, mnu1SetColor, mnuLeastDistancesFromThisPoint, mnuWorkInsertSurvey As ToolStripMenuItem
     Friend WithEvents mnuPasteCopiedCurve As ToolStripMenuItem
     Friend WithEvents mnuEmptyPaste As ToolStripMenuItem
     Friend WithEvents mnuWorkSepTD As ToolStripMenuItem
@@ -1427,6 +1428,10 @@ Partial Public Class Form3D
         Me.mnu2TurnOnComments = New ToolStripMenuItem With {.Name = "mnu2TurnOnComments"}
         Me.mnu2AddSideTrack = New ToolStripMenuItem With {.Name = "mnu2AddSideTrack"}
         Me.mnu2Hide = New ToolStripMenuItem With {.Name = "mnu2Hide"}
+        Me.mnu2SetColor = New ToolStripMenuItem With {.Name = "mnu2SetColor"}
+        Me.mnu1SetColor = New ToolStripMenuItem With {.Name = "mnu1SetColor"}
+        Me.mnuLeastDistancesFromThisPoint = New ToolStripMenuItem With {.Name = "mnuLeastDistancesFromThisPoint"}
+        Me.mnuWorkInsertSurvey = New ToolStripMenuItem With {.Name = "mnuWorkInsertSurvey"}
         Me.mnuPasteCopiedCurve = New ToolStripMenuItem With {.Name = "mnuPasteCopiedCurve"}
         Me.mnuEmptyPaste = New ToolStripMenuItem With {.Name = "mnuEmptyPaste"}
         Me.mnuWorkSepTD = New ToolStripMenuItem With {.Name = "mnuWorkSepTD"}
@@ -1686,18 +1691,18 @@ Partial Public Class Form3D
         Me.ContextMenuSlotNode.Items.AddRange({Me.mnuSetReferenceSlot, Me.mnuPasteCopiedCurve, Me.mnuEditSlotData, Me.mnuRetrieveRealTimeCurve, Me.mnuSlotTargetsList, Me.mnuAddNewWell, Me.mnuDeleteThisSlot, Me.SepDeleteSlot})
         Me.ContextMenuForTargets.Items.AddRange({Me.mnuTarGo, Me.mnuTarFirst, Me.mnuTarSecond, Me.mnuTarDelete, Me.mnuAdjustTarget, Me.mnuTargetHide, Me.mnuTarClone, Me.mnuSetasHorzTarget, Me.mnuEditHardLeaseLine, Me.mnuAddHardLine, Me.mnuAddLeaseLine, Me.mnuEdit3DTargFont, Me.mnuTargetsList, Me.mnuProjAddHardLine, Me.mnuProjAddLeaseLine, Me.mnuStructAddHardLine, Me.mnuStructAddLeaseLine, Me.mnuOnOffCrossHair})
         Me.ContextMenuForProject.Items.AddRange({Me.mnuProCreateNewStruct, Me.mnuAddCurrentStructure, Me.mnuToggleAllStruct, Me.MoveThisProject, Me.mnuCallGeoDetics, Me.mnuEditProject, Me.mnuDeleteThisProject, Me.ToolStripSeparator1})
-        Me.ContextMenuForWorkCurve.Items.AddRange({Me.mnuWorkSet, Me.mnuDeleteWorkCurve, Me.mnuAddWorkSurvey, Me.mnuWorkLithology, Me.mnuWorkCasing, Me.mnuWorkJob, Me.mnuEditWorkCurve, Me.mnuWorkTreeSurveyReport, Me.mnuClearComments, Me.mnuWorkTA, Me.mnuWorkClearComments, Me.mnuSendToSlideSheet, Me.mnuWorkSaveProjection, Me.mnuWorkPaste, Me.mnuWorkAppend, Me.mnuWorkSepTD})
+        Me.ContextMenuForWorkCurve.Items.AddRange({Me.mnuWorkSet, Me.mnuDeleteWorkCurve, Me.mnuAddWorkSurvey, Me.mnuWorkLithology, Me.mnuWorkCasing, Me.mnuWorkJob, Me.mnuEditWorkCurve, Me.mnuWorkTreeSurveyReport, Me.mnuClearComments, Me.mnuWorkTA, Me.mnuWorkClearComments, Me.mnuSendToSlideSheet, Me.mnuWorkSaveProjection, Me.mnuWorkPaste, Me.mnuWorkAppend, Me.mnuWorkSepTD, Me.mnu2CutFromHere, Me.mnu2AddAnno, Me.mnu2CreateTargetPlane, Me.mnu2TurnOnComments, Me.mnu2AddSideTrack, Me.mnu2Hide, Me.mnu2SetColor, Me.mnuLeastDistancesFromThisPoint, Me.mnuWorkInsertSurvey, Me.mnuWorkTreeShowTD})
         Me.ContextMenuForWayPoint.Items.AddRange({Me.txtRow1, Me.txtRow2, Me.txtRow3, Me.txtRow4, Me.txtRow5, Me.txtRow6, Me.txtRow7, Me.txtRow8, Me.txtRow9, Me.mnuNormalSight, Me.mnuTVDSight, Me.mnuSightEditor, Me.mnuHideSight, Me.mnuShowCurrentSight, Me.mnuPutInCenter, Me.mnuSetAsWayPoint, Me.mnuSaveAsPermTarget})
         Me.ContextMenuForProjections.Items.AddRange({Me.tolProjSet, Me.mnuAnnoOnOff, Me.mnuDeleteAnnotation, Me.mnuAnnoEdit, Me.tolProjShowSurveyReport, Me.mnuProjMakeTargetPlane, Me.tolSetAsNewProposal})
         Me.ContextMenuForStruct.Items.AddRange({Me.mnuEditStruct, Me.mnuAddNewSlot, Me.mnuStructLithology, Me.mnuRemoveStructure, Me.OnOffAllCurvesInSlot, Me.mnuToggleAllSlots, Me.mnuOnOffAllCurves, Me.mnuOnOffAllTargets, Me.mnuStructTargetList, Me.mnuStructureManager, Me.mnuToggleLithilogy, Me.mnuShowLithology, Me.SepAddSlot, Me.SepRemoveFromProject, Me.SepStructHardLeaseLine})
-        Me.ContextMenu3DProperties.Items.AddRange({Me.EllRow10, Me.EllRow11, Me.EllRow12, Me.EllRow1, Me.EllRow2, Me.EllRow3, Me.EllRow4, Me.EllRow5, Me.EllRow6, Me.mnuShowRigMesh, Me.ToolStripSeparator15, Me.EllRow7, Me.EllRow8, Me.EllRow9, Me.mnu1HideTL, Me.mnuCreateTarPlaneTL, Me.mnu1CutFromHere, Me.mnu1AddAnno, Me.mnu1CreateTargetPlane, Me.mnu1TurnOnComments, Me.mnu1AddSideTrack, Me.mnu1Hide, Me.mnuPropInsertSurvey, Me.mnuProTreeShowTDrag, Me.mnu2CutFromHere, Me.mnu2AddAnno, Me.mnu2CreateTargetPlane, Me.mnu2TurnOnComments, Me.mnu2AddSideTrack, Me.mnu2Hide, Me.mnuWorkTreeShowTD, Me.mnuEditCasings, Me.mnuOnOffCasings, Me.mnuDeleteCasings, Me.mnuAdd3DFormation, Me.OnOffTargetLines, Me.DeleteAllTargetLines, Me.LithologyEditorToolStripMenuItem})
-        Me.ContextMenuForProposalCurve.Items.AddRange({Me.mnuDeleteProposalCurve, Me.mnuAddProposalSurvey, Me.mnuEditPropCurve, Me.mnuPropTreeAutoComments, Me.mnuPropTreeSurveyReport, Me.mnuPropTA, Me.mnuPropSaveProjection, Me.mnuPropPaste, Me.mnuPropAppend, Me.mnuProposalSet, Me.mnuMainExporterProp, Me.mnuImportFile_Prop, Me.mnuPropSepTP, Me.mnuPropSepTD, Me.mnuProTreeCopy})
+        Me.ContextMenu3DProperties.Items.AddRange({Me.EllRow10, Me.EllRow11, Me.EllRow12, Me.EllRow1, Me.EllRow2, Me.EllRow3, Me.EllRow4, Me.EllRow5, Me.EllRow6, Me.mnuShowRigMesh, Me.ToolStripSeparator15, Me.EllRow7, Me.EllRow8, Me.EllRow9, Me.mnuEditCasings, Me.mnuOnOffCasings, Me.mnuDeleteCasings, Me.mnuAdd3DFormation, Me.LithologyEditorToolStripMenuItem})
+        Me.ContextMenuForProposalCurve.Items.AddRange({Me.mnuDeleteProposalCurve, Me.mnuAddProposalSurvey, Me.mnuEditPropCurve, Me.mnuPropTreeAutoComments, Me.mnuPropTreeSurveyReport, Me.mnuPropTA, Me.mnuPropSaveProjection, Me.mnuPropPaste, Me.mnuPropAppend, Me.mnuProposalSet, Me.mnuMainExporterProp, Me.mnuImportFile_Prop, Me.mnuPropSepTP, Me.mnuPropSepTD, Me.mnuProTreeCopy, Me.mnu1CutFromHere, Me.mnu1AddAnno, Me.mnu1CreateTargetPlane, Me.mnu1TurnOnComments, Me.mnu1AddSideTrack, Me.mnu1Hide, Me.mnu1SetColor, Me.mnuPropInsertSurvey, Me.mnuProTreeShowTDrag, Me.OnOffTargetLines, Me.DeleteAllTargetLines})
         Me.ContextMenuForField.Items.AddRange({Me.mnuEmptyPaste, Me.mnuDeleteThisField, Me.mnuTreePaste})
         Me.mnuPrimary.Items.AddRange({Me.rbNewProjectWizard, Me.ToolStripSeparator9, Me.NewDatabase, Me.OpenDatabases, Me.OpenHawkDB, Me.OpenWinserveDB, Me.OpenCompassDB, Me.rbBackupDB, Me.rbSaveAsNewFile, Me.MergeHawkeyeDatabases, Me.ToolStripSeparator12, Me.saveasexportproject, Me.SaveCurrentProject, Me.ExportoWinserve, Me.SendToServer, Me.ToolStripSeparator13, Me.ExportCurrentCurve, Me.ExportCurrentToCSV, Me.ImportSAYfile, Me.ImportTextFiles, Me.ImportCOMPASSTextFile, Me.ToolStripSeparator14, Me.rbRecentProjects, Me.rbRecentFiles, Me.ToolStripSeparator19, Me.Saveandexit})
         Me.mnuEllipsoidMode.Items.AddRange({Me.None, Me.Ellipsoid, Me.EllipsoidWireCyl, Me.WireCylinder, Me.EllipSolidCyl, Me.EllipSolidWireCyl, Me.AllSolidCylinders})
         For i As Integer = 0 To Me.mnuEllipsoidMode.Items.Count - 1 : Me.mnuEllipsoidMode.Items(i).Tag = i + 1 : Next
         Me.mnuISCWSADisplays.Items.AddRange({Me.rbISCWSASigma, Me.chkShowEllipsoid, Me.chkShow3DAxes, Me.chkLDEllipses, Me.chkShowSightPlane, Me.chkWithPedalCurves, Me.chkShowEllipsoidCompCurve, Me.chkShowNE, Me.tsLblSigma, Me.chkShowHL})
-        Me.ContextMenuForTL.Items.AddRange({Me.mnuEditPropCurveTL, Me.mnuProposalSetTL, Me.mnuDeleteTL})
+        Me.ContextMenuForTL.Items.AddRange({Me.mnuEditPropCurveTL, Me.mnuProposalSetTL, Me.mnuDeleteTL, Me.mnu1HideTL, Me.mnuCreateTarPlaneTL})
         Me.ContextMenuForRoot.Items.AddRange({Me.mnuAddNewField})
         Me.ToolStrip2.Items.AddRange({Me.toolSetAsTarget1, Me.toolSetAsTarget2, Me.toolGoToTarget, Me.toolCloneTarget})
         Me.ExportCurrentCurve.DropDownItems.AddRange({Me.LAS, Me.DIMMS, Me.MMS, Me.SAYWINSERVE})
@@ -1953,5 +1958,8 @@ Partial Public Class Form3D
         AddHandler Me.mnuPropInsertSurvey.Click, AddressOf ItemContextMenuForWork3D_Click
         AddHandler Me.mnu2TurnOnComments.Click, AddressOf ItemContextMenuForWork3D_Click
         AddHandler Me.mnu1TurnOnComments.Click, AddressOf ItemContextMenuForWork3D_Click
+        For Each it As ToolStripMenuItem In {Me.mnu2SetColor, Me.mnu1SetColor, Me.mnuLeastDistancesFromThisPoint, Me.mnuWorkInsertSurvey}
+            AddHandler it.Click, AddressOf ItemContextMenuForWork3D_Click
+        Next
     End Sub
 End Class

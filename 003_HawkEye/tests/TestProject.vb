@@ -20,6 +20,8 @@ Friend NotInheritable Class TestProject
     ''' <summary>The button (its text without the ampersand, e.g. "Yes") that answers the next modal windows.</summary>
     Public Answer As String
     Private ReadOnly SavedConnection As String = strSQLLocalDB
+    ''' <summary>File > New and Open keep the file's path in this setting, which the next start reads: it is put back.</summary>
+    Private ReadOnly LastFile As String = GetSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath", "")
     Private WithEvents Closer As New Timer With {.Interval = 200}
 
     Public Sub New()
@@ -27,6 +29,7 @@ Friend NotInheritable Class TestProject
         strSQLLocalDB = "Data Source=127.0.0.1," & Server.Port & ";User ID=hawkeye;Password=hawkeye;Connect Timeout=30;AttachDbFilename="
         GeneralModule.ApplicationPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar)
         intViewer = TypeUsage.Field
+        CurProject = Nothing
         Form = New Form3D
         LT_Viewer.frm3D = Form
         Form.currentFillNode = New Node("Temp")
@@ -62,7 +65,11 @@ Friend NotInheritable Class TestProject
     Public Sub Dispose() Implements IDisposable.Dispose
         Closer.Stop()
         Form.Dispose()
+        ' The program's project state as before any project was open, so the next test does not reach for this server.
+        CurProject = Nothing : CurXSurveys.Clear() : Lithology_Data = Nothing : ConnectString = ""
+        indexWorkCurve = -1 : indexProposalCurve = -1 : indexCurrentCurve = -1
         strSQLLocalDB = SavedConnection
+        If LastFile <> "" Then SaveSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath", LastFile) Else DeleteSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath")
         Data.SqlClient.SqlConnection.ClearAllPools()
         Server.Stop()
         Try

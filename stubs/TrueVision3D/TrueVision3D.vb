@@ -25,6 +25,8 @@ Namespace TrueVision3D
 
     Public Class TVEngine
         Friend Shared Window As Control
+        ''' <summary>The viewport drawn last, whose camera the scene picks with.</summary>
+        Friend Shared Current As TVViewport
         Private ReadOnly clock As Stopwatch = Stopwatch.StartNew()
         Private lastFrame As Double
         Public Property DisplayFPS As Boolean
@@ -40,6 +42,7 @@ Namespace TrueVision3D
         End Function
 
         Public Sub SetViewport(viewport As TVViewport, Optional clearIt As Boolean = True)
+            Current = viewport
         End Sub
 
         Public Sub Clear(Optional onlyZBuffer As Boolean = False)
@@ -75,7 +78,8 @@ Namespace TrueVision3D
 
     Public Class _TVCamera
         Private position, lookAt As D3DVECTOR
-        Private roll, fieldOfView, farPlane, nearPlane As Single
+        Private roll, farPlane, nearPlane As Single
+        Private fieldOfView As Single = 60
 
         Public Sub SetCamera(x As Single, y As Single, z As Single, lookX As Single, lookY As Single, lookZ As Single)
             position = TVMathLibrary.Vec(x, y, z)
@@ -96,6 +100,21 @@ Namespace TrueVision3D
 
         Public Sub RotateZ(angle As Single)
             roll = angle
+        End Sub
+
+        ''' <summary>
+        ''' The ray from the camera through point (x, y) of a window Width by Height: left-handed, y up turned by the
+        ''' roll, the field of view the vertical one in degrees; the direction reaches the screen plane at distance 1.
+        ''' </summary>
+        Friend Sub GetRay(x As Integer, y As Integer, width As Integer, height As Integer, ByRef origin As D3DVECTOR, ByRef direction As D3DVECTOR)
+            Dim m As New TVMathLibrary, f, r As D3DVECTOR
+            m.TVVec3Normalize(f, m.VSubtract(lookAt, position))
+            Dim up As D3DVECTOR = TVMathLibrary.Vec(CSng(-Math.Sin(roll * Math.PI / 180)), CSng(Math.Cos(roll * Math.PI / 180)), 0)
+            m.TVVec3Normalize(r, TVMathLibrary.Cross(up, f))
+            Dim u As D3DVECTOR = TVMathLibrary.Cross(f, r), t As Single = CSng(Math.Tan(fieldOfView * Math.PI / 360))
+            width = Math.Max(1, width) : height = Math.Max(1, height)
+            origin = position
+            direction = TVMathLibrary.VAdd(f, TVMathLibrary.VAdd(m.VScale(r, (2.0F * x / width - 1) * t * width / height), m.VScale(u, (1 - 2.0F * y / height) * t)))
         End Sub
 
         ''' <summary>Puts the camera at the mesh's position plus the offsets (no smoothing, nothing is drawn).</summary>
@@ -122,9 +141,35 @@ Namespace TrueVision3D
             Return _TVMesh.Live.Find(Function(m) m.GetMeshName() = name)
         End Function
 
-        ''' <summary>Nothing is drawn, so nothing can be hit: the result holds no collision.</summary>
+        ''' <summary>
+        ''' The nearest shown mesh with a shape whose bounding box the ray from the current camera through window point
+        ''' (x, y) enters. A mesh's box is the unit cube about its origin, sized, turned and moved by its world matrix;
+        ''' a box the camera stands in is not hit. With no hit the result holds no collision.
+        ''' </summary>
         Public Function MousePicking(x As Integer, y As Integer, objectType As CONST_TV_OBJECT_TYPE, testType As CONST_TV_TESTTYPE) As TVCollisionResult
-            Return New TVCollisionResult
+            If TVEngine.Current Is Nothing OrElse TVEngine.Window Is Nothing Then Return New TVCollisionResult
+            Dim o, d As D3DVECTOR, m As New TVMathLibrary
+            TVEngine.Current.GetCamera.GetRay(x, y, TVEngine.Window.ClientSize.Width, TVEngine.Window.ClientSize.Height, o, d)
+            Dim best As TVMesh = Nothing, bestT As Single = Single.MaxValue
+            For Each mesh As TVMesh In _TVMesh.Live
+                If Not mesh.IsMeshEnabled OrElse Not mesh.HasShape Then Continue For
+                Dim inv As D3DMATRIX, det As Single, lo, lp As D3DVECTOR
+                m.TVMatrixInverse(inv, det, mesh.GetMatrix)
+                If det = 0 Then Continue For
+                TVMathLibrary.TVVec3TransformCoord(lo, o, inv)
+                TVMathLibrary.TVVec3TransformCoord(lp, TVMathLibrary.VAdd(o, d), inv)
+                Dim ld As D3DVECTOR = m.VSubtract(lp, lo), near As Single = Single.MinValue, far As Single = Single.MaxValue
+                For Each a As Single() In {New Single() {lo.x, ld.x}, New Single() {lo.y, ld.y}, New Single() {lo.z, ld.z}}
+                    If a(1) = 0 Then
+                        If Math.Abs(a(0)) > 0.5 Then far = Single.MinValue
+                    Else
+                        Dim t1 As Single = (-0.5F - a(0)) / a(1), t2 As Single = (0.5F - a(0)) / a(1)
+                        near = Math.Max(near, Math.Min(t1, t2)) : far = Math.Min(far, Math.Max(t1, t2))
+                    End If
+                Next
+                If near <= far AndAlso near > 0 AndAlso near < bestT Then best = mesh : bestT = near
+            Next
+            Return If(best Is Nothing, New TVCollisionResult, New TVCollisionResult(best, TVMathLibrary.VAdd(o, m.VScale(d, bestT))))
         End Function
 
         Public Sub RenderAllMeshes(Optional sorted As Boolean = False)
@@ -134,6 +179,13 @@ Namespace TrueVision3D
     Public Class TVCollisionResult
         Private ReadOnly mesh As TVMesh
         Private ReadOnly impact As D3DVECTOR
+
+        Public Sub New()
+        End Sub
+
+        Friend Sub New(hit As TVMesh, point As D3DVECTOR)
+            mesh = hit : impact = point
+        End Sub
 
         Public Function IsCollision() As Boolean
             Return mesh IsNot Nothing
@@ -157,6 +209,8 @@ Namespace TrueVision3D
         Private vertices As New List(Of D3DVECTOR)
         Private material, texture, color As Integer
         Public Property Tag As String
+        ''' <summary>A built mesh is empty until it is sized or loaded from a file; only then can it be picked.</summary>
+        Friend HasShape As Boolean
 
         Public Sub SetMeshName(meshName As String)
             name = meshName
@@ -212,6 +266,7 @@ Namespace TrueVision3D
 
         Public Sub ScaleMesh(x As Single, y As Single, z As Single)
             scale = TVMathLibrary.Vec(x, y, z)
+            HasShape = True
         End Sub
 
         Public Function GetMeshScale() As D3DVECTOR
@@ -261,10 +316,12 @@ Namespace TrueVision3D
 
         ''' <summary>No file reader: a mesh file only has to exist.</summary>
         Public Function LoadXFile(fileName As String, Optional loadTextures As Boolean = True, Optional loadMaterials As Boolean = True) As Boolean
+            HasShape = HasShape OrElse IO.File.Exists(fileName)
             Return IO.File.Exists(fileName)
         End Function
 
         Public Function Load3DSMesh(fileName As String, Optional a As Boolean = True, Optional b As Boolean = True, Optional c As Boolean = False, Optional d As Boolean = True, Optional e As Boolean = True) As Boolean
+            HasShape = HasShape OrElse IO.File.Exists(fileName)
             Return IO.File.Exists(fileName)
         End Function
 
@@ -381,10 +438,16 @@ Namespace TrueVision3D
         End Sub
     End Class
 
-    ''' <summary>Keyboard and mouse state, read from the Windows Forms messages and the render window.</summary>
+    ''' <summary>
+    ''' Keyboard and mouse state, read from the Windows Forms messages before the controls get them: the keys and mouse
+    ''' buttons held, and where the mouse last was, in the render window's coordinates.
+    ''' </summary>
     Public Class TVInputEngine
         Implements IMessageFilter
         Private ReadOnly keysDown As New HashSet(Of Integer)
+        Private mouse, lastRead As Point
+        Private ReadOnly buttons(2) As Boolean
+        Private roll As Integer
 
         Public Sub New()
             Application.AddMessageFilter(Me)
@@ -393,6 +456,13 @@ Namespace TrueVision3D
         Private Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
             If m.Msg = &H100 Then keysDown.Add(m.WParam.ToInt32())
             If m.Msg = &H101 Then keysDown.Remove(m.WParam.ToInt32())
+            If m.Msg = &H20A Then roll += CShort((m.WParam.ToInt64() >> 16) And &HFFFF) \ 120
+            If m.Msg >= &H200 AndAlso m.Msg <= &H208 Then
+                ' Mouse move, then down and up of the left (201, 202), right (204, 205) and middle (207, 208) button.
+                Dim c As Control = Control.FromHandle(m.HWnd), l As Integer = m.LParam.ToInt32()
+                If c IsNot Nothing AndAlso TVEngine.Window IsNot Nothing Then mouse = TVEngine.Window.PointToClient(c.PointToScreen(New Point(CShort(l And &HFFFF), CShort((l >> 16) And &HFFFF))))
+                If m.Msg > &H200 Then buttons((m.Msg - &H201) \ 3) = ((m.Msg - &H201) Mod 3 = 0)
+            End If
             Return False
         End Function
 
@@ -401,11 +471,16 @@ Namespace TrueVision3D
         End Function
 
         Public Sub GetAbsMouseState(ByRef x As Integer, ByRef y As Integer, Optional ByRef button1 As Boolean = False, Optional ByRef button2 As Boolean = False, Optional ByRef button3 As Boolean = False)
-            Dim p As Point = If(TVEngine.Window Is Nothing, Control.MousePosition, TVEngine.Window.PointToClient(Control.MousePosition))
-            x = p.X : y = p.Y
-            button1 = (Control.MouseButtons And MouseButtons.Left) <> 0
-            button2 = (Control.MouseButtons And MouseButtons.Right) <> 0
-            button3 = (Control.MouseButtons And MouseButtons.Middle) <> 0
+            x = mouse.X : y = mouse.Y
+            button1 = buttons(0) : button2 = buttons(1) : button3 = buttons(2)
+        End Sub
+
+        ''' <summary>The mouse's movement since the last call, the buttons held and the wheel's notches turned so far.</summary>
+        Public Sub GetMouseState(ByRef x As Integer, ByRef y As Integer, Optional ByRef button1 As Boolean = False, Optional ByRef button2 As Boolean = False, Optional ByRef button3 As Boolean = False, Optional ByRef wheel As Integer = 0)
+            x = mouse.X - lastRead.X : y = mouse.Y - lastRead.Y
+            lastRead = mouse
+            button1 = buttons(0) : button2 = buttons(1) : button3 = buttons(2)
+            wheel = roll
         End Sub
     End Class
 
@@ -418,6 +493,10 @@ Namespace TrueVision3D
 
         Friend Shared Function VAdd(a As D3DVECTOR, b As D3DVECTOR) As D3DVECTOR
             Return Vec(a.x + b.x, a.y + b.y, a.z + b.z)
+        End Function
+
+        Friend Shared Function Cross(a As D3DVECTOR, b As D3DVECTOR) As D3DVECTOR
+            Return Vec(a.y * b.z - a.z * b.y, a.z * b.x - a.x * b.z, a.x * b.y - a.y * b.x)
         End Function
 
         Public Function VSubtract(a As D3DVECTOR, b As D3DVECTOR) As D3DVECTOR

@@ -1,0 +1,175 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xceed.SmartUI
+Imports Xceed.SmartUI.Controls.TreeView
+Imports Surveys
+Imports TrueVision3D
+
+Public Class SceneTests
+    Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+
+    ''' <summary>
+    ''' The project of these tests: a new file with the 3-D scene made as the form's Load makes it. Two wells come from survey
+    ''' lists on the clipboard through the 3-D view's menu (a right click on empty space): the first pasted over the current
+    ''' work curve, the second as a new curve in a new slot; then the file is opened again and its slots opened in the tree.
+    ''' </summary>
+    Private Shared Function OpenTwoWells() As TestProject
+        Dim p As New TestProject
+        ' The 3-D view at the size the shown window gives it (the form is not shown here).
+        p.Form.Picture0.Dock = DockStyle.None : p.Form.Picture0.Size = New Drawing.Size(800, 600)
+        p.Form.CreateSceneObjects()
+        GetType(Form3D).GetMethod("InitChart2D", Flags).Invoke(p.Form, Nothing)
+        Dim file As String = p.Open("Scene")
+        p.Form.Form3DLoaded = True
+        For Each w In {New With {.List = "0 0 0|1000 0 0|2000 20 45|3000 40 45", .Item = p.Form.mnuPasteList, .Answer = "Yes"},
+                       New With {.List = "0 0 0|1500 0 0|2500 30 225|3500 50 225", .Item = p.Form.mnuAddNewCurveInNewSlot, .Answer = "OK"}}
+            Clipboard.SetText(w.List.Replace(" ", vbTab).Replace("|", vbCrLf))
+            Mouse(p.Form, "Down", MouseButtons.Right, 5, 5)
+            p.Answer = w.Answer
+            w.Item.PerformClick()
+        Next
+        p.Answer = "OK"
+        p.Form.OpenHawkEyeFile(file)
+        For Each n As SmartItem In {p.Root, p.Root.Items(0), p.Root.Items(0).Items(0), p.Root.Items(0).Items(0).Items(0)}
+            If n.Items.Count = 1 AndAlso Not TypeOf n.Items(0).Tag Is String Then UserExpands(n)
+        Next
+        For Each slot As SmartItem In p.Root.Items(0).Items(0).Items(0).Items.Cast(Of SmartItem).ToArray
+            If slot.Items.Count = 1 AndAlso Not TypeOf slot.Items(0).Tag Is String Then UserExpands(slot)
+            For Each c As SmartItem In slot.Items.Cast(Of SmartItem).Where(Function(n) CStr(n.Tag).StartsWith("CUR`") AndAlso CurXSurveys(CStr(n.Tag).Substring(4)).XSurvey.Count > 1)
+                TreeNodeOf(c).Checked = True
+            Next
+        Next
+        Return p
+    End Function
+
+    Private Shared Function TreeNodeOf(ByVal Item As SmartItem) As TreeNode
+        Return CType(GetType(SmartItem).GetField("TN", Flags).GetValue(Item), TreeNode)
+    End Function
+
+    ''' <summary>A click on the node's plus sign.</summary>
+    Private Shared Sub UserExpands(ByVal Item As SmartItem)
+        TreeNodeOf(Item).Expand()
+    End Sub
+
+    ''' <summary>
+    ''' The mouse over the 3-D view, as Windows Forms delivers it: the message that the input engine reads first, then the
+    ''' control's event. Down and Up press and release Button at (X, Y), Move goes to (X, Y), Wheel turns Delta there.
+    ''' </summary>
+    Private Shared Sub Mouse(ByVal f As Form3D, ByVal Kind As String, ByVal Button As MouseButtons, ByVal X As Integer, ByVal Y As Integer, Optional ByVal Delta As Integer = 0)
+        Dim b As Integer = If(Button = MouseButtons.Left, 0, If(Button = MouseButtons.Right, 3, 6))
+        If Kind <> "Move" Then Filter(f, &H200, 0, X, Y)
+        Filter(f, If(Kind = "Down", &H201 + b, If(Kind = "Up", &H202 + b, If(Kind = "Wheel", &H20A, &H200))), Delta << 16, X, Y)
+        Dim target As Control = If(Kind = "Wheel", CType(f, Control), f.Picture0)
+        GetType(Control).GetMethod("OnMouse" & Kind, Flags).Invoke(target, {New MouseEventArgs(Button, 1, X, Y, Delta)})
+    End Sub
+
+    Private Shared Sub Filter(ByVal f As Form3D, ByVal Msg As Integer, ByVal WParam As Integer, ByVal X As Integer, ByVal Y As Integer)
+        Dim m As Message = Message.Create(f.Picture0.Handle, Msg, New IntPtr(WParam), New IntPtr((Y << 16) Or X))
+        CType(InputEngine, IMessageFilter).PreFilterMessage(m)
+    End Sub
+
+    ''' <summary>Where the 3-D view shows a point of the scene, as the user sees it: the camera of the last frame drawn, its field of view and roll.</summary>
+    Private Shared Function ScreenOf(ByVal f As Form3D, ByVal W As DxVBLibA.D3DVECTOR) As Drawing.Point
+        Dim cam As _TVCamera = Viewports(0).GetCamera, m As New TVMathLibrary
+        Dim fov As Single = CSng(GetType(_TVCamera).GetField("fieldOfView", Flags).GetValue(cam)), roll As Single = CSng(GetType(_TVCamera).GetField("roll", Flags).GetValue(cam))
+        Dim fw, r As DxVBLibA.D3DVECTOR, d As DxVBLibA.D3DVECTOR = m.VSubtract(W, cam.GetPosition)
+        m.TVVec3Normalize(fw, m.VSubtract(cam.GetLookAt, cam.GetPosition))
+        Dim up As DxVBLibA.D3DVECTOR = TVGlobalsForForm3D.Vector(CSng(-Math.Sin(roll * Math.PI / 180)), CSng(Math.Cos(roll * Math.PI / 180)), 0)
+        m.TVVec3Normalize(r, Cross(up, fw))
+        Dim u As DxVBLibA.D3DVECTOR = Cross(fw, r), t As Double = Math.Tan(fov * Math.PI / 360), z As Double = m.VDotProduct(d, fw)
+        Dim size As Drawing.Size = f.Picture0.ClientSize
+        Return New Drawing.Point(CInt((m.VDotProduct(d, r) / z / (t * size.Width / size.Height) + 1) * size.Width / 2), CInt((1 - m.VDotProduct(d, u) / z / t) * size.Height / 2))
+    End Function
+
+    Private Shared Function Cross(ByVal a As DxVBLibA.D3DVECTOR, ByVal b As DxVBLibA.D3DVECTOR) As DxVBLibA.D3DVECTOR
+        Return TVGlobalsForForm3D.Vector(a.y * b.z - a.z * b.y, a.z * b.x - a.x * b.z, a.x * b.y - a.y * b.x)
+    End Function
+
+    Private Shared Function Distance(ByVal a As DxVBLibA.D3DVECTOR, ByVal b As DxVBLibA.D3DVECTOR) As Double
+        Return Math.Sqrt((a.x - b.x) ^ 2 + (a.y - b.y) ^ 2 + (a.z - b.z) ^ 2)
+    End Function
+
+    ''' <summary>The MDs of a well's stations as the file holds them.</summary>
+    Private Shared Function StationsInFile(ByVal WellID As Integer) As Double()
+        Dim mds As New List(Of Double)
+        Using con As New Data.SqlClient.SqlConnection(ConnectString), cmd As New Data.SqlClient.SqlCommand("SELECT MD FROM SURVEYS WHERE Well_ID = @id ORDER BY MD", con)
+            cmd.Parameters.AddWithValue("@id", WellID)
+            con.Open()
+            Using r = cmd.ExecuteReader
+                While r.Read
+                    mds.Add(CDbl(r(0)))
+                End While
+            End Using
+        End Using
+        Return mds.ToArray
+    End Function
+
+    ''' <summary>
+    ''' The scene holds a tube for each course of both wells, where the course lies (a twentieth of the feet, TVD up, EW
+    ''' towards -z). The wheel zooms out and a drag with the left button turns the view round the look-at point; the view is
+    ''' kept in the file and comes back when it is opened again.
+    ''' </summary>
+    <Fact>
+    Public Sub SceneOfTheWellsIsNavigatedAndTheViewKeptWithTheProject()
+        Using p As TestProject = OpenTwoWells()
+            Dim f As Form3D = p.Form
+            For Each id As String In {"1", "3"}
+                Dim c As XSurv = CurXSurveys(id), a As Survey = c.XSurvey(1), b As Survey = c.XSurvey(2), tube As TVMesh = StationMesh(1, c.IndexCurve)
+                Assert.True(tube.IsMeshEnabled)
+                Assert.Equal(0, Distance(tube.GetPosition, TVGlobalsForForm3D.Vector(CSng((a.NS + b.NS) / 40), CSng(-(a.TVD + b.TVD) / 40), CSng(-(a.EW + b.EW) / 40))), 3)
+            Next
+            f.RenderTV(0, True)
+            Dim cam = Viewports(0).GetCamera, radius As Single = sngRadius
+            Mouse(f, "Wheel", MouseButtons.None, 200, 200, 120)
+            f.RenderTV(0, True)
+            Assert.True(sngRadius > radius)
+            Assert.Equal(sngRadius, Distance(cam.GetPosition, cam.GetLookAt), 2)
+            Dim angle As Single = sngAngle, verAngle As Single = sngVerAngle, look As DxVBLibA.D3DVECTOR = cam.GetLookAt
+            Mouse(f, "Down", MouseButtons.Left, 200, 200)
+            Mouse(f, "Move", MouseButtons.Left, 260, 200)
+            Mouse(f, "Up", MouseButtons.Left, 260, 200)
+            Assert.True(sngAngle > angle)
+            Assert.Equal(verAngle, sngVerAngle)
+            Assert.Equal(0, Distance(look, cam.GetLookAt), 3)
+            Assert.Equal(sngRadius, Distance(cam.GetPosition, cam.GetLookAt), 2)
+            Dim kept() As Single = {sngRadius, sngAngle}
+            p.Open("Other")
+            sngRadius = 50 : sngAngle = 0
+            f.OpenHawkEyeFile(Path.Combine(p.Folder, "Scene.HawkEye.mdf"))
+            Assert.Equal(kept(0), sngRadius, 3)
+            Assert.Equal(kept(1), sngAngle, 5)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A right click on a well in the 3-D view opens that curve's menu: on the other well it turns the well off (its tubes
+    ''' go), on the work curve "Cut From Here" (answered Yes) cuts it at the point clicked, halfway along its second course,
+    ''' and the file keeps the stations above that point and the point itself (on the tube, so within its radius of 1500 ft).
+    ''' </summary>
+    <Fact>
+    Public Sub RightClickOnAWellOpensItsMenu()
+        Using p As TestProject = OpenTwoWells()
+            Dim f As Form3D = p.Form
+            f.RenderTV(0, True)
+            Dim other As XSurv = CurXSurveys("3"), pt As Drawing.Point = ScreenOf(f, StationMesh(1, other.IndexCurve).GetPosition)
+            Mouse(f, "Down", MouseButtons.Right, pt.X, pt.Y)
+            Assert.Same(f.ContextMenuForWorkCurve, f.Picture0.ContextMenuStrip)
+            Assert.Equal(3, CurContextCurve)
+            Assert.Equal("Turn Off This Curve", f.mnu2Hide.Text)
+            f.mnu2Hide.PerformClick()
+            Assert.False(other.plotflag)
+            Assert.False(StationMesh(1, other.IndexCurve).IsMeshEnabled)
+            pt = ScreenOf(f, StationMesh(1, CurXSurveys("1").IndexCurve).GetPosition)
+            Mouse(f, "Down", MouseButtons.Right, pt.X, pt.Y)
+            Assert.Equal(1, CurContextCurve)
+            Assert.False(f.mnu2Hide.Visible)
+            p.Answer = "Yes"
+            f.mnu2CutFromHere.PerformClick()
+            Dim mds() As Double = StationsInFile(1)
+            Assert.Equal(3, mds.Length)
+            Assert.Equal({0.0, 1000.0}, mds.Take(2))
+            Assert.InRange(mds(2), 1450, 1550)
+        End Using
+    End Sub
+End Class
