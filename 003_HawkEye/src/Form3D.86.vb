@@ -650,7 +650,7 @@ Partial Public Class Form3D
 
 #End Region
 
-    Private Sub rbSplitView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub rbSplitView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbSplitView.Click
 
         ' Tag is read late-bound, so each view button must carry the value that ClickedOnViewMenu
         ' expects.

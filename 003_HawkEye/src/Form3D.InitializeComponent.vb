@@ -86,6 +86,7 @@ Partial Public Class Form3D
     Friend WithEvents mnu2AddSideTrack As ToolStripMenuItem
     Friend WithEvents mnu2Hide As ToolStripMenuItem
     Friend WithEvents mnu2SetColor, mnu1SetColor, mnuLeastDistancesFromThisPoint, mnuWorkInsertSurvey As ToolStripMenuItem
+    Friend WithEvents rbSplitView As Button
     Friend WithEvents mnuPasteCopiedCurve As ToolStripMenuItem
     Friend WithEvents mnuEmptyPaste As ToolStripMenuItem
     Friend WithEvents mnuWorkSepTD As ToolStripMenuItem
@@ -528,6 +529,7 @@ Partial Public Class Form3D
         Me.rbHighSIdeToggle = New CheckBox With {.Name = "rbHighSIdeToggle"}
         Me.rbSightEditor = New Button With {.Name = "rbSightEditor"}
         Me.rbDrillersViewReset = New Button With {.Name = "rbDrillersViewReset"}
+        Me.rbSplitView = New Button With {.Name = "rbSplitView", .Tag = "viewsplit"}
         Me.rbSwitchCurve = New Button With {.Name = "rbSwitchCurve"}
         Me.QuickPlots = New Button With {.Name = "QuickPlots"}
         Me.rbAddSurvey = New Button With {.Name = "rbAddSurvey"}
@@ -1027,7 +1029,7 @@ Partial Public Class Form3D
         Me.chkAlignSameDLS = New CheckBox With {.Name = "chkAlignSameDLS"}
         Me.chkTLToWayPoint = New CheckBox With {.Name = "chkTLToWayPoint"}
         Me.chkTLAutoCalc = New CheckBox With {.Name = "chkTLAutoCalc"}
-        Me.TextureLabel = New Label With {.Name = "TextureLabel"}
+        Me.TextureLabel = New Label With {.Name = "TextureLabel", .Tag = True}
         Me.toolSetAsTarget1 = New ToolStripButton With {.Name = "toolSetAsTarget1"}
         Me.toolSetAsTarget2 = New ToolStripButton With {.Name = "toolSetAsTarget2"}
         Me.toolGoToTarget = New ToolStripButton With {.Name = "toolGoToTarget"}
@@ -1675,7 +1677,7 @@ Partial Public Class Form3D
         Me.rbGrpEditors.Controls.AddRange({Me.rbLithology, Me.rbShowLithologies, Me.rbCasing, Me.rbShowCasings, Me.rbJobData, Me.rbSightEditor, Me.rbProposalSight, Me.rbWorkSight, Me.rbHighSIdeToggle})
         Me.rbGrpGeodetics.Controls.AddRange({Me.rbGeodetics, Me.rbMagnetics})
         Me.FlowLayoutHome.Controls.AddRange({Me.mnuSaveData, Me.QuickPlots, Me.Reports, Me.rbWellPlanning, Me.rbSurveyGrid, Me.rbSnapShots, Me.BHAInput})
-        Me.grpWellDisplay.Controls.AddRange({Me.rbShow3DLines, Me.rbShow3DObject, Me.rbFixedTVD, Me.rbShowCompass, Me.rbTheme, Me.rbDrillersViewReset, Me.rbRemoteView})
+        Me.grpWellDisplay.Controls.AddRange({Me.rbShow3DLines, Me.rbShow3DObject, Me.rbFixedTVD, Me.rbShowCompass, Me.rbTheme, Me.rbDrillersViewReset, Me.rbSplitView, Me.rbRemoteView})
         Me.grpLabels.Controls.AddRange({Me.rbCreateAnnotation, Me.rbAutoComments, Me.rbClearComments, Me.rbReset2DLabels, Me.rb2DSettings, Me.rbFontName})
         Me.grpProjections.Controls.AddRange({Me.BittoSensor, Me.TVD, Me.BOT, Me.Nudge, Me.Multinudge, Me.Slant, Me.Aligned, Me.Horizontal, Me.rbMDProjection, Me.rbAppend})
         Me.grpUncertaintyOptions.Controls.AddRange({Me.IPM, Me.RecalculateModel, Me.rbCalcProximity})

@@ -460,7 +460,7 @@ Namespace TrueVision3D
             If m.Msg >= &H200 AndAlso m.Msg <= &H208 Then
                 ' Mouse move, then down and up of the left (201, 202), right (204, 205) and middle (207, 208) button.
                 Dim c As Control = Control.FromHandle(m.HWnd), l As Integer = m.LParam.ToInt32()
-                If c IsNot Nothing AndAlso TVEngine.Window IsNot Nothing Then mouse = TVEngine.Window.PointToClient(c.PointToScreen(New Point(CShort(l And &HFFFF), CShort((l >> 16) And &HFFFF))))
+                If c IsNot Nothing AndAlso Not c.IsDisposed AndAlso TVEngine.Window IsNot Nothing AndAlso Not TVEngine.Window.IsDisposed Then mouse = TVEngine.Window.PointToClient(c.PointToScreen(New Point(CShort(l And &HFFFF), CShort((l >> 16) And &HFFFF))))
                 If m.Msg > &H200 Then buttons((m.Msg - &H201) \ 3) = ((m.Msg - &H201) Mod 3 = 0)
             End If
             Return False
