@@ -371,26 +371,26 @@ Partial Public Class Form3D
         ' working plane, and ShowSight stores 1 or 0.
         If indexWorkCurve <> -1 Then
             PlaneEnable(0) = Toggle(Plane(0).IsMeshEnabled)
-            CurXSurveys(indexWorkCurve).ShowSight = IIf(PlaneEnable(0) = True, 1, 0)
+            CurXSurveys(CStr(indexWorkCurve)).ShowSight = IIf(PlaneEnable(0) = True, 1, 0)
         End If
     End Sub
     Private Sub TogglePropSetIcon()
         ' Slot 1 is the proposal plane, and -1 means no proposal curve.
         If indexProposalCurve <> -1 Then
             PlaneEnable(1) = Toggle(Plane(1).IsMeshEnabled)
-            CurXSurveys(indexProposalCurve).ShowSight = IIf(PlaneEnable(1) = True, 1, 0)
+            CurXSurveys(CStr(indexProposalCurve)).ShowSight = IIf(PlaneEnable(1) = True, 1, 0)
         End If
     End Sub
     Private Sub ToggleWorkSetIcon(ByVal blnValue As Boolean)
         If indexWorkCurve <> -1 Then
             PlaneEnable(0) = blnValue
-            CurXSurveys(indexWorkCurve).ShowSight = IIf(PlaneEnable(0) = True, 1, 0)
+            CurXSurveys(CStr(indexWorkCurve)).ShowSight = IIf(PlaneEnable(0) = True, 1, 0)
         End If
     End Sub
     Private Sub TogglePropSetIcon(ByVal blnValue As Boolean)
         If indexProposalCurve <> -1 Then
             PlaneEnable(1) = blnValue
-            CurXSurveys(indexProposalCurve).ShowSight = IIf(PlaneEnable(1) = True, 1, 0)
+            CurXSurveys(CStr(indexProposalCurve)).ShowSight = IIf(PlaneEnable(1) = True, 1, 0)
         End If
     End Sub
 

@@ -88,7 +88,8 @@ Public Class XSurv
     Public Property CamRadius As Double
     Public Property CamAngle As Double
     Public Property CamVerAngle As Double
-    Public Property ShowSight As Boolean
+    ''' <summary>1 when the curve's sight is shown, 0 when it is hidden.</summary>
+    Public Property ShowSight As Integer
     Public Property FreeRotAnnotations As Integer = 1
     Public Property TurnOnComments As Integer
     Public Property LookAtProjection As String = ""

@@ -21,7 +21,7 @@ Public Class SceneTests
         p.Form.CreateSceneObjects()
         GetType(Form3D).GetMethod("InitChart2D", Flags).Invoke(p.Form, Nothing)
         Dim file As String = p.Open("Scene")
-        p.Form.Form3DLoaded = True
+        p.Form.Form3DLoaded = True : blnForm3DLoading = False
         For Each w In {New With {.List = "0 0 0|1000 0 0|2000 20 45|3000 40 45", .Item = p.Form.mnuPasteList, .Answer = "Yes"},
                        New With {.List = "0 0 0|1500 0 0|2500 30 225|3500 50 225", .Item = p.Form.mnuAddNewCurveInNewSlot, .Answer = "OK"}}
             Clipboard.SetText(w.List.Replace(" ", vbTab).Replace("|", vbCrLf))
@@ -62,6 +62,11 @@ Public Class SceneTests
         Filter(f, If(Kind = "Down", &H201 + b, If(Kind = "Up", &H202 + b, If(Kind = "Wheel", &H20A, &H200))), Delta << 16, X, Y)
         Dim target As Control = If(Kind = "Wheel", CType(f, Control), f.Picture0)
         GetType(Control).GetMethod("OnMouse" & Kind, Flags).Invoke(target, {New MouseEventArgs(Button, 1, X, Y, Delta)})
+    End Sub
+
+    ''' <summary>A click as the user's, on a control of the form that is not shown here (PerformClick needs it shown).</summary>
+    Private Shared Sub Click(ByVal c As Control)
+        GetType(Control).GetMethod("OnClick", Flags).Invoke(c, {EventArgs.Empty})
     End Sub
 
     Private Shared Sub Filter(ByVal f As Form3D, ByVal Msg As Integer, ByVal WParam As Integer, ByVal X As Integer, ByVal Y As Integer)
@@ -170,6 +175,129 @@ Public Class SceneTests
             Assert.Equal(3, mds.Length)
             Assert.Equal({0.0, 1000.0}, mds.Take(2))
             Assert.InRange(mds(2), 1450, 1550)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Display options of the 3-D Screen tab change the scene and are kept in the settings: the walls and the compass off,
+    ''' the rig off (its pointer at the rig floor instead), and a narrower field of view (zoom), which draws a station deep in
+    ''' the other well further from the middle of the view.
+    ''' </summary>
+    <Fact>
+    Public Sub DisplayOptionsChangeTheSceneAndAreKept()
+        Dim kept = {"Chart2D|blnWallsVisible", "3DSpace|ShowDirectionalCompass", "3DSpace|blnShowRig", "Chart2D|ZoomFactor3d"}.Select(Function(k) New With {.Key = k.Split("|"c), .Value = GetSetting(strAppName, k.Split("|"c)(0), k.Split("|"c)(1), "")}).ToArray
+        Try
+            Using p As TestProject = OpenTwoWells()
+                Dim f As Form3D = p.Form
+                f.RenderTV(0, True)
+                Dim deep As DxVBLibA.D3DVECTOR = StationMesh(2, CurXSurveys("3").IndexCurve).GetPosition, before As Drawing.Point = ScreenOf(f, deep)
+                For Each box As CheckBox In {f.chkVisibleWalls, f.rbShowCompass, f.chkShowRig}
+                    box.Checked = True : box.Checked = False
+                Next
+                f.trbZoomFactor.Value = 30
+                GetType(TrackBar).GetMethod("OnScroll", Flags).Invoke(f.trbZoomFactor, {EventArgs.Empty})
+                f.RenderTV(0, True)
+                For Each wall As String In {"Floor", "NSWall", "SNwall", "EWWall", "WEwall"}
+                    Assert.False(TVGlobalsForForm3D.GetMesh(wall).IsMeshEnabled, wall)
+                Next
+                Assert.False(Plane(10).IsMeshEnabled)
+                Assert.False(f.RigMesh.IsMeshEnabled)
+                Assert.True(f.RigPointer.IsMeshEnabled)
+                Assert.Equal((CurProject.RefTVDToMSL + 10) * 0.05, f.RigPointer.GetPosition.y, 3)
+                Dim after As Drawing.Point = ScreenOf(f, deep), middle As New Drawing.Point(f.Picture0.Width \ 2, f.Picture0.Height \ 2)
+                Assert.True(Math.Abs(after.Y - middle.Y) > 1.8 * Math.Abs(before.Y - middle.Y))
+                Assert.Equal({"False", "False", "False", "30"}, kept.Select(Function(k) GetSetting(strAppName, k.Key(0), k.Key(1), "")))
+            End Using
+        Finally
+            For Each k In kept
+                SaveSetting(strAppName, k.Key(0), k.Key(1), k.Value)
+            Next
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The sights as the program's start draws them when their images are missing or not yet redrawn: the work and proposal
+    ''' sight images saved, the compass picture of the project's north made. The ribbon's Work Sight box then hides the work
+    ''' curve's sight, the look-at marker showing in its place, and the curve keeps its sight hidden in the file.
+    ''' </summary>
+    <Fact>
+    Public Sub SightsAreDrawnAndTheWorkSightHiddenWithItsCurve()
+        Using p As TestProject = OpenTwoWells()
+            Dim f As Form3D = p.Form, dir As String = Path.Combine(GeneralModule.ApplicationPath, "SightImages")
+            SaveSetting(strAppName, "Form3DSettings", "ReDrawSights", "False")
+            For Each old As String In {"WorkSight.bmp", "ProposalSight.bmp"}
+                File.Delete(Path.Combine(dir, old))
+            Next
+            f.CheckAndDrawSightImages()
+            Assert.Equal("True", GetSetting(strAppName, "Form3DSettings", "ReDrawSights", ""))
+            For Each drawn As String In {"WorkSight.bmp", "ProposalSight.bmp", "CompassSight" & If(CurProject.NorthRef <> 0, "TN", "GN") & ".bmp"}
+                Assert.True(File.Exists(Path.Combine(dir, drawn)), drawn)
+            Next
+            f.rbWorkSight.Checked = True : f.rbWorkSight.Checked = False
+            f.RenderTV(0, True)
+            Assert.False(Plane(0).IsMeshEnabled)
+            Assert.True(f.LookAtStation.IsMeshEnabled)
+            Assert.Equal(0, Distance(Plane(0).GetPosition, f.LookAtStation.GetPosition), 3)
+            p.Open("Other")
+            f.OpenHawkEyeFile(Path.Combine(p.Folder, "Scene.HawkEye.mdf"))
+            Assert.Equal(0, CurXSurveys("1").ShowSight)
+            Assert.False(f.PlaneEnable(0))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The texture of a target: with its edit panel open (Adjust Target), a click on the texture opens the picker on the
+    ''' Textures folder; softblue.bmp's thumbnail chosen and OK, the target's row and the panel take it.
+    ''' </summary>
+    <Fact>
+    Public Sub TargetTakesATextureFromThePicker()
+        Using p As TestProject = OpenTwoWells()
+            Dim f As Form3D = p.Form
+            IndTarget = 1
+            f.mnuAdjustTarget.PerformClick()
+            ' The picker is answered here, not by the fixture, which would close it.
+            CType(GetType(TestProject).GetProperty("Closer", Flags).GetValue(p), Timer).Stop()
+            Dim user As New Timer With {.Interval = 100}
+            AddHandler user.Tick, Sub()
+                                      Dim t As Textures = Application.OpenForms.OfType(Of Textures).FirstOrDefault
+                                      If t Is Nothing Then Exit Sub
+                                      user.Stop()
+                                      Dim thumb As PictureBox = Enumerable.Range(0, 16).Select(Function(i) t.Image1(CShort(i))).First(Function(x) CStr(x.Tag) = "softblue.bmp")
+                                      Click(thumb)
+                                      t.btnOK.PerformClick()
+                                  End Sub
+            user.Start()
+            Click(f.TextureLabel)
+            user.Dispose()
+            Assert.Equal("softblue.bmp", f.XTARGETS(1).TargetInfo.Texture_Name)
+            Assert.NotNull(f.TextureLabel.Image)
+            Assert.True(CBool(f.EDITTARGETGROUP.Tag))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Reset Drillers' View, after the user turned and zoomed the view: the work curve current again, seen from its end in
+    ''' the high-side view (a 40° field of view, 90° right of the well's azimuth and 5° above its inclination). Split View
+    ''' puts the survey sheet beside the view, with the proximity panel in its tab.
+    ''' </summary>
+    <Fact>
+    Public Sub DrillersViewIsResetAndTheViewSplit()
+        Using p As TestProject = OpenTwoWells()
+            Dim f As Form3D = p.Form
+            f.RenderTV(0, True)
+            sngAngle = 0.1 : sngRadius = 500
+            Click(f.rbDrillersViewReset)
+            f.RenderTV(0, True)
+            Assert.True(f.blnHighSide)
+            Assert.Equal(indexWorkCurve, indexCurrentCurve)
+            Dim last As Survey = CurXSurveys(CStr(indexWorkCurve)).XSurvey(3)
+            Assert.Equal(last.MD, f.curPoint.MD, 0)
+            Assert.Equal((f.curPoint.Azm + 90) * Math.PI / 180, sngAngle, 3)
+            Assert.Equal(-(f.curPoint.Inc - 5) * Math.PI / 180, sngVerAngle, 3)
+            Assert.Equal(40.0F, CSng(GetType(_TVCamera).GetField("fieldOfView", Flags).GetValue(Viewports(0).GetCamera)))
+            Click(f.rbSplitView)
+            Assert.Equal(7, f.CaseView)
+            Assert.Same(f.tabProximity, f.splitProximity.Parent)
         End Using
     End Sub
 End Class

@@ -129,6 +129,11 @@ Namespace TrueVision3D
     End Class
 
     Public Class TVScene
+        ''' <summary>A new scene starts empty: the meshes of the one before are gone with it.</summary>
+        Public Sub New()
+            _TVMesh.Live.Clear()
+        End Sub
+
         Public Function CreateMeshBuilder(Optional name As String = "") As TVMesh
             Dim mesh As New TVMesh
             mesh.SetMeshName(name)
