@@ -136,10 +136,13 @@ Partial Public Class Form3D
         End Try
     End Function
 
-    ''' <summary>HaveInternet is True when one of the hosts answers a ping; ShowMessage tells the user when none does.</summary>
+    ''' <summary>
+    ''' HaveInternet is True when one of the hosts answers a ping; ShowMessage tells the user when none does. The hosts the
+    ''' callers name are fixed addresses: the setting Download/Hosts (comma-separated; empty, none) stands in their place when it is set.
+    ''' </summary>
     Public Function IsOnline(ByVal Host1 As String, ByVal Host2 As String, ByVal ShowMessage As Boolean) As Boolean
         HaveInternet = False
-        For Each h As String In {Host1, Host2}
+        For Each h As String In GetSetting(strAppName, "Download", "Hosts", Host1 & "," & Host2).Split({","c}, StringSplitOptions.RemoveEmptyEntries)
             Try
                 If New System.Net.NetworkInformation.Ping().Send(h, 1500).Status = System.Net.NetworkInformation.IPStatus.Success Then HaveInternet = True : Exit For
             Catch ex As Exception

@@ -462,7 +462,7 @@ Partial Public Class Form3D
     Private Sub CheckAndDownloadDocuments(strTitle As String, strFileName As String, strRemoteLink As String)
         '28.8.3.2018 - Deprecated the uses of Quick Start Guide
         Try
-            Dim strLocalFile As String = ApplicationPath & "\Quickstart\" & strFileName
+            Dim strLocalFile As String = DriveName & "HawkEye\Quickstart\" & strFileName
             If Directory.Exists(DriveName & "HawkEye\Quickstart") = False Then Directory.CreateDirectory(DriveName & "HawkEye\Quickstart")
             If Not File.Exists(strLocalFile) Then
                 If GiveMsg.TaiTestFile() < MinimumSpeed Then Exit Sub
@@ -470,7 +470,7 @@ Partial Public Class Form3D
                 If res = Windows.Forms.DialogResult.No Then Exit Sub
                 OpenfrmProgress("Downloading " & strTitle & " from Internet, please wait ...", True)
 
-                If Directory.Exists(DriveName & "HawkEyeTemp") = False Then Directory.CreateDirectory(DriveName & "HawkEyeTemp")
+                If Directory.Exists(DriveName & "HawkeyeTemp") = False Then Directory.CreateDirectory(DriveName & "HawkeyeTemp")
                 GiveMsg.DownloadFile("HawkEye_Download\", DriveName & "HawkEye\Quickstart\", strFileName)
 
                 SetInvisiblefrmProgress()

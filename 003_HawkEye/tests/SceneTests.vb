@@ -300,4 +300,83 @@ Public Class SceneTests
             Assert.Same(f.tabProximity, f.splitProximity.Parent)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Help, About and the update check go to the download site of the settings, empty or a plain HTTP server on this machine.
+    ''' Empty: Quickstart (its download agreed to) and the hot-key map bring nothing, the flags are not downloaded, and Check
+    ''' for Updates finds no connection (the hosts it pings set empty too). With the site here: each file comes from it into
+    ''' the program's folder (the flags unpacked), Check for Updates pings this machine and ends, the program not being
+    ''' deployed by ClickOnce, before it asks for a version, and About shows the program's name. Every request went to that
+    ''' site's download folder.
+    ''' </summary>
+    <Fact>
+    Public Sub HelpAndUpdatesUseTheDownloadSiteOfTheSettings()
+        Dim keys() As String = {"Server", "Hosts", "QuickstartGuideLink"}
+        Dim saved() As String = keys.Select(Function(k) GetSetting(strAppName, "Download", k, "")).ToArray, drive As String = DriveName
+        Dim root As String = Path.Combine(Path.GetTempPath, "HawkEyeHelp" & Guid.NewGuid.ToString("N")), site As String = Path.Combine(root, "site", "HawkEye_Download")
+        Directory.CreateDirectory(Path.Combine(site, "Startup"))
+        File.WriteAllText(Path.Combine(site, "QuickstartGuide.pdf"), "%PDF-1.4")
+        File.WriteAllBytes(Path.Combine(site, "TestFile.dat"), New Byte(4095) {})
+        Using bmp As New Drawing.Bitmap(8, 8)
+            bmp.Save(Path.Combine(site, "Startup", "HotKeyMap.bmp"))
+        End Using
+        Using zip = IO.Compression.ZipFile.Open(Path.Combine(site, "Flags.zip"), IO.Compression.ZipArchiveMode.Create), w As New StreamWriter(zip.CreateEntry("Flags/Flag_of_the_United_States.svg").Open)
+            w.Write("<svg/>")
+        End Using
+        Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+        probe.Stop()
+        Dim server As New Net.HttpListener, requests As New Concurrent.ConcurrentQueue(Of String)
+        server.Prefixes.Add("http://127.0.0.1:" & port & "/") : server.Start()
+        Dim serving As New Threading.Thread(Sub()
+                                                Do While server.IsListening
+                                                    Try
+                                                        Dim c = server.GetContext, f As String = Path.Combine(root, "site", c.Request.Url.AbsolutePath.TrimStart("/"c))
+                                                        requests.Enqueue(c.Request.Url.AbsolutePath)
+                                                        If File.Exists(f) Then c.Response.OutputStream.Write(File.ReadAllBytes(f), 0, CInt(New FileInfo(f).Length)) Else c.Response.StatusCode = 404
+                                                        c.Response.Close()
+                                                    Catch ex As Net.HttpListenerException
+                                                    End Try
+                                                Loop
+                                            End Sub) With {.IsBackground = True}
+        serving.Start()
+        Try
+            Using p As New TestProject With {.Answer = "Yes"}
+                Dim f As Form3D = p.Form, shown As Func(Of String, Boolean) = Function(s) File.Exists(Path.Combine(root, "HawkEye", s))
+                DriveName = root & Path.DirectorySeparatorChar
+                f.frmSplashScreen = New SplashScreen2
+                SaveSetting(strAppName, "Download", "Server", "") : SaveSetting(strAppName, "Download", "Hosts", "")
+                For Each b As Control In {f.Quickstart, f.ShowHotKeyMap, f.DownloadFlagsFolder, f.CheckforUpdates}
+                    Click(b)
+                Next
+                Assert.False(shown("Quickstart/QuickstartGuide.pdf") OrElse shown("Images/Startup/HotKeyMap.bmp") OrElse Directory.Exists(Path.Combine(root, "HawkEye", "Flags")))
+                Assert.Contains(p.Shown, Function(s) s.StartsWith("Check For Updates: No Internet connection"))
+                Assert.Empty(requests)
+                SaveSetting(strAppName, "Download", "Server", "http://127.0.0.1:" & port & "/") : SaveSetting(strAppName, "Download", "Hosts", "127.0.0.1")
+                SaveSetting(strAppName, "Download", "QuickstartGuideLink", "http://127.0.0.1:" & port & "/HawkEye_Download/QuickstartGuide.pdf")
+                Try
+                    Click(f.Quickstart)
+                Catch ex As TargetInvocationException When TypeOf ex.InnerException Is System.ComponentModel.Win32Exception
+                    ' This machine has no program to show the guide and no browser for its link: the download is what is checked.
+                End Try
+                Click(f.ShowHotKeyMap)
+                Click(f.DownloadFlagsFolder)
+                Click(f.CheckforUpdates)
+                Click(f.AboutHawkEye)
+                Assert.True(shown("Quickstart/QuickstartGuide.pdf") AndAlso shown("Images/Startup/HotKeyMap.bmp") AndAlso shown("Flags/Flag_of_the_United_States.svg"))
+                Assert.Equal(Today.ToString("yyyyMMdd"), GetSetting(strAppName, "Form3DSettings", "LastMaintenance", ""))
+                Assert.Contains("About HawkEye", p.Shown)
+                Assert.All(requests, Sub(r) Assert.StartsWith("/HawkEye_Download/", r))
+                Assert.Equal({"/HawkEye_Download/Flags.zip", "/HawkEye_Download/QuickstartGuide.pdf", "/HawkEye_Download/Startup/HotKeyMap.bmp", "/HawkEye_Download/TestFile.dat"}, requests.Distinct.OrderBy(Function(r) r))
+            End Using
+        Finally
+            DriveName = drive
+            server.Close()
+            For i As Integer = 0 To keys.Length - 1
+                SaveSetting(strAppName, "Download", keys(i), saved(i))
+            Next
+            Directory.Delete(root, True)
+        End Try
+    End Sub
 End Class

@@ -114,16 +114,16 @@ Partial Public Class Form3D
     End Sub
 
     Private Sub Quickstart_Click(sender As Object, e As EventArgs) Handles Quickstart.Click
-        CheckAndDownloadDocuments("Quickstart Guide", My.Settings.QuickStart, "https://downloads.example/images/DOWNLOADS/QuickstartGuide.pdf")
+        CheckAndDownloadDocuments("Quickstart Guide", My.Settings.QuickStart, GetSetting(strAppName, "Download", "QuickstartGuideLink", "https://downloads.example/images/DOWNLOADS/QuickstartGuide.pdf"))
     End Sub
 
 
     Private Sub UsersGuide_Click(sender As Object, e As EventArgs) Handles Usersguide.Click
-        CheckAndDownloadDocuments("User Manual", My.Settings.Manual, "https://downloads.example/images/DOWNLOADS/UserManual.pdf")
+        CheckAndDownloadDocuments("User Manual", My.Settings.Manual, GetSetting(strAppName, "Download", "UserManualLink", "https://downloads.example/images/DOWNLOADS/UserManual.pdf"))
     End Sub
 
     Private Sub TutorialVideos_Click(sender As Object, e As EventArgs) Handles TutorialVideos.Click
-        Dim strDriveName As String = GeneralModule.DriveName & "GaldeRo\Training Videos\"
+        Dim strDriveName As String = GeneralModule.DriveName & "HawkEye\Training Videos\"
         ' This one video file is the marker that the local set is installed. Without it, the
         ' online link from the settings opens instead.
         If Directory.Exists(strDriveName) AndAlso File.Exists(strDriveName & "8.21 Presentation Plots Inkscape Setup Tricks.mp4") = True Then
