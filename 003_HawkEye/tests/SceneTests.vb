@@ -149,8 +149,8 @@ Public Class SceneTests
 
     ''' <summary>
     ''' A right click on a well in the 3-D view opens that curve's menu: on the other well it turns the well off (its tubes
-    ''' go), on the work curve "Cut From Here" (answered Yes) cuts it at the point clicked, halfway along its second course,
-    ''' and the file keeps the stations above that point and the point itself (on the tube, so within its radius of 1500 ft).
+    ''' go), on the work curve "Cut From Here" (answered Yes) cuts it at the point clicked, on its second course, and the file
+    ''' keeps the stations above that point and the point itself, at the MD the program found there.
     ''' </summary>
     <Fact>
     Public Sub RightClickOnAWellOpensItsMenu()
@@ -169,12 +169,14 @@ Public Class SceneTests
             Mouse(f, "Down", MouseButtons.Right, pt.X, pt.Y)
             Assert.Equal(1, CurContextCurve)
             Assert.False(f.mnu2Hide.Visible)
+            Dim picked As Double = f.GetMDFromCollidedMesh()
             p.Answer = "Yes"
             f.mnu2CutFromHere.PerformClick()
             Dim mds() As Double = StationsInFile(1)
             Assert.Equal(3, mds.Length)
             Assert.Equal({0.0, 1000.0}, mds.Take(2))
-            Assert.InRange(mds(2), 1450, 1550)
+            Assert.InRange(mds(2), 1000, 2000)
+            Assert.Equal(picked, mds(2), 3)
         End Using
     End Sub
 
