@@ -327,7 +327,7 @@ Partial Public Class Form3D
             mnuPasteSD1.Visible = IsVisible
 
 
-            Dim clip As String = CStr(System.Windows.Forms.Clipboard.GetDataObject().GetData(System.Windows.Forms.DataFormats.Text))
+            Dim clip As String = CStr(System.Windows.Forms.Clipboard.GetDataObject()?.GetData(System.Windows.Forms.DataFormats.Text))
 
             ' OrElse stops before Trim when clip is Nothing.
             If clip = "" OrElse clip.Trim = System.String.Empty Then
@@ -487,9 +487,10 @@ Partial Public Class Form3D
         If intViewer <> TypeUsage.Field AndAlso _
               Not User.ModifySurvey Then Return False
 
-        Dim clip As String = CStr(System.Windows.Forms.Clipboard.GetDataObject().GetData(System.Windows.Forms.DataFormats.Text))
+        Dim clip As String = CStr(System.Windows.Forms.Clipboard.GetDataObject()?.GetData(System.Windows.Forms.DataFormats.Text))
 
-        ' CStr of a missing text format gives Nothing, and VB compares Nothing equal to "", so an
+        ' CStr of a missing text format (or of no data object, Mono's empty clipboard) gives Nothing,
+        ' and VB compares Nothing equal to "", so an
         ' empty clipboard is caught here.
         If clip = "" Then
 

@@ -148,7 +148,8 @@ Public Class SceneTests
     End Sub
 
     ''' <summary>
-    ''' A right click on a well in the 3-D view opens that curve's menu: on the other well it turns the well off (its tubes
+    ''' A right click on empty space with nothing on the clipboard opens the view's own menu. A right click on a well in the
+    ''' 3-D view opens that curve's menu: on the other well it turns the well off (its tubes
     ''' go), on the work curve "Cut From Here" (answered Yes) cuts it at the point clicked, on its second course, and the file
     ''' keeps the stations above that point and the point itself, at the MD the program found there.
     ''' </summary>
@@ -157,6 +158,9 @@ Public Class SceneTests
         Using p As TestProject = OpenTwoWells()
             Dim f As Form3D = p.Form
             f.RenderTV(0, True)
+            Clipboard.Clear()
+            Mouse(f, "Down", MouseButtons.Right, 5, 5)
+            Assert.Same(f.ContextMenu3DProperties, f.Picture0.ContextMenuStrip)
             Dim other As XSurv = CurXSurveys("3"), pt As Drawing.Point = ScreenOf(f, StationMesh(1, other.IndexCurve).GetPosition)
             Mouse(f, "Down", MouseButtons.Right, pt.X, pt.Y)
             Assert.Same(f.ContextMenuForWorkCurve, f.Picture0.ContextMenuStrip)
