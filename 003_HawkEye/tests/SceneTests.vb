@@ -7,10 +7,17 @@ Imports Surveys
 Imports TrueVision3D
 
 Public Class SceneTests
+    Implements IDisposable
     Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
 
+    ''' <summary>The program's start is not over for the next test, as before this one.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        blnForm3DLoading = True
+    End Sub
+
     ''' <summary>
-    ''' The project of these tests: a new file with the 3-D scene made as the form's Load makes it. Two wells come from survey
+    ''' The project of these tests: a new file, on the main form with the 3-D scene and display settings as its Load leaves
+    ''' them (its start then over). Two wells come from survey
     ''' lists on the clipboard through the 3-D view's menu (a right click on empty space): the first pasted over the current
     ''' work curve, the second as a new curve in a new slot; then the file is opened again and its slots opened in the tree.
     ''' </summary>
