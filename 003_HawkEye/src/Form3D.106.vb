@@ -157,7 +157,11 @@ Partial Public Class Form3D
         ta.Update(t)
     End Sub
 
-    ''' <summary>The open project's WinSURV3DSettings row takes the work and proposal curves and the open structures, slots and curves.</summary>
+    ''' <summary>
+    ''' The open project's WinSURV3DSettings row takes the work and proposal curves, the open structures, slots and
+    ''' curves, and the view as SearchProjectRecord reads it back: camera and look-at point, then angles, radius, MD,
+    ''' station and curve.
+    ''' </summary>
     Private Sub UpdateWinSURV3DSettings()
         If CurProject Is Nothing OrElse DataSet_Target.WinSURV3DSettings.Rows.Count = 0 Then Exit Sub
         With DataSet_Target.WinSURV3DSettings.Rows(0)
@@ -168,9 +172,8 @@ Partial Public Class Form3D
             .Item("OpenedStructures") = st
             .Item("OpenedSlots") = sl
             .Item("OpenedCurves") = cu
-            ' The camera as SearchProjectRecord reads it back: fields 6 to 11 angle, vertical angle, radius, MD, station and curve.
-            If indexCurrentCurve <> -1 Then CurProject.CameraSetup = "0|0|0|0|0|0|" & sngAngle & "|" & sngVerAngle & "|" & sngRadius & "|" & currentMD & "|" & indexCurrentStation & "|" & indexCurrentCurve
-            If CurProject.CameraSetup IsNot Nothing Then .Item("CameraSetup") = CurProject.CameraSetup
+            CurProject.CameraSetup = String.Join("|", {sngX, sngY, sngZ, lookAtX, lookAtY, lookAtZ, sngAngle, sngVerAngle, sngRadius, currentMD, indexCurrentStation, indexCurrentCurve})
+            .Item("CameraSetup") = CurProject.CameraSetup
         End With
         Call New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter().Update(DataSet_Target.WinSURV3DSettings)
     End Sub

@@ -489,7 +489,8 @@ Partial Public Class Form3D
 
         Dim clip As String = CStr(System.Windows.Forms.Clipboard.GetDataObject()?.GetData(System.Windows.Forms.DataFormats.Text))
 
-        ' CStr of a missing text format gives Nothing, and VB compares Nothing equal to "", so an
+        ' CStr of a missing text format (or of no data object, Mono's empty clipboard) gives Nothing,
+        ' and VB compares Nothing equal to "", so an
         ' empty clipboard is caught here.
         If clip = "" Then
 
