@@ -295,10 +295,14 @@ Partial Public Class Form3D
         Next
     End Sub
 
-    ''' <summary>Ends the program once the form is closing: the threads and timers stop and the splash goes.</summary>
+    ''' <summary>Ends the program once the form is closing: the threads and timers stop and the splash goes; the main form's close ends the application.</summary>
     Private Sub Main_Quit()
         Timer12.Stop()
         If frmSplashScreen IsNot Nothing AndAlso Not frmSplashScreen.IsDisposed Then frmSplashScreen.Close()
-        If flagEndProgram Then Application.Exit()
     End Sub
+
+    ''' <summary>Closing the form validates the focused control only, as on .NET (Mono validates every child), so a box the user never entered does not hold the program open.</summary>
+    Public Overrides Function ValidateChildren() As Boolean
+        Return Validate()
+    End Function
 End Class

@@ -109,7 +109,10 @@ Partial Public Class Form3D
         Next
     End Sub
 
-    ''' <summary>The open project's saved view: its WinSURV3DSettings row (made with empty lists when missing) alone in DataSet_Target, read into CurProject.</summary>
+    ''' <summary>
+    ''' The open project's saved view: its WinSURV3DSettings row (made with empty lists when missing, its last structure
+    ''' open where it has one, the camera on no curve) alone in DataSet_Target, read into CurProject.
+    ''' </summary>
     Private Sub GetProjectSettings()
         Dim ta As New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter
         Dim t As DataTable = DataSet_Target.WinSURV3DSettings
@@ -119,7 +122,7 @@ Partial Public Class Form3D
         Next
         t.AcceptChanges()
         If t.Rows.Count = 0 Then
-            t.Rows.Add(CurProject.Project_ID, -1, -1, "~", "~", "~", "", "")
+            t.Rows.Add(CurProject.Project_ID, -1, -1, If(CurProject.LastStructure > 0, CStr(CurProject.LastStructure), "~"), "~", "~", "0|0|0|0|0|0|0.85|-1.32|200|0|0|0", "")
             ta.Update(t)
         End If
         Dim r As DataRow = t.Rows(0)
@@ -161,19 +164,21 @@ Partial Public Class Form3D
             .Item("OpenedStructures") = st
             .Item("OpenedSlots") = sl
             .Item("OpenedCurves") = cu
+            ' The camera as SearchProjectRecord reads it back: fields 6 to 11 angle, vertical angle, radius, MD, station and curve.
+            If indexCurrentCurve <> -1 Then CurProject.CameraSetup = "0|0|0|0|0|0|" & sngAngle & "|" & sngVerAngle & "|" & sngRadius & "|" & currentMD & "|" & indexCurrentStation & "|" & indexCurrentCurve
             If CurProject.CameraSetup IsNot Nothing Then .Item("CameraSetup") = CurProject.CameraSetup
         End With
         Call New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter().Update(DataSet_Target.WinSURV3DSettings)
     End Sub
 
-    ''' <summary>Keeps each open curve's view settings (as the curve loader reads them back), display flag, colour and name in its survinfo row.</summary>
+    ''' <summary>Keeps each open curve's view settings (as the curve loader reads them back), display flag, colour and name in its survinfo row; the default curve of a project without one (slot 0) has no row.</summary>
     Public Sub SaveSettingForEachCurve()
         If ConnectString = "" Then Exit Sub
         Using con As New SqlConnection(ConnectString)
             If Not OpenSQL_Connection(con) Then Exit Sub
             For i As Integer = 1 To CurXSurveys.Count
                 With CurXSurveys(i)
-                    If .IsDeleted Then Continue For
+                    If .IsDeleted OrElse .SlotID = 0 Then Continue For
                     Dim settings As String = String.Join("|", .IndexCurve, .LookAtMD, .LookAtStation, .CamRadius, .CamAngle, .CamVerAngle, .ShowSight, .FreeRotAnnotations, .TurnOnComments) &
                         "`" & .LookAtProjection & "`" & .ProjectionString & "`" & If(.IsCurrent, 1, 0) & "`" & .LithDirection & "`" &
                         String.Join("|", .XVSPMarks, .YVSPMarks, .XTopViewMarks, .YTopViewMarks)
@@ -279,7 +284,7 @@ Partial Public Class Form3D
         Dim n As New Node(SlotName)
         n.UseMnemonic = False
         n.Key = "SLO" & SlotID
-        n.Tag = "SLO`" & SlotID & "`" & If(IsDBNull(GeoMagnetics), "", CStr(GeoMagnetics))
+        n.Tag = "SLO`" & SlotID & "`" & If(IsDBNull(GeoMagnetics), "", CStr(GeoMagnetics)) & "`" & (SlotID = RefSlotID)
         n.ToolTipText = SlotID & " | " & Easting.ToString & " | " & Northing.ToString
         n.ImageIndex = 16
         If SlotID = RefSlotID AndAlso BoldTreeviewFont IsNot Nothing Then n.Font = BoldTreeviewFont

@@ -69,7 +69,7 @@ Partial Public Class Form3D
             Me.GridWellData.ContextMenuStrip = Nothing
         End If
     End Sub
-    Public Sub FillGrids(ByVal indexCurve As Integer)
+    Public Sub FillGrids(ByVal indexCurve As String)
         Try
             Dim intSize As Integer
             intSize = 0

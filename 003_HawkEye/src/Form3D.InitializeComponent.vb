@@ -644,7 +644,7 @@ Partial Public Class Form3D
         Me.OnOffAllCurvesInSlot = New ToolStripMenuItem With {.Name = "OnOffAllCurvesInSlot"}
         Me.mnuToggleAllSlots = New ToolStripMenuItem With {.Name = "mnuToggleAllSlots"}
         Me.mnuOnOffAllCurves = New ToolStripMenuItem With {.Name = "mnuOnOffAllCurves"}
-        Me.mnuOnOffAllTargets = New ToolStripMenuItem With {.Name = "mnuOnOffAllTargets"}
+        Me.mnuOnOffAllTargets = New ToolStripMenuItem With {.Name = "mnuOnOffAllTargets", .Tag = ""}
         Me.mnuStructTargetList = New ToolStripMenuItem With {.Name = "mnuStructTargetList"}
         Me.SurvinfoTableAdapter = New HawkEye.Dataset_TargetTableAdapters.survinfoTableAdapter
         Me.mnuWorkSet = New ToolStripMenuItem With {.Name = "mnuWorkSet"}

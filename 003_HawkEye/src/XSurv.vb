@@ -185,8 +185,8 @@ End Class
 End Namespace
 
 ''' <summary>
-''' The loaded curves (CurXSurveys, curXProjections): by key (String, the curve's SurveyID) or by
-''' position (a number, from 1), like a Visual Basic Collection.
+''' The loaded curves (CurXSurveys, curXProjections): by key (String, the curve's SurveyID, or a Long
+''' holding it as the callers' WellID parameters do) or by position (an Integer, from 1).
 ''' </summary>
 Public Class XSurvs
     Private ReadOnly Keys As New List(Of String)
@@ -194,7 +194,7 @@ Public Class XSurvs
 
     Default Public ReadOnly Property Item(ByVal Index As Object) As Surveys.XSurv
         Get
-            If TypeOf Index Is String Then Return Curves(Keys.IndexOf(Index))
+            If TypeOf Index Is String OrElse TypeOf Index Is Long Then Return Curves(Keys.IndexOf(CStr(Index)))
             Return Curves(CInt(Index) - 1)
         End Get
     End Property
