@@ -171,7 +171,7 @@ Partial Public Class Form3D
         Call New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter().Update(DataSet_Target.WinSURV3DSettings)
     End Sub
 
-    ''' <summary>Keeps each open curve's view settings (as the curve loader reads them back), display flag, colour and name in its survinfo row; the default curve of a project without one (slot 0) has no row.</summary>
+    ''' <summary>Keeps each open curve's view settings (as the curve loader reads them back), display flag, colour and name in its survinfo row, and its stations, when changed, in SURVEYS; the default curve of a project without one (slot 0) has no row.</summary>
     Public Sub SaveSettingForEachCurve()
         If ConnectString = "" Then Exit Sub
         Using con As New SqlConnection(ConnectString)
@@ -191,6 +191,7 @@ Partial Public Class Form3D
                         cmd.Parameters.AddWithValue("@id", CInt(.Well_ID))
                         cmd.ExecuteNonQuery()
                     End Using
+                    ReadAndUpdateSurvey(CLng(.Well_ID))
                 End With
             Next
         End Using

@@ -25,7 +25,7 @@ Partial Public Class Form3D
     Public PlansCurve As New SurveyCollection
     Public arrGCurve As New List(Of GCurve), arrGCurveID(100), arrGFromCurveID(100) As Integer
     Public VSPProjAnno(1000), TopViewProjAnno(1000), SlotAnnoTopView() As Steema.TeeChart.Tools.Annotation
-    Public VSPAnnotations(,), TopViewAnnotations(,) As Steema.TeeChart.Tools.Annotation
+    Public VSPAnnotations(1000, 50), TopViewAnnotations(1000, 50) As Steema.TeeChart.Tools.Annotation
     Public clickedAnnotation As Steema.TeeChart.Tools.Annotation
     Public TargetSlots As Dataset_Target.SlotsDataTable
     Public APTieTVD, APTieInc, APTieAzm, APTieNS, APTieEW, APDLS1, APDLS2, APExtBefore, APExtAfter, APIncAtTarg1, APAzmatTarg1 As Double

@@ -412,14 +412,21 @@ Namespace Xceed.Grid
         End Sub
         Public ReadOnly Property Count As Integer
             Get
+                Sync()
                 Return G.V.Rows.Count
             End Get
         End Property
         Default Public ReadOnly Property Item(index As Integer) As DataRow
             Get
+                Sync()
                 Return G.RowOf(G.V.Rows(index))
             End Get
         End Property
+        ''' The rows follow the bound list, which a plain list changes without telling the grid.
+        Private Sub Sync()
+            Dim l = TryCast(G.V.DataSource, System.Collections.IList)
+            If l IsNot Nothing AndAlso l.Count <> G.V.Rows.Count Then CType(G.V.BindingContext(l, G.V.DataMember), CurrencyManager).Refresh()
+        End Sub
         Public Function IndexOf(row As DataRow) As Integer
             Return If(row Is Nothing OrElse row.R Is Nothing OrElse row.R.DataGridView IsNot G.V, -1, row.R.Index)
         End Function

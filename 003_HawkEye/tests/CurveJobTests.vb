@@ -1,0 +1,88 @@
+Imports System.Data
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+
+''' <summary>
+''' The planner's curve, report and editor jobs on a project file of the SQL Server stand-in, with two wells of our own
+''' surveys: each well a CSV file dropped on the 3-D view (ShowImportCSVForm), its well path dialog answered with OK.
+''' </summary>
+Public Class CurveJobTests
+    ''' <summary>Well A: vertical to 1000 ft, built to 30° at azimuth 45 by 2000 ft, held to 3000 ft.</summary>
+    Private Const WellA As String = "0,0,0" & vbLf & "500,0,0" & vbLf & "1000,0,0" & vbLf & "1300,9,45" & vbLf & "1600,18,45" & vbLf &
+                                    "2000,30,45" & vbLf & "2500,30,45" & vbLf & "3000,30,45"
+    ''' <summary>Well B: vertical to 800 ft, built to 20° at azimuth 225 by 1800 ft, held to 3000 ft.</summary>
+    Private Const WellB As String = "0,0,0" & vbLf & "500,0,0" & vbLf & "800,0,0" & vbLf & "1100,6,225" & vbLf & "1400,12,225" & vbLf &
+                                    "1800,20,225" & vbLf & "2400,20,225" & vbLf & "3000,20,225"
+
+    ''' <summary>Opens a new project file and imports wells A and B into it; returns the file. Their IDs are 3 and 4.</summary>
+    Private Shared Function OpenWithTwoWells(ByVal p As TestProject) As String
+        p.Form.CreateSceneObjects()
+        Dim file As String = p.Open("Wells")
+        p.Answer = "OK"
+        For Each w In {WellA, WellB}
+            Dim csv As String = Path.Combine(p.Folder, "well" & CurXSurveys.Count & ".csv")
+            IO.File.WriteAllText(csv, w)
+            p.Form.ShowImportCSVForm(csv)
+        Next
+        p.Answer = Nothing
+        Return file
+    End Function
+
+    ''' <summary>The rows of a query on the open project file.</summary>
+    Private Shared Function Rows(ByVal Sql As String) As DataRow()
+        Dim t As New DataTable
+        Using con As New Data.SqlClient.SqlConnection(ConnectString), da As New Data.SqlClient.SqlDataAdapter(Sql, con)
+            da.Fill(t)
+        End Using
+        Return t.Select()
+    End Function
+
+    ''' <summary>Runs a private method of the main form, as its control's event would.</summary>
+    Private Shared Function Run(ByVal f As Form3D, ByVal Name As String, ParamArray Args() As Object) As Object
+        Return GetType(Form3D).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(f, Args)
+    End Function
+
+    ''' <summary>The user right-clicks the row selector of a row of the survey grid, as for its menu.</summary>
+    Private Shared Sub RightClickRow(ByVal v As DataGridView, ByVal Row As Integer)
+        v.CurrentCell = Nothing : v.ClearSelection() : v.Rows(Row).Selected = True
+        Run(LT_Viewer.frm3D, "RowSelector_MouseDown", LT_Viewer.frm3D.GridWellData.DataRows(Row).RowSelector, New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0))
+    End Sub
+
+    ''' <summary>The user clicks a cell of the survey grid.</summary>
+    Private Shared Sub ClickCell(ByVal v As DataGridView, ByVal Row As Integer, ByVal Field As String)
+        v.CurrentCell = v.Rows(Row).Cells(Field)
+        GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(v, {New DataGridViewCellEventArgs(v.Columns(Field).Index, Row)})
+    End Sub
+
+    ''' <summary>
+    ''' Job 43: in the survey grid of well A the user adds a survey at the end, inserts one above the fourth row,
+    ''' deletes the second row and types a new Inc at 1300 ft; Save Data keeps them in the file, and the file opened again shows
+    ''' the curve so edited.
+    ''' </summary>
+    <Fact>
+    Public Sub SurveyGridEditsAreReadBackAfterReopening()
+        Using p As New TestProject
+            Dim file As String = OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            CurContextCurve = 3 : f.mnuWorkSet.PerformClick()
+            f.radOtherCurve.Checked = True : f.radWorkCurve.Checked = True
+            Dim v As DataGridView = f.GridWellData.Controls.OfType(Of DataGridView).First(Function(g) g.DataSource Is CurXSurveys("3").XSurvey)
+            v.CreateControl() : v.Dock = DockStyle.None : v.Size = New Drawing.Size(900, 400)   ' as the Surveys tab sizes it on the screen
+            f.AddSurvey.PerformClick()
+            Assert.Equal(9, f.GridWellData.DataRows.Count)
+            RightClickRow(v, 3)
+            f.InsertSurvey.PerformClick()
+            Assert.Equal(10, f.GridWellData.DataRows.Count)
+            RightClickRow(v, 1)
+            f.DeleteSurvey.PerformClick()
+            ClickCell(v, 3, "Inc") : v.BeginEdit(True) : v.EditingControl.Text = "10" : Assert.True(v.EndEdit())
+            f.mnuSaveData.PerformClick()
+            f.OpenHawkEyeFile(file)
+            Assert.Equal({0.0, 1000, 1150, 1300, 1600, 2000, 2500, 3000, 3100}, CurXSurveys("3").XSurvey.Select(Function(s) s.MD).ToArray)
+            Assert.Equal(4.5, CurXSurveys("3").XSurvey(2).Inc, 6)
+            Assert.Equal(10, CurXSurveys("3").XSurvey(3).Inc, 6)
+            Assert.Equal(9, Rows("SELECT MD FROM SURVEYS WHERE Well_ID = 3").Length)
+        End Using
+    End Sub
+End Class
