@@ -296,8 +296,9 @@ Partial Public Class Form3D
 
         Dim curSurvey As XSurv = CurXSurveys(CStr(WellID))
 
-        ' An empty MagDate defaults to today. Rows(0) is whatever survinfo holds before the refill
-        ' below.
+        ' An empty MagDate defaults to today. Rows(0) is the well's survinfo row.
+        SurvinfoTableAdapter.Connection.ConnectionString = ConnectString
+        SurvinfoTableAdapter.FillByWellID(DataSet_Target.survinfo, WellID)
         Dim MagDate As Date = IIf(Convert.IsDBNull(DataSet_Target.survinfo.Rows(0)("MagDate")), Today, DataSet_Target.survinfo.Rows(0)("MagDate"))
 
         With curSurvey

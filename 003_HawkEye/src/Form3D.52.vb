@@ -438,13 +438,13 @@ Partial Public Class Form3D
             TargetLineExist = False
             ' Only a visible child node counts as an existing target line. Hidden ones do not add
             ' "TARGET LINES" to the prompt.
-            If CurXSurveys(CurContextCurve).CheckBoxCurve.Items.Count = 0 Then
+            If CurXSurveys(CStr(CurContextCurve)).CheckBoxCurve.Items.Count = 0 Then
                 TargetLineExist = False
             Else
                 Dim i As Integer = 0
-                For i = 0 To CurXSurveys(CurContextCurve).CheckBoxCurve.Items.Count - 1
+                For i = 0 To CurXSurveys(CStr(CurContextCurve)).CheckBoxCurve.Items.Count - 1
                     Dim CbxTargetLine As Xceed.SmartUI.Controls.OptionList.CheckBoxNode
-                    CbxTargetLine = CurXSurveys(CurContextCurve).CheckBoxCurve.Items(i)
+                    CbxTargetLine = CurXSurveys(CStr(CurContextCurve)).CheckBoxCurve.Items(i)
                     If CbxTargetLine.Visible Then
                         TargetLineExist = True
                         Exit For
@@ -488,7 +488,7 @@ Partial Public Class Form3D
 
             If curCheckBoxCurve IsNot Nothing Then
                 curCheckBoxCurve.Checked = False
-                CurXSurveys(CurContextCurve).IsDeleted = True
+                CurXSurveys(CStr(CurContextCurve)).IsDeleted = True
 
                 curCheckBoxCurve.Visible = False
             End If

@@ -259,7 +259,7 @@ Namespace Global.Geo_Hawk
 
         ''' <summary>
         ''' The magnetic field at a date and place from the model file, unless UseOverride: then
-        ''' OverrideValues hold declination, field strength and dip. The declination, field and dip
+        ''' OverrideValues hold declination, field strength and dip; without the model file the values given stand. The declination, field and dip
         ''' come back in Declination, BField, Dip and in Mag.
         ''' </summary>
         Public Sub CalculateMagnetics(ByVal Geo As clsGEOProjection, ByVal MagDate As Date, ByVal MagFile As String, ByVal Latitude As Double,
@@ -268,6 +268,8 @@ Namespace Global.Geo_Hawk
                                       Optional ByRef UseOverride As Boolean = False, Optional ByRef OverrideValues() As Double = Nothing)
             If UseOverride AndAlso OverrideValues IsNot Nothing AndAlso OverrideValues.Length >= 3 Then
                 Mag = New clsGeoMag With {.magDeclination = OverrideValues(0), .magFieldStrength = OverrideValues(1), .MAGDIP = OverrideValues(2)}
+            ElseIf Not File.Exists(If(MagFile, "")) Then
+                Mag = New clsGeoMag With {.magDeclination = Declination, .magFieldStrength = BField, .MAGDIP = Dip}
             Else
                 Mag = clsGeoMag.FromModel(MagFile, MagDate, Latitude, Longitude)
             End If

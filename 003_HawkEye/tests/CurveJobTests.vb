@@ -49,6 +49,11 @@ Public Class CurveJobTests
         Run(LT_Viewer.frm3D, "RowSelector_MouseDown", LT_Viewer.frm3D.GridWellData.DataRows(Row).RowSelector, New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0))
     End Sub
 
+    ''' <summary>The user clicks a button of the main form (PerformClick needs the form on the screen).</summary>
+    Private Shared Sub Click(ByVal b As Control)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(b, {EventArgs.Empty})
+    End Sub
+
     ''' <summary>The user clicks a cell of the survey grid.</summary>
     Private Shared Sub ClickCell(ByVal v As DataGridView, ByVal Row As Integer, ByVal Field As String)
         v.CurrentCell = v.Rows(Row).Cells(Field)
@@ -77,12 +82,69 @@ Public Class CurveJobTests
             RightClickRow(v, 1)
             f.DeleteSurvey.PerformClick()
             ClickCell(v, 3, "Inc") : v.BeginEdit(True) : v.EditingControl.Text = "10" : Assert.True(v.EndEdit())
-            f.mnuSaveData.PerformClick()
+            Click(f.mnuSaveData)
             f.OpenHawkEyeFile(file)
             Assert.Equal({0.0, 1000, 1150, 1300, 1600, 2000, 2500, 3000, 3100}, CurXSurveys("3").XSurvey.Select(Function(s) s.MD).ToArray)
             Assert.Equal(4.5, CurXSurveys("3").XSurvey(2).Inc, 6)
             Assert.Equal(10, CurXSurveys("3").XSurvey(3).Inc, 6)
             Assert.Equal(9, Rows("SELECT MD FROM SURVEYS WHERE Well_ID = 3").Length)
+        End Using
+    End Sub
+
+    ''' <summary>While it lives, answers the next modal window of type T with Act (its fields filled, a button clicked) in place of the fixture's closer.</summary>
+    Private NotInheritable Class Answering(Of T As Form)
+        Implements IDisposable
+        Private WithEvents Tick As New Timer With {.Interval = 20}
+        Private ReadOnly Act As Action(Of T), Closer As Timer
+        Public Sub New(ByVal p As TestProject, ByVal Act As Action(Of T))
+            Me.Act = Act
+            Closer = CType(GetType(TestProject).GetField("_Closer", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(p), Timer)
+            Closer.Stop() : Tick.Start()
+        End Sub
+        Private Sub Tick_Tick(sender As Object, e As EventArgs) Handles Tick.Tick
+            Dim d As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(x) x.Modal)
+            If d IsNot Nothing Then Tick.Stop() : Act(d)
+        End Sub
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Tick.Dispose() : Closer.Start()
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' Job 45: well B edited to a new name from its tree menu and its magnetics typed into the magnetics window (Home >
+    ''' Magnetics on it as the current curve); well A deleted from its tree menu. The file opened again holds well B
+    ''' so named, with that declination, and no well A.
+    ''' </summary>
+    <Fact>
+    Public Sub CurveEditedDeletedAndItsMagneticsAreReadBack()
+        Using p As New TestProject
+            Dim file As String = OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            CurContextCurve = 4 : f.curCheckBoxCurve = CurXSurveys("4").CheckBoxCurve
+            Using New Answering(Of AddNewWellPath)(p, Sub(d)
+                                                       d.txtName.Text = "Well B2"
+                                                       d.btnOK.PerformClick()
+                                                   End Sub)
+                f.mnuEditWorkCurve.PerformClick()
+            End Using
+            indexCurrentCurve = "4"
+            Using New Answering(Of Form)(p, Sub(d)
+                                             d.Controls.OfType(Of TextBox).First.Text = "4.5"
+                                             d.Controls.OfType(Of CheckBox).First.Checked = True
+                                             d.AcceptButton.PerformClick()
+                                         End Sub)
+                Click(f.rbMagnetics)
+            End Using
+            CurContextCurve = 3 : f.curCheckBoxCurve = CurXSurveys("3").CheckBoxCurve
+            p.Answer = "Yes"
+            f.mnuDeleteWorkCurve.PerformClick()
+            p.Answer = Nothing
+            Click(f.mnuSaveData)
+            f.OpenHawkEyeFile(file)
+            Assert.False(CurXSurveys.IsContain(3))
+            Assert.Equal("Well B2", CurXSurveys("4").Curvename)
+            Assert.Equal(4.5, CDbl(Rows("SELECT Magnetic_Declination FROM survinfo WHERE Well_ID = 4")(0)(0)))
+            Assert.Empty(Rows("SELECT Well_ID FROM survinfo WHERE Well_ID = 3"))
         End Using
     End Sub
 End Class
