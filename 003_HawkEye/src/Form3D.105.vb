@@ -81,7 +81,7 @@ Partial Public Class Form3D
         Try
             Dim utm As String = My.Settings.UTM_HAWKEYEFilePath
             Dim install As String = Path.Combine(ApplicationPath, "InstallFiles", Path.GetFileName(utm))
-            If Not File.Exists(utm) AndAlso File.Exists(install) Then File.Copy(install, utm)
+            If Not File.Exists(utm) AndAlso File.Exists(install) Then Directory.CreateDirectory(Path.GetDirectoryName(utm)) : File.Copy(install, utm)
             If File.Exists(utm) Then CheckAndAddRows_UTMHawkEye(DriveName)
         Catch ex As Exception
             LogException(ex, "CheckUTM_HawkEye", "")
@@ -108,6 +108,7 @@ Partial Public Class Form3D
             If Not File.Exists(install) Then Return False
             If File.Exists(target) AndAlso File.GetLastWriteTime(target) >= File.GetLastWriteTime(install) Then Return False
             If File.Exists(target) Then DetachDatabase(target)
+            Directory.CreateDirectory(Path.GetDirectoryName(target))
             File.Copy(install, target, True)
             Delete_LogLdf(target)
             SaveSetting(strAppName, "Form3DSettings", "ISCWSAIsOK", "True")

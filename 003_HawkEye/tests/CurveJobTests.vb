@@ -147,4 +147,30 @@ Public Class CurveJobTests
             Assert.Empty(Rows("SELECT Well_ID FROM survinfo WHERE Well_ID = 3"))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Job 23: the survey tools of ISCWSA.mdf load as the start loads them and the tools window (IPM) lists them; Recalculate
+    ''' Model gives every station of both wells below the tie-in a position covariance that grows down the well.
+    ''' </summary>
+    <Fact>
+    Public Sub ToolListAndUncertaintyRecalculation()
+        Using p As New TestProject
+            OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            f.GetSurveyToolsList(True)
+            Assert.Equal("COMPASS`MWD", f.SurveyToolsList)
+            Click(f.IPM)
+            Dim tools As SurveyTools = Application.OpenForms.OfType(Of SurveyTools).Single
+            Assert.Equal({"COMPASS"}, tools.gridTools.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("ToolName").Value)).ToArray)
+            tools.Close()
+            Click(f.RecalculateModel)
+            For Each id In {"3", "4"}
+                Dim st = CurXSurveys(id).XSurvey
+                Assert.Equal(0, st(0).Covar11)
+                For k As Integer = 2 To st.Count - 1
+                    Assert.True(st(k).Covar11 + st(k).Covar22 + st(k).Covar33 > st(k - 1).Covar11 + st(k - 1).Covar22 + st(k - 1).Covar33, id & " at " & st(k).MD)
+                Next
+            Next
+        End Using
+    End Sub
 End Class
