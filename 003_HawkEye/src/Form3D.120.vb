@@ -13,7 +13,7 @@ Partial Public Class Form3D
     Public Hoverover As String = "", Screenmsg As String = "", ProHandleInfo As String = ""
     Public ZoomFactor3D As Single = 40, UserScale1 As Single, Floorscale As Single = 1
     Public RadiusSight(1) As Single
-    Public ISCWSASigma As Double = 2, APMDonPlan, APHoldToMD As Double, curSrollMD, LastCurpointMD, MaxScale As Double
+    Public ISCWSASigma As Double = 2, APMDonPlan, APHoldToMD As Double, curSrollMD, LastCurpointMD As Double
     Public targetNS(20), targetEW(20), targetTVD(20) As Double
     ''' <summary>The fields of the picked curve mesh's tag: 0 the curve type, 9 the curve's well id.</summary>
     Public CollisionCurve() As String = New String(9) {}

@@ -21,6 +21,19 @@ Partial Public Class Form3D
         RenderTV(0, False)
     End Sub
 
+    ''' <summary>The proximity panel's boxes: Calculate turns the least distance scan on or off; True, Normal and TVD the kinds of distance listed.</summary>
+    Private Sub ProximityBoxes_CheckedChanged(sender As Object, e As EventArgs) Handles chkCalculateProximity.CheckedChanged, chkTrueProximity.CheckedChanged,
+                                                                                        chkNormalProximity.CheckedChanged, chkTVDProximity.CheckedChanged
+        Dim isOn As Boolean = CType(sender, CheckBox).Checked
+        Select Case CType(sender, Control).Name
+            Case "chkCalculateProximity" : blnCalculateProximity = isOn
+            Case "chkTrueProximity" : blnTrueProximity = isOn
+            Case "chkNormalProximity" : blnNormalproximity = isOn
+            Case "chkTVDProximity" : blnTVDproximity = isOn
+        End Select
+        UpdateProximity()
+    End Sub
+
     ''' <summary>Sets the well tubes to diameter Diameter; each tube keeps its length (tag field 3).</summary>
     Public Sub ChangeWellDiameter(ByVal Diameter As Double)
         CasingMinRadius = Diameter

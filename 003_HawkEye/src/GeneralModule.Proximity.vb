@@ -63,7 +63,10 @@ Partial Public Module Proximity
     Public Sub ScanLeastDistances(ByVal blnLadder As Boolean, ByVal ProximityType As Integer, ByVal CurveSide As Single, ByVal Point As D3DVECTOR,
                                   ByVal CompCurve As Integer, ByVal RefCurve As Integer, ByVal RefStation As Integer, ByVal AnalysisCurve As Integer,
                                   ByVal MD As Double, ByVal StartStation As Integer)
-        If Not blnLadder Then ReDim TrueDistRecs(CurXSurveys.Count)
+        If Not blnLadder Then
+            ReDim TrueDistRecs(CurXSurveys.Count)
+            For i As Integer = 0 To TrueDistRecs.GetUpperBound(0) : TrueDistRecs(i).Info = New mindist : Next   ' no curve measured: ToCurve 0
+        End If
         If Not CurXSurveys.IsContain(CStr(RefCurve)) Then Exit Sub
         Dim ref As XSurv = CurXSurveys(CStr(RefCurve))
         If ref.XSurvey.Count = 0 Then Exit Sub

@@ -173,4 +173,29 @@ Public Class CurveJobTests
             Next
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Job 24: with well A the work curve, the view at 2500 ft on it and the 10000 ft scale, Calculate Proximity lists
+    ''' well B (the second well, "Curve4") in the proximity table: 845.71 ft away at its 2139.34 ft, with no left or right
+    ''' offset (the wells lie in one vertical plane, azimuths 45 and 225).
+    ''' </summary>
+    <Fact>
+    Public Sub ProximityPanelListsTheOtherWell()
+        Using p As New TestProject
+            OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            CurContextCurve = 3 : f.mnuWorkSet.PerformClick()
+            indexCurrentCurve = "3" : f.GoToMD(1, 2500)
+            blnForm3DLoading = False                                              ' as the form's Load leaves it
+            Try
+                f.rad10000.Checked = True
+                Click(f.rbCalcProximity)
+                f.UpdateProximity()
+            Finally
+                blnForm3DLoading = True
+            End Try
+            Dim row As DataRow = f.tblProximity.Rows.Cast(Of DataRow).Single
+            Assert.Equal({845.71, "True", 543.61, 0.0, "Curve4", 2139.34}, row.ItemArray.Take(6).ToArray)
+        End Using
+    End Sub
 End Class
