@@ -401,7 +401,7 @@ Partial Public Class Form3D
             r("Wellpath_NAME") = CurveName
             r("SurveyType") = SurveyType.ToUpper
             r("JobNO") = JobNo
-            r("Feet/Meters") = If(LENUNIT, "Feet", "Meters")
+            r("Feet/Meters") = If(LENUNIT, -1, 0)
             r("TIE_IN_NS") = TieNS : r("TIE_IN_EW") = TieEW : r("TIE_IN_TVD") = TieTVD
             r("AutoCadColor") = CurveColor
             r("LineType") = 0

@@ -369,11 +369,11 @@ Public Module GeneralModule
         End Try
     End Sub
 
-    ''' <summary>Reads lines up to a line holding only "~" and returns them joined.</summary>
+    ''' <summary>Reads lines up to a section mark (a line starting with "~", as the report templates' ~L and ~C) and returns them joined.</summary>
     Public Function ReadToTild(ByVal Reader As TextReader) As String
         Dim lines As New List(Of String)
         Dim line As String = Reader.ReadLine
-        Do While line IsNot Nothing AndAlso line.Trim <> "~"
+        Do While line IsNot Nothing AndAlso Not line.TrimStart.StartsWith("~")
             lines.Add(line)
             line = Reader.ReadLine
         Loop

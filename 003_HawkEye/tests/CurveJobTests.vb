@@ -91,22 +91,48 @@ Public Class CurveJobTests
         End Using
     End Sub
 
-    ''' <summary>While it lives, answers the next modal window of type T with Act (its fields filled, a button clicked) in place of the fixture's closer.</summary>
-    Private NotInheritable Class Answering(Of T As Form)
+    ''' <summary>
+    ''' While it lives, answers the modal windows that open next in place of the fixture's closer: each window of the type of
+    ''' the next step with that step (its fields filled, a button clicked; a step may open the next window itself), any other
+    ''' closed, its caption kept in Others.
+    ''' </summary>
+    Private NotInheritable Class Answering
         Implements IDisposable
+        Public ReadOnly Others As New List(Of String)
         Private WithEvents Tick As New Timer With {.Interval = 20}
-        Private ReadOnly Act As Action(Of T), Closer As Timer
-        Public Sub New(ByVal p As TestProject, ByVal Act As Action(Of T))
-            Me.Act = Act
+        Private ReadOnly Steps As New Queue(Of KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))), Handled As New HashSet(Of Form), Errors As New List(Of Exception), Closer As Timer
+        Public Sub New(ByVal p As TestProject)
             Closer = CType(GetType(TestProject).GetField("_Closer", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(p), Timer)
             Closer.Stop() : Tick.Start()
         End Sub
+        ''' <summary>The next window of type T gets Act.</summary>
+        Public Function Answer(Of T As Form)(ByVal Act As Action(Of T)) As Answering
+            Steps.Enqueue(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(Function(d) TypeOf d Is T, Sub(d) Act(CType(d, T))))
+            Return Me
+        End Function
         Private Sub Tick_Tick(sender As Object, e As EventArgs) Handles Tick.Tick
-            Dim d As T = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(x) x.Modal)
-            If d IsNot Nothing Then Tick.Stop() : Act(d)
+            Dim d As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x.Modal AndAlso Not Handled.Contains(x))
+            If d Is Nothing Then Exit Sub
+            Handled.Add(d)
+            If Steps.Count = 0 OrElse Not Steps.Peek.Key(d) Then
+                Dim fi = d.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                Others.Add(d.Text & If(fi Is Nothing, "", ": " & CStr(fi.GetValue(d)))) : d.Close()
+                Exit Sub
+            End If
+            ' Posted, not run here: a timer does not tick again while its handler runs, and a step may open the next window.
+            Dim act As Action(Of Form) = Steps.Dequeue().Value
+            d.BeginInvoke(New MethodInvoker(Sub()
+                                                Try
+                                                    act(d)
+                                                Catch ex As Exception
+                                                    Errors.Add(New Exception(d.GetType.Name & " """ & d.Text & """: " & ex.Message, ex)) : d.Close()
+                                                End Try
+                                            End Sub))
         End Sub
+        ''' <summary>Ends the answering; a step that failed fails the test here.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
             Tick.Dispose() : Closer.Start()
+            If Errors.Count > 0 Then Throw New AggregateException(Errors)
         End Sub
     End Class
 
@@ -121,14 +147,14 @@ Public Class CurveJobTests
             Dim file As String = OpenWithTwoWells(p)
             Dim f As Form3D = p.Form
             CurContextCurve = 4 : f.curCheckBoxCurve = CurXSurveys("4").CheckBoxCurve
-            Using New Answering(Of AddNewWellPath)(p, Sub(d)
-                                                       d.txtName.Text = "Well B2"
-                                                       d.btnOK.PerformClick()
-                                                   End Sub)
+            Using New Answering(p).Answer(Of AddNewWellPath)(Sub(d)
+                                                                 d.txtName.Text = "Well B2"
+                                                                 d.btnOK.PerformClick()
+                                                             End Sub)
                 f.mnuEditWorkCurve.PerformClick()
             End Using
             indexCurrentCurve = "4"
-            Using New Answering(Of Form)(p, Sub(d)
+            Using New Answering(p).Answer(Of Form)(Sub(d)
                                              d.Controls.OfType(Of TextBox).First.Text = "4.5"
                                              d.Controls.OfType(Of CheckBox).First.Checked = True
                                              d.AcceptButton.PerformClick()
