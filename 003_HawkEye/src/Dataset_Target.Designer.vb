@@ -305,7 +305,7 @@ Partial Public Class Dataset_Target
     Public Class tblJOBDataTable
         Inherits TypedDataTable(Of DataRow)
         Public Sub New()
-            MyBase.New("tblJOB", "Job ID*:s,Company:s,Location:s,API JOB #:s,Rig Name:s,State/Province:s,County/Parish:s,Country:s,Comment:s,UNUSEDSTR2:s")
+            MyBase.New("tblJOB", "Job ID*:s100,Company:s,Location:s,API JOB #:s,Rig Name:s,State/Province:s,County/Parish:s,Country:s,Comment:s,UNUSEDSTR2:s")
         End Sub
         Public Function FindByJob_ID(ByVal Job_ID As String) As DataRow
             Return FindRow(Job_ID)
@@ -773,7 +773,7 @@ End Class
 
 ''' <summary>
 ''' Shared base of the typed DataTables: the columns come from a list "Name:type,..." where the type
-''' is i (Integer), d (Double), s (String), t (Date), b (Boolean) or x (Byte()); a name ending in *
+''' is i (Integer), d (Double), s (String; sN at most N characters), t (Date), b (Boolean) or x (Byte()); a name ending in *
 ''' is part of the primary key, one ending in + is a key the database numbers (an identity), one ending in
 ''' ! is a key in the database only, which the program sets after adding the row.
 ''' </summary>
@@ -788,6 +788,8 @@ Public Class TypedDataTable(Of TRow As DataRow)
         For Each item As String In columnList.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
             Dim parts() As String = item.Trim.Split(":"c)
             Dim col As DataColumn = Columns.Add(parts(0).TrimEnd("*"c, "+"c, "!"c), ColumnType(parts(1)))
+            ' Text columns are as long as the file's (sN: N characters, s: NVARCHAR(MAX)).
+            If col.DataType Is GetType(String) Then col.MaxLength = If(parts(1).Length > 1, CInt(parts(1).Substring(1)), Integer.MaxValue)
             If parts(0).EndsWith("+") Then
                 col.AutoIncrement = True : col.AutoIncrementSeed = -1 : col.AutoIncrementStep = -1
             End If

@@ -280,7 +280,7 @@ Partial Public Class Form3D
                     End Select
                 Else
                     CalculateMagneticsForCurve(CurveID)
-                    .Curve = CurXSurveys.Item(CurveID)
+                    .Curve = CurXSurveys.Item(CStr(CurveID))
                 End If
                 Dim StrImagePath As String = ApplicationPath & "\Snapshots\LastCoverSnapshot.bmp"
                 JpgPath = ApplicationPath & "\SnapShots"

@@ -348,8 +348,11 @@ Public Class JobInformation
             If selectedJobID <> "System.Data.DataRowView" Then
                 ' Choosing the create-new entry refills the list with blnEnterNewJob set, which
                 ' adds and selects the strNewJobID row. Exit here so the placeholder row is never
-                ' loaded into the fields.
+                ' loaded into the fields. The refill itself selects the entry again on the way
+                ' (Mono raises this event while the bound table is cleared and refilled): once the
+                ' new job is being entered, that is not a new choice.
                 If selectedJobID = strCreateNewJobID Then
+                    If blnEnterNewJob Then Exit Sub
                     blnEnterNewJob = True
                     FillcmbJobIDsWithHawkeye(ConnectString)
                     Exit Sub

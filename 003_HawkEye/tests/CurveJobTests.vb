@@ -224,4 +224,30 @@ Public Class CurveJobTests
             Assert.Equal({845.71, "True", 543.61, 0.0, "Curve4", 2139.34}, row.ItemArray.Take(6).ToArray)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Job 49: Job on well A's tree menu opens the job window; the user picks Create New Job, types the job ID and its
+    ''' company and presses OK. The file opened again holds the job and well A carries it.
+    ''' </summary>
+    <Fact>
+    Public Sub JobInformationIsReadBack()
+        Using p As New TestProject
+            Dim file As String = OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            indexCurrentCurve = "3"
+            Using New Answering(p).Answer(Of JobInformation)(
+                      Sub(j)
+                          j.Job_IDComboBox.SelectedValue = strCreateNewJobID
+                          j.Job_IDComboBox.Text = "J-100"
+                          j.CompanyTextBox.Text = "Acme Drilling"
+                          j.btnOK.PerformClick()
+                      End Sub)
+                f.mnuWorkJob.PerformClick()
+            End Using
+            Click(f.mnuSaveData)
+            f.OpenHawkEyeFile(file)
+            Assert.Equal("J-100", CurXSurveys("3").Jobno)
+            Assert.Equal("Acme Drilling", CStr(Rows("SELECT Company FROM tblJOB WHERE [Job ID] = 'J-100'").Single()(0)))
+        End Using
+    End Sub
 End Class
