@@ -250,4 +250,30 @@ Public Class CurveJobTests
             Assert.Equal("Acme Drilling", CStr(Rows("SELECT Company FROM tblJOB WHERE [Job ID] = 'J-100'").Single()(0)))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Job 48: Casing on well A's tree menu opens the casing editor; Add Layer twice and OK keep two casings of well A in
+    ''' the file (20 in from the top, then a second from where the first is set), which the file opened again still holds.
+    ''' </summary>
+    <Fact>
+    Public Sub CasingsAreSavedWithTheWell()
+        Using p As New TestProject
+            Dim file As String = OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            indexCurrentCurve = "3"
+            Using New Answering(p).Answer(Of Casing)(
+                      Sub(c)
+                          c.btnAddLayer.PerformClick()
+                          c.btnAddLayer.PerformClick()
+                          c.btnOK.PerformClick()
+                      End Sub)
+                f.mnuWorkCasing.PerformClick()
+            End Using
+            f.OpenHawkEyeFile(file)
+            Dim cs = Rows("SELECT Size, [Top Depth], [Set Depth] FROM tblWellPathCasing WHERE Well_ID = 3 ORDER BY [Top Depth]")
+            Assert.Equal(2, cs.Length)
+            Assert.Equal(20.0, CDbl(cs(0)("Size")))
+            Assert.Equal(CDbl(cs(0)("Set Depth")), CDbl(cs(1)("Top Depth")))
+        End Using
+    End Sub
 End Class

@@ -139,6 +139,7 @@ Namespace Xceed.Grid
 
     Public Class Row
         Inherits GridElement
+        Implements ISupportInitialize
         Friend R As DataGridViewRow
         Private mVisible As Boolean = True
         Private mHeight As Integer
@@ -147,6 +148,12 @@ Namespace Xceed.Grid
 
         Public Sub New()
             RowSelector = New RowSelector(Me)
+        End Sub
+        ''' A designer sets a row template's properties between these; each already shows as it is set.
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+            Apply()
         End Sub
         Public Property Visible As Boolean
             Get
