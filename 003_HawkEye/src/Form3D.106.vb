@@ -110,8 +110,8 @@ Partial Public Class Form3D
     End Sub
 
     ''' <summary>
-    ''' The open project's saved view: its WinSURV3DSettings row (made with empty lists when missing, its last structure
-    ''' open where it has one, the camera on no curve) alone in DataSet_Target, read into CurProject.
+    ''' The open project's saved view: its WinSURV3DSettings row (made with empty lists when missing, the camera on no
+    ''' curve; a real-time job's last structure open) alone in DataSet_Target, read into CurProject.
     ''' </summary>
     Private Sub GetProjectSettings()
         Dim ta As New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter
@@ -122,7 +122,7 @@ Partial Public Class Form3D
         Next
         t.AcceptChanges()
         If t.Rows.Count = 0 Then
-            t.Rows.Add(CurProject.Project_ID, -1, -1, If(CurProject.LastStructure > 0, CStr(CurProject.LastStructure), "~"), "~", "~", "0|0|0|0|0|0|0.85|-1.32|200|0|0|0", "")
+            t.Rows.Add(CurProject.Project_ID, -1, -1, If(intViewer <> TypeUsage.Field AndAlso CurProject.LastStructure > 0, CStr(CurProject.LastStructure), "~"), "~", "~", "0|0|0|0|0|0|0.85|-1.32|200|0|0|0", "")
             ta.Update(t)
         End If
         Dim r As DataRow = t.Rows(0)

@@ -79,24 +79,38 @@ Public Class CollisionDetection
     End Sub
 End Class
 
-''' <summary>The lithology table editor.</summary>
+''' <summary>
+''' The lithology editor: the formations of the curve (LithologySender "CUR": tblWellpathFormation rows of CurContextCurve)
+''' or of the open structure ("STR": tblStructFormation rows of CurProject.LastStructure); Save writes them back.
+''' </summary>
 Public Class Lithology
     Inherits Form
-    Private ReadOnly Adapter As New Dataset_TargetTableAdapters.tblLithologyTableAdapter
-    Private ReadOnly Table As New Dataset_Target.tblLithologyDataTable
+    Private ReadOnly Table As DataTable
 
     Public Sub New()
-        Text = "Lithology"
+        Dim forCurve As Boolean = LithologySender <> "STR"
+        Dim owner As Integer = If(forCurve, CurContextCurve, CurProject.LastStructure)
+        Text = "Lithology - " & If(forCurve AndAlso CurXSurveys.IsContain(CStr(owner)), CurXSurveys(CStr(owner)).Curvename, "Structure")
         Size = New Size(640, 400)
+        Dim save As Action
+        If forCurve Then
+            Dim t As New Dataset_Target.tblWellpathFormationDataTable, a As New Dataset_TargetTableAdapters.tblWellpathFormationTableAdapter
+            a.FillByWellID(t, owner) : Table = t : save = Sub() a.Update(t)
+        Else
+            Dim t As New Dataset_Target.tblStructFormationDataTable, a As New Dataset_TargetTableAdapters.tblStructFormationTableAdapter
+            a.FillByStructID(t, owner) : Table = t : save = Sub() a.Update(t)
+        End If
+        ' Struct_ID holds the owner: the well's ID in tblWellpathFormation, the structure's in tblStructFormation.
+        Table.Columns("Struct_ID").DefaultValue = owner
         Dim grid As New DataGridView With {.Dock = DockStyle.Fill, .DataSource = Table}
-        Dim save As New Button With {.Text = "Save", .Dock = DockStyle.Bottom}
-        AddHandler save.Click, Sub()
-                                   Adapter.Update(Table)
-                                   DialogResult = DialogResult.OK
-                               End Sub
+        Dim btnSave As New Button With {.Text = "Save", .Dock = DockStyle.Bottom}
+        AddHandler btnSave.Click, Sub()
+                                      grid.EndEdit()
+                                      save()
+                                      DialogResult = DialogResult.OK
+                                  End Sub
         Controls.Add(grid)
-        Controls.Add(save)
-        Adapter.Fill(Table)
+        Controls.Add(btnSave)
     End Sub
 End Class
 

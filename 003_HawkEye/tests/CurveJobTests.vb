@@ -201,8 +201,8 @@ Public Class CurveJobTests
     End Sub
 
     ''' <summary>
-    ''' Job 24: with well A the work curve, the view at 2500 ft on it and the 10000 ft scale, Calculate Proximity lists
-    ''' well B (the second well, "Curve4") in the proximity table: 845.71 ft away at its 2139.34 ft, with no left or right
+    ''' Job 24: with both wells ticked in the tree, well A the work curve, the view at 2500 ft on it and the 10000 ft scale, Calculate Proximity lists
+    ''' well B (the second well) in the proximity table: 845.71 ft away at its 2139.34 ft, with no left or right
     ''' offset (the wells lie in one vertical plane, azimuths 45 and 225).
     ''' </summary>
     <Fact>
@@ -210,6 +210,7 @@ Public Class CurveJobTests
         Using p As New TestProject
             OpenWithTwoWells(p)
             Dim f As Form3D = p.Form
+            For Each id In {"3", "4"} : CurXSurveys(id).CheckBoxCurve.Checked = True : Next   ' both wells ticked in the tree
             CurContextCurve = 3 : f.mnuWorkSet.PerformClick()
             indexCurrentCurve = "3" : f.GoToMD(1, 2500)
             blnForm3DLoading = False                                              ' as the form's Load leaves it
@@ -220,8 +221,9 @@ Public Class CurveJobTests
             Finally
                 blnForm3DLoading = True
             End Try
-            Dim row As DataRow = f.tblProximity.Rows.Cast(Of DataRow).Single
-            Assert.Equal({845.71, "True", 543.61, 0.0, "Curve4", 2139.34}, row.ItemArray.Take(6).ToArray)
+            ' The field viewer opens the file without its structure, so its placeholder "Default" curve is listed too.
+            Dim row As DataRow = f.tblProximity.Rows.Cast(Of DataRow).Single(Function(r) CStr(r(4)) = CurXSurveys("4").Curvename)
+            Assert.Equal({845.71, "True", 543.61, 0.0, CurXSurveys("4").Curvename, 2139.34}, row.ItemArray.Take(6).ToArray)
         End Using
     End Sub
 
@@ -274,6 +276,35 @@ Public Class CurveJobTests
             Assert.Equal(2, cs.Length)
             Assert.Equal(20.0, CDbl(cs(0)("Size")))
             Assert.Equal(CDbl(cs(0)("Set Depth")), CDbl(cs(1)("Top Depth")))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 26: Lithology on well A's tree menu (well A the work curve) opens its formations; a formation typed in from
+    ''' 1200 to 1500 ft and saved is read back from the file with the well, and the lithology shown with the work curve
+    ''' spans it.
+    ''' </summary>
+    <Fact>
+    Public Sub LithologyOfTheCurveIsSavedAndShown()
+        Using p As New TestProject
+            Dim file As String = OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            CurContextCurve = 3 : f.mnuWorkSet.PerformClick()
+            indexCurrentCurve = "3" : Lithology_Data.WellID = 3
+            Using New Answering(p).Answer(Of Lithology)(
+                      Sub(l)
+                          Dim t As DataTable = CType(l.Controls.OfType(Of DataGridView).Single.DataSource, DataTable)
+                          Dim r As DataRow = t.NewRow
+                          r("Name") = "Sand A" : r("Top") = 1200 : r("Bottom") = 1500
+                          t.Rows.Add(r)
+                          l.Controls.OfType(Of Button).Single.PerformClick()
+                      End Sub)
+                f.mnuWorkLithology.PerformClick()
+            End Using
+            Assert.Equal(1200, Lithology_Data.MinD)
+            Assert.Equal(1500, Lithology_Data.MaxD)
+            f.OpenHawkEyeFile(file)
+            Assert.Equal("Sand A", CStr(Rows("SELECT Name FROM tblWellpathFormation WHERE Struct_ID = 3").Single()(0)))
         End Using
     End Sub
 End Class
