@@ -178,14 +178,14 @@ Partial Public Class Form3D
         Call New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter().Update(DataSet_Target.WinSURV3DSettings)
     End Sub
 
-    ''' <summary>Keeps each open curve's view settings (as the curve loader reads them back), display flag, colour and name in its survinfo row.</summary>
+    ''' <summary>Keeps each open curve's view settings (as the curve loader reads them back), display flag, colour and name in its survinfo row, and its stations, when changed, in SURVEYS; the default curve of a project without one (slot 0) has no row.</summary>
     Public Sub SaveSettingForEachCurve()
         If ConnectString = "" Then Exit Sub
         Using con As New SqlConnection(ConnectString)
             If Not OpenSQL_Connection(con) Then Exit Sub
             For i As Integer = 1 To CurXSurveys.Count
                 With CurXSurveys(i)
-                    If .IsDeleted Then Continue For
+                    If .IsDeleted OrElse .SlotID = 0 Then Continue For
                     Dim settings As String = String.Join("|", .IndexCurve, .LookAtMD, .LookAtStation, .CamRadius, .CamAngle, .CamVerAngle, .ShowSight, .FreeRotAnnotations, .TurnOnComments) &
                         "`" & .LookAtProjection & "`" & .ProjectionString & "`" & If(.IsCurrent, 1, 0) & "`" & .LithDirection & "`" &
                         String.Join("|", .XVSPMarks, .YVSPMarks, .XTopViewMarks, .YTopViewMarks)
@@ -198,6 +198,7 @@ Partial Public Class Form3D
                         cmd.Parameters.AddWithValue("@id", CInt(.Well_ID))
                         cmd.ExecuteNonQuery()
                     End Using
+                    ReadAndUpdateSurvey(CLng(.Well_ID))
                 End With
             Next
         End Using

@@ -13,7 +13,7 @@ Partial Public Class Form3D
     Public Hoverover As String = "", Screenmsg As String = "", ProHandleInfo As String = ""
     Public ZoomFactor3D As Single = 40, UserScale1 As Single, Floorscale As Single = 1
     Public RadiusSight(1) As Single
-    Public ISCWSASigma As Double = 2, APMDonPlan, APHoldToMD As Double, curSrollMD, LastCurpointMD, MaxScale As Double
+    Public ISCWSASigma As Double = 2, APMDonPlan, APHoldToMD As Double, curSrollMD, LastCurpointMD As Double
     Public targetNS(20), targetEW(20), targetTVD(20) As Double
     ''' <summary>The fields of the picked curve mesh's tag: 0 the curve type, 9 the curve's well id.</summary>
     Public CollisionCurve() As String = New String(9) {}
@@ -25,7 +25,7 @@ Partial Public Class Form3D
     Public PlansCurve As New SurveyCollection
     Public arrGCurve As New List(Of GCurve), arrGCurveID(100), arrGFromCurveID(100) As Integer
     Public VSPProjAnno(1000), TopViewProjAnno(1000), SlotAnnoTopView(1000) As Steema.TeeChart.Tools.Annotation
-    Public VSPAnnotations(,), TopViewAnnotations(,) As Steema.TeeChart.Tools.Annotation
+    Public VSPAnnotations(1000, 50), TopViewAnnotations(1000, 50) As Steema.TeeChart.Tools.Annotation
     Public clickedAnnotation As Steema.TeeChart.Tools.Annotation
     Public TargetSlots As Dataset_Target.SlotsDataTable
     Public APTieTVD, APTieInc, APTieAzm, APTieNS, APTieEW, APDLS1, APDLS2, APExtBefore, APExtAfter, APIncAtTarg1, APAzmatTarg1 As Double

@@ -54,7 +54,7 @@ Namespace Xceed.Grid
                 If value Is V.DataSource Then V.DataSource = Nothing
                 V.DataSource = value
                 Binding = False
-                SyncColumns()
+                SyncColumns(True)
             End Set
         End Property
 
@@ -179,8 +179,9 @@ Namespace Xceed.Grid
 
         ''' Builds the column list from the DataGridView's columns, keeping each field's column,
         ''' template cell and insertion cell (with their settings and handlers) across rebinding.
-        Friend Sub SyncColumns()
-            If mInit > 0 Then Return
+        ''' The columns follow the data source; Force: at once, within BeginInit/EndInit too, as binding a source makes its columns.
+        Friend Sub SyncColumns(Optional ByVal Force As Boolean = False)
+            If mInit > 0 AndAlso Not Force Then Return
             For Each c In Columns.Where(Function(x) Not cache.ContainsKey(x.FieldName)).ToList()
                 cache(c.FieldName) = c
             Next
@@ -412,14 +413,21 @@ Namespace Xceed.Grid
         End Sub
         Public ReadOnly Property Count As Integer
             Get
+                Sync()
                 Return G.V.Rows.Count
             End Get
         End Property
         Default Public ReadOnly Property Item(index As Integer) As DataRow
             Get
+                Sync()
                 Return G.RowOf(G.V.Rows(index))
             End Get
         End Property
+        ''' The rows follow the bound list, which a plain list changes without telling the grid.
+        Private Sub Sync()
+            Dim l = TryCast(G.V.DataSource, System.Collections.IList)
+            If l IsNot Nothing AndAlso l.Count <> G.V.Rows.Count Then CType(G.V.BindingContext(l, G.V.DataMember), CurrencyManager).Refresh()
+        End Sub
         Public Function IndexOf(row As DataRow) As Integer
             Return If(row Is Nothing OrElse row.R Is Nothing OrElse row.R.DataGridView IsNot G.V, -1, row.R.Index)
         End Function

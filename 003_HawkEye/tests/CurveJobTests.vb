@@ -1,0 +1,310 @@
+Imports System.Data
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+
+''' <summary>
+''' The planner's curve, report and editor jobs on a project file of the SQL Server stand-in, with two wells of our own
+''' surveys: each well a CSV file dropped on the 3-D view (ShowImportCSVForm), its well path dialog answered with OK.
+''' </summary>
+Public Class CurveJobTests
+    ''' <summary>Well A: vertical to 1000 ft, built to 30° at azimuth 45 by 2000 ft, held to 3000 ft.</summary>
+    Private Const WellA As String = "0,0,0" & vbLf & "500,0,0" & vbLf & "1000,0,0" & vbLf & "1300,9,45" & vbLf & "1600,18,45" & vbLf &
+                                    "2000,30,45" & vbLf & "2500,30,45" & vbLf & "3000,30,45"
+    ''' <summary>Well B: vertical to 800 ft, built to 20° at azimuth 225 by 1800 ft, held to 3000 ft.</summary>
+    Private Const WellB As String = "0,0,0" & vbLf & "500,0,0" & vbLf & "800,0,0" & vbLf & "1100,6,225" & vbLf & "1400,12,225" & vbLf &
+                                    "1800,20,225" & vbLf & "2400,20,225" & vbLf & "3000,20,225"
+
+    ''' <summary>Opens a new project file and imports wells A and B into it; returns the file. Their IDs are 3 and 4.</summary>
+    Private Shared Function OpenWithTwoWells(ByVal p As TestProject) As String
+        p.Form.CreateSceneObjects()
+        Dim file As String = p.Open("Wells")
+        p.Answer = "OK"
+        For Each w In {WellA, WellB}
+            Dim csv As String = Path.Combine(p.Folder, "well" & CurXSurveys.Count & ".csv")
+            IO.File.WriteAllText(csv, w)
+            p.Form.ShowImportCSVForm(csv)
+        Next
+        p.Answer = Nothing
+        Return file
+    End Function
+
+    ''' <summary>The rows of a query on the open project file.</summary>
+    Private Shared Function Rows(ByVal Sql As String) As DataRow()
+        Dim t As New DataTable
+        Using con As New Data.SqlClient.SqlConnection(ConnectString), da As New Data.SqlClient.SqlDataAdapter(Sql, con)
+            da.Fill(t)
+        End Using
+        Return t.Select()
+    End Function
+
+    ''' <summary>Runs a private method of the main form, as its control's event would.</summary>
+    Private Shared Function Run(ByVal f As Form3D, ByVal Name As String, ParamArray Args() As Object) As Object
+        Return GetType(Form3D).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(f, Args)
+    End Function
+
+    ''' <summary>The user right-clicks the row selector of a row of the survey grid, as for its menu.</summary>
+    Private Shared Sub RightClickRow(ByVal v As DataGridView, ByVal Row As Integer)
+        v.CurrentCell = Nothing : v.ClearSelection() : v.Rows(Row).Selected = True
+        Run(LT_Viewer.frm3D, "RowSelector_MouseDown", LT_Viewer.frm3D.GridWellData.DataRows(Row).RowSelector, New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0))
+    End Sub
+
+    ''' <summary>The user clicks a button of the main form (PerformClick needs the form on the screen).</summary>
+    Private Shared Sub Click(ByVal b As Control)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(b, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>The user clicks a cell of the survey grid.</summary>
+    Private Shared Sub ClickCell(ByVal v As DataGridView, ByVal Row As Integer, ByVal Field As String)
+        v.CurrentCell = v.Rows(Row).Cells(Field)
+        GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(v, {New DataGridViewCellEventArgs(v.Columns(Field).Index, Row)})
+    End Sub
+
+    ''' <summary>
+    ''' Job 43: in the survey grid of well A the user adds a survey at the end, inserts one above the fourth row,
+    ''' deletes the second row and types a new Inc at 1300 ft; Save Data keeps them in the file, and the file opened again shows
+    ''' the curve so edited.
+    ''' </summary>
+    <Fact>
+    Public Sub SurveyGridEditsAreReadBackAfterReopening()
+        Using p As New TestProject
+            Dim file As String = OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            CurContextCurve = 3 : f.mnuWorkSet.PerformClick()
+            f.radOtherCurve.Checked = True : f.radWorkCurve.Checked = True
+            Dim v As DataGridView = f.GridWellData.Controls.OfType(Of DataGridView).First(Function(g) g.DataSource Is CurXSurveys("3").XSurvey)
+            v.CreateControl() : v.Dock = DockStyle.None : v.Size = New Drawing.Size(900, 400)   ' as the Surveys tab sizes it on the screen
+            f.AddSurvey.PerformClick()
+            Assert.Equal(9, f.GridWellData.DataRows.Count)
+            RightClickRow(v, 3)
+            f.InsertSurvey.PerformClick()
+            Assert.Equal(10, f.GridWellData.DataRows.Count)
+            RightClickRow(v, 1)
+            f.DeleteSurvey.PerformClick()
+            ClickCell(v, 3, "Inc") : v.BeginEdit(True) : v.EditingControl.Text = "10" : Assert.True(v.EndEdit())
+            Click(f.mnuSaveData)
+            f.OpenHawkEyeFile(file)
+            Assert.Equal({0.0, 1000, 1150, 1300, 1600, 2000, 2500, 3000, 3100}, CurXSurveys("3").XSurvey.Select(Function(s) s.MD).ToArray)
+            Assert.Equal(4.5, CurXSurveys("3").XSurvey(2).Inc, 6)
+            Assert.Equal(10, CurXSurveys("3").XSurvey(3).Inc, 6)
+            Assert.Equal(9, Rows("SELECT MD FROM SURVEYS WHERE Well_ID = 3").Length)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' While it lives, answers the modal windows that open next in place of the fixture's closer: each window of the type of
+    ''' the next step with that step (its fields filled, a button clicked; a step may open the next window itself), any other
+    ''' closed, its caption kept in Others.
+    ''' </summary>
+    Private NotInheritable Class Answering
+        Implements IDisposable
+        Public ReadOnly Others As New List(Of String)
+        Private WithEvents Tick As New Timer With {.Interval = 20}
+        Private ReadOnly Steps As New Queue(Of KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))), Handled As New HashSet(Of Form), Errors As New List(Of Exception), Closer As Timer
+        Public Sub New(ByVal p As TestProject)
+            Closer = CType(GetType(TestProject).GetField("_Closer", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(p), Timer)
+            Closer.Stop() : Tick.Start()
+        End Sub
+        ''' <summary>The next window of type T gets Act.</summary>
+        Public Function Answer(Of T As Form)(ByVal Act As Action(Of T)) As Answering
+            Steps.Enqueue(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(Function(d) TypeOf d Is T, Sub(d) Act(CType(d, T))))
+            Return Me
+        End Function
+        Private Sub Tick_Tick(sender As Object, e As EventArgs) Handles Tick.Tick
+            Dim d As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x.Modal AndAlso Not Handled.Contains(x))
+            If d Is Nothing Then Exit Sub
+            Handled.Add(d)
+            If Steps.Count = 0 OrElse Not Steps.Peek.Key(d) Then
+                Dim fi = d.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                Others.Add(d.Text & If(fi Is Nothing, "", ": " & CStr(fi.GetValue(d)))) : d.Close()
+                Exit Sub
+            End If
+            ' Posted, not run here: a timer does not tick again while its handler runs, and a step may open the next window.
+            Dim act As Action(Of Form) = Steps.Dequeue().Value
+            d.BeginInvoke(New MethodInvoker(Sub()
+                                                Try
+                                                    act(d)
+                                                Catch ex As Exception
+                                                    Errors.Add(New Exception(d.GetType.Name & " """ & d.Text & """: " & ex.Message, ex)) : d.Close()
+                                                End Try
+                                            End Sub))
+        End Sub
+        ''' <summary>Ends the answering; a step that failed fails the test here.</summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Tick.Dispose() : Closer.Start()
+            If Errors.Count > 0 Then Throw New AggregateException(Errors)
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' Job 45: well B edited to a new name from its tree menu and its magnetics typed into the magnetics window (Home >
+    ''' Magnetics on it as the current curve); well A deleted from its tree menu. The file opened again holds well B
+    ''' so named, with that declination, and no well A.
+    ''' </summary>
+    <Fact>
+    Public Sub CurveEditedDeletedAndItsMagneticsAreReadBack()
+        Using p As New TestProject
+            Dim file As String = OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            CurContextCurve = 4 : f.curCheckBoxCurve = CurXSurveys("4").CheckBoxCurve
+            Using New Answering(p).Answer(Of AddNewWellPath)(Sub(d)
+                                                                 d.txtName.Text = "Well B2"
+                                                                 d.btnOK.PerformClick()
+                                                             End Sub)
+                f.mnuEditWorkCurve.PerformClick()
+            End Using
+            indexCurrentCurve = "4"
+            Using New Answering(p).Answer(Of Form)(Sub(d)
+                                             d.Controls.OfType(Of TextBox).First.Text = "4.5"
+                                             d.Controls.OfType(Of CheckBox).First.Checked = True
+                                             d.AcceptButton.PerformClick()
+                                         End Sub)
+                Click(f.rbMagnetics)
+            End Using
+            CurContextCurve = 3 : f.curCheckBoxCurve = CurXSurveys("3").CheckBoxCurve
+            p.Answer = "Yes"
+            f.mnuDeleteWorkCurve.PerformClick()
+            p.Answer = Nothing
+            Click(f.mnuSaveData)
+            f.OpenHawkEyeFile(file)
+            Assert.False(CurXSurveys.IsContain(3))
+            Assert.Equal("Well B2", CurXSurveys("4").Curvename)
+            Assert.Equal(4.5, CDbl(Rows("SELECT Magnetic_Declination FROM survinfo WHERE Well_ID = 4")(0)(0)))
+            Assert.Empty(Rows("SELECT Well_ID FROM survinfo WHERE Well_ID = 3"))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 23: the survey tools of ISCWSA.mdf load as the start loads them and the tools window (IPM) lists them; Recalculate
+    ''' Model gives every station of both wells below the tie-in a position covariance that grows down the well.
+    ''' </summary>
+    <Fact>
+    Public Sub ToolListAndUncertaintyRecalculation()
+        Using p As New TestProject
+            OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            f.GetSurveyToolsList(True)
+            Assert.Equal("COMPASS`MWD", f.SurveyToolsList)
+            Click(f.IPM)
+            Dim tools As SurveyTools = Application.OpenForms.OfType(Of SurveyTools).Single
+            Assert.Equal({"COMPASS"}, tools.gridTools.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("ToolName").Value)).ToArray)
+            tools.Close()
+            Click(f.RecalculateModel)
+            For Each id In {"3", "4"}
+                Dim st = CurXSurveys(id).XSurvey
+                Assert.Equal(0, st(0).Covar11)
+                For k As Integer = 2 To st.Count - 1
+                    Assert.True(st(k).Covar11 + st(k).Covar22 + st(k).Covar33 > st(k - 1).Covar11 + st(k - 1).Covar22 + st(k - 1).Covar33, id & " at " & st(k).MD)
+                Next
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 24: with both wells ticked in the tree, well A the work curve, the view at 2500 ft on it and the 10000 ft scale, Calculate Proximity lists
+    ''' well B (the second well) in the proximity table: 845.71 ft away at its 2139.34 ft, with no left or right
+    ''' offset (the wells lie in one vertical plane, azimuths 45 and 225).
+    ''' </summary>
+    <Fact>
+    Public Sub ProximityPanelListsTheOtherWell()
+        Using p As New TestProject
+            OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            For Each id In {"3", "4"} : CurXSurveys(id).CheckBoxCurve.Checked = True : Next   ' both wells ticked in the tree
+            CurContextCurve = 3 : f.mnuWorkSet.PerformClick()
+            indexCurrentCurve = "3" : f.GoToMD(1, 2500)
+            blnForm3DLoading = False                                              ' as the form's Load leaves it
+            Try
+                f.rad10000.Checked = True
+                Click(f.rbCalcProximity)
+                f.UpdateProximity()
+            Finally
+                blnForm3DLoading = True
+            End Try
+            ' The field viewer opens the file without its structure, so its placeholder "Default" curve is listed too.
+            Dim row As DataRow = f.tblProximity.Rows.Cast(Of DataRow).Single(Function(r) CStr(r(4)) = CurXSurveys("4").Curvename)
+            Assert.Equal({845.71, "True", 543.61, 0.0, CurXSurveys("4").Curvename, 2139.34}, row.ItemArray.Take(6).ToArray)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 49: Job on well A's tree menu opens the job window; the user picks Create New Job, types the job ID and its
+    ''' company and presses OK. The file opened again holds the job and well A carries it.
+    ''' </summary>
+    <Fact>
+    Public Sub JobInformationIsReadBack()
+        Using p As New TestProject
+            Dim file As String = OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            indexCurrentCurve = "3"
+            Using New Answering(p).Answer(Of JobInformation)(
+                      Sub(j)
+                          j.Job_IDComboBox.SelectedValue = strCreateNewJobID
+                          j.Job_IDComboBox.Text = "J-100"
+                          j.CompanyTextBox.Text = "Acme Drilling"
+                          j.btnOK.PerformClick()
+                      End Sub)
+                f.mnuWorkJob.PerformClick()
+            End Using
+            Click(f.mnuSaveData)
+            f.OpenHawkEyeFile(file)
+            Assert.Equal("J-100", CurXSurveys("3").Jobno)
+            Assert.Equal("Acme Drilling", CStr(Rows("SELECT Company FROM tblJOB WHERE [Job ID] = 'J-100'").Single()(0)))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 48: Casing on well A's tree menu opens the casing editor; Add Layer twice and OK keep two casings of well A in
+    ''' the file (20 in from the top, then a second from where the first is set), which the file opened again still holds.
+    ''' </summary>
+    <Fact>
+    Public Sub CasingsAreSavedWithTheWell()
+        Using p As New TestProject
+            Dim file As String = OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            indexCurrentCurve = "3"
+            Using New Answering(p).Answer(Of Casing)(
+                      Sub(c)
+                          c.btnAddLayer.PerformClick()
+                          c.btnAddLayer.PerformClick()
+                          c.btnOK.PerformClick()
+                      End Sub)
+                f.mnuWorkCasing.PerformClick()
+            End Using
+            f.OpenHawkEyeFile(file)
+            Dim cs = Rows("SELECT Size, [Top Depth], [Set Depth] FROM tblWellPathCasing WHERE Well_ID = 3 ORDER BY [Top Depth]")
+            Assert.Equal(2, cs.Length)
+            Assert.Equal(20.0, CDbl(cs(0)("Size")))
+            Assert.Equal(CDbl(cs(0)("Set Depth")), CDbl(cs(1)("Top Depth")))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 26: Lithology on well A's tree menu (well A the work curve) opens its formations; a formation typed in from
+    ''' 1200 to 1500 ft and saved is read back from the file with the well, and the lithology shown with the work curve
+    ''' spans it.
+    ''' </summary>
+    <Fact>
+    Public Sub LithologyOfTheCurveIsSavedAndShown()
+        Using p As New TestProject
+            Dim file As String = OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            CurContextCurve = 3 : f.mnuWorkSet.PerformClick()
+            indexCurrentCurve = "3" : Lithology_Data.WellID = 3
+            Using New Answering(p).Answer(Of Lithology)(
+                      Sub(l)
+                          Dim t As DataTable = CType(l.Controls.OfType(Of DataGridView).Single.DataSource, DataTable)
+                          Dim r As DataRow = t.NewRow
+                          r("Name") = "Sand A" : r("Top") = 1200 : r("Bottom") = 1500
+                          t.Rows.Add(r)
+                          l.Controls.OfType(Of Button).Single.PerformClick()
+                      End Sub)
+                f.mnuWorkLithology.PerformClick()
+            End Using
+            Assert.Equal(1200, Lithology_Data.MinD)
+            Assert.Equal(1500, Lithology_Data.MaxD)
+            f.OpenHawkEyeFile(file)
+            Assert.Equal("Sand A", CStr(Rows("SELECT Name FROM tblWellpathFormation WHERE Struct_ID = 3").Single()(0)))
+        End Using
+    End Sub
+End Class
