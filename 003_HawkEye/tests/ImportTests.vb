@@ -155,6 +155,8 @@ Public Class ImportTests
             File.Copy(Path.Combine(GeneralModule.ApplicationPath, "InstallFiles", "UTM_HAWKEYE.mdf"), Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath)
             Dim edm As String = Path.Combine(p.Folder, "Gulf.edm.xml")
             File.WriteAllText(edm, TransferFile)
+            ' The file dialog opens in the folder of the last transfer file, which an earlier test's folder (deleted) may be.
+            SaveSetting(strAppName, "Form3DSettings", "CompassFolder", edm)
             Try
                 WithDialogs(p, Function(f)
                                    If TypeOf f Is frmFilterCompass Then
