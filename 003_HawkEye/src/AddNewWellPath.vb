@@ -40,6 +40,7 @@ Public Class AddNewWellPath
             NewCurveID = LT_Viewer.frm3D.AddNewWellPath(TieInNS, TieInEW, TieInTVD, SlotID, CurProject.GeoMagnetics, IIf(radSurvey.Checked, "SURVEY", "PROPOSAL"), False,
                                                         txtName.Text.Trim, IIf(radSurvey.Checked, -Color.Blue.ToArgb, -Color.Red.ToArgb), " ", blnFirst,
                                                         IIf(blnFirst, FirstMD, -9999.9999), FirstInc, FirstAzm, " ", 0.0000001, -9999.9999, 0, 0, 0, True, True)
+            If NewCurveID <> -1 Then LT_Viewer.frm3D.GetInputFromWinsurv3D_UsingXSurv(CurProject.Project_ID, NewCurveID, True, True, False, True, False)
         ElseIf CurXSurveys.IsContain(CStr(CurContextCurve)) Then
             With CurXSurveys(CStr(CurContextCurve))
                 .Curvename = txtName.Text.Trim

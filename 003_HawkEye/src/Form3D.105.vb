@@ -226,11 +226,7 @@ Partial Public Class Form3D
             SaveSetting(strAppName, "Form3DSettings", "strRecentFiles", String.Join("|", OpenedHawkeyeFiles.Cast(Of Object).Select(Function(o) CStr(o))))
             SaveSetting(strAppName, "Form3DSettings", "strRecentProjects", String.Join("|", OpenedProjects.Cast(Of Object).Select(Function(o) CStr(o))))
             If WindowState = FormWindowState.Normal Then SaveSetting(strAppName, "Form3DSettings", "SplitContainer1Dis", CStr(SplitContainer1.SplitterDistance))
-            If blnAll AndAlso CurProject IsNot Nothing Then
-                UpdateTblProjects()
-                UpdateWinSURV3DSettings()
-                SaveSettingForEachCurve()
-            End If
+            If blnAll AndAlso CurProject IsNot Nothing Then UpdateSettingsForProjectNode(False)
         Catch ex As Exception
             LogException(ex, "SaveGeneralSettings", "")
         End Try

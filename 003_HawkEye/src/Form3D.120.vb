@@ -84,7 +84,7 @@ Partial Public Class Form3D
     Public PreMDWhenMouseStopWheeling, StructAndSlotToMSL, InTargetTF, InRPM, InTorque, InROP, InFlowRate, APTieMD As Double
     Public dblProximityMinDist, InWOB, InDiffPress, dblDefault, dblMinInnerLH, dblScaleTrans, InHookload, InPipePress As Double
     Public dblMinOuterLH As Double
-    Public strAxisTitleFontName, str3DAxisFontName, strCurveChecked_Alerts, strSortSlot, strHDGM, strNodeInformation, StrTargetFontName, strDeleteTargets As String
+    Public strAxisTitleFontName, str3DAxisFontName, strCurveChecked_Alerts, strSortSlot, strHDGM, strNodeInformation, StrTargetFontName As String, strDeleteTargets As String = ""
     Public strSubseaDepth, strRKBTVD, strVerY, strVerX, strPlanY, strPlanX, strForm3DStatus, strBGGM As String
     Public strStatViewInc, strCompanyKey As String
     Public strCameraLookat, StructureOpenArray As String()

@@ -19,6 +19,7 @@ Partial Public Class Form3D
             m.Enable(blnWallsVisible)
         Next
         LookAtStation = Scene.CreateMeshBuilder("LookAtStation")
+        RigMesh = Scene.CreateMeshBuilder("RigMesh") : RigPointer = Scene.CreateMeshBuilder("RigPointer")
         Sight(0) = Scene.CreateMeshBuilder("Sig0")
         Sight(1) = Scene.CreateMeshBuilder("Sig1")
         FirstCyl = Scene.CreateMeshBuilder("FirstCyl")

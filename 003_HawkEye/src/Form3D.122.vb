@@ -56,10 +56,11 @@ Partial Public Class Form3D
         FillNode_WinSURV3D(Node)
     End Sub
 
-    ''' <summary>The project's targets in the target list; the scene's targets are rebuilt from it afterwards.</summary>
+    ''' <summary>The project's targets, as the scene holds them, in the target list; the scene's targets are rebuilt from it afterwards.</summary>
     Public Sub ShowTargetsList(ByVal SlotID As Integer, ByVal strFrom As String, ByVal CurveID As Integer, ByVal blnForCurve As Boolean)
         Try
             SetLogViewerTopMost(False)
+            RefreshTargetsData()
             Using f As New frmTargetsList
                 If blnForCurve AndAlso CurXSurveys.IsContain(CurveID) Then f.Text &= " - " & CurXSurveys(CStr(CurveID)).Curvename
                 f.ShowDialog(Me)
@@ -130,7 +131,7 @@ Partial Public Class Form3D
             ConvertLocalTieInToGridNorth(CurProject.NorthRef, 0, 0, EW, NS, CurProject.Convergence, 0, 0, E, N)
             If TargetName = "" Then TargetName = "Target Plane " & (XTARGETS.Count + 1)
             Dim TargetID As Integer = If(blnUpdate AndAlso IndTarget > 0 AndAlso IndTarget <= XTARGETS.Count, XTARGETS(IndTarget).TargetInfo.TARG_ID, 0)
-            Dim index As Integer = CreateNewTargetForProposal(TargetName, "LITH", "DEFAULT|TargetPlane", Size, Size, If(Thickness > 0, Thickness, -1), -1, -1,
+            Dim index As Integer = CreateNewTargetForProposal(TargetName, "LITH", "DEFAULT|" & CurProject.LastStructure & "|" & CurProject.LastDrillingSite & "|" & CurProject.Project_ID & "|TargetPlane", Size, Size, If(Thickness > 0, Thickness, -1), -1, -1,
                                                               Math.Max(0, ParentTargID), DipAngle, DipDir, E + CurProject.OriginEasting, N + CurProject.OriginNorthing, TVD,
                                                               TargetID:=TargetID, CurveID:=Math.Max(0, CurveID))
             If blnShow AndAlso index > 0 AndAlso chkBoxTargets IsNot Nothing AndAlso index <= chkBoxTargets.GetUpperBound(0) AndAlso chkBoxTargets(index) IsNot Nothing Then chkBoxTargets(index).Checked = True

@@ -3,11 +3,12 @@ Imports Surveys
 ' Form3D: survey rows into a curve, target geometry along and across the dip, comment positions.
 Partial Public Class Form3D
 
-    ''' <summary>The well's SURVEYS rows, by MD, as stations of Stations (their chart label offsets from ISCWSATYPE).</summary>
+    ''' <summary>The well's SURVEYS rows, by MD, become the stations of Stations (their chart label offsets from ISCWSATYPE).</summary>
     Public Sub GetDataTableForXSurv(ByVal WellID As Integer, ByVal Stations As SurveyCollection)
         SURVEYSTableAdapter.Connection.ConnectionString = ConnectString
         Dim t As New Dataset_Target.SURVEYSDataTable
         SURVEYSTableAdapter.FillByWellID(t, WellID)
+        Stations.Clear()
         For Each r As DataRow In t.Select("", "MD")
             Dim s As New Survey(CDbl(r("MD")), CDbl(r("Inc")), CDbl(r("AZIMUTH")), If(IsDBNull(r("Comment")), "", CStr(r("Comment")).Trim), If(IsDBNull(r("Type")), "", CStr(r("Type"))))
             s.BHAno = If(IsDBNull(r("BHANo")), 0, r("BHANo"))

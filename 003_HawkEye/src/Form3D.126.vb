@@ -49,6 +49,7 @@ Partial Public Class Form3D
         Next
         If XTARGETS IsNot Nothing Then
             For i As Integer = 1 To XTARGETS.Count
+                If XTARGETS(i).IsDeleted Then Continue For
                 With XTARGETS(i).TargetInfo
                     minN = Math.Min(minN, .NS) : maxN = Math.Max(maxN, .NS)
                     minE = Math.Min(minE, .EW) : maxE = Math.Max(maxE, .EW)

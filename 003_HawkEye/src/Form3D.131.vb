@@ -26,7 +26,7 @@ Partial Public Class Form3D
             .RKB_Dip = CSng(Row.RKB_DIP) : .RKB_TVD = CSng(Row.RKB_TVD) : .TVD_Offset = CSng(Row.TVD_Offset)
             .Diameter = CSng(Row.Circle_Diameter) : .Color = Row.Color : .Translucency = CInt(Row.Translucency)
             .Texture_Name = Row.Texture_Name & "" : .Filename = Row("Filename") & "" : .PolySides = Row.Polysides : .PolyCoords = Row("PolyCoords") & ""
-            .VerticesCoords = Row("VerticesCoords") & "" : .WallThickness = Row.Field5
+            .VerticesCoords = Row("VerticesCoords") & "" : .WallThickness = Val(Row("Field5") & "")
             CalcVS(.LocalEW, .LocalNS, .Closure, .ClDir)
         End With
         If blnFillGroup Then

@@ -168,8 +168,17 @@ Partial Public Class Form3D
         indexProposalCurve = -1
     End Sub
 
-    ''' <summary>A project without a structure: the default curve, current and plan curves reset.</summary>
+    ''' <summary>
+    ''' A project with no saved view: its last structure opens as a saved view of it would, with the curves of its
+    ''' slot; without a structure, the default curve, current and plan curves reset.
+    ''' </summary>
     Public Sub ProcessWhenNoPreviousRecord(ByVal nodeToFill As Object)
+        If CurProject.LastStructure > 0 AndAlso DataSet_Target.WinSURV3DSettings.Rows.Count > 0 Then
+            CurProject.OpenedStructures = CStr(CurProject.LastStructure)
+            DataSet_Target.WinSURV3DSettings.Rows(0)("OpenedStructures") = CurProject.OpenedStructures
+            SearchProjectRecord(nodeToFill)
+            Exit Sub
+        End If
         CreateDefaultXSurveys()
         CleanPlanCurve()
         IndexOfLookAtProjection = 0

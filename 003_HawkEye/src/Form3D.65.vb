@@ -345,33 +345,9 @@ Partial Public Class Form3D
                 End If
             End If
 
-            Dim intTargetID As Integer
             'UPDATE TARGET NAME IS SURVEY QC
-            If rbFirstTarget.Items.Count > 0 Then
-                For index As Integer = 0 To rbFirstTarget.Items.Count - 1
-                    intTargetID = XTARGETS(IndTarget).TargetInfo.TARG_ID
-                    ' Each button's Tag holds a target ID. The same index is used for
-                    ' rbSecondTarget, so both lists must keep the targets in the same order.
-                    If rbFirstTarget.Items(index).Tag = intTargetID Then   'It is the target with current targetid being changed
-                        Dim strNewText As String = XTARGETS(IndTarget).TargetInfo.NAME
-                        With CType(rbFirstTarget.Items(index), Button)
-                            .Text = .Text.Replace(.Text, strNewText)
-                        End With
-
-                        With CType(rbSecondTarget.Items(index), Button)
-                            .Text = .Text.Replace(.Text, strNewText)
-                        End With
-                        If rbFirstTarget.SelectedItem Is rbFirstTarget.Items(index) Then
-                            rbFirstTarget.SelectedItem = CType(rbFirstTarget.Items(index), Button)
-                        End If
-                        If rbSecondTarget.SelectedItem Is rbSecondTarget.Items(index) Then
-                            rbSecondTarget.SelectedItem = CType(rbSecondTarget.Items(index), Button)
-                        End If
-                        ' Only the first button with a matching ID is renamed.
-                        Exit For
-                    End If
-                Next
-            End If
+            ' The first and second target lists are bound to the targets' names, so they are bound again.
+            FillTargetsComboboxes()
 
             SetTargetList()
 

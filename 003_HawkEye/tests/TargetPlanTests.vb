@@ -1,0 +1,149 @@
+Imports System.Data
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xceed.SmartUI.Controls.TreeView
+
+Partial Public Class TargetPlanTests
+    ''' <summary>
+    ''' While Job runs, the modal windows that come up go to Answer (which fills them in and closes them when it knows
+    ''' them); the others are closed as the fixture closes them, their text kept in Shown.
+    ''' </summary>
+    Private Shared Sub WithDialogs(ByVal p As TestProject, ByVal Answer As Func(Of Form, Boolean), ByVal Job As Action)
+        Dim fixture As Timer = CType(GetType(TestProject).GetField("_Closer", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(p), Timer)
+        Dim mine As New Timer With {.Interval = 100}
+        AddHandler mine.Tick, Sub()
+                                  For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible).ToArray
+                                      If Not Answer(f) Then
+                                          Dim b As Button = f.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text.Replace("&", "") = p.Answer)
+                                          p.Shown.Add(f.Text)
+                                          If b IsNot Nothing Then b.PerformClick() Else f.Close()
+                                      End If
+                                  Next
+                              End Sub
+        fixture.Stop() : mine.Start()
+        Try
+            Job()
+        Finally
+            mine.Dispose() : fixture.Start()
+        End Try
+    End Sub
+
+    ''' <summary>The user clicks Button, as the button raises it (the form is not shown, so PerformClick would not).</summary>
+    Private Shared Sub Click(ByVal Button As Object)
+        Button.GetType.GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Button, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>The user right-clicks the tree node Item, as the tree raises it.</summary>
+    Private Shared Sub RightClick(ByVal p As TestProject, ByVal Item As Xceed.SmartUI.SmartItem)
+        GetType(Form3D).GetMethod("SmartTreeView1_ItemMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p.Form,
+            {p.Form.SmartTreeView1, New Xceed.SmartUI.SmartItemMouseEventArgs(Item, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))})
+    End Sub
+
+    Private Shared Function Find(ByVal n As Xceed.SmartUI.SmartItem, ByVal Tag As String) As Xceed.SmartUI.SmartItem
+        If n.Tag IsNot Nothing AndAlso n.Tag.ToString = Tag Then Return n
+        For Each c As Xceed.SmartUI.SmartItem In n.Items
+            Dim f = Find(c, Tag)
+            If f IsNot Nothing Then Return f
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' A project file with two wells of our own surveys, made as the user makes them: the list of Alpha's surveys copied
+    ''' and pasted over its work curve from the curve's menu, then Beta's list pasted into a new curve in a new slot 200 ft
+    ''' east of Alpha's.
+    ''' </summary>
+    Private Shared Function OpenTwoWells(ByVal p As TestProject) As String
+        p.Form.CreateSceneObjects()
+        Dim file As String = p.Open("Alpha")
+        Clipboard.SetText(String.Join(vbCr, "0" & vbTab & "0" & vbTab & "0", "1000" & vbTab & "0" & vbTab & "0", "2000" & vbTab & "20" & vbTab & "45", "3000" & vbTab & "40" & vbTab & "45"))
+        RightClick(p, Find(p.Root, "CUR`1"))
+        p.Answer = "Yes"
+        WithDialogs(p, Function(f) False, Sub() p.Form.mnuPasteList.PerformClick())
+        Clipboard.SetText(String.Join(vbCr, "0" & vbTab & "0" & vbTab & "0", "1500" & vbTab & "0" & vbTab & "0", "2500" & vbTab & "15" & vbTab & "90"))
+        RightClick(p, Find(p.Root, "CUR`1"))
+        WithDialogs(p, Function(f)
+                           If TypeOf f Is frmSlotEditor Then
+                               Dim s As frmSlotEditor = CType(f, frmSlotEditor)
+                               s.txtName.Text = "Beta" : s.txtEasting.Text = "200" : s.txtNorthing.Text = "0"
+                               s.btnOK.PerformClick()
+                           ElseIf TypeOf f Is AddNewWellPath Then
+                               Dim w As AddNewWellPath = CType(f, AddNewWellPath)
+                               w.txtName.Text = "Beta Actual" : w.radSurvey.Checked = True
+                               w.btnOK.PerformClick()
+                           Else
+                               Return False
+                           End If
+                           Return True
+                       End Function, Sub() p.Form.mnuAddNewCurveInNewSlot.PerformClick())
+        p.Answer = Nothing
+        Return file
+    End Function
+
+    ''' <summary>The rows of a table of the open project file.</summary>
+    Private Shared Function Rows(ByVal Table As String) As DataRow()
+        Dim t As New DataTable
+        Using da As New SqlClient.SqlDataAdapter("SELECT * FROM [" & Table & "]", ConnectString)
+            da.Fill(t)
+        End Using
+        Return t.Select
+    End Function
+
+    ''' <summary>A control or field of a form that the program's own files reach as Private or Friend.</summary>
+    Private Shared Function Part(ByVal Owner As Object, ByVal Name As String) As Object
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+        Dim p As PropertyInfo = Owner.GetType.GetProperty(Name, flags)
+        Return If(p IsNot Nothing, p.GetValue(Owner), Owner.GetType.GetField(Name, flags).GetValue(Owner))
+    End Function
+
+    Private Shared Sub Dump(ByVal n As Object, ByVal depth As Integer, ByVal sb As Text.StringBuilder)
+        sb.AppendLine(New String(" "c, depth * 2) & n.Text & " tag=" & If(n.Tag Is Nothing, "", Left(n.Tag.ToString, 20)))
+        For Each c In n.Items
+            Dump(c, depth + 1, sb)
+        Next
+    End Sub
+
+    ''' <summary>The user leaves the text box Box, as it raises it.</summary>
+    Private Shared Sub Validated(ByVal Box As Control)
+        GetType(Control).GetMethod("OnValidated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Box, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>
+    ''' Targets saved to the project file: a quick target at the work curve's last station (Switch Curve to the work
+    ''' curve, Add Quick Target), named in the target panel, cloned and gone to; the clone deleted from its menu in the
+    ''' tree; a target plane (Add Target Plane) moved to 2500 ft in the target list. Reopened, the file holds them so.
+    ''' </summary>
+    <Fact>
+    Public Sub TargetsEditedAreSavedToTheFile()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            Click(p.Form.rbSwitchCurve)
+            p.Form.RenderTV(0, True)
+            Click(p.Form.rbAddQuickTarget)
+            p.Form.tbtTargetName.Text = "Entry"
+            Validated(p.Form.tbtTargetName)
+            Click(p.Form.toolCloneTarget)
+            Dim clone As XTarget = p.Form.XTARGETS(p.Form.XTARGETS.Count)
+            Click(p.Form.toolGoToTarget)
+            Assert.Equal(CSng(-clone.TargetInfo.TVD), p.Form.CurTarCoor.y)
+            RightClick(p, p.Form.chkBoxTargets(clone.Index))
+            p.Answer = "Yes"
+            p.Form.mnuTarDelete.PerformClick()
+            Click(p.Form.rbAddTargetPlane)
+            WithDialogs(p, Function(f)
+                               If TypeOf f IsNot frmTargetsList Then Return False
+                               Dim g As DataGridView = CType(f, frmTargetsList).gridAuthor
+                               g.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells("NAME").Value).StartsWith("Target Plane")).Cells("TVD").Value = 2500
+                               CType(f, frmTargetsList).btnOK.PerformClick()
+                               f.Close()
+                               Return True
+                           End Function, Sub() Click(p.Form.rbTargetList_2))
+            p.Form.OpenHawkEyeFile(file)
+            Dim saved = Rows("TARGETS").Select(Function(r) CStr(r("NAME")) & "|" & CStr(r("SHAPE")) & "|" & Math.Round(CDbl(r("TVD")), 2) & "|" & Math.Round(CDbl(r("Northing")), 2)).ToArray
+            Dim last As Surveys.Survey = CurXSurveys("1").XSurvey(3)
+            Assert.Equal({"Alpha Target|CYLINDER|5000|1000", "Entry|CYLINDER|" & Math.Round(last.TVD, 2) & "|" & Math.Round(last.NS, 2), "Target Plane 4|LITH|2500|" & Math.Round(last.NS, 2)}, saved)
+            Assert.Equal({"Alpha Target", "Entry", "Target Plane 4"}, Enumerable.Range(1, p.Form.XTARGETS.Count).Select(Function(i) p.Form.XTARGETS(i).TargetInfo.NAME))
+        End Using
+    End Sub
+End Class
