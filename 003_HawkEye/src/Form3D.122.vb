@@ -148,6 +148,7 @@ Partial Public Class Form3D
     Public Sub EditHard_LeaseLine_Polygon()
         If XTARGETS Is Nothing OrElse IndTarget < 1 OrElse IndTarget > XTARGETS.Count Then Exit Sub
         curHardLineID = XTARGETS(IndTarget).TargetInfo.TARG_ID
+        GetCurrentTargetInfo(XTARGETS(IndTarget).TargetInfo, False)
         ShowHardLineEditor()
     End Sub
 

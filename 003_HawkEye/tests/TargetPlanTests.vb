@@ -55,6 +55,7 @@ Partial Public Class TargetPlanTests
     ''' east of Alpha's.
     ''' </summary>
     Private Shared Function OpenTwoWells(ByVal p As TestProject) As String
+        CurProject = Nothing            ' as at the program's start: no project open yet, none of an earlier test
         p.Form.CreateSceneObjects()
         Dim file As String = p.Open("Alpha")
         Clipboard.SetText(String.Join(vbCr, "0" & vbTab & "0" & vbTab & "0", "1000" & vbTab & "0" & vbTab & "0", "2000" & vbTab & "20" & vbTab & "45", "3000" & vbTab & "40" & vbTab & "45"))
@@ -102,6 +103,75 @@ Partial Public Class TargetPlanTests
         For Each c In n.Items
             Dump(c, depth + 1, sb)
         Next
+    End Sub
+
+    ''' <summary>The controls of a window, at every depth.</summary>
+    Private Shared Function Parts(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Parts(x)))
+    End Function
+
+    ''' <summary>Add Lease Line on the ribbon, the line named Name where the program asks for it; returns the editor it opens.</summary>
+    Private Shared Function AddLeaseLine(ByVal p As TestProject, ByVal Name As String) As LeaseLineEditor
+        WithDialogs(p, Function(f)
+                           Dim t As TextBox = Parts(f).OfType(Of TextBox).FirstOrDefault
+                           If t Is Nothing Then Return False
+                           t.Text = Name
+                           Parts(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
+                           Return True
+                       End Function, Sub() Click(p.Form.rbAddLeaseLine))
+        Return Application.OpenForms.OfType(Of LeaseLineEditor).Single
+    End Function
+
+    ''' <summary>
+    ''' The lease line editor: a lease line added from the ribbon opens in it with its default segment; four corners
+    ''' copied as east-north offsets are pasted over it, the line is closed and updated. Reopened, the file holds the
+    ''' closed outline, its last point back on the first.
+    ''' </summary>
+    <Fact>
+    Public Sub LeaseLineEditedIsSavedToTheFile()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            Dim ed As LeaseLineEditor = AddLeaseLine(p, "North lease")
+            Assert.Equal("Lease Line Editor", ed.Text)
+            Assert.Equal(2, ed.Grid.DataRows.Count)
+            Clipboard.SetText(String.Join(vbCr, "-500" & vbTab & "-500", "1500" & vbTab & "-500", "1500" & vbTab & "1500", "-500" & vbTab & "1500"))
+            Click(ed.PasteByEW_NS)
+            ed.chkClosedLine.Checked = True
+            Click(ed.btnUpdate)
+            ed.Close()
+            p.Form.OpenHawkEyeFile(file)
+            Dim line As DataRow = Rows("TARGETS").Single(Function(r) CStr(r("NAME")) = "North lease")
+            Assert.Equal("LEASE LINE", line("SHAPE"))
+            Dim pts = Rows("TARGPOLY").Where(Function(r) r("TARG ID").Equals(line("TARG_ID"))).OrderBy(Function(r) CInt(r("ORDER"))).Select(Function(r) CDbl(r("X Point")) & "," & CDbl(r("Y Point")))
+            Assert.Equal({"-500,-500", "1500,-500", "1500,1500", "-500,1500", "-500,-500"}, pts)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A lease line hidden from its menu in the tree (Hide) leaves the scene, and the picking that turns lines off and
+    ''' on again leaves it off; reopened, it is still hidden and unticked; ticked, it shows again.
+    ''' </summary>
+    <Fact>
+    Public Sub LeaseLineHiddenStaysHidden()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            AddLeaseLine(p, "North lease").Close()
+            Dim x As XTarget = p.Form.XTARGETS(2)
+            Assert.True(x.TargetMesh.IsMeshEnabled)
+            RightClick(p, p.Form.chkBoxTargets(2))
+            p.Form.mnuTargetHide.PerformClick()
+            Assert.False(x.TargetMesh.IsMeshEnabled)
+            p.Form.OnOffHardLeaseLines(False)
+            Assert.False(x.TargetMesh.IsMeshEnabled)
+            p.Form.OpenHawkEyeFile(file)
+            x = p.Form.XTARGETS(2)
+            Assert.Equal("North lease", x.TargetInfo.NAME)
+            Assert.False(p.Form.chkBoxTargets(2).Checked)
+            Assert.False(x.TargetMesh.IsMeshEnabled)
+            p.Form.chkBoxTargets(2).Checked = True
+            Assert.True(x.TargetMesh.IsMeshEnabled)
+            Assert.True(x.TargetInfo.Visible)
+        End Using
     End Sub
 
     ''' <summary>The user leaves the text box Box, as it raises it.</summary>

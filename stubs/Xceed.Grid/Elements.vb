@@ -139,9 +139,20 @@ Namespace Xceed.Grid
 
     Public Class Row
         Inherits GridElement
+        Implements ISupportInitialize
         Friend R As DataGridViewRow
         Private mVisible As Boolean = True
         Private mHeight As Integer
+        Private mInit As Integer
+
+        ''' What is set on the row between BeginInit and the last EndInit is shown at that EndInit.
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+            mInit += 1
+        End Sub
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+            If mInit > 0 Then mInit -= 1
+            If mInit = 0 Then Apply()
+        End Sub
         Public Property AutoHeightMode As AutoHeightMode
         Public ReadOnly Property RowSelector As RowSelector
 
