@@ -82,11 +82,15 @@ Partial Public Class Form3D
         DropProjectObjects()
     End Sub
 
-    ''' <summary>Drops the open project's curves (and their 3D meshes) and empties its node.</summary>
+    ''' <summary>Drops the open project's curves (and their 3D meshes and chart lines) and empties its node.</summary>
     Private Sub DropProjectObjects()
         For i As Integer = CurXSurveys.Count To 1 Step -1
             If CurXSurveys(i).IndexCurve >= 0 Then ClearCurveMeshes(CurXSurveys(i).IndexCurve, 0)
         Next
+        For Each l As Steema.TeeChart.Styles.FastLine In If(FastLinesVSP, {}).Concat(If(FastLinesTopView, {}))
+            If l IsNot Nothing Then l.Chart.Series.Remove(l)
+        Next
+        FastLinesVSP = Nothing : FastLinesTopView = Nothing
         CurXSurveys.Clear()
         indexWorkCurve = -1 : indexProposalCurve = -1 : indexCurrentCurve = -1
         OpenedProjectNode.Items.Clear()
@@ -109,7 +113,7 @@ Partial Public Class Form3D
         Next
     End Sub
 
-    ''' <summary>The open project's saved view: its WinSURV3DSettings row (made with empty lists when missing) alone in DataSet_Target, read into CurProject.</summary>
+    ''' <summary>The open project's saved view: its WinSURV3DSettings row (made with empty lists when missing) alone in DataSet_Target, read into CurProject with the structures shown (OpenTargets).</summary>
     Private Sub GetProjectSettings()
         Dim ta As New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter
         Dim t As DataTable = DataSet_Target.WinSURV3DSettings
@@ -129,6 +133,7 @@ Partial Public Class Form3D
         If Not IsDBNull(r("OpenedSlots")) Then CurProject.OpenedSlots = r("OpenedSlots")
         If Not IsDBNull(r("OpenedCurves")) Then CurProject.OpenedCurves = r("OpenedCurves")
         If Not IsDBNull(r("CameraSetup")) Then CurProject.CameraSetup = r("CameraSetup")
+        If Not IsDBNull(r("OpenTargets")) AndAlso CStr(r("OpenTargets")) <> "" Then CurProject.TurnOnStructures = r("OpenTargets")
     End Sub
 
     ''' <summary>The open project's row of tblProjects takes CurProject's last structure, slot, plot and geodetics.</summary>
@@ -150,7 +155,7 @@ Partial Public Class Form3D
         ta.Update(t)
     End Sub
 
-    ''' <summary>The open project's WinSURV3DSettings row takes the work and proposal curves and the open structures, slots and curves.</summary>
+    ''' <summary>The open project's WinSURV3DSettings row takes the work and proposal curves, the open structures, slots and curves, and the structures shown.</summary>
     Private Sub UpdateWinSURV3DSettings()
         If CurProject Is Nothing OrElse DataSet_Target.WinSURV3DSettings.Rows.Count = 0 Then Exit Sub
         With DataSet_Target.WinSURV3DSettings.Rows(0)
@@ -162,6 +167,7 @@ Partial Public Class Form3D
             .Item("OpenedSlots") = sl
             .Item("OpenedCurves") = cu
             If CurProject.CameraSetup IsNot Nothing Then .Item("CameraSetup") = CurProject.CameraSetup
+            .Item("OpenTargets") = CurProject.TurnOnStructures
         End With
         Call New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter().Update(DataSet_Target.WinSURV3DSettings)
     End Sub

@@ -136,11 +136,37 @@ Partial Public Class Form3D
                         .Tag = xs.IndexCurveType & "|" & idx & "|" & i & "|" & len & "|" & a.MD & "|" & a.TVD & "|" & sceneTVD * 0.05 & "|" & b.MD & "|" & a.Inc & "|" & xs.Well_ID
                     End With
                 Next
+                ShowCurveOnCharts(xs)
             Next
         Catch ex As Exception
             LogException(ex, "", "")
             If DebugMode Then MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "CreateWellPath")
         End Try
+    End Sub
+
+    ''' <summary>The curve on the vertical section (VS against absolute TVD) and on the plan view (EW against NS), shown while it is plotted.</summary>
+    Public Sub ShowCurveOnCharts(ByVal xs As XSurv)
+        Dim idx As Integer = xs.IndexCurve
+        If FastLinesVSP Is Nothing OrElse FastLinesVSP.GetUpperBound(0) < idx Then
+            ReDim Preserve FastLinesVSP(Math.Max(idx, MaxNoCurves))
+            ReDim Preserve FastLinesTopView(Math.Max(idx, MaxNoCurves))
+        End If
+        ShowOnCharts(xs, FastLinesVSP, FastLinesTopView, idx)
+    End Sub
+
+    ''' <summary>Curve xs as series Index of the section lines VSP and the plan lines Plan (made when missing).</summary>
+    Private Sub ShowOnCharts(ByVal xs As XSurv, ByVal VSP() As FastLine, ByVal Plan() As FastLine, ByVal Index As Integer)
+        For Each l In {New With {.Lines = VSP, .Chart = TChartVSP, .X = "VS", .Y = "AbsoluteTVD"}, New With {.Lines = Plan, .Chart = TChartTopView, .X = "EW", .Y = "NS"}}
+            If l.Lines(Index) Is Nothing Then l.Lines(Index) = New FastLine(l.Chart.Chart) With {.ZOrder = Index}
+            With l.Lines(Index)
+                .XValues.Order = ValueListOrder.None : .YValues.Order = ValueListOrder.None
+                .Title = xs.Curvename
+                .Color = Color.FromArgb(If(xs.LineColor > 0, -xs.LineColor, xs.LineColor))
+                .Visible = xs.plotflag
+                .XValues.DataMember = l.X : .YValues.DataMember = l.Y
+                .DataSource = xs.XSurvey
+            End With
+        Next
     End Sub
 
     ''' <summary>Destroys the curve's segment meshes from station FromStation on.</summary>

@@ -4,8 +4,6 @@ Imports Xceed.SmartUI.Controls.TreeView
 
 ' Form3D: targets in the database, the rebuild of the project's targets and their outlines on the 2D charts.
 Partial Public Class Form3D
-    Private ReadOnly TargetLinesVSP As New Dictionary(Of Integer, FastLine), TargetLinesTopView As New Dictionary(Of Integer, FastLine)
-
     ''' <summary>Deletes from the database the targets (and their points) whose positions strDeleteTargets lists.</summary>
     Public Sub DeleteMarkedTargets()
         Dim con As SqlConnection = TARGETSTableAdapter1.Connection
@@ -53,10 +51,15 @@ Partial Public Class Form3D
             Dim h As TrueVision3D.TVMesh = GetMesh("Handle" & i)
             If h IsNot Nothing Then h.Destroy()
         Next
-        For Each l As FastLine In TargetLinesVSP.Values.Concat(TargetLinesTopView.Values)
-            l.Chart.Series.Remove(l)
+        For Each faces As FastLine() In {TargetTopFaceVSP, TargetBotFaceVSP, TargetTopFaceTopView, TargetBotFaceTopView}
+            For i As Integer = 0 To faces.GetUpperBound(0)
+                If faces(i) IsNot Nothing Then faces(i).Chart.Series.Remove(faces(i)) : faces(i) = Nothing
+            Next
         Next
-        TargetLinesVSP.Clear() : TargetLinesTopView.Clear()
+        For Each a As Steema.TeeChart.Tools.Annotation In If(TargetAnnoVSP, {}).Concat(If(TargetAnnoTopView, {}))
+            If a IsNot Nothing Then TChartVSP.Chart.Tools.Remove(a) : TChartTopView.Chart.Tools.Remove(a)
+        Next
+        TargetAnnoVSP = Nothing : TargetAnnoTopView = Nothing
         XTARGETS.ClearTargets()
         ReDim chkBoxTargets(0)
     End Sub
@@ -97,39 +100,56 @@ Partial Public Class Form3D
 
     ''' <summary>
     ''' Draws target x (top and bottom outlines, moved by the offsets) on the vertical section (VS
-    ''' against TVD) and the plan view (EW against NS), as the series of position Index.
+    ''' against TVD) and the plan view (EW against NS), as the face lines of position Index, with
+    ''' its name as their label.
     ''' </summary>
     Public Sub DrawTargetOnTCharts(ByVal x As XTarget, ByVal Top() As DxVBLibA.D3DVECTOR, ByVal Bottom() As DxVBLibA.D3DVECTOR, ByVal OffsetNS As Double, ByVal OffsetTVD As Double,
                                    ByVal OffsetEW As Double, ByVal blnShow As Boolean, ByVal Index As Integer)
         If Top Is Nothing OrElse Top.Length = 0 Then Exit Sub
-        Dim vsp As FastLine = TargetLine(TargetLinesVSP, TChartVSP, Index), plan As FastLine = TargetLine(TargetLinesTopView, TChartTopView, Index)
         Dim a As Double = updVSPAngle.Value * Math.PI / 180
         Dim c As Color = Color.FromArgb(255, Color.FromArgb(CInt(-x.TargetInfo.Color)))
-        vsp.Clear() : plan.Clear()
-        For Each outline As DxVBLibA.D3DVECTOR() In {Top, Bottom}
-            If outline Is Nothing Then Continue For
-            For k As Integer = 0 To outline.Length
-                Dim v As DxVBLibA.D3DVECTOR = outline(k Mod outline.Length)
-                Dim ns As Double = v.x + OffsetNS, ew As Double = v.z + OffsetEW
-                vsp.Add(ns * Math.Cos(a) + ew * Math.Sin(a), v.y + OffsetTVD)
-                If outline Is Top Then plan.Add(ew, ns)
+        Dim show As Boolean = blnShow AndAlso x.TargetInfo.Visible
+        For Each face In {New With {.Outline = Top, .VSP = TargetTopFaceVSP, .Plan = TargetTopFaceTopView}, New With {.Outline = Bottom, .VSP = TargetBotFaceVSP, .Plan = TargetBotFaceTopView}}
+            Dim vsp As FastLine = TargetLine(face.VSP, TChartVSP, Index), plan As FastLine = TargetLine(face.Plan, TChartTopView, Index)
+            vsp.Clear() : plan.Clear()
+            If face.Outline IsNot Nothing Then
+                For k As Integer = 0 To face.Outline.Length
+                    Dim v As DxVBLibA.D3DVECTOR = face.Outline(k Mod face.Outline.Length)
+                    Dim ns As Double = v.x + OffsetNS, ew As Double = v.z + OffsetEW
+                    vsp.Add(ns * Math.Cos(a) + ew * Math.Sin(a), v.y + OffsetTVD)
+                    plan.Add(ew, ns)
+                Next
+            End If
+            For Each l As FastLine In {vsp, plan}
+                l.Title = x.TargetInfo.NAME
+                l.Color = c
+                l.Visible = show
             Next
         Next
-        For Each l As FastLine In {vsp, plan}
-            l.Title = x.TargetInfo.NAME
-            l.Color = c
-            l.Visible = blnShow AndAlso x.TargetInfo.Visible
+        If TargetAnnoVSP Is Nothing OrElse TargetAnnoVSP.GetUpperBound(0) < Index Then
+            ReDim Preserve TargetAnnoVSP(Math.Max(Index, XTARGETS.Count))
+            ReDim Preserve TargetAnnoTopView(Math.Max(Index, XTARGETS.Count))
+        End If
+        ' On the section view only hard and lease lines take a label; the other faces carry their name as the mark of their first point.
+        Dim isLine As Boolean = x.TargetInfo.SHAPE = "HARD LINE" OrElse x.TargetInfo.SHAPE = "LEASE LINE"
+        For Each label In {New With {.Annos = TargetAnnoVSP, .Chart = TChartVSP, .Kind = -1}, New With {.Annos = TargetAnnoTopView, .Chart = TChartTopView, .Kind = -2}}
+            If label.Kind = -1 AndAlso Not isLine Then Continue For
+            If label.Annos(Index) Is Nothing Then
+                label.Annos(Index) = New Steema.TeeChart.Tools.Annotation(label.Chart.Chart)
+                AddHandler label.Annos(Index).Click, AddressOf Anno_Click
+            End If
+            label.Annos(Index).Text = x.TargetInfo.NAME
+            SetAnnoProperties(label.Annos(Index), Index, label.Kind, CInt(-x.TargetInfo.Color), PointerStyles.Rectangle)
+            label.Annos(Index).Active = show
         Next
     End Sub
 
-    Private Function TargetLine(ByVal lines As Dictionary(Of Integer, FastLine), ByVal chart As Steema.TeeChart.TChart, ByVal Index As Integer) As FastLine
-        Dim l As FastLine = Nothing
-        If Not lines.TryGetValue(Index, l) Then
-            l = New FastLine(chart.Chart)
-            l.XValues.Order = ValueListOrder.None
-            l.YValues.Order = ValueListOrder.None
-            lines(Index) = l
+    Private Function TargetLine(ByVal Lines() As FastLine, ByVal chart As Steema.TeeChart.TChart, ByVal Index As Integer) As FastLine
+        If Lines(Index) Is Nothing Then
+            Lines(Index) = New FastLine(chart.Chart)
+            Lines(Index).XValues.Order = ValueListOrder.None
+            Lines(Index).YValues.Order = ValueListOrder.None
         End If
-        Return l
+        Return Lines(Index)
     End Function
 End Class

@@ -38,6 +38,7 @@ Partial Public Class Form3D
         For s As Integer = 0 To StationMesh.GetUpperBound(0)
             If xs.IndexCurve >= 0 AndAlso StationMesh(s, xs.IndexCurve) IsNot Nothing Then StationMesh(s, xs.IndexCurve).Enable(xs.plotflag)
         Next
+        If xs.IndexCurve >= 0 Then ShowCurveOnCharts(xs)
         ActivateRenderTV()
     End Sub
 End Class

@@ -151,6 +151,7 @@ Partial Public Class Form3D
             m.SetTexture(texture, -1)
             m.Tag = "PROJECTION|" & Index & "|" & i & "|" & len & "|" & a.MD & "|" & a.TVD & "|" & b.MD
         Next
+        ShowOnCharts(xs, ProjectionVSP, ProjectionTopView, Index)
         ActivateRenderTV()
     End Sub
 

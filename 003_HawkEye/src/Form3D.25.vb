@@ -45,7 +45,7 @@ Partial Public Class Form3D
                 Case "tal", "tar"
                     ' The menu is attached only when ix is in range and the target row is still
                     ' live. Otherwise the strip from the previous right-click is left in place.
-                    If ix <= XTARGETS.Count - 1 Then
+                    If ix <= XTARGETS.Count Then
                         If Not XTARGETS(ix).TargetInfo Is Nothing Then
 
                             If XTARGETS(ix).TargetInfo.RowState <> DataRowState.Detached _

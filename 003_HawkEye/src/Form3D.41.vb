@@ -535,23 +535,9 @@ Partial Public Class Form3D
 
                     If CurXSurveys(indexCurve).XSurvey IsNot Nothing Then
                         Dim sc As Integer = CurXSurveys(indexCurve).XSurvey.Count
-                        ' With two or more stations the whole path is recalculated. The north
-                        ' reference is captured beforehand so that a change during calculation
-                        ' marks the curve for saving.
-                        If sc > 1 Then
-                            WellId = CurXSurveys(indexCurve).Well_ID
-                            ' Only wells with at least two stations go into this list, so only
-                            ' they get the north reference update after the loop.
-                            strWellIDs &= WellId & ","
-
-                            Dim blnAzm As Boolean = CurXSurveys(indexCurve).NORTHREFERENCE
-                            Xsurveycalculation(0, CurXSurveys(indexCurve), sc - 1, False, True)
-                            CurXSurveys(indexCurve).GetDataFortbldata()
-                            If CurXSurveys(indexCurve).NORTHREFERENCE <> blnAzm Then
-                                CurXSurveys(indexCurve).IsModified = True
-                            End If
-
-                        ElseIf sc = 1 Then
+                        ' The tie-in station takes its place from the curve's tie-in (its slot and tie
+                        ' offsets); the stations after it are calculated from there.
+                        If sc >= 1 Then
                             With CurXSurveys(indexCurve)
 
                                 Dim ns As Double
@@ -568,8 +554,25 @@ Partial Public Class Form3D
                                 .XSurvey.Item(0).AbsoluteTVD = .TieTVD - (.RefTVDtosubsea - CurProject.RefTVDToMSL)
                                 .XSurvey.Item(0).SubSea = .TieTVD - .RefTVDtosubsea
                                 .XSurvey.Item(0).CourseLength = 0
-                                .IsModified = True
+                                If sc = 1 Then .IsModified = True
                             End With
+                        End If
+                        ' With two or more stations the whole path is recalculated. The north
+                        ' reference is captured beforehand so that a change during calculation
+                        ' marks the curve for saving.
+                        If sc > 1 Then
+                            WellId = CurXSurveys(indexCurve).Well_ID
+                            ' Only wells with at least two stations go into this list, so only
+                            ' they get the north reference update after the loop.
+                            strWellIDs &= WellId & ","
+
+                            Dim blnAzm As Boolean = CurXSurveys(indexCurve).NORTHREFERENCE
+                            Xsurveycalculation(0, CurXSurveys(indexCurve), sc - 1, False, True)
+                            CurXSurveys(indexCurve).GetDataFortbldata()
+                            If CurXSurveys(indexCurve).NORTHREFERENCE <> blnAzm Then
+                                CurXSurveys(indexCurve).IsModified = True
+                            End If
+
                         End If
 
                     End If

@@ -377,14 +377,9 @@ Partial Public Class Form3D
                         If CurXSurveys(lngNoCurves).XSurvey IsNot Nothing Then
                             Dim SurveyCount As Integer
                             SurveyCount = CurXSurveys(lngNoCurves).XSurvey.Count
-                            ' With more than one station the curve is fully recalculated and
-                            ' queued for the north reference update. A single station is placed
-                            ' straight from the tie-in. Zero stations are left as they are.
-                            If SurveyCount > 1 Then
-                                btpcountPW = CInt(CurXSurveys(lngNoCurves).Well_ID)
-                                Xsurveycalculation(0, CurXSurveys(lngNoCurves), SurveyCount - 1, False, True) 'From the beginning of the Survey to The "LastRecordID - 1" , "True"- ReCalculate heavy changes, with the resetting of all the parameters for the Survey 
-                                WellList = WellList & btpcountPW & ","
-                            ElseIf SurveyCount = 1 Then
+                            ' The tie-in station takes its place from the curve's tie-in (its slot and
+                            ' tie offsets); the stations after it are calculated from there.
+                            If SurveyCount >= 1 Then
                                 With CurXSurveys(lngNoCurves)
                                     NorthRefXY(False, CurProject.NorthRef, .ReferenceEasting, .ReferenceNorthing, .FirstSurveyEasting, .FirstSurveyNorthing, CurProject.Convergence, 0, 0, xx, yy)
                                     ' Station values are rounded to two decimals through Format
@@ -400,8 +395,16 @@ Partial Public Class Form3D
                                     .XSurvey(0).AbsoluteTVD = .TieTVD - (.RefTVDtosubsea - CurProject.RefTVDToMSL)
                                     .XSurvey(0).SubSea = .TieTVD - .RefTVDtosubsea
                                     .XSurvey(0).CourseLength = 0
-                                    .IsModified = True
+                                    If SurveyCount = 1 Then .IsModified = True
                                 End With
+                            End If
+                            ' With more than one station the curve is fully recalculated and
+                            ' queued for the north reference update. A single station is placed
+                            ' straight from the tie-in. Zero stations are left as they are.
+                            If SurveyCount > 1 Then
+                                btpcountPW = CInt(CurXSurveys(lngNoCurves).Well_ID)
+                                Xsurveycalculation(0, CurXSurveys(lngNoCurves), SurveyCount - 1, False, True) 'From the beginning of the Survey to The "LastRecordID - 1" , "True"- ReCalculate heavy changes, with the resetting of all the parameters for the Survey 
+                                WellList = WellList & btpcountPW & ","
                             End If
                         End If
                     End If

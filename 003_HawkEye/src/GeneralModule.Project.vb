@@ -11,7 +11,7 @@ Public Class clsProject
     Public IsOffShore, ToggleAllStructs, blnUsingRefSlot As Boolean
     Public Project_Name, Project_Type, Operator_Company_Name, Service_Company, Comments, GeoMagnetics, InputUnitFromUser, EDM_Geo,
            RulesetName, GridSettings, CameraSetup, LastPlotName As String
-    Public OpenedCurves As String = "~", OpenedStructures As String = "~", OpenedSlots As String = "~", TurnOnStructures As String = ","
+    Public OpenedCurves As String = "~", OpenedStructures As String = "~", OpenedSlots As String = "~", TurnOnStructures As String = "~"
 End Class
 
 Partial Module GeneralModule

@@ -6,7 +6,7 @@ Partial Module GeneralModule
     ''' <summary>
     ''' Recomputes stations StartIndex (at least 1) to EndIndex of Curve from the station before each:
     ''' TVD, NS, EW, course length, DLS, build, turn and toolface; with blnFull also the vertical
-    ''' section (along Curve.VSP, from the slot), closure, subsea depth and grid easting/northing.
+    ''' section (along Curve.VSP, from the slot), closure, subsea and absolute depth (from the project's datum) and grid easting/northing.
     ''' Station 0 holds the tie-in and is kept. blnFlagModified marks the curve changed.
     ''' </summary>
     Public Sub Xsurveycalculation(ByVal StartIndex As Long, ByVal Curve As XSurv, ByVal EndIndex As Long,
@@ -42,6 +42,7 @@ Partial Module GeneralModule
                 b.VS = ns * Math.Cos(Curve.VSP * d2r) + ew * Math.Sin(Curve.VSP * d2r) + Curve.VsRef
                 DataModule.CalcVS(ew, ns, b.Closure, b.ClDir)
                 b.SubSea = b.TVD - Curve.RefTVDtosubsea
+                b.AbsoluteTVD = b.SubSea + If(CurProject Is Nothing, 0, CurProject.RefTVDToMSL)
                 If i > 0 Then
                     Dim gE As Double, gN As Double
                     InpNorthRefXY(Curve.NORTHREFERENCE, b.EW - s0.EW, b.NS - s0.NS, s0.Easting, s0.Northing, gE, Geo.Convergence, gN)

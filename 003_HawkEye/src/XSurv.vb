@@ -161,11 +161,11 @@ Public Class XSurv
     ''' <summary>Puts the stations into tbldata, one row each.</summary>
     Public Sub GetDataFortbldata()
         tbldata = New DataTable("tbldata")
-        For Each c As String In {"MD", "Inc", "Azm", "TVD", "NS", "EW", "VS", "DLS"}
+        For Each c As String In {"MD", "Inc", "Azm", "TVD", "NS", "EW", "VS", "DLS", "AbsoluteTVD"}
             tbldata.Columns.Add(c, GetType(Double))
         Next
         For Each s As Survey In XSurvey
-            tbldata.Rows.Add(s.MD, s.Inc, s.Azm, s.TVD, s.NS, s.EW, s.VS, s.DLS)
+            tbldata.Rows.Add(s.MD, s.Inc, s.Azm, s.TVD, s.NS, s.EW, s.VS, s.DLS, s.AbsoluteTVD)
         Next
     End Sub
 

@@ -5,6 +5,15 @@ Imports System.Windows.Forms
 Imports Xceed.SmartUI.Controls.TreeView
 
 Partial Public Class TargetPlanTests
+    Implements IDisposable
+
+    ''' <summary>The project file each test opened is gone with its server: the program's globals go back to no project open.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CurProject = Nothing
+        ConnectString = ""
+        CurXSurveys.Clear() : curXProjections.Clear()
+    End Sub
+
     ''' <summary>
     ''' While Job runs, the modal windows that come up go to Answer (which fills them in and closes them when it knows
     ''' them); the others are closed as the fixture closes them, their text kept in Shown.
@@ -171,6 +180,45 @@ Partial Public Class TargetPlanTests
             p.Form.chkBoxTargets(2).Checked = True
             Assert.True(x.TargetMesh.IsMeshEnabled)
             Assert.True(x.TargetInfo.Visible)
+        End Using
+    End Sub
+
+    ''' <summary>The user opens the tree node tagged Tag (its +), as the tree raises it.</summary>
+    Private Shared Sub Expand(ByVal p As TestProject, ByVal Tag As String)
+        Dim stack As New Stack(Of TreeNode)(p.Form.SmartTreeView1.Nodes.Cast(Of TreeNode))
+        While stack.Count > 0
+            Dim n As TreeNode = stack.Pop
+            If TypeOf n.Tag Is Xceed.SmartUI.SmartItem AndAlso CStr(CType(n.Tag, Xceed.SmartUI.SmartItem).Tag) = Tag Then n.Expand() : Return
+            For Each c As TreeNode In n.Nodes
+                stack.Push(c)
+            Next
+        End While
+    End Sub
+
+    ''' <summary>
+    ''' The vertical-section and plan charts of the project's curves, reopened: each well is a line through its stations,
+    ''' the section in vertical section against TVD (Alpha's ending where its build to 40° at 45° azimuth puts it) and the
+    ''' plan in east against north (Beta's starting at its slot 200 ft east of Alpha's, its turn to 15° east ending 130 ft
+    ''' further); unticking Beta in the tree takes its lines off both charts.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartsShowTheProjectsCurves()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            p.Form.OpenHawkEyeFile(file)
+            Dim alpha As Surveys.XSurv = CurXSurveys("1"), beta As Surveys.XSurv = CurXSurveys("3")
+            Dim r As Double = 1000 / (20 * Math.PI / 180), s As Double = 1000 / (15 * Math.PI / 180)
+            Dim section As Steema.TeeChart.Styles.FastLine = p.Form.FastLinesVSP(alpha.IndexCurve), plan As Steema.TeeChart.Styles.FastLine = p.Form.FastLinesTopView(beta.IndexCurve)
+            Assert.Equal(4, section.Count)
+            Assert.Equal(r * (1 - Math.Cos(40 * Math.PI / 180)) * Math.Cos(Math.PI / 4), section.XValues(3), 2)
+            Assert.Equal(1000 + r * Math.Sin(40 * Math.PI / 180), section.YValues(3), 2)
+            Assert.Equal({200.0, 0}, {plan.XValues(0), plan.YValues(0)})
+            Assert.Equal(200 + s * (1 - Math.Cos(15 * Math.PI / 180)), plan.XValues(2), 2)
+            Assert.True(section.Visible AndAlso plan.Visible)
+            Expand(p, "SLO`2")
+            Find(p.Root, "CUR`3").Checked = False
+            Assert.False(plan.Visible)
+            Assert.False(p.Form.FastLinesVSP(beta.IndexCurve).Visible)
         End Using
     End Sub
 
