@@ -242,5 +242,7 @@ Partial Public Class Form3D
         Next
         maxTargetWin3D = XTARGETS.Count
         ReDim Preserve chkBoxTargets(maxTargetWin3D)
+        ReDim Preserve TargetAnnoVSP(maxTargetWin3D)
+        ReDim Preserve TargetAnnoTopView(maxTargetWin3D)
     End Sub
 End Class
