@@ -155,7 +155,7 @@ Partial Public Class Form3D
         ta.Update(t)
     End Sub
 
-    ''' <summary>The open project's WinSURV3DSettings row takes the work and proposal curves, the open structures, slots and curves, and the structures shown.</summary>
+    ''' <summary>The open project's WinSURV3DSettings row takes the work and proposal curves, the open structures, slots and curves, the structures shown and the camera.</summary>
     Private Sub UpdateWinSURV3DSettings()
         If CurProject Is Nothing OrElse DataSet_Target.WinSURV3DSettings.Rows.Count = 0 Then Exit Sub
         With DataSet_Target.WinSURV3DSettings.Rows(0)
@@ -166,15 +166,22 @@ Partial Public Class Form3D
             .Item("OpenedStructures") = st
             .Item("OpenedSlots") = sl
             .Item("OpenedCurves") = cu
+            ' The camera as it stands: fields 6 to 11 are read back as the angles, radius, MD, station and curve it looks at.
+            If indexCurrentCurve <> -1 Then CurProject.CameraSetup = String.Join("|", 0, 0, 0, 0, 0, 0, sngAngle, sngVerAngle, sngRadius, currentMD, indexCurrentStation, indexCurrentCurve)
             If CurProject.CameraSetup IsNot Nothing Then .Item("CameraSetup") = CurProject.CameraSetup
             .Item("OpenTargets") = CurProject.TurnOnStructures
         End With
         Call New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter().Update(DataSet_Target.WinSURV3DSettings)
     End Sub
 
-    ''' <summary>Keeps each open curve's view settings (as the curve loader reads them back), display flag, colour and name in its survinfo row.</summary>
+    ''' <summary>
+    ''' Keeps each open curve's view settings (as the curve loader reads them back), display flag, colour and name in its
+    ''' survinfo row; the projection settings go with the curve they were loaded from (the work curve, else the proposal).
+    ''' </summary>
     Public Sub SaveSettingForEachCurve()
         If ConnectString = "" Then Exit Sub
+        Dim owner As Integer = If(indexWorkCurve <> -1, indexWorkCurve, indexProposalCurve)
+        If ClassProjection IsNot Nothing AndAlso CurXSurveys.IsContain(owner) Then CurXSurveys(CStr(owner)).ProjectionString = GetProjectionSettings()
         Using con As New SqlConnection(ConnectString)
             If Not OpenSQL_Connection(con) Then Exit Sub
             For i As Integer = 1 To CurXSurveys.Count

@@ -153,10 +153,14 @@ Partial Public Class Form3D
         ShowHardLineEditor()
     End Sub
 
-    ''' <summary>Puts ClassProjection's values in the projection boxes; the MD and TVD totals build on lastMD/lastTVD, or on the curve's last point (-999.9999999).</summary>
+    ''' <summary>
+    ''' Puts ClassProjection's values in the projection boxes and its auto flags in their check boxes (without acting on
+    ''' them); the MD and TVD totals build on lastMD/lastTVD, or on the curve's last point (-999.9999999).
+    ''' </summary>
     Public Sub ResetProjectionInputControls(ByVal lastMD As Double, ByVal lastTVD As Double)
         If ClassProjection Is Nothing Then Exit Sub
         SettingControlValue = True
+        blnLoadingProjectionControls = True
         Try
             If lastMD = -999.9999999 OrElse lastTVD = -999.9999999 Then
                 Dim src As XSurv = Nothing
@@ -195,9 +199,14 @@ Partial Public Class Form3D
                 tbtHorExtension2.Text = Format(.HorExtension, "0.00")
                 tbtHorStrikeDir2.Text = Format(.HorzStrikeDir, "0.00")
                 tbtHorStrikeInc2.Text = Format(.HorzStrikeInc, "0.00")
+                chkBitAutoCalc2.Checked = .BitProjAutoFlag = 1 : chkMDAutoCalc2.Checked = .StraightAutoFlag = 1
+                chkTVDAutoCalc2.Checked = .TVDAutoFlag = 1 : chkQuijaAutoCalc2.Checked = .QuijaAutoFlag = 1
+                chkSlantAutoCalc2.Checked = .SlantAutoFlag = 1 : chkAlignedAutoCalc2.Checked = .AlignAutoFlag = 1
+                chkHorizontalAutoCalc2.Checked = .HorzAutoFlag = 1 : chkBOTAutoCalc2.Checked = .BOTAutoFlag = 1
             End With
         Finally
             SettingControlValue = False
+            blnLoadingProjectionControls = False
         End Try
     End Sub
 

@@ -102,7 +102,8 @@ Public Module GeneralModule
     Public CurveChangeBySomeOne As Boolean
     Public blnDeletingRows As Boolean
     Public blnForm3DLoading As Boolean = True
-    Public blnFieldMode As Boolean
+    ''' <summary>Field mode (projections drawn in the scene and on the charts) until EnableWellPlanningControls switches to well planning.</summary>
+    Public blnFieldMode As Boolean = True
     Public CallingFromProjectWard As Boolean
     Public NewFieldID As Integer
     Public ParentWellID As Object

@@ -11,7 +11,7 @@ Partial Public Class TargetPlanTests
     Public Sub Dispose() Implements IDisposable.Dispose
         CurProject = Nothing
         ConnectString = ""
-        CurXSurveys.Clear() : curXProjections.Clear()
+        CurXSurveys.Clear() : curXProjections.Clear() : ClassProjection = New clsProjection
     End Sub
 
     ''' <summary>
@@ -219,6 +219,36 @@ Partial Public Class TargetPlanTests
             Find(p.Root, "CUR`3").Checked = False
             Assert.False(plan.Visible)
             Assert.False(p.Form.FastLinesVSP(beta.IndexCurve).Visible)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The MD projection on the work curve (Switch Curve to it, the MD tool, 500 ft added, auto): it runs from the last
+    ''' survey at 40° for 500 ft, in the grid's curve list and on the section chart; reopened, the work curve keeps the
+    ''' 500 ft in its projection settings, and auto again projects from the file's last survey.
+    ''' </summary>
+    <Fact>
+    Public Sub MDProjectionOnTheWorkCurveKeepsItsSettings()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            Dim last As Double = 1000 + 1000 / (20 * Math.PI / 180) * Math.Sin(40 * Math.PI / 180), ends As Double = last + 500 * Math.Cos(40 * Math.PI / 180)
+            Click(p.Form.rbSwitchCurve)
+            Click(p.Form.rbMDProjection)
+            p.Form.tbtAddedMD2.Text = "500"
+            GetType(Control).GetMethod("OnLeave", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p.Form.tbtAddedMD2, {EventArgs.Empty})
+            p.Form.chkMDAutoCalc2.Checked = True
+            Dim md As Surveys.XSurv = curXProjections(2)
+            Assert.True(md.plotflag)
+            Assert.Equal({3000.0, 3500}, md.XSurvey.Select(Function(s) s.MD))
+            Assert.Equal(ends, md.XSurvey(1).TVD, 2)
+            Assert.True(p.Form.ProjectionVSP(2) IsNot Nothing, "no VSP line")
+            Assert.Equal(ends, p.Form.ProjectionVSP(2).YValues(1), 2)
+            p.Form.OpenHawkEyeFile(file)
+            Assert.Equal(indexWorkCurve, indexCurrentCurve)
+            Assert.Equal("500.00", p.Form.tbtAddedMD2.Text)
+            p.Form.chkMDAutoCalc2.Checked = False
+            p.Form.chkMDAutoCalc2.Checked = True
+            Assert.Equal(ends, curXProjections(2).XSurvey(1).TVD, 2)
         End Using
     End Sub
 
