@@ -63,11 +63,19 @@ Partial Public Class Form3D
         ActivateRenderTV()
     End Sub
 
-    ''' <summary>The picked curve mesh: its tag fields go to CollisionCurve and the impact point is kept.</summary>
+    ''' <summary>The picked curve mesh: its tag fields go to CollisionCurve and the impact point is kept (a projection's tag names the projection).</summary>
     Public Sub ProcessCollidedMesh(ByVal Mesh As TVMesh, ByVal ImpactPoint As D3DVECTOR)
         vtCollidedPosition = ImpactPoint
         CollisionTestMeshName = Mesh.GetMeshName
         Collision3CharMN = Strings.Left(CollisionTestMeshName, 3)
+        ' A right click on a projection opens the projection menu on it.
+        If Mesh.Tag IsNot Nothing AndAlso Mesh.Tag.StartsWith("PROJECTION|") Then
+            If tmpMouseB2 = 0 Then Exit Sub
+            curContextMenuProjection = CInt(Mesh.Tag.Split("|"c)(1))
+            SetContextMenuForProjections()
+            Picture0.ContextMenuStrip = ContextMenuForProjections
+            Exit Sub
+        End If
         If Mesh.Tag Is Nothing OrElse Mesh.Tag.Split("|"c).Length < 10 Then Exit Sub
         CollisionCurve = Mesh.Tag.Split("|"c)
         If tmpMouseB2 = 0 OrElse Not CurXSurveys.IsContain(CollisionCurve(9)) Then Exit Sub

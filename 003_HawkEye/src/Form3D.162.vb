@@ -205,7 +205,9 @@ Partial Public Class Form3D
                 .NewCurveID = CurContextCurve
             ElseIf FromProjection AndAlso curXProjections.IsContain(IndexOfLookAtProjection) Then
                 With curXProjections(IndexOfLookAtProjection)
-                    NewSurveyListForm.TieInNS = .TieNS : NewSurveyListForm.TieInEW = .TieEW : NewSurveyListForm.TieInTVD = .TieTVD
+                    ' The file keeps tie-ins on true north.
+                    ConvertLocalTieInToTrueNorth(CurProject.NorthRef, 0, 0, .TieEW, .TieNS, CurProject.Convergence, 0, 0, NewSurveyListForm.TieInEW, NewSurveyListForm.TieInNS)
+                    NewSurveyListForm.TieInTVD = .TieTVD
                     NewSurveyListForm.FirstMD = .XSurvey(0).MD : NewSurveyListForm.FirstInc = .XSurvey(0).Inc : NewSurveyListForm.FirstAzm = .XSurvey(0).Azm
                 End With
             End If

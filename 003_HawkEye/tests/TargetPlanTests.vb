@@ -222,6 +222,15 @@ Partial Public Class TargetPlanTests
         End Using
     End Sub
 
+    ''' <summary>Switch Curve to the work curve, then its MD projection tool: Length ft added, auto.</summary>
+    Private Shared Sub ProjectMD(ByVal p As TestProject, ByVal Length As Double)
+        Click(p.Form.rbSwitchCurve)
+        Click(p.Form.rbMDProjection)
+        p.Form.tbtAddedMD2.Text = CStr(Length)
+        GetType(Control).GetMethod("OnLeave", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p.Form.tbtAddedMD2, {EventArgs.Empty})
+        p.Form.chkMDAutoCalc2.Checked = True
+    End Sub
+
     ''' <summary>
     ''' The MD projection on the work curve (Switch Curve to it, the MD tool, 500 ft added, auto): it runs from the last
     ''' survey at 40° for 500 ft, in the grid's curve list and on the section chart; reopened, the work curve keeps the
@@ -232,16 +241,11 @@ Partial Public Class TargetPlanTests
         Using p As New TestProject
             Dim file As String = OpenTwoWells(p)
             Dim last As Double = 1000 + 1000 / (20 * Math.PI / 180) * Math.Sin(40 * Math.PI / 180), ends As Double = last + 500 * Math.Cos(40 * Math.PI / 180)
-            Click(p.Form.rbSwitchCurve)
-            Click(p.Form.rbMDProjection)
-            p.Form.tbtAddedMD2.Text = "500"
-            GetType(Control).GetMethod("OnLeave", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p.Form.tbtAddedMD2, {EventArgs.Empty})
-            p.Form.chkMDAutoCalc2.Checked = True
+            ProjectMD(p, 500)
             Dim md As Surveys.XSurv = curXProjections(2)
             Assert.True(md.plotflag)
             Assert.Equal({3000.0, 3500}, md.XSurvey.Select(Function(s) s.MD))
             Assert.Equal(ends, md.XSurvey(1).TVD, 2)
-            Assert.True(p.Form.ProjectionVSP(2) IsNot Nothing, "no VSP line")
             Assert.Equal(ends, p.Form.ProjectionVSP(2).YValues(1), 2)
             p.Form.OpenHawkEyeFile(file)
             Assert.Equal(indexWorkCurve, indexCurrentCurve)
@@ -251,6 +255,53 @@ Partial Public Class TargetPlanTests
             Assert.Equal(ends, curXProjections(2).XSurvey(1).TVD, 2)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' A projection saved from its menu in the scene (a right click on the MD projection): as a target plane at its
+    ''' end, and as a new proposal, named MD plan in the curve dialog, whose stations are the projection's. Reopened,
+    ''' the file holds both where the projection put them.
+    ''' </summary>
+    <Fact>
+    Public Sub ProjectionSavedAsProposalAndTargetPlane()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            ProjectMD(p, 500)
+            Dim ends As Surveys.Survey = curXProjections(2).XSurvey(1)
+            GetType(Form3D).GetField("tmpMouseB2", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(p.Form, CShort(1))           ' the right button down, as the input engine reads it
+            p.Form.ProcessCollidedMesh(TVGlobalsForForm3D.GetMesh("Proj,0,2"), New DxVBLibA.D3DVECTOR)
+            Assert.Same(p.Form.ContextMenuForProjections, p.Form.Picture0.ContextMenuStrip)
+            p.Form.mnuProjMakeTargetPlane.PerformClick()
+            WithDialogs(p, Function(f)
+                               If TypeOf f IsNot AddNewWellPath Then Return False
+                               Dim w As AddNewWellPath = CType(f, AddNewWellPath)
+                               w.txtName.Text = "MD plan" : w.radProposal.Checked = True
+                               w.btnOK.PerformClick()
+                               Return True
+                           End Function, Sub() p.Form.tolSetAsNewProposal.PerformClick())
+            p.Form.OpenHawkEyeFile(file)
+            Dim plane As DataRow = Rows("TARGETS").Single(Function(r) CStr(r("TargetType")) = "PLANE")
+            Assert.Equal({ends.EW, ends.NS, ends.TVD}, {CDbl(plane("Easting")), CDbl(plane("Northing")), CDbl(plane("TVD"))})
+            Dim plan As Surveys.XSurv = Enumerable.Range(1, CurXSurveys.Count).Select(Function(i) CurXSurveys(i)).Single(Function(c) c.Curvename = "MD plan")
+            Assert.Equal("PROPOSAL", plan.SurveyType)
+            Assert.Equal({3000.0, 3500}, plan.XSurvey.Select(Function(s) s.MD))
+            Assert.Equal({ends.NS, ends.EW, ends.TVD}, {plan.XSurvey(1).NS, plan.XSurvey(1).EW, plan.XSurvey(1).TVD}, New RoundedTo(2))
+        End Using
+    End Sub
+
+    ''' <summary>Doubles compared to Digits decimals.</summary>
+    Private Class RoundedTo
+        Implements IEqualityComparer(Of Double)
+        Private ReadOnly Digits As Integer
+        Public Sub New(ByVal Digits As Integer)
+            Me.Digits = Digits
+        End Sub
+        Public Overloads Function Equals(ByVal x As Double, ByVal y As Double) As Boolean Implements IEqualityComparer(Of Double).Equals
+            Return Math.Round(x, Digits) = Math.Round(y, Digits)
+        End Function
+        Public Overloads Function GetHashCode(ByVal obj As Double) As Integer Implements IEqualityComparer(Of Double).GetHashCode
+            Return Math.Round(obj, Digits).GetHashCode
+        End Function
+    End Class
 
     ''' <summary>The user leaves the text box Box, as it raises it.</summary>
     Private Shared Sub Validated(ByVal Box As Control)
