@@ -183,12 +183,13 @@ Partial Public Class TargetPlanTests
         End Using
     End Sub
 
-    ''' <summary>The user opens the tree node tagged Tag (its +), as the tree raises it.</summary>
+    ''' <summary>The user opens the tree node whose tag starts with Tag (its +), as the tree raises it.</summary>
     Private Shared Sub Expand(ByVal p As TestProject, ByVal Tag As String)
         Dim stack As New Stack(Of TreeNode)(p.Form.SmartTreeView1.Nodes.Cast(Of TreeNode))
         While stack.Count > 0
             Dim n As TreeNode = stack.Pop
-            If TypeOf n.Tag Is Xceed.SmartUI.SmartItem AndAlso CStr(CType(n.Tag, Xceed.SmartUI.SmartItem).Tag) = Tag Then n.Expand() : Return
+            Dim t As Object = If(TypeOf n.Tag Is Xceed.SmartUI.SmartItem, CType(n.Tag, Xceed.SmartUI.SmartItem).Tag, Nothing)
+            If TypeOf t Is String AndAlso (CStr(t) = Tag OrElse CStr(t).StartsWith(Tag & "`")) Then n.Expand() : Return
             For Each c As TreeNode In n.Nodes
                 stack.Push(c)
             Next
@@ -285,6 +286,29 @@ Partial Public Class TargetPlanTests
             Assert.Equal("PROPOSAL", plan.SurveyType)
             Assert.Equal({3000.0, 3500}, plan.XSurvey.Select(Function(s) s.MD))
             Assert.Equal({ends.NS, ends.EW, ends.TVD}, {plan.XSurvey(1).NS, plan.XSurvey(1).EW, plan.XSurvey(1).TVD}, New RoundedTo(2))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Switching the work and proposal curve: Switch Curve goes from the plan to Alpha's work curve (the grid follows);
+    ''' Beta's curve set as work curve from its menu in the tree makes Beta's slot the reference slot; reopened, the
+    ''' file gives back Beta's curve as work and current curve on its slot.
+    ''' </summary>
+    <Fact>
+    Public Sub WorkCurveSwitchedAndSetIsKept()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            Assert.Equal(indexProposalCurve, indexCurrentCurve)
+            Click(p.Form.rbSwitchCurve)
+            Assert.Equal(1, CInt(indexCurrentCurve))
+            Assert.Equal(1, CInt(p.Form.GridWellData.Tag))
+            Expand(p, "SLO`2")
+            RightClick(p, Find(p.Root, "CUR`3"))
+            p.Form.mnuWorkSet.PerformClick()
+            Assert.Equal({3, 3, 2}, {CInt(indexWorkCurve), CInt(indexCurrentCurve), CurProject.CurSlotReference})
+            p.Form.OpenHawkEyeFile(file)
+            Assert.Equal({3, 3, 2}, {CInt(indexWorkCurve), CInt(indexCurrentCurve), CurProject.CurSlotReference})
+            Assert.Equal("Beta Actual", CurXSurveys(CStr(indexWorkCurve)).Curvename)
         End Using
     End Sub
 

@@ -131,6 +131,8 @@ Namespace Xceed.SmartUI
                 Return TN.IsExpanded
             End Get
             Set(value As Boolean)
+                ' A change made in code raises ExpandedChanging once, as a click on the node does.
+                If value <> TN.IsExpanded Then RaiseEvent ExpandedChanging(Me, EventArgs.Empty)
                 Quiet = True
                 If value Then TN.Expand() Else TN.Collapse()
                 Quiet = False
