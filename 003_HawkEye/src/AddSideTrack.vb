@@ -22,8 +22,12 @@ Public Class AddSideTrack
             Dim index As Integer = 0
             Dim st As New InfoStation
             CalculateCurrentNED(True, md, index, st, parent.XSurvey, Nothing, False)
-            LT_Viewer.frm3D.AddNewWellPath(st.NS, st.EW, st.TVD, parent.SlotID, CurProject.GeoMagnetics, "PROPOSAL", False, txtName.Text.Trim,
+            ' The tie-in is taken from the slot (where the parent's tie-in station stands less its own tie-in) and kept on true north, as the file keeps it.
+            Dim tieEW, tieNS As Double
+            ConvertLocalTieInToTrueNorth(CurProject.NorthRef, parent.XSurvey(0).EW - parent.TieEW, parent.XSurvey(0).NS - parent.TieNS, st.EW, st.NS, CurProject.Convergence, 0, 0, tieEW, tieNS)
+            Dim id As Integer = LT_Viewer.frm3D.AddNewWellPath(tieNS, tieEW, st.TVD, parent.SlotID, CurProject.GeoMagnetics, "PROPOSAL", False, txtName.Text.Trim,
                                            -Color.Red.ToArgb, parent.Jobno, True, md, st.Inc, st.Azm, " ", parent.VSP, -9999.9999, 0, 0, CInt(parent.SurveyID), True, True)
+            If id <> -1 Then LT_Viewer.frm3D.GetInputFromWinsurv3D_UsingXSurv(CurProject.Project_ID, id, True, True, False, True, False)
             blnAddSideTrackForCurve = False
             Me.Close()
         Catch ex As Exception

@@ -312,6 +312,34 @@ Partial Public Class TargetPlanTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A side-track from Beta's work curve (set from its menu in the tree, Add Side Track, kicked off at 2000 ft): a
+    ''' proposal under Beta's curve, tied in at Beta's point at 2000 ft (east of Beta's slot); reopened (Beta's slot now the
+    ''' reference), the file holds it there.
+    ''' </summary>
+    <Fact>
+    Public Sub SideTrackStartsOnItsParent()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            Expand(p, "SLO`2")
+            RightClick(p, Find(p.Root, "CUR`3"))
+            p.Form.mnuWorkSet.PerformClick()
+            Click(p.Form.rbAddSideTrack)
+            Dim st As AddSideTrack = Application.OpenForms.OfType(Of AddSideTrack).Single
+            st.txtName.Text = "Beta ST"
+            st.txtMD.Text = "2000"
+            st.btnOK.PerformClick()
+            p.Form.OpenHawkEyeFile(file)
+            Dim side As Surveys.XSurv = CurXSurveys("4"), beta As Surveys.XSurv = CurXSurveys("3"), kick As New InfoStation
+            CalculateCurrentNED(True, 2000, 0, kick, beta.XSurvey, Nothing, True)
+            Assert.Equal({"Beta ST", "PROPOSAL"}, {side.Curvename, side.SurveyType})
+            Assert.Equal(3, side.RootPlanID)
+            Assert.Equal({2000.0, kick.Inc}, {side.XSurvey(0).MD, side.XSurvey(0).Inc})
+            Assert.Equal({kick.NS, kick.EW, kick.TVD}, {side.XSurvey(0).NS, side.XSurvey(0).EW, side.XSurvey(0).TVD}, New RoundedTo(2))
+            Assert.True(kick.EW - beta.XSurvey(0).EW > 30)
+        End Using
+    End Sub
+
     ''' <summary>Doubles compared to Digits decimals.</summary>
     Private Class RoundedTo
         Implements IEqualityComparer(Of Double)
