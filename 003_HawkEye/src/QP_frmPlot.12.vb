@@ -66,7 +66,10 @@ Partial Public Class QP_frmPlot
 
         Try
 
-            'Correction ratio between printer DPI and screen DPI
+            'Correction ratio between printer DPI and screen DPI: the page is drawn in hundredths of an inch, the screen in pixels
+            Using g As Graphics = CreateGraphics()
+                PrintRat = 100 / g.DpiX
+            End Using
             Screen_Printer_Ratio = PrintRat
             ' The same file is overwritten on every report.
             Image3DPath = ApplicationPath & "\tempShot.bmp"
@@ -151,6 +154,8 @@ Partial Public Class QP_frmPlot
 
             'Printable area for page
             Dim Bnds As RectangleF = PD.DefaultPageSettings.PrintableArea
+            ' Mono gives the printer no printable area: the paper stands for it.
+            If Bnds.IsEmpty Then Bnds = New RectangleF(0, 0, PD.DefaultPageSettings.PaperSize.Width, PD.DefaultPageSettings.PaperSize.Height)
 
             If PageSettings1.Landscape Then
 

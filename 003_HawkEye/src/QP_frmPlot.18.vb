@@ -419,15 +419,22 @@ Partial Public Class QP_frmPlot
         ActivateRenderTV()
     End Sub
 
-    ''' <summary>Takes the 3D view from the main window; it goes back when the quick plot closes.</summary>
+    ''' <summary>
+    ''' Takes the 3D view from the main window; it goes back when the quick plot closes, and so do the navigator and
+    ''' the target panel that the plot takes after it (left on the plot, they would be disposed with it).
+    ''' </summary>
     Public Sub BringPicture0ToOtherForm()
         Dim p0 As Control = LT_Viewer.frm3D.Picture0
         If Picture0Home Is Nothing AndAlso p0.Parent IsNot Nothing Then
             Picture0Home = p0.Parent
             Dim bounds As Rectangle = p0.Bounds, dock As DockStyle = p0.Dock, anchor As AnchorStyles = p0.Anchor
+            Dim borrowed = {LT_Viewer.frm3D.PnlNavigator, LT_Viewer.frm3D.EDITTARGETGROUP}.Select(Function(c) Tuple.Create(c, c.Parent, c.Bounds, c.Dock)).ToArray
             AddHandler FormClosed, Sub()
                                        Picture0Home.Controls.Add(p0)
                                        p0.Anchor = anchor : p0.Dock = dock : p0.Bounds = bounds
+                                       For Each b In borrowed
+                                           b.Item2.Controls.Add(b.Item1) : b.Item1.Dock = b.Item4 : b.Item1.Bounds = b.Item3
+                                       Next
                                        Picture0Home = Nothing
                                    End Sub
         End If

@@ -110,6 +110,9 @@ Partial Public Class QP_frmPlot
         AddHandler Button11.Click, AddressOf Button11_Click : AddHandler btnPlotLabels.Click, AddressOf btnPlotLabels_Click : AddHandler btnAddText.Click, AddressOf btnAddText_Click
         AddHandler btnVertAuto.Click, AddressOf btnVertAuto_Click : AddHandler btnHorzAuto.Click, AddressOf btnHorzAuto_Click
         AddHandler Button2.Click, Sub() Close()
+        ' The dialog closes without validating its children, as a modal dialog does on Windows: Mono's close
+        ' validates them all, and the borrowed target panel's empty target name would keep it open.
+        AddHandler FormClosing, Sub(s, e) e.Cancel = False
         For Each c As CheckBox In {chkCasing, chkCasingList, ChkCRpts, chkLithology, chkLogTrack, chkWhiteout, chkGeoDetics, chkMagnetics, chkHardlines, chkLeaselines, chkTargetList, chkProjection}
             AddHandler c.MouseDown, AddressOf chkCasing_MouseDown
         Next

@@ -26,7 +26,7 @@ Partial Public Class TargetPlanTests
                                       If Not Answer(f) Then
                                           Dim b As Button = f.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text.Replace("&", "") = p.Answer)
                                           p.Shown.Add(f.Text)
-                                          If b IsNot Nothing Then b.PerformClick() Else f.Close()
+                                          If b IsNot Nothing Then b.PerformClick() Else f.DialogResult = DialogResult.Cancel
                                       End If
                                   Next
                               End Sub
