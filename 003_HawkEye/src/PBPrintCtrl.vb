@@ -34,7 +34,11 @@ Public Class PBPrintCtrl
         Dim src As DataTable, cols()() As String
         Select Case strObject
             Case "TARGETLIST" : src = ds.TARGETS : cols = {({"NAME", "Name|"}), ({"TVD", "TVD|"}), ({"NS", "N/S|"}), ({"EW", "E/W|"})}
-            Case "CASINGLIST" : src = ds.tblWellPathCasing : cols = {({"Size", "Size|"}), ({"Top Depth", "Top|MD|"}), ({"Set Depth", "Set|MD|"}), ({"Comment", "Comment|"})}
+            Case "CASINGLIST"
+                ' The list is of the work curve's casings, as the section draws them.
+                LT_Viewer.frm3D.TblWellPathCasingTableAdapter.Connection.ConnectionString = ConnectString
+                LT_Viewer.frm3D.TblWellPathCasingTableAdapter.FillByWellID(ds.tblWellPathCasing, indexWorkCurve)
+                src = ds.tblWellPathCasing : cols = {({"Size", "Size|"}), ({"Top Depth", "Top|MD|"}), ({"Set Depth", "Set|MD|"}), ({"Comment", "Comment|"})}
             Case "LITHOLOGYLIST" : src = ds.tblWellpathFormation : cols = {({"Name", "Name|"}), ({"Top", "TVD Top|"}), ({"Bottom", "TVD Bottom|"})}
             Case Else : Exit Sub
         End Select

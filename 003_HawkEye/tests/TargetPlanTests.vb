@@ -397,4 +397,125 @@ Partial Public Class TargetPlanTests
             Assert.Equal({"Alpha Target", "Entry", "Target Plane 4"}, Enumerable.Range(1, p.Form.XTARGETS.Count).Select(Function(i) p.Form.XTARGETS(i).TargetInfo.NAME))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Quick Plots on the ribbon, the main window being the program's main form; Job acts on the open quick plot, which
+    ''' is then closed with its Close button. Dialogs that come up meanwhile go to Answer.
+    ''' </summary>
+    Private Shared Sub QuickPlot(ByVal p As TestProject, ByVal Answer As Func(Of Form, Boolean), ByVal Job As Action(Of QP_frmPlot))
+        Dim forms As Object = GetType(Form3D).Assembly.GetType("HawkEye.My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static).GetValue(Nothing)
+        Dim main As FieldInfo = forms.GetType.GetField("m_Form3D", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance), before As Object = main.GetValue(forms)
+        main.SetValue(forms, p.Form)
+        Dim seen As QP_frmPlot = Nothing, failed As Exception = Nothing
+        WithDialogs(p, Function(f)
+                           If TypeOf f IsNot QP_frmPlot Then Return Answer(f)
+                           If seen Is Nothing Then
+                               seen = CType(f, QP_frmPlot)
+                               Dim t As New Timer With {.Interval = 50}
+                               AddHandler t.Tick, Sub()
+                                                      t.Dispose()
+                                                      Try
+                                                          Job(seen)
+                                                      Catch ex As Exception
+                                                          failed = ex
+                                                      End Try
+                                                      seen.Button2.PerformClick()
+                                                  End Sub
+                               t.Start()
+                           End If
+                           Return True
+                       End Function, Sub() Click(p.Form.QuickPlots))
+        main.SetValue(forms, before)
+        Assert.NotNull(seen)
+        If failed IsNot Nothing Then Throw New Exception("In the quick plot", failed)
+    End Sub
+
+    ''' <summary>
+    ''' The quick plot, once the work curve's MD projection is calculated: it opens on the work curve with its
+    ''' projection plotted; its vertical scale set one step finer and saved as the project's
+    ''' template. Reopened, the project's quick plot opens at that scale.
+    ''' </summary>
+    <Fact>
+    Public Sub QuickPlotKeepsItsScaleInTheProject()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            ProjectMD(p, 500)
+            Dim finer() As Double = Nothing
+            QuickPlot(p, Function(f) False, Sub(qp)
+                                                Assert.Equal("Actual", Part(qp, "LEASE_WELL"))
+                                                Assert.True(curXProjections(2).plotflag)
+                                                Dim was As Double = MyGraphs.VScale
+                                                qp.numericupdown1.Value -= 1
+                                                finer = {MyGraphs.VScale, qp.numericupdown1.Value}
+                                                Assert.True(finer(0) < was)
+                                                qp.btnSaveTemplate.PerformClick()
+                                            End Sub)
+            p.Form.OpenHawkEyeFile(file)
+            MyGraphs.VScale = 0
+            QuickPlot(p, Function(f) False, Sub(qp) Assert.Equal(finer, {MyGraphs.VScale, qp.numericupdown1.Value}))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The quick plot's print preview: one A4 page (at a hundredth of an inch a pixel) on which the plan shows Alpha's
+    ''' work curve in its colour; the 3-D view is back in the main window after the plot closes.
+    ''' </summary>
+    <Fact>
+    Public Sub QuickPlotPrintPreviewDrawsThePage()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            ProjectMD(p, 500)
+            Dim page As Drawing.Bitmap = Nothing
+            QuickPlot(p, Function(f)
+                             If TypeOf f IsNot PrintPreviewDialog Then Return False
+                             Dim d As PrintPreviewDialog = CType(f, PrintPreviewDialog)
+                             Dim pages = CType(GetType(PrintPreviewControl).GetField("page_infos", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(d.PrintPreviewControl), Drawing.Printing.PreviewPageInfo())
+                             If pages Is Nothing OrElse pages.Length = 0 Then Return True
+                             Assert.Single(pages)
+                             page = New Drawing.Bitmap(pages(0).Image)
+                             d.DialogResult = DialogResult.Cancel
+                             Return True
+                         End Function, Sub(qp) qp.Button6.PerformClick())
+            Assert.Equal(New Drawing.Size(827, 1169), page.Size)
+            Dim colour As Drawing.Color = Drawing.Color.FromArgb(-CurXSurveys("1").LineColor)
+            Dim near As Integer = 0
+            For x = 0 To page.Width - 1 Step 2
+                For y = 0 To page.Height - 1 Step 2
+                    Dim c As Drawing.Color = page.GetPixel(x, y)
+                    If Math.Abs(CInt(c.R) - colour.R) + Math.Abs(CInt(c.G) - colour.G) + Math.Abs(CInt(c.B) - colour.B) < 60 Then near += 1
+                Next
+            Next
+            Assert.True(near > 20, near & " points of the curve's colour " & colour.ToString)
+            Assert.Equal("TabPage3D", p.Form.Picture0.Parent.Name)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The quick plot's casing overlay: a right click on Casing opens the casing editor of the work curve, a casing
+    ''' added there is kept in the file; ticked, the casing list on the plot shows it.
+    ''' </summary>
+    <Fact>
+    Public Sub QuickPlotCasingListShowsTheWorkCurvesCasing()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            ProjectMD(p, 500)
+            Dim title As String = Nothing
+            QuickPlot(p, Function(f)
+                             If TypeOf f IsNot Casing Then Return False
+                             title = f.Text
+                             CType(f, Casing).AddCasing.PerformClick()
+                             f.DialogResult = DialogResult.OK
+                             Return True
+                         End Function, Sub(qp)
+                                           GetType(QP_frmPlot).GetMethod("chkCasing_MouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(qp, {qp.chkCasing, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})
+                                           qp.chkCasingList.Checked = True
+                                           Dim list As PBPrintCtrl = QP_QuickPlotComponents.PBList(1)
+                                           Assert.True(list.Visible)
+                                           Assert.Equal({"20", "0", "30"}, list.tblData.Rows(0).ItemArray.Take(3).Select(Function(v) CStr(v)))
+                                       End Sub)
+            Assert.Equal("Casing Editor For Curve ""Actual""", title)
+            Dim row As DataRow = Rows("tblWellPathCasing").Single
+            Assert.Equal({1.0, 30}, {CDbl(row("Well_ID")), CDbl(row("Set Depth"))})
+        End Using
+    End Sub
 End Class

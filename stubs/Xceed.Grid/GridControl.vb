@@ -54,7 +54,7 @@ Namespace Xceed.Grid
                 If value Is V.DataSource Then V.DataSource = Nothing
                 V.DataSource = value
                 Binding = False
-                SyncColumns()
+                SyncColumns(True)
             End Set
         End Property
 
@@ -179,8 +179,9 @@ Namespace Xceed.Grid
 
         ''' Builds the column list from the DataGridView's columns, keeping each field's column,
         ''' template cell and insertion cell (with their settings and handlers) across rebinding.
-        Friend Sub SyncColumns()
-            If mInit > 0 Then Return
+        ''' A new source (Force) makes them at once, also during an init, as the code reads its fields there.
+        Friend Sub SyncColumns(Optional ByVal Force As Boolean = False)
+            If mInit > 0 AndAlso Not Force Then Return
             For Each c In Columns.Where(Function(x) Not cache.ContainsKey(x.FieldName)).ToList()
                 cache(c.FieldName) = c
             Next
