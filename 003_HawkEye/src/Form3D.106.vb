@@ -88,11 +88,15 @@ Partial Public Class Form3D
         DropProjectObjects()
     End Sub
 
-    ''' <summary>Drops the open project's curves (and their 3D meshes) and empties its node.</summary>
+    ''' <summary>Drops the open project's curves (and their 3D meshes and chart lines) and empties its node.</summary>
     Private Sub DropProjectObjects()
         For i As Integer = CurXSurveys.Count To 1 Step -1
             If CurXSurveys(i).IndexCurve >= 0 Then ClearCurveMeshes(CurXSurveys(i).IndexCurve, 0)
         Next
+        For Each l As Steema.TeeChart.Styles.FastLine In If(FastLinesVSP, {}).Concat(If(FastLinesTopView, {}))
+            If l IsNot Nothing Then l.Chart.Series.Remove(l)
+        Next
+        FastLinesVSP = Nothing : FastLinesTopView = Nothing
         CurXSurveys.Clear()
         indexWorkCurve = -1 : indexProposalCurve = -1 : indexCurrentCurve = -1
         OpenedProjectNode.Items.Clear()
@@ -117,7 +121,7 @@ Partial Public Class Form3D
 
     ''' <summary>
     ''' The open project's saved view: its WinSURV3DSettings row (made with empty lists when missing, the camera on no
-    ''' curve; a real-time job's last structure open) alone in DataSet_Target, read into CurProject.
+    ''' curve; a real-time job's last structure open) alone in DataSet_Target, read into CurProject with the structures shown (OpenTargets).
     ''' </summary>
     Private Sub GetProjectSettings()
         Dim ta As New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter
@@ -138,6 +142,7 @@ Partial Public Class Form3D
         If Not IsDBNull(r("OpenedSlots")) Then CurProject.OpenedSlots = r("OpenedSlots")
         If Not IsDBNull(r("OpenedCurves")) Then CurProject.OpenedCurves = r("OpenedCurves")
         If Not IsDBNull(r("CameraSetup")) Then CurProject.CameraSetup = r("CameraSetup")
+        If Not IsDBNull(r("OpenTargets")) AndAlso CStr(r("OpenTargets")) <> "" Then CurProject.TurnOnStructures = r("OpenTargets")
     End Sub
 
     ''' <summary>The open project's row of tblProjects takes CurProject's last structure, slot, plot and geodetics (its north reference and reference TVD are the edit dialog's).</summary>
@@ -159,7 +164,7 @@ Partial Public Class Form3D
 
     ''' <summary>
     ''' The open project's WinSURV3DSettings row takes the work and proposal curves, the open structures, slots and
-    ''' curves, and the view as SearchProjectRecord reads it back: camera and look-at point, then angles, radius, MD,
+    ''' curves, the structures shown, and the view as SearchProjectRecord reads it back: camera and look-at point, then angles, radius, MD,
     ''' station and curve.
     ''' </summary>
     Private Sub UpdateWinSURV3DSettings()
@@ -174,13 +179,16 @@ Partial Public Class Form3D
             .Item("OpenedCurves") = cu
             CurProject.CameraSetup = String.Join("|", {sngX, sngY, sngZ, lookAtX, lookAtY, lookAtZ, sngAngle, sngVerAngle, sngRadius, currentMD, indexCurrentStation, indexCurrentCurve})
             .Item("CameraSetup") = CurProject.CameraSetup
+            .Item("OpenTargets") = CurProject.TurnOnStructures
         End With
         Call New Dataset_TargetTableAdapters.WinSURV3DSettingsTableAdapter().Update(DataSet_Target.WinSURV3DSettings)
     End Sub
 
-    ''' <summary>Keeps each open curve's view settings (as the curve loader reads them back), display flag, colour and name in its survinfo row, and its stations, when changed, in SURVEYS; the default curve of a project without one (slot 0) has no row.</summary>
+    ''' <summary>Keeps each open curve's view settings (as the curve loader reads them back), display flag, colour and name in its survinfo row, and its stations, when changed, in SURVEYS; the projection settings go with the curve they were loaded from (the work curve, else the proposal); the default curve of a project without one (slot 0) has no row.</summary>
     Public Sub SaveSettingForEachCurve()
         If ConnectString = "" Then Exit Sub
+        Dim owner As Integer = If(indexWorkCurve <> -1, indexWorkCurve, indexProposalCurve)
+        If ClassProjection IsNot Nothing AndAlso CurXSurveys.IsContain(owner) Then CurXSurveys(CStr(owner)).ProjectionString = GetProjectionSettings()
         Using con As New SqlConnection(ConnectString)
             If Not OpenSQL_Connection(con) Then Exit Sub
             For i As Integer = 1 To CurXSurveys.Count
@@ -210,7 +218,7 @@ Partial Public Class Form3D
         If Nodes = "" Then Nodes = "~"
     End Sub
 
-    ''' <summary>Keeps the open project's view in the file (blnAsk asks first) before another file or project opens.</summary>
+    ''' <summary>Keeps the open project's view, and its targets' deletions and changes, in the file (blnAsk asks first) before another file or project opens.</summary>
     Public Sub UpdateSettingsForProjectNode(ByVal blnAsk As Boolean)
         If CurProject Is Nothing OrElse CurProject.Project_ID <= 0 Then Exit Sub
         If blnAsk AndAlso MessageBox.Show("Save the settings of the current project?", strProgramName, MessageBoxButtons.YesNo) <> DialogResult.Yes Then Exit Sub
@@ -218,6 +226,7 @@ Partial Public Class Form3D
             UpdateTblProjects()
             UpdateWinSURV3DSettings()
             SaveSettingForEachCurve()
+            RefreshTargetsData()
         Catch ex As Exception
             LogException(ex, "UpdateSettingsForProjectNode", "")
         End Try

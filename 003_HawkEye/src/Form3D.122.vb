@@ -56,10 +56,11 @@ Partial Public Class Form3D
         FillNode_WinSURV3D(Node)
     End Sub
 
-    ''' <summary>The project's targets in the target list; the scene's targets are rebuilt from it afterwards.</summary>
+    ''' <summary>The project's targets, as the scene holds them, in the target list; the scene's targets are rebuilt from it afterwards.</summary>
     Public Sub ShowTargetsList(ByVal SlotID As Integer, ByVal strFrom As String, ByVal CurveID As Integer, ByVal blnForCurve As Boolean)
         Try
             SetLogViewerTopMost(False)
+            RefreshTargetsData()
             Using f As New frmTargetsList
                 If blnForCurve AndAlso CurXSurveys.IsContain(CurveID) Then f.Text &= " - " & CurXSurveys(CStr(CurveID)).Curvename
                 f.ShowDialog(Me)
@@ -93,6 +94,7 @@ Partial Public Class Form3D
                 For s As Integer = 0 To StationMesh.GetUpperBound(0)
                     If xs.IndexCurve >= 0 AndAlso StationMesh(s, xs.IndexCurve) IsNot Nothing Then StationMesh(s, xs.IndexCurve).Enable(xs.plotflag)
                 Next
+                If xs.IndexCurve >= 0 Then ShowCurveOnCharts(xs)
             Next
         End Using
         ActivateRenderTV()
@@ -130,7 +132,7 @@ Partial Public Class Form3D
             ConvertLocalTieInToGridNorth(CurProject.NorthRef, 0, 0, EW, NS, CurProject.Convergence, 0, 0, E, N)
             If TargetName = "" Then TargetName = "Target Plane " & (XTARGETS.Count + 1)
             Dim TargetID As Integer = If(blnUpdate AndAlso IndTarget > 0 AndAlso IndTarget <= XTARGETS.Count, XTARGETS(IndTarget).TargetInfo.TARG_ID, 0)
-            Dim index As Integer = CreateNewTargetForProposal(TargetName, "LITH", "DEFAULT|TargetPlane", Size, Size, If(Thickness > 0, Thickness, -1), -1, -1,
+            Dim index As Integer = CreateNewTargetForProposal(TargetName, "LITH", "DEFAULT|" & CurProject.LastStructure & "|" & CurProject.LastDrillingSite & "|" & CurProject.Project_ID & "|TargetPlane", Size, Size, If(Thickness > 0, Thickness, -1), -1, -1,
                                                               Math.Max(0, ParentTargID), DipAngle, DipDir, E + CurProject.OriginEasting, N + CurProject.OriginNorthing, TVD,
                                                               TargetID:=TargetID, CurveID:=Math.Max(0, CurveID))
             If blnShow AndAlso index > 0 AndAlso chkBoxTargets IsNot Nothing AndAlso index <= chkBoxTargets.GetUpperBound(0) AndAlso chkBoxTargets(index) IsNot Nothing Then chkBoxTargets(index).Checked = True
@@ -147,13 +149,18 @@ Partial Public Class Form3D
     Public Sub EditHard_LeaseLine_Polygon()
         If XTARGETS Is Nothing OrElse IndTarget < 1 OrElse IndTarget > XTARGETS.Count Then Exit Sub
         curHardLineID = XTARGETS(IndTarget).TargetInfo.TARG_ID
+        GetCurrentTargetInfo(XTARGETS(IndTarget).TargetInfo, False)
         ShowHardLineEditor()
     End Sub
 
-    ''' <summary>Puts ClassProjection's values in the projection boxes; the MD and TVD totals build on lastMD/lastTVD, or on the curve's last point (-999.9999999).</summary>
+    ''' <summary>
+    ''' Puts ClassProjection's values in the projection boxes and its auto flags in their check boxes (without acting on
+    ''' them); the MD and TVD totals build on lastMD/lastTVD, or on the curve's last point (-999.9999999).
+    ''' </summary>
     Public Sub ResetProjectionInputControls(ByVal lastMD As Double, ByVal lastTVD As Double)
         If ClassProjection Is Nothing Then Exit Sub
         SettingControlValue = True
+        blnLoadingProjectionControls = True
         Try
             If lastMD = -999.9999999 OrElse lastTVD = -999.9999999 Then
                 Dim src As XSurv = Nothing
@@ -192,9 +199,14 @@ Partial Public Class Form3D
                 tbtHorExtension2.Text = Format(.HorExtension, "0.00")
                 tbtHorStrikeDir2.Text = Format(.HorzStrikeDir, "0.00")
                 tbtHorStrikeInc2.Text = Format(.HorzStrikeInc, "0.00")
+                chkBitAutoCalc2.Checked = .BitProjAutoFlag = 1 : chkMDAutoCalc2.Checked = .StraightAutoFlag = 1
+                chkTVDAutoCalc2.Checked = .TVDAutoFlag = 1 : chkQuijaAutoCalc2.Checked = .QuijaAutoFlag = 1
+                chkSlantAutoCalc2.Checked = .SlantAutoFlag = 1 : chkAlignedAutoCalc2.Checked = .AlignAutoFlag = 1
+                chkHorizontalAutoCalc2.Checked = .HorzAutoFlag = 1 : chkBOTAutoCalc2.Checked = .BOTAutoFlag = 1
             End With
         Finally
             SettingControlValue = False
+            blnLoadingProjectionControls = False
         End Try
     End Sub
 

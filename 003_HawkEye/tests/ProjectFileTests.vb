@@ -102,7 +102,6 @@ Public Class ProjectFileTests
 
     ''' <summary>The fixture's Open, on a form whose 3D scene also holds the rig that the program's start makes.</summary>
     Private Shared Function Open(ByVal p As TestProject, ByVal Name As String) As String
-        If p.Form.RigMesh Is Nothing Then p.Form.RigMesh = Scene.CreateMeshBuilder("RigMesh") : p.Form.RigPointer = Scene.CreateMeshBuilder("RigPointer")
         ' A new main window has no project open yet, as at the program's start (not the one of the test before).
         If p.Form.SmartTreeView1.Items.Count = 0 Then CurProject = Nothing
         Return p.Open(Name)

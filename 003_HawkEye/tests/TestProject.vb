@@ -34,6 +34,7 @@ Friend NotInheritable Class TestProject
         LT_Viewer.frm3D = Form
         Form.currentFillNode = New Node("Temp")
         TVEngineSettings(Form, Form.Picture0)
+        Form.CreateSceneObjects()
         Form.RootFilePath = Path.Combine(GeneralModule.ApplicationPath, "Database", "Standard.hawkeye.mdf")
         Closer.Start()
     End Sub
@@ -72,9 +73,7 @@ Friend NotInheritable Class TestProject
         If LastFile <> "" Then SaveSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath", LastFile) Else If GetSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath") <> "" Then DeleteSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath")
         Data.SqlClient.SqlConnection.ClearAllPools()
         Server.Stop()
-        Try
-            Directory.Delete(Folder, True)
-        Catch ex As IOException
-        End Try
+        ' The folder stays: the program keeps the last folder of its file dialogs in the settings, and Mono's dialog
+        ' opened on a deleted folder stops at Open.
     End Sub
 End Class

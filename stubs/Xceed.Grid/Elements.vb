@@ -143,17 +143,21 @@ Namespace Xceed.Grid
         Friend R As DataGridViewRow
         Private mVisible As Boolean = True
         Private mHeight As Integer
+        Private mInit As Integer
+
+        ''' What is set on the row between BeginInit and the last EndInit is shown at that EndInit.
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+            mInit += 1
+        End Sub
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+            If mInit > 0 Then mInit -= 1
+            If mInit = 0 Then Apply()
+        End Sub
         Public Property AutoHeightMode As AutoHeightMode
         Public ReadOnly Property RowSelector As RowSelector
 
         Public Sub New()
             RowSelector = New RowSelector(Me)
-        End Sub
-        ''' A designer sets a row template's properties between these; each already shows as it is set.
-        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
-        End Sub
-        Public Sub EndInit() Implements ISupportInitialize.EndInit
-            Apply()
         End Sub
         Public Property Visible As Boolean
             Get

@@ -1,0 +1,521 @@
+Imports System.Data
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xceed.SmartUI.Controls.TreeView
+
+Partial Public Class TargetPlanTests
+    Implements IDisposable
+
+    ''' <summary>The project file each test opened is gone with its server: the program's globals go back to no project open.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CurProject = Nothing
+        ConnectString = ""
+        CurXSurveys.Clear() : curXProjections.Clear() : ClassProjection = New clsProjection
+    End Sub
+
+    ''' <summary>
+    ''' While Job runs, the modal windows that come up go to Answer (which fills them in and closes them when it knows
+    ''' them); the others are closed as the fixture closes them, their text kept in Shown.
+    ''' </summary>
+    Private Shared Sub WithDialogs(ByVal p As TestProject, ByVal Answer As Func(Of Form, Boolean), ByVal Job As Action)
+        Dim fixture As Timer = CType(GetType(TestProject).GetField("_Closer", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(p), Timer)
+        Dim mine As New Timer With {.Interval = 100}
+        AddHandler mine.Tick, Sub()
+                                  For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible).ToArray
+                                      If Not Answer(f) Then
+                                          Dim b As Button = f.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text.Replace("&", "") = p.Answer)
+                                          p.Shown.Add(f.Text)
+                                          If b IsNot Nothing Then b.PerformClick() Else f.DialogResult = DialogResult.Cancel
+                                      End If
+                                  Next
+                              End Sub
+        fixture.Stop() : mine.Start()
+        Try
+            Job()
+        Finally
+            mine.Dispose() : fixture.Start()
+        End Try
+    End Sub
+
+    ''' <summary>The user clicks Button, as the button raises it (the form is not shown, so PerformClick would not).</summary>
+    Private Shared Sub Click(ByVal Button As Object)
+        Button.GetType.GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Button, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>The user right-clicks the tree node Item, as the tree raises it.</summary>
+    Private Shared Sub RightClick(ByVal p As TestProject, ByVal Item As Xceed.SmartUI.SmartItem)
+        GetType(Form3D).GetMethod("SmartTreeView1_ItemMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p.Form,
+            {p.Form.SmartTreeView1, New Xceed.SmartUI.SmartItemMouseEventArgs(Item, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))})
+    End Sub
+
+    Private Shared Function Find(ByVal n As Xceed.SmartUI.SmartItem, ByVal Tag As String) As Xceed.SmartUI.SmartItem
+        If n.Tag IsNot Nothing AndAlso n.Tag.ToString = Tag Then Return n
+        For Each c As Xceed.SmartUI.SmartItem In n.Items
+            Dim f = Find(c, Tag)
+            If f IsNot Nothing Then Return f
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' A project file with two wells of our own surveys, made as the user makes them: the list of Alpha's surveys copied
+    ''' and pasted over its work curve from the curve's menu, then Beta's list pasted into a new curve in a new slot 200 ft
+    ''' east of Alpha's.
+    ''' </summary>
+    Private Shared Function OpenTwoWells(ByVal p As TestProject) As String
+        CurProject = Nothing            ' as at the program's start: no project open yet, none of an earlier test
+        p.Form.CreateSceneObjects()
+        Dim file As String = p.Open("Alpha")
+        Clipboard.SetText(String.Join(vbCr, "0" & vbTab & "0" & vbTab & "0", "1000" & vbTab & "0" & vbTab & "0", "2000" & vbTab & "20" & vbTab & "45", "3000" & vbTab & "40" & vbTab & "45"))
+        RightClick(p, Find(p.Root, "CUR`1"))
+        p.Answer = "Yes"
+        WithDialogs(p, Function(f) False, Sub() p.Form.mnuPasteList.PerformClick())
+        Clipboard.SetText(String.Join(vbCr, "0" & vbTab & "0" & vbTab & "0", "1500" & vbTab & "0" & vbTab & "0", "2500" & vbTab & "15" & vbTab & "90"))
+        RightClick(p, Find(p.Root, "CUR`1"))
+        WithDialogs(p, Function(f)
+                           If TypeOf f Is frmSlotEditor Then
+                               Dim s As frmSlotEditor = CType(f, frmSlotEditor)
+                               s.txtName.Text = "Beta" : s.txtEasting.Text = "200" : s.txtNorthing.Text = "0"
+                               s.btnOK.PerformClick()
+                           ElseIf TypeOf f Is AddNewWellPath Then
+                               Dim w As AddNewWellPath = CType(f, AddNewWellPath)
+                               w.txtName.Text = "Beta Actual" : w.radSurvey.Checked = True
+                               w.btnOK.PerformClick()
+                           Else
+                               Return False
+                           End If
+                           Return True
+                       End Function, Sub() p.Form.mnuAddNewCurveInNewSlot.PerformClick())
+        p.Answer = Nothing
+        Return file
+    End Function
+
+    ''' <summary>The rows of a table of the open project file.</summary>
+    Private Shared Function Rows(ByVal Table As String) As DataRow()
+        Dim t As New DataTable
+        Using da As New SqlClient.SqlDataAdapter("SELECT * FROM [" & Table & "]", ConnectString)
+            da.Fill(t)
+        End Using
+        Return t.Select
+    End Function
+
+    ''' <summary>A control or field of a form that the program's own files reach as Private or Friend.</summary>
+    Private Shared Function Part(ByVal Owner As Object, ByVal Name As String) As Object
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+        Dim p As PropertyInfo = Owner.GetType.GetProperty(Name, flags)
+        Return If(p IsNot Nothing, p.GetValue(Owner), Owner.GetType.GetField(Name, flags).GetValue(Owner))
+    End Function
+
+    Private Shared Sub Dump(ByVal n As Object, ByVal depth As Integer, ByVal sb As Text.StringBuilder)
+        sb.AppendLine(New String(" "c, depth * 2) & n.Text & " tag=" & If(n.Tag Is Nothing, "", Left(n.Tag.ToString, 20)))
+        For Each c In n.Items
+            Dump(c, depth + 1, sb)
+        Next
+    End Sub
+
+    ''' <summary>The controls of a window, at every depth.</summary>
+    Private Shared Function Parts(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Parts(x)))
+    End Function
+
+    ''' <summary>Add Lease Line on the ribbon, the line named Name where the program asks for it; returns the editor it opens.</summary>
+    Private Shared Function AddLeaseLine(ByVal p As TestProject, ByVal Name As String) As LeaseLineEditor
+        WithDialogs(p, Function(f)
+                           Dim t As TextBox = Parts(f).OfType(Of TextBox).FirstOrDefault
+                           If t Is Nothing Then Return False
+                           t.Text = Name
+                           Parts(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
+                           Return True
+                       End Function, Sub() Click(p.Form.rbAddLeaseLine))
+        Return Application.OpenForms.OfType(Of LeaseLineEditor).Single
+    End Function
+
+    ''' <summary>
+    ''' The lease line editor: a lease line added from the ribbon opens in it with its default segment; four corners
+    ''' copied as east-north offsets are pasted over it, the line is closed and updated. Reopened, the file holds the
+    ''' closed outline, its last point back on the first.
+    ''' </summary>
+    <Fact>
+    Public Sub LeaseLineEditedIsSavedToTheFile()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            Dim ed As LeaseLineEditor = AddLeaseLine(p, "North lease")
+            Assert.Equal("Lease Line Editor", ed.Text)
+            Assert.Equal(2, ed.Grid.DataRows.Count)
+            Clipboard.SetText(String.Join(vbCr, "-500" & vbTab & "-500", "1500" & vbTab & "-500", "1500" & vbTab & "1500", "-500" & vbTab & "1500"))
+            Click(ed.PasteByEW_NS)
+            ed.chkClosedLine.Checked = True
+            Click(ed.btnUpdate)
+            ed.Close()
+            p.Form.OpenHawkEyeFile(file)
+            Dim line As DataRow = Rows("TARGETS").Single(Function(r) CStr(r("NAME")) = "North lease")
+            Assert.Equal("LEASE LINE", line("SHAPE"))
+            Dim pts = Rows("TARGPOLY").Where(Function(r) r("TARG ID").Equals(line("TARG_ID"))).OrderBy(Function(r) CInt(r("ORDER"))).Select(Function(r) CDbl(r("X Point")) & "," & CDbl(r("Y Point")))
+            Assert.Equal({"-500,-500", "1500,-500", "1500,1500", "-500,1500", "-500,-500"}, pts)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A lease line hidden from its menu in the tree (Hide) leaves the scene, and the picking that turns lines off and
+    ''' on again leaves it off; reopened, it is still hidden and unticked; ticked, it shows again.
+    ''' </summary>
+    <Fact>
+    Public Sub LeaseLineHiddenStaysHidden()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            AddLeaseLine(p, "North lease").Close()
+            Dim x As XTarget = p.Form.XTARGETS(2)
+            Assert.True(x.TargetMesh.IsMeshEnabled)
+            RightClick(p, p.Form.chkBoxTargets(2))
+            p.Form.mnuTargetHide.PerformClick()
+            Assert.False(x.TargetMesh.IsMeshEnabled)
+            p.Form.OnOffHardLeaseLines(False)
+            Assert.False(x.TargetMesh.IsMeshEnabled)
+            p.Form.OpenHawkEyeFile(file)
+            x = p.Form.XTARGETS(2)
+            Assert.Equal("North lease", x.TargetInfo.NAME)
+            Assert.False(p.Form.chkBoxTargets(2).Checked)
+            Assert.False(x.TargetMesh.IsMeshEnabled)
+            p.Form.chkBoxTargets(2).Checked = True
+            Assert.True(x.TargetMesh.IsMeshEnabled)
+            Assert.True(x.TargetInfo.Visible)
+        End Using
+    End Sub
+
+    ''' <summary>The user opens the tree node whose tag starts with Tag (its +), as the tree raises it.</summary>
+    Private Shared Sub Expand(ByVal p As TestProject, ByVal Tag As String)
+        Dim stack As New Stack(Of TreeNode)(p.Form.SmartTreeView1.Nodes.Cast(Of TreeNode))
+        While stack.Count > 0
+            Dim n As TreeNode = stack.Pop
+            Dim t As Object = If(TypeOf n.Tag Is Xceed.SmartUI.SmartItem, CType(n.Tag, Xceed.SmartUI.SmartItem).Tag, Nothing)
+            If TypeOf t Is String AndAlso (CStr(t) = Tag OrElse CStr(t).StartsWith(Tag & "`")) Then n.Expand() : Return
+            For Each c As TreeNode In n.Nodes
+                stack.Push(c)
+            Next
+        End While
+    End Sub
+
+    ''' <summary>
+    ''' The vertical-section and plan charts of the project's curves, reopened: each well is a line through its stations,
+    ''' the section in vertical section against TVD (Alpha's ending where its build to 40° at 45° azimuth puts it) and the
+    ''' plan in east against north (Beta's starting at its slot 200 ft east of Alpha's, its turn to 15° east ending 130 ft
+    ''' further); unticking Beta in the tree takes its lines off both charts.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartsShowTheProjectsCurves()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            p.Form.OpenHawkEyeFile(file)
+            Dim alpha As Surveys.XSurv = CurXSurveys("1"), beta As Surveys.XSurv = CurXSurveys("3")
+            Dim r As Double = 1000 / (20 * Math.PI / 180), s As Double = 1000 / (15 * Math.PI / 180)
+            Dim section As Steema.TeeChart.Styles.FastLine = p.Form.FastLinesVSP(alpha.IndexCurve), plan As Steema.TeeChart.Styles.FastLine = p.Form.FastLinesTopView(beta.IndexCurve)
+            Assert.Equal(4, section.Count)
+            Assert.Equal(r * (1 - Math.Cos(40 * Math.PI / 180)) * Math.Cos(Math.PI / 4), section.XValues(3), 2)
+            Assert.Equal(1000 + r * Math.Sin(40 * Math.PI / 180), section.YValues(3), 2)
+            Assert.Equal({200.0, 0}, {plan.XValues(0), plan.YValues(0)})
+            Assert.Equal(200 + s * (1 - Math.Cos(15 * Math.PI / 180)), plan.XValues(2), 2)
+            Assert.True(section.Visible AndAlso plan.Visible)
+            Expand(p, "SLO`2")
+            Find(p.Root, "CUR`3").Checked = False
+            Assert.False(plan.Visible)
+            Assert.False(p.Form.FastLinesVSP(beta.IndexCurve).Visible)
+        End Using
+    End Sub
+
+    ''' <summary>Switch Curve to the work curve, then its MD projection tool: Length ft added, auto.</summary>
+    Private Shared Sub ProjectMD(ByVal p As TestProject, ByVal Length As Double)
+        Click(p.Form.rbSwitchCurve)
+        Click(p.Form.rbMDProjection)
+        p.Form.tbtAddedMD2.Text = CStr(Length)
+        GetType(Control).GetMethod("OnLeave", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p.Form.tbtAddedMD2, {EventArgs.Empty})
+        p.Form.chkMDAutoCalc2.Checked = True
+    End Sub
+
+    ''' <summary>
+    ''' The MD projection on the work curve (Switch Curve to it, the MD tool, 500 ft added, auto): it runs from the last
+    ''' survey at 40° for 500 ft, in the grid's curve list and on the section chart; reopened, the work curve keeps the
+    ''' 500 ft in its projection settings, and auto again projects from the file's last survey.
+    ''' </summary>
+    <Fact>
+    Public Sub MDProjectionOnTheWorkCurveKeepsItsSettings()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            Dim last As Double = 1000 + 1000 / (20 * Math.PI / 180) * Math.Sin(40 * Math.PI / 180), ends As Double = last + 500 * Math.Cos(40 * Math.PI / 180)
+            ProjectMD(p, 500)
+            Dim md As Surveys.XSurv = curXProjections(2)
+            Assert.True(md.plotflag)
+            Assert.Equal({3000.0, 3500}, md.XSurvey.Select(Function(s) s.MD))
+            Assert.Equal(ends, md.XSurvey(1).TVD, 2)
+            Assert.Equal(ends, p.Form.ProjectionVSP(2).YValues(1), 2)
+            p.Form.OpenHawkEyeFile(file)
+            Assert.Equal(indexWorkCurve, indexCurrentCurve)
+            Assert.Equal("500.00", p.Form.tbtAddedMD2.Text)
+            p.Form.chkMDAutoCalc2.Checked = False
+            p.Form.chkMDAutoCalc2.Checked = True
+            Assert.Equal(ends, curXProjections(2).XSurvey(1).TVD, 2)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A projection saved from its menu in the scene (a right click on the MD projection): as a target plane at its
+    ''' end, and as a new proposal, named MD plan in the curve dialog, whose stations are the projection's. Reopened,
+    ''' the file holds both where the projection put them.
+    ''' </summary>
+    <Fact>
+    Public Sub ProjectionSavedAsProposalAndTargetPlane()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            ProjectMD(p, 500)
+            Dim ends As Surveys.Survey = curXProjections(2).XSurvey(1)
+            GetType(Form3D).GetField("tmpMouseB2", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(p.Form, CShort(1))           ' the right button down, as the input engine reads it
+            p.Form.ProcessCollidedMesh(TVGlobalsForForm3D.GetMesh("Proj,0,2"), New DxVBLibA.D3DVECTOR)
+            Assert.Same(p.Form.ContextMenuForProjections, p.Form.Picture0.ContextMenuStrip)
+            p.Form.mnuProjMakeTargetPlane.PerformClick()
+            WithDialogs(p, Function(f)
+                               If TypeOf f IsNot AddNewWellPath Then Return False
+                               Dim w As AddNewWellPath = CType(f, AddNewWellPath)
+                               w.txtName.Text = "MD plan" : w.radProposal.Checked = True
+                               w.btnOK.PerformClick()
+                               Return True
+                           End Function, Sub() p.Form.tolSetAsNewProposal.PerformClick())
+            p.Form.OpenHawkEyeFile(file)
+            Dim plane As DataRow = Rows("TARGETS").Single(Function(r) CStr(r("TargetType")) = "PLANE")
+            Assert.Equal({ends.EW, ends.NS, ends.TVD}, {CDbl(plane("Easting")), CDbl(plane("Northing")), CDbl(plane("TVD"))})
+            Dim plan As Surveys.XSurv = Enumerable.Range(1, CurXSurveys.Count).Select(Function(i) CurXSurveys(i)).Single(Function(c) c.Curvename = "MD plan")
+            Assert.Equal("PROPOSAL", plan.SurveyType)
+            Assert.Equal({3000.0, 3500}, plan.XSurvey.Select(Function(s) s.MD))
+            Assert.Equal({ends.NS, ends.EW, ends.TVD}, {plan.XSurvey(1).NS, plan.XSurvey(1).EW, plan.XSurvey(1).TVD}, New RoundedTo(2))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Switching the work and proposal curve: Switch Curve goes from the plan to Alpha's work curve (the grid follows);
+    ''' Beta's curve set as work curve from its menu in the tree makes Beta's slot the reference slot; reopened, the
+    ''' file gives back Beta's curve as work and current curve on its slot.
+    ''' </summary>
+    <Fact>
+    Public Sub WorkCurveSwitchedAndSetIsKept()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            Assert.Equal(indexProposalCurve, indexCurrentCurve)
+            Click(p.Form.rbSwitchCurve)
+            Assert.Equal(1, CInt(indexCurrentCurve))
+            Assert.Equal(1, CInt(p.Form.GridWellData.Tag))
+            Expand(p, "SLO`2")
+            RightClick(p, Find(p.Root, "CUR`3"))
+            p.Form.mnuWorkSet.PerformClick()
+            Assert.Equal({3, 3, 2}, {CInt(indexWorkCurve), CInt(indexCurrentCurve), CurProject.CurSlotReference})
+            p.Form.OpenHawkEyeFile(file)
+            Assert.Equal({3, 3, 2}, {CInt(indexWorkCurve), CInt(indexCurrentCurve), CurProject.CurSlotReference})
+            Assert.Equal("Beta Actual", CurXSurveys(CStr(indexWorkCurve)).Curvename)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A side-track from Beta's work curve (set from its menu in the tree, Add Side Track, kicked off at 2000 ft): a
+    ''' proposal under Beta's curve, tied in at Beta's point at 2000 ft (east of Beta's slot); reopened (Beta's slot now the
+    ''' reference), the file holds it there.
+    ''' </summary>
+    <Fact>
+    Public Sub SideTrackStartsOnItsParent()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            Expand(p, "SLO`2")
+            RightClick(p, Find(p.Root, "CUR`3"))
+            p.Form.mnuWorkSet.PerformClick()
+            Click(p.Form.rbAddSideTrack)
+            Dim st As AddSideTrack = Application.OpenForms.OfType(Of AddSideTrack).Single
+            st.txtName.Text = "Beta ST"
+            st.txtMD.Text = "2000"
+            st.btnOK.PerformClick()
+            p.Form.OpenHawkEyeFile(file)
+            Dim side As Surveys.XSurv = CurXSurveys("4"), beta As Surveys.XSurv = CurXSurveys("3"), kick As New InfoStation
+            CalculateCurrentNED(True, 2000, 0, kick, beta.XSurvey, Nothing, True)
+            Assert.Equal({"Beta ST", "PROPOSAL"}, {side.Curvename, side.SurveyType})
+            Assert.Equal(3, side.RootPlanID)
+            Assert.Equal({2000.0, kick.Inc}, {side.XSurvey(0).MD, side.XSurvey(0).Inc})
+            Assert.Equal({kick.NS, kick.EW, kick.TVD}, {side.XSurvey(0).NS, side.XSurvey(0).EW, side.XSurvey(0).TVD}, New RoundedTo(2))
+            Assert.True(kick.EW - beta.XSurvey(0).EW > 30)
+        End Using
+    End Sub
+
+    ''' <summary>Doubles compared to Digits decimals.</summary>
+    Private Class RoundedTo
+        Implements IEqualityComparer(Of Double)
+        Private ReadOnly Digits As Integer
+        Public Sub New(ByVal Digits As Integer)
+            Me.Digits = Digits
+        End Sub
+        Public Overloads Function Equals(ByVal x As Double, ByVal y As Double) As Boolean Implements IEqualityComparer(Of Double).Equals
+            Return Math.Round(x, Digits) = Math.Round(y, Digits)
+        End Function
+        Public Overloads Function GetHashCode(ByVal obj As Double) As Integer Implements IEqualityComparer(Of Double).GetHashCode
+            Return Math.Round(obj, Digits).GetHashCode
+        End Function
+    End Class
+
+    ''' <summary>The user leaves the text box Box, as it raises it.</summary>
+    Private Shared Sub Validated(ByVal Box As Control)
+        GetType(Control).GetMethod("OnValidated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Box, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>
+    ''' Targets saved to the project file: a quick target at the work curve's last station (Switch Curve to the work
+    ''' curve, Add Quick Target), named in the target panel, cloned and gone to; the clone deleted from its menu in the
+    ''' tree; a target plane (Add Target Plane) moved to 2500 ft in the target list. Reopened, the file holds them so.
+    ''' </summary>
+    <Fact>
+    Public Sub TargetsEditedAreSavedToTheFile()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            Click(p.Form.rbSwitchCurve)
+            p.Form.RenderTV(0, True)
+            Click(p.Form.rbAddQuickTarget)
+            p.Form.tbtTargetName.Text = "Entry"
+            Validated(p.Form.tbtTargetName)
+            Click(p.Form.toolCloneTarget)
+            Dim clone As XTarget = p.Form.XTARGETS(p.Form.XTARGETS.Count)
+            Click(p.Form.toolGoToTarget)
+            Assert.Equal(CSng(-clone.TargetInfo.TVD), p.Form.CurTarCoor.y)
+            RightClick(p, p.Form.chkBoxTargets(clone.Index))
+            p.Answer = "Yes"
+            p.Form.mnuTarDelete.PerformClick()
+            Click(p.Form.rbAddTargetPlane)
+            WithDialogs(p, Function(f)
+                               If TypeOf f IsNot frmTargetsList Then Return False
+                               Dim g As DataGridView = CType(f, frmTargetsList).gridAuthor
+                               g.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells("NAME").Value).StartsWith("Target Plane")).Cells("TVD").Value = 2500
+                               CType(f, frmTargetsList).btnOK.PerformClick()
+                               f.Close()
+                               Return True
+                           End Function, Sub() Click(p.Form.rbTargetList_2))
+            p.Form.OpenHawkEyeFile(file)
+            Dim saved = Rows("TARGETS").Select(Function(r) CStr(r("NAME")) & "|" & CStr(r("SHAPE")) & "|" & Math.Round(CDbl(r("TVD")), 2) & "|" & Math.Round(CDbl(r("Northing")), 2)).ToArray
+            Dim last As Surveys.Survey = CurXSurveys("1").XSurvey(3)
+            Assert.Equal({"Alpha Target|CYLINDER|5000|1000", "Entry|CYLINDER|" & Math.Round(last.TVD, 2) & "|" & Math.Round(last.NS, 2), "Target Plane 4|LITH|2500|" & Math.Round(last.NS, 2)}, saved)
+            Assert.Equal({"Alpha Target", "Entry", "Target Plane 4"}, Enumerable.Range(1, p.Form.XTARGETS.Count).Select(Function(i) p.Form.XTARGETS(i).TargetInfo.NAME))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Quick Plots on the ribbon, the main window being the program's main form; Job acts on the open quick plot, which
+    ''' is then closed with its Close button. Dialogs that come up meanwhile go to Answer.
+    ''' </summary>
+    Private Shared Sub QuickPlot(ByVal p As TestProject, ByVal Answer As Func(Of Form, Boolean), ByVal Job As Action(Of QP_frmPlot))
+        Dim forms As Object = GetType(Form3D).Assembly.GetType("HawkEye.My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static).GetValue(Nothing)
+        Dim main As FieldInfo = forms.GetType.GetField("m_Form3D", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance), before As Object = main.GetValue(forms)
+        main.SetValue(forms, p.Form)
+        Dim seen As QP_frmPlot = Nothing, failed As Exception = Nothing
+        WithDialogs(p, Function(f)
+                           If TypeOf f IsNot QP_frmPlot Then Return Answer(f)
+                           If seen Is Nothing Then
+                               seen = CType(f, QP_frmPlot)
+                               Dim t As New Timer With {.Interval = 50}
+                               AddHandler t.Tick, Sub()
+                                                      t.Dispose()
+                                                      Try
+                                                          Job(seen)
+                                                      Catch ex As Exception
+                                                          failed = ex
+                                                      End Try
+                                                      seen.Button2.PerformClick()
+                                                  End Sub
+                               t.Start()
+                           End If
+                           Return True
+                       End Function, Sub() Click(p.Form.QuickPlots))
+        main.SetValue(forms, before)
+        Assert.NotNull(seen)
+        If failed IsNot Nothing Then Throw New Exception("In the quick plot", failed)
+    End Sub
+
+    ''' <summary>
+    ''' The quick plot, once the work curve's MD projection is calculated: it opens on the work curve with its
+    ''' projection plotted; its vertical scale set one step finer and saved as the project's
+    ''' template. Reopened, the project's quick plot opens at that scale.
+    ''' </summary>
+    <Fact>
+    Public Sub QuickPlotKeepsItsScaleInTheProject()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            ProjectMD(p, 500)
+            Dim finer() As Double = Nothing
+            QuickPlot(p, Function(f) False, Sub(qp)
+                                                Assert.Equal("Actual", Part(qp, "LEASE_WELL"))
+                                                Assert.True(curXProjections(2).plotflag)
+                                                Dim was As Double = MyGraphs.VScale
+                                                qp.numericupdown1.Value -= 1
+                                                finer = {MyGraphs.VScale, qp.numericupdown1.Value}
+                                                Assert.True(finer(0) < was)
+                                                qp.btnSaveTemplate.PerformClick()
+                                            End Sub)
+            p.Form.OpenHawkEyeFile(file)
+            MyGraphs.VScale = 0
+            QuickPlot(p, Function(f) False, Sub(qp) Assert.Equal(finer, {MyGraphs.VScale, qp.numericupdown1.Value}))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The quick plot's print preview: one A4 page (at a hundredth of an inch a pixel) on which the plan shows Alpha's
+    ''' work curve in its colour; the 3-D view is back in the main window after the plot closes.
+    ''' </summary>
+    <Fact>
+    Public Sub QuickPlotPrintPreviewDrawsThePage()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            ProjectMD(p, 500)
+            Dim page As Drawing.Bitmap = Nothing
+            QuickPlot(p, Function(f)
+                             If TypeOf f IsNot PrintPreviewDialog Then Return False
+                             Dim d As PrintPreviewDialog = CType(f, PrintPreviewDialog)
+                             Dim pages = CType(GetType(PrintPreviewControl).GetField("page_infos", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(d.PrintPreviewControl), Drawing.Printing.PreviewPageInfo())
+                             If pages Is Nothing OrElse pages.Length = 0 Then Return True
+                             Assert.Single(pages)
+                             page = New Drawing.Bitmap(pages(0).Image)
+                             d.DialogResult = DialogResult.Cancel
+                             Return True
+                         End Function, Sub(qp) qp.Button6.PerformClick())
+            Assert.Equal(New Drawing.Size(827, 1169), page.Size)
+            Dim colour As Drawing.Color = Drawing.Color.FromArgb(-CurXSurveys("1").LineColor)
+            Dim near As Integer = 0
+            For x = 0 To page.Width - 1 Step 2
+                For y = 0 To page.Height - 1 Step 2
+                    Dim c As Drawing.Color = page.GetPixel(x, y)
+                    If Math.Abs(CInt(c.R) - colour.R) + Math.Abs(CInt(c.G) - colour.G) + Math.Abs(CInt(c.B) - colour.B) < 60 Then near += 1
+                Next
+            Next
+            Assert.True(near > 20, near & " points of the curve's colour " & colour.ToString)
+            Assert.Equal("TabPage3D", p.Form.Picture0.Parent.Name)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The quick plot's casing overlay: a right click on Casing opens the casing editor of the work curve, a casing
+    ''' added there is kept in the file; ticked, the casing list on the plot shows it.
+    ''' </summary>
+    <Fact>
+    Public Sub QuickPlotCasingListShowsTheWorkCurvesCasing()
+        Using p As New TestProject
+            Dim file As String = OpenTwoWells(p)
+            ProjectMD(p, 500)
+            Dim title As String = Nothing
+            QuickPlot(p, Function(f)
+                             If TypeOf f IsNot Casing Then Return False
+                             title = f.Text
+                             CType(f, Casing).AddCasing.PerformClick()
+                             f.DialogResult = DialogResult.OK
+                             Return True
+                         End Function, Sub(qp)
+                                           GetType(QP_frmPlot).GetMethod("chkCasing_MouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(qp, {qp.chkCasing, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})
+                                           qp.chkCasingList.Checked = True
+                                           Dim list As PBPrintCtrl = QP_QuickPlotComponents.PBList(1)
+                                           Assert.True(list.Visible)
+                                           Assert.Equal({"20", "0", "30"}, list.tblData.Rows(0).ItemArray.Take(3).Select(Function(v) CStr(v)))
+                                       End Sub)
+            Assert.Equal("Casing Editor For Curve ""Actual""", title)
+            Dim row As DataRow = Rows("tblWellPathCasing").Single
+            Assert.Equal({1.0, 30}, {CDbl(row("Well_ID")), CDbl(row("Set Depth"))})
+        End Using
+    End Sub
+End Class
