@@ -34,7 +34,8 @@ Friend NotInheritable Class TestProject
         LT_Viewer.frm3D = Form
         Form.currentFillNode = New Node("Temp")
         TVEngineSettings(Form, Form.Picture0)
-        Form.CreateSceneObjects()
+        ' The rig's meshes, which the start's CreateSceneObjects makes (its fonts are left out: each test's would be finalized on the finalizer thread).
+        Form.RigMesh = Scene.CreateMeshBuilder("RigMesh") : Form.RigPointer = Scene.CreateMeshBuilder("RigPointer")
         Form.RootFilePath = Path.Combine(GeneralModule.ApplicationPath, "Database", "Standard.hawkeye.mdf")
         Closer.Start()
     End Sub
