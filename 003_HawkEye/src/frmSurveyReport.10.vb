@@ -769,7 +769,7 @@ Partial Public Class frmSurveyReport
         Try
             If Myfile = "" Then Exit Sub
             With My.Computer.FileSystem
-                If .FileExists(Myfile.ToUpper) = True Then
+                If .FileExists(Myfile) = True Then
                     srs = .OpenTextFileReader(Myfile)
                 Else
                     Exit Sub

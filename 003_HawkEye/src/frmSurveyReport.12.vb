@@ -38,7 +38,7 @@ Partial Public Class frmSurveyReport
         Dim SR As StreamReader
         With My.Computer.FileSystem
             ' If the file is not there after the export, the viewer is never opened.
-            If .FileExists(strExportFileName.ToUpper) Then
+            If .FileExists(strExportFileName) Then
                 SR = .OpenTextFileReader(strExportFileName)
             Else
                 Exit Sub

@@ -16,7 +16,7 @@ Public Class CurveJobTests
                                     "1800,20,225" & vbLf & "2400,20,225" & vbLf & "3000,20,225"
 
     ''' <summary>Opens a new project file and imports wells A and B into it; returns the file. Their IDs are 3 and 4.</summary>
-    Private Shared Function OpenWithTwoWells(ByVal p As TestProject) As String
+    Friend Shared Function OpenWithTwoWells(ByVal p As TestProject) As String
         p.Form.CreateSceneObjects()
         Dim file As String = p.Open("Wells")
         p.Answer = "OK"

@@ -14,7 +14,7 @@ Public Class ImportTests
     ''' While Job runs, the modal windows that come up are handed to Answer (filled in and closed by it when it knows
     ''' them); the others are closed as the fixture closes them, their text kept in Shown.
     ''' </summary>
-    Private Shared Sub WithDialogs(ByVal p As TestProject, ByVal Answer As Func(Of Form, Boolean), ByVal Job As Action)
+    Friend Shared Sub WithDialogs(ByVal p As TestProject, ByVal Answer As Func(Of Form, Boolean), ByVal Job As Action)
         Dim fixture As Timer = CType(GetType(TestProject).GetField("_Closer", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(p), Timer)
         Dim mine As New Timer With {.Interval = 100}
         AddHandler mine.Tick, Sub()
@@ -36,7 +36,7 @@ Public Class ImportTests
     End Function
 
     ''' <summary>A file dialog titled Title ("" for any) answered as a user does: FilePath typed as its file name, then Open or Save.</summary>
-    Private Shared Function FileDialog(ByVal f As Form, ByVal Title As String, ByVal FilePath As String) As Boolean
+    Friend Shared Function FileDialog(ByVal f As Form, ByVal Title As String, ByVal FilePath As String) As Boolean
         If Title <> "" AndAlso f.Text <> Title OrElse Not Parts(f).OfType(Of Button).Any(Function(b) {"Open", "Save"}.Contains(b.Text.Replace("&", ""))) Then Return False
         Parts(f).OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = FilePath
         Parts(f).OfType(Of Button).First(Function(b) {"Open", "Save"}.Contains(b.Text.Replace("&", ""))).PerformClick()

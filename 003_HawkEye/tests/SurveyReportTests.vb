@@ -1,0 +1,101 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+
+''' <summary>
+''' The survey report (frmSurveyReport) of a project with two wells of our own surveys (CurveJobTests.OpenWithTwoWells),
+''' opened from well A's tree menu as the user opens it; its file dialogs answered with the files given.
+''' </summary>
+Public Class SurveyReportTests
+    ''' <summary>Opens the survey report of well A from its tree menu, runs Act on it, closes it; file dialogs get the file in Target.</summary>
+    Private Shared Sub OnReport(ByVal p As TestProject, ByVal Target As Func(Of String), ByVal Act As Action(Of frmSurveyReport))
+        Dim started As Boolean, failed As Exception = Nothing
+        ImportTests.WithDialogs(p, Function(d)
+                                       If TypeOf d Is frmTextViewer Then d.Close() : Return True
+                                       If TypeOf d IsNot frmSurveyReport Then Return ImportTests.FileDialog(d, "", Target())
+                                       If started Then Return True
+                                       started = True
+                                       ' Posted: the dialogs the report opens need the answering timer to tick again.
+                                       d.BeginInvoke(New MethodInvoker(Sub()
+                                                                           Try
+                                                                               Act(CType(d, frmSurveyReport))
+                                                                           Catch ex As Exception
+                                                                               failed = ex
+                                                                           End Try
+                                                                           d.Close()
+                                                                       End Sub))
+                                       Return True
+                                   End Function,
+                                   Sub()
+                                       CurContextCurve = 3
+                                       p.Form.mnuWorkTreeSurveyReport.PerformClick()
+                                   End Sub)
+        Assert.True(started, String.Join(vbLf, p.Shown))
+        If failed IsNot Nothing Then Throw New Exception(failed.Message, failed)
+    End Sub
+
+    ''' <summary>The CSV rows (after the headings) as numbers of their first Count columns.</summary>
+    Private Shared Function CsvRows(ByVal FilePath As String, ByVal Count As Integer) As Double()()
+        Return File.ReadAllLines(FilePath).Skip(1).Select(Function(l) l.Split(","c).Take(Count).Select(Function(v) Math.Round(Double.Parse(v, Globalization.CultureInfo.InvariantCulture), 2)).ToArray).ToArray
+    End Function
+
+    ''' <summary>
+    ''' Job 46: the survey report of well A opens on the report template the program ships (default.fmt), previews its
+    ''' eight stations on one page, and Export CSV and Excel write them: at 3000 ft, TVD 2820.96 and 534.48 ft north
+    ''' and east (30° toward 45° from 2000 ft).
+    ''' </summary>
+    <Fact>
+    Public Sub SurveyReportPreviewCsvAndExcel()
+        Using p As New TestProject
+            CurveJobTests.OpenWithTwoWells(p)
+            Dim csv As String = Path.Combine(p.Folder, "A.csv"), xlsx As String = Path.Combine(p.Folder, "A.xlsx"), target As String = csv
+            Dim columns As String = "", pages As String = ""
+            OnReport(p, Function() target, Sub(r)
+                                                columns = String.Join(",", r.ListBox2.Items.Cast(Of String).Select(Function(c) c.Trim))
+                                                pages = r.Label5.Text
+                                                r.btnExport.PerformClick()
+                                                target = xlsx
+                                                r.Button1.PerformClick()
+                                            End Sub)
+            Assert.Equal("Measured Depth,INC,AZM,TVD,NS,EW,VS,DLS,Comment", columns)
+            Assert.Equal(" of 1", pages)
+            Dim rows = CsvRows(csv, 6)
+            Assert.Equal({0.0, 500, 1000, 1300, 1600, 2000, 2500, 3000}, rows.Select(Function(r) r(0)))
+            Assert.Equal({3000, 30, 45, 2820.96, 534.48, 534.48}, rows.Last)
+            Using x As New OfficeOpenXml.ExcelPackage(New FileInfo(xlsx))
+                Dim ws = x.Workbook.Worksheets("Full Survey Report")
+                Dim last = Enumerable.Range(1, ws.Dimension.End.Row).Last(Function(i) ws.Cells(i, 2).Value IsNot Nothing)
+                Assert.Equal({"Measured Depth", "INC", "AZM", "TVD", "NS"}, Enumerable.Range(2, 5).Select(Function(j) ws.Cells(2, j).Text))
+                Assert.Equal({3000, 30, 45, 2820.96, 534.48}, Enumerable.Range(2, 5).Select(Function(j) Math.Round(CDbl(ws.Cells(last, j).Value), 2)))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Explore47()
+        Using p As New TestProject
+            CurveJobTests.OpenWithTwoWells(p)
+            DebugMode = False
+            Dim csv As String = Path.Combine(p.Folder, "I.csv"), log As New List(Of String)
+            OnReport(p, Function() csv, Sub(r)
+                                            r.txtIncrement.Text = "250"
+                                            r.radInterpolateSurvey.PerformClick()
+                                            log.Add("interp " & r.Curve.XSurvey.Count & " " & r.Label5.Text)
+                                            r.btnExport.PerformClick()
+                                            log.Add(File.ReadAllText(csv))
+                                            r.radCriticalPoints.PerformClick()
+                                            log.Add("crit " & r.Curve.XSurvey.Count & " " & r.Label5.Text)
+                                            log.Add("cmbMD " & r.cmbMD.Text & " items " & r.cmbMD.Items.Count)
+                                            r.radLeastDist.PerformClick()
+                                            Dim cr = CType(GetType(frmSurveyReport).GetField("CompRows", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(r), Data.DataRow())
+                                            log.Add("least " & r.cmbRefCurve.SelectedValue & " items " & String.Join(";", r.chlProComparedCurves.Items.Cast(Of Object)) & " checked " & r.chlProComparedCurves.CheckedItems.Count & " rows " & If(cr Is Nothing, "none", cr.Length.ToString) & " " & r.Label5.Text)
+                                            If cr IsNot Nothing Then log.AddRange(cr.Take(40).Select(Function(x) String.Join(",", x.ItemArray)))
+                                            r.radDistanceReport.PerformClick()
+                                            cr = CType(GetType(frmSurveyReport).GetField("CompRows", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(r), Data.DataRow())
+                                            log.Add("dist rows " & If(cr Is Nothing, "none", cr.Length.ToString) & " " & r.Label5.Text)
+                                        End Sub)
+            DebugMode = False
+            Console.WriteLine(String.Join(vbLf, log.Concat(p.Shown).Where(Function(s) Not s.StartsWith("Check_Movement"))))
+        End Using
+    End Sub
+End Class
