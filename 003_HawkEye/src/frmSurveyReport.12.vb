@@ -169,7 +169,7 @@ Partial Public Class frmSurveyReport
             If RefCurveID > 0 Then
                 cmbRefCurve.SelectedValue = RefCurveID
             Else
-                cmbRefCurve.SelectedValue = indexCurrentCurve
+                cmbRefCurve.SelectedValue = CInt(indexCurrentCurve)
                 RefCurveID = indexCurrentCurve
             End If
 

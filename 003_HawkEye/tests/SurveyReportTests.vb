@@ -12,6 +12,9 @@ Public Class SurveyReportTests
         Dim started As Boolean, failed As Exception = Nothing
         ImportTests.WithDialogs(p, Function(d)
                                        If TypeOf d Is frmTextViewer Then d.Close() : Return True
+                                       ' The question whether to regenerate the proximity data is answered Yes.
+                                       Dim yes As Button = d.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Yes")
+                                       If yes IsNot Nothing Then yes.PerformClick() : Return True
                                        If TypeOf d IsNot frmSurveyReport Then Return ImportTests.FileDialog(d, "", Target())
                                        If started Then Return True
                                        started = True
@@ -71,31 +74,41 @@ Public Class SurveyReportTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Job 47 on well A: Interpolated Survey (250 ft on the straight parts, the 100 ft default in the build) exports
+    ''' stations at those steps; Critical Points keeps them; the Anticollision Report against well B (ticked, Create Report,
+    ''' regenerate Yes) finds well B 845.71 ft from well A's 2500 ft station, at its 2139.34 ft, as the proximity panel
+    ''' does; the Criticality Report lists the same eight stations.
+    ''' </summary>
     <Fact>
-    Public Sub Explore47()
+    Public Sub InterpolatedCriticalLeastDistanceAndDistanceReports()
         Using p As New TestProject
             CurveJobTests.OpenWithTwoWells(p)
-            DebugMode = False
-            Dim csv As String = Path.Combine(p.Folder, "I.csv"), log As New List(Of String)
+            indexCurrentCurve = "3"
+            Dim csv As String = Path.Combine(p.Folder, "I.csv"), crit, dist As Integer, least As Double()()
+            Dim rows = Function(r As frmSurveyReport) CType(GetType(frmSurveyReport).GetField("CompRows", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(r), Data.DataRow())
             OnReport(p, Function() csv, Sub(r)
                                             r.txtIncrement.Text = "250"
                                             r.radInterpolateSurvey.PerformClick()
-                                            log.Add("interp " & r.Curve.XSurvey.Count & " " & r.Label5.Text)
                                             r.btnExport.PerformClick()
-                                            log.Add(File.ReadAllText(csv))
                                             r.radCriticalPoints.PerformClick()
-                                            log.Add("crit " & r.Curve.XSurvey.Count & " " & r.Label5.Text)
-                                            log.Add("cmbMD " & r.cmbMD.Text & " items " & r.cmbMD.Items.Count)
+                                            crit = r.Curve.XSurvey.Count
                                             r.radLeastDist.PerformClick()
-                                            Dim cr = CType(GetType(frmSurveyReport).GetField("CompRows", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(r), Data.DataRow())
-                                            log.Add("least " & r.cmbRefCurve.SelectedValue & " items " & String.Join(";", r.chlProComparedCurves.Items.Cast(Of Object)) & " checked " & r.chlProComparedCurves.CheckedItems.Count & " rows " & If(cr Is Nothing, "none", cr.Length.ToString) & " " & r.Label5.Text)
-                                            If cr IsNot Nothing Then log.AddRange(cr.Take(40).Select(Function(x) String.Join(",", x.ItemArray)))
+                                            r.chlProComparedCurves.SetItemChecked(r.chlProComparedCurves.Items.IndexOf("Wells - Curve4"), True)
+                                            r.btnCreateReport.PerformClick()
+                                            least = rows(r).Select(Function(x) x.ItemArray.OfType(Of Double).Select(Function(v) Math.Round(v, 2)).ToArray).ToArray   ' the next report clears the rows
                                             r.radDistanceReport.PerformClick()
-                                            cr = CType(GetType(frmSurveyReport).GetField("CompRows", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(r), Data.DataRow())
-                                            log.Add("dist rows " & If(cr Is Nothing, "none", cr.Length.ToString) & " " & r.Label5.Text)
+                                            dist = rows(r).Length
                                         End Sub)
-            DebugMode = False
-            Console.WriteLine(String.Join(vbLf, log.Concat(p.Shown).Where(Function(s) Not s.StartsWith("Check_Movement"))))
+            Dim md = CsvRows(csv, 1).Select(Function(x) x(0)).ToArray
+            Assert.Equal({0.0, 250, 500, 750, 1000, 1100, 1200, 1300}, md.Take(8))
+            Assert.Equal({2000.0, 2250, 2500, 2750, 3000}, md.Skip(14))
+            Assert.Equal(19, crit)
+            Assert.Equal(8, least.Length)
+            Dim at2500 = least.Single(Function(x) x.Contains(2500))
+            Assert.Contains(845.71, at2500)
+            Assert.Contains(2139.34, at2500)
+            Assert.Equal(8, dist)
         End Using
     End Sub
 End Class
