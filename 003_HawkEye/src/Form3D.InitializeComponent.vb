@@ -1563,6 +1563,9 @@ Partial Public Class Form3D
             Me.tblLadderPlot.Columns.Add(f, GetType(Double))
         Next
         Me.tblLadderPlot.Columns.Add("SlotID", GetType(Integer)) : Me.tblLadderPlot.Columns.Add("StructID", GetType(Integer))
+        ' The least-distance report's marks of the minimums and its criticality label (boxed at the width of "Level-5").
+        For Each f In {"MinCC", "MinES", "MinSF"} : Me.tblLadderPlot.Columns.Add(New DataColumn(f, GetType(Boolean)) With {.DefaultValue = False}) : Next
+        Me.tblLadderPlot.Columns.Add("Warning", GetType(String), "'Level-' + Criticality")
         Me.tblProximity.Columns.AddRange({New DataColumn("Dist", GetType(Double)), New DataColumn("Type"), New DataColumn("UD", GetType(Double)), New DataColumn("LR", GetType(Double)), New DataColumn("Curve"), New DataColumn("MD", GetType(Double)), New DataColumn("Color", GetType(Integer)), New DataColumn("Index", GetType(Integer)), New DataColumn("Angle", GetType(Double)), New DataColumn("SP", GetType(Double))})
         Me.DataSetProximity.Tables.AddRange({Me.tblLadderPlot, Me.tblProximity})
         Me.gridProximity = New DataGridView With {.Name = "gridProximity", .Dock = DockStyle.Fill, .AutoGenerateColumns = False, .ReadOnly = True, .AllowUserToAddRows = False}

@@ -97,8 +97,12 @@ Public Class SurveyReportTests
                                             r.chlProComparedCurves.SetItemChecked(r.chlProComparedCurves.Items.IndexOf("Wells - Curve4"), True)
                                             r.btnCreateReport.PerformClick()
                                             least = rows(r).Select(Function(x) x.ItemArray.OfType(Of Double).Select(Function(v) Math.Round(v, 2)).ToArray).ToArray   ' the next report clears the rows
+                                            Application.DoEvents()                                       ' the preview drawn
                                             r.radDistanceReport.PerformClick()
+                                            r.chlProComparedCurves.SetItemChecked(r.chlProComparedCurves.Items.IndexOf("Wells - Curve4"), True)
+                                            r.btnCreateReport.PerformClick()
                                             dist = rows(r).Length
+                                            Application.DoEvents()
                                         End Sub)
             Dim md = CsvRows(csv, 1).Select(Function(x) x(0)).ToArray
             Assert.Equal({0.0, 250, 500, 750, 1000, 1100, 1200, 1300}, md.Take(8))
@@ -109,6 +113,7 @@ Public Class SurveyReportTests
             Assert.Contains(845.71, at2500)
             Assert.Contains(2139.34, at2500)
             Assert.Equal(8, dist)
+            Assert.DoesNotContain("Error", p.Shown)   ' no page of the previews failed
         End Using
     End Sub
 End Class
