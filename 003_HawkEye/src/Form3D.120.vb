@@ -39,7 +39,9 @@ Partial Public Class Form3D
     Public selectedSpeed, GridSelectedIndex, TotFrames, MaterialForMTF, TVDStyleFlag, FirstTargetSWell As Integer
     Public ShowDrillHole, HaveLRUDonGrid, LoadingSurveysOPCTest, PreShowNorthWall, PreShowEastWall, ShowSpecialPlane, ManualProj, HaveSSESCurves, ShowEastingFT, AutoBlockHeighFlag As Boolean
     Public DrillerMaxCurSPTime, DrillerMaxNextSPTime, LastTimeDrillerConfirmed, DrillerMaxBackboneTime, LastBackboneTime, CurrentTimeForLog As Date
-    Public constProjectionString, PrefixGCurve, LastDDMessage, curSteemaChartSettings, GaugeImagePath, TCImagePath, PreviousTargetName, prefixTargetFromWP As String
+    ''' <summary>The three characters before a G-curve's number in its name ("GC-0 Original", "GC-1 Target Line"); FillFromCurveForGCurve drops them to sort.</summary>
+    Public PrefixGCurve As String = "GC-"
+    Public constProjectionString, LastDDMessage, curSteemaChartSettings, GaugeImagePath, TCImagePath, PreviousTargetName, prefixTargetFromWP As String
     Public VSPTenFileLocation, TopViewTenFileLocation, VSPDefaultTenFileLocation, TopViewDefaultTenFileLocation, SurveyToolsList, PreWits0_rec1, NewSlotName, CopiedCurveType As String
     Public SlotOpenArray(), ColumnSetting_Planning(49), HeadCol_Planning(49), GridSetting_Planning(9) As String
     Public ArrSurvey(,), arrAnno(,) As String

@@ -656,6 +656,7 @@ Partial Public Class Form3D
 
                     SetTargIDForRbCombobox(1)
                     SetTargIDForRbCombobox(2)
+                    FillFromCurveForGCurve()
 
                     Set3DTextVisibilityForComments(False)
                     If Lithology_Data Is Nothing = True Then

@@ -284,6 +284,7 @@ Partial Public Class Form3D
             IndexOfLookAtProjection = 0
             '*********
             SetReferenceSlot(CurSlotID, CurNodeSlot, CheckSlotNodeForCurve(indexProposalCurve))
+            FillFromCurveForGCurve()
             UpdateCoordinatesForComments()
             Set3DTextVisibilityForComments(False)
             If blnFieldMode = False Then

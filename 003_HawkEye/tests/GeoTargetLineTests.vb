@@ -1,0 +1,48 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+
+Public Class GeoTargetLineTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CurProject = Nothing : ConnectString = ""
+        CurXSurveys.Clear() : curXProjections.Clear() : ClassProjection = New clsProjection
+    End Sub
+
+    Private Shared Sub Raise(ByVal Control As Control, ByVal Method As String)
+        Control.GetType.GetMethod(Method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Control, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>
+    ''' The geological target lines: the plan gets its stations pasted from its tree menu; the From Curve list offers it,
+    ''' Start MD 2000 is typed, Create copies the plan as "GC-0 Original" and branches "GC-1 Target Line" from it at
+    ''' 2000 with the plan's Inc and Azm there. Reopened, the file holds both and the list offers them from the start.
+    ''' </summary>
+    <Fact>
+    Public Sub TargetLineCreatedFromThePlanIsSavedToTheFile()
+        Using p As New TestProject
+            CurProject = Nothing
+            p.Form.CreateSceneObjects()
+            Dim file As String = p.Open("Alpha")
+            Dim f As Form3D = p.Form
+            Assert.Equal({"- Select Curve -", "Plan"}, f.rbGFromCurve.Items.Cast(Of String).ToArray)
+            Clipboard.SetText(String.Join(vbCr, "0" & vbTab & "0" & vbTab & "0", "1000" & vbTab & "0" & vbTab & "0", "2000" & vbTab & "20" & vbTab & "45", "3000" & vbTab & "40" & vbTab & "45"))
+            GetType(Form3D).GetMethod("SmartTreeView1_ItemMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f,
+                {f.SmartTreeView1, New Xceed.SmartUI.SmartItemMouseEventArgs(CurXSurveys("2").CheckBoxCurve, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))})
+            p.Answer = "Yes"
+            f.mnuPasteList.PerformClick()
+            f.rbGFromCurve.SelectedIndex = 1
+            Assert.True(f.rbGCreate.Enabled)
+            f.rbGStartMD.Text = "2000"
+            Raise(f.rbGStartMD, "OnLostFocus")
+            Assert.Equal("20.00", f.rbGDip.Text)
+            Raise(f.rbGCreate, "OnClick")
+            f.OpenHawkEyeFile(file)
+            Assert.Equal({"- Select Curve -", "GC-1 Target Line", "GC-0 Original", "Plan"}, f.rbGFromCurve.Items.Cast(Of String).ToArray)
+            With CurXSurveys(CStr(f.arrGCurveID(0))).XSurvey(0)
+                Assert.Equal({2000.0, 20, 45}, {Math.Round(.MD, 2), Math.Round(.Inc, 2), Math.Round(.Azm, 2)})
+            End With
+            Assert.Equal(2000.0, CurXSurveys(CStr(f.arrGCurveID(1))).XSurvey.Last.MD, 2)
+        End Using
+    End Sub
+End Class
