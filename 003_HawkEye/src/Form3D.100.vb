@@ -331,7 +331,8 @@ Partial Public Class Form3D
     End Sub
 
     ''' <summary>
-    ''' Only the NAV viewer polls, and only for the current set point.
+    ''' Only the NAV viewer polls: the driller's confirmation of the current set point, and a motor
+    ''' yield another DD approved.
     ''' </summary>
     Private Sub TimerDD_Tick(sender As Object, e As EventArgs) Handles TimerDD.Tick
         If blnForm3DLoading Then Exit Sub
@@ -339,6 +340,7 @@ Partial Public Class Form3D
             If intViewer = TypeUsage.NAV Then
                 If UpdateDDInterface = False Then Exit Sub
                 CheckConfirmationFromDriller(1)
+                CheckLatestMotorYield()
             Else
                 Exit Sub
             End If

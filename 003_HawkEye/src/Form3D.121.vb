@@ -25,6 +25,9 @@ Partial Public Class Form3D
         FirstCyl = Scene.CreateMeshBuilder("FirstCyl")
         SecondCyl = Scene.CreateMeshBuilder("SecondCyl")
         TCMesh = Scene.CreateMeshBuilder("TCMesh")
+        ' The survey tool and the slide pointers (gravity, magnetic and invalid tool face) that BuildSlideMesh duplicates.
+        SurveyToolMesh = Scene.CreateMeshBuilder("SurveyToolMesh") : GTFStation = Scene.CreateMeshBuilder("GTFStation")
+        MTFStation = Scene.CreateMeshBuilder("MTFStation") : InvalidTFStation = Scene.CreateMeshBuilder("InvalidTFStation")
         TCMesh.Enable(ShowTCOn3D)
         TargetMat = MatFactory.CreateMaterial("TargetMat")
         MatFactory.SetDiffuse(TargetMat, 1, 1, 1, 0.5)

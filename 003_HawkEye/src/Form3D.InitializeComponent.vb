@@ -1246,7 +1246,7 @@ Partial Public Class Form3D
         Me.txtDistToNextDriller = New TextBox With {.Name = "txtDistToNextDriller"}
         Me.TimerDD = New Timer(components)
         Me.RTDataSet = New HawkEye.RTDataSet
-        Me.NavSurveysAnalysisBindingSource = New BindingSource
+        Me.NavSurveysAnalysisBindingSource = New BindingSource With {.DataSource = Me.RTDataSet, .DataMember = "NavSurveysAnalysis"}
         Me.NavSurveysAnalysisTableAdapter = New HawkEye.RTDataSetTableAdapters.NavSurveysAnalysisTableAdapter
         Me.DataPointsDataGridViewTextBoxColumn = New DataGridViewTextBoxColumn With {.Name = "DataPointsDataGridViewTextBoxColumn"}
         Me.radBackboneCurve = New RadioButton With {.Name = "radBackboneCurve"}
@@ -1607,6 +1607,7 @@ Partial Public Class Form3D
         Me.gridMY.FixedHeaderRows.Add(Me.ColumnManagerRow4) : Me.gridMY.FixedHeaderRows.Add(Me.InsertionRow3)
         Me.cellDataRow2dbl3 = Me.DataRow2.Cells("dbl3")
         Me.gridMY.EndInit()
+        Me.gridMY.DataSource = Me.NavSurveysAnalysisBindingSource
         Me.GridControl1.FixedHeaderRows.Add(Me.ColumnManagerRow1)
         Me.splitProximity.Dock = DockStyle.Fill : Me.tabProximity.Controls.Add(Me.splitProximity)
         Me.picProximity.Dock = DockStyle.Fill : Me.splitProximity.Panel1.Controls.Add(Me.picProximity)

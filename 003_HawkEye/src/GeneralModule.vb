@@ -172,7 +172,8 @@ Public Module GeneralModule
             QuickSurveyCalculator.HistoryVirtSurveys = value
         End Set
     End Property
-    Public DepthInterval_NavDataPoints As Integer = 30
+    ' The NAV data points are kept in buckets of 100 ft, so a course between surveys lies in its start and end buckets.
+    Public DepthInterval_NavDataPoints As Integer = 100
     Public curNavHoleDepth As Double = -9999.95
     Public curNAVMotorYield As Double
     Public curNAVTFBias As Double

@@ -1,4 +1,5 @@
 ''' <summary>A slide interval found in the drilling data: where it starts, how long, its tool face and the mean drilling parameters.</summary>
+<Serializable()>
 Public Class RTSlideStation
     Public Property MD As Double
     Public Property Length As Double

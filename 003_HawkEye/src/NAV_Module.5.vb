@@ -615,9 +615,8 @@ ContinueDo_XL:
                             End If
                         Next
                     End If
-                    If StartSurveyID + 1 > MaxSurveyIndex Then Exit Do
-
                     NeedRefreshMotorYieldGrid = True
+                    If StartSurveyID + 1 > MaxSurveyIndex Then Exit Do
 
                     ' Keeps the progress form responsive. UI events handled here can run other
                     ' code before the next interval.

@@ -70,9 +70,7 @@ Partial Public Class QuickSurveyCalculator
         If slide Then dblTFO = TF
         TFOut = dblTFO
         Comment = Mode.ToString
-        If blnReplay Then
-            NeedAddVirtPt = True
-            VirtMD = LastVS_MD : VirtInc = LastVS_Inc : VirtAzm = LastVS_Azm
-        End If
+        NeedAddVirtPt = True
+        VirtMD = LastVS_MD : VirtInc = LastVS_Inc : VirtAzm = LastVS_Azm
     End Sub
 End Class

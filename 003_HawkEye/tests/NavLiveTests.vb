@@ -1,0 +1,159 @@
+Imports System.Data.SqlClient
+Imports System.IO
+Imports System.Reflection
+
+''' <summary>
+''' HawkEye NAV's steering tools fed by the live loop, on a job brought up as the NAV start brings it up (RTJobFixture):
+''' the rig's time log grows in the store while the loop runs, a survey arrives, and the virtual curve, the motor-yield
+''' analysis, the slides and the slide report card follow from them.
+''' </summary>
+Public Class NavLiveTests
+
+    Private Shared ReadOnly Witsml As XNamespace = "http://www.witsml.org/schemas/131"
+    ''' <summary>The rig's channels: mnemonic, unit and the place the job's mapping gives it (README: 0 time, 1 hole depth, ...).</summary>
+    Private Shared ReadOnly Channels() As String = {"TIME|s|0", "DEPT|ft|1", "BDEP|ft|2", "FLOW|gpm|3", "WOB|klbf|4", "SPP|psi|5", "RPM|rpm|7", "ROP|ft/h|8", "TQ|kft.lbf|9", "GTF|dega|12", "DIFP|psi|79"}
+    ''' <summary>The times of the rows, 2 s apart and ending a second ago (or from just after midnight, so all fall on today).</summary>
+    Private ReadOnly Times As New List(Of Date)
+
+    Public Sub New()
+        Dim first As Date = Date.Now.AddSeconds(-241)
+        If first.Date < Date.Today Then first = Date.Today.AddSeconds(1)
+        Dim gap As Double = Math.Min(2, (Date.Now.AddSeconds(-1) - first).TotalSeconds / 120)
+        For i As Integer = 0 To 119
+            Times.Add(first.AddSeconds(gap * i).ToUniversalTime)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The rig's feed into the store's time log L-TIME, its channels replaced by the rig's on the first call: row n drills
+    ''' 0.5 ft from 2000 ft, rotating (120 RPM, the toolface turning) or sliding (no RPM, GTF 90).
+    ''' </summary>
+    Private Sub Feed(ByVal j As RTJobFixture, ByVal FromRow As Integer, ByVal ToRow As Integer, ByVal Slide As Boolean)
+        Dim file As String = Path.Combine(j.Folder, "witsml", "log", "W-RT1", "B-RT1", "L-TIME.xml")
+        Dim log = XElement.Load(file)
+        If FromRow = 0 Then
+            log.Elements(Witsml + "logCurveInfo").Remove()
+            log.Element(Witsml + "logData").RemoveNodes()
+            log.Element(Witsml + "logData").AddBeforeSelf(Channels.Select(Function(c, i) New XElement(Witsml + "logCurveInfo", New XAttribute("uid", c.Split("|"c)(0)),
+                New XElement(Witsml + "mnemonic", c.Split("|"c)(0)), New XElement(Witsml + "unit", c.Split("|"c)(1)), New XElement(Witsml + "columnIndex", i + 1))))
+        End If
+        For n As Integer = FromRow To ToRow
+            Dim md As String = Str(2000 + n / 2).Trim
+            log.Element(Witsml + "logData").Add(New XElement(Witsml + "data", String.Join(",", Format(Times(n), "yyyy-MM-ddTHH:mm:ss.fffZ"), md, md, "500", "20", "2500",
+                If(Slide, "0", "120"), "60", If(Slide, "2", "8"), If(Slide, "90", CStr(n * 37 Mod 360)), "300")))
+        Next
+        log.Save(file)
+    End Sub
+
+    ''' <summary>
+    ''' The job as dd1 loads it at the program's second start (the first start chose the job's working trajectory), its
+    ''' channels mapped on its server, with the start's threads: the trajectory check, the days of the time log, the gauges.
+    ''' </summary>
+    Private Shared Sub LoadJob(ByVal j As RTJobFixture)
+        j.SignIn("dd1", "secret")
+        Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("INSERT INTO UniqueJob (ID, Company, Job) VALUES (@ID, '7', 'W-RT1'); " &
+                "INSERT INTO tblLogMaster (ID, wbUID, LogUID, usingUID, strCurveInfos) VALUES (@ID, 'B-RT1', 'L-TIME', 0, @Infos)", con)
+            cmd.Parameters.AddWithValue("@ID", Guid.NewGuid)
+            cmd.Parameters.AddWithValue("@Infos", String.Join("|", Enumerable.Range(0, 80).Select(Function(i) "`" & Channels.Where(Function(c) c.EndsWith("|" & i)).Select(Function(c) c.Split("|"c)(0)).FirstOrDefault)))
+            con.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Assert.True(j.Load())
+        j.Form.ThreadObjWells.Join()
+        j.Restart()
+        j.SignIn("dd1", "secret")
+        Assert.True(j.Load())
+        j.Form.ThreadObjWells.Join()
+        Start(j)
+    End Sub
+
+    ''' <summary>The threads Form3D_Load starts for a NAV job, waited for.</summary>
+    Private Shared Sub Start(ByVal j As RTJobFixture)
+        LT_Viewer.CountSkip = 0 : LT_Viewer.CountBadResult = 0
+        j.Form.RunThreadTraj()
+        j.Form.ThreadTraj.Join()
+        j.Form.CreateThreadForTimeLog()
+        j.Form.ThreadTime.Join()
+        j.Form.CallShineItDll()
+    End Sub
+
+    ''' <summary>
+    ''' A second of the job's thread timer when the time log is read (at the end of its minute, also the trajectory), then
+    ''' a tick of the form's timer.
+    ''' </summary>
+    Private Shared Sub Tick(ByVal j As RTJobFixture, Optional ByVal EndOfMinute As Boolean = False)
+        LT_Viewer.intTimer1Thread = If(EndOfMinute, 59, 4)
+        LT_Viewer.OnTimer1ThreadEvent(Nothing, Nothing)
+        Tick(j.Form.Timer12)
+    End Sub
+
+    ''' <summary>A tick of a timer of the form, as the running program gets it.</summary>
+    Private Shared Sub Tick(ByVal Timer As Windows.Forms.Timer)
+        GetType(Windows.Forms.Timer).GetMethod("OnTick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Timer, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Drills rows FromRow to ToRow, a tick of the loop a row, as they come in.</summary>
+    Private Sub Drill(ByVal j As RTJobFixture, ByVal FromRow As Integer, ByVal ToRow As Integer, ByVal Slide As Boolean)
+        For n As Integer = FromRow To ToRow
+            Feed(j, n, n, Slide)
+            Tick(j)
+        Next
+    End Sub
+
+    ''' <summary>The MWD's survey at MD posted to the work trajectory in the store.</summary>
+    Private Shared Sub PostSurvey(ByVal j As RTJobFixture, ByVal MD As Double, ByVal Inc As Double, ByVal Azm As Double)
+        Dim file As String = Path.Combine(j.Folder, "witsml", "trajectory", "W-RT1", "B-RT1", "T-RT1.xml")
+        Dim t = XElement.Load(file)
+        t.Elements(Witsml + "trajectoryStation").Last.AddAfterSelf(New XElement(Witsml + "trajectoryStation", New XAttribute("uid", "S" & MD),
+            New XElement(Witsml + "md", New XAttribute("uom", "ft"), MD), New XElement(Witsml + "incl", New XAttribute("uom", "dega"), Inc), New XElement(Witsml + "azi", New XAttribute("uom", "dega"), Azm)))
+        t.Save(file)
+    End Sub
+
+    ''' <summary>The state the loop leaves in the program's modules, as before the job was loaded.</summary>
+    Private Shared Sub Reset()
+        blnForm3DLoading = True
+        DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False : GetTieInFromOPCTest = False : LoadedVirtualCurve = False
+        QuickSurveyCalculator.HistoryVirtSurveys.Clear()
+        curNAVMotorYield = 0 : curNavHoleDepth = -9999.95
+    End Sub
+
+    ''' <summary>
+    ''' Job 67: the time log grows while the loop runs (rotating from 2000 ft to 2030, then a slide and rotation); the
+    ''' virtual curve, tied on at the last survey, follows the hole depth. A survey posted at 2050 ft is analysed by the
+    ''' loop: the motor-yield grid shows the course 2000-2050 with its slide and a motor yield, from the data points the
+    ''' loop kept on the server.
+    ''' A yield another DD approves then reaches this DD's input at the DD's next poll.
+    ''' </summary>
+    <Fact>
+    Public Sub LiveLoopBuildsTheVirtualCurveAndTheMotorYieldAnalysis()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Try
+                Feed(j, 0, 59, False)
+                LoadJob(j)
+                blnForm3DLoading = False
+                Tick(j)
+                Drill(j, 60, 89, True)
+                Drill(j, 90, 100, False)
+                Assert.Equal(2050.0, VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last.MD, 1)
+
+                PostSurvey(j, 2050, 11.5, 51)
+                Tick(j, True)
+                NAV_Module.ThreadDoSurveysAnalysis.Join()
+                Tick(j)
+                Dim row = j.Form.gridMY.DataRows.Cast(Of Xceed.Grid.DataRow).Single
+                Assert.Equal({2000.0, 2050.0}, {CDbl(row.Cells("StartSurvey").Value), CDbl(row.Cells("EndSurvey").Value)})
+                Assert.Equal("R29.5 S15.0 R5.5", row.Cells("DrillProfile").Value)
+                Assert.True(CDbl(row.Cells("MotorYield").Value) > 0)
+
+                Tick(j.Form.TimerDD)
+                UserID = "dd2"
+                SaveDataToTableNAVMotorYield(7, curNavHoleDepth, -9999.95, curRS_Yield, IsRSS, curRSTF_VC, curRS_NoOfLastSurveys)
+                UserID = "dd1"
+                Tick(j.Form.TimerDD)
+                Assert.Equal({"7", "7"}, {j.Form.txtMYInput.Text, CStr(curNAVMotorYield)})
+            Finally
+                Reset()
+            End Try
+        End Using
+    End Sub
+End Class
