@@ -67,13 +67,15 @@ Public Class NavLiveTests
         Start(j)
     End Sub
 
-    ''' <summary>The threads Form3D_Load starts for a NAV job, waited for.</summary>
+    ''' <summary>The threads Form3D_Load starts for a NAV job (the last, the slides of the analysed courses), waited for.</summary>
     Private Shared Sub Start(ByVal j As RTJobFixture)
         LT_Viewer.CountSkip = 0 : LT_Viewer.CountBadResult = 0
         j.Form.RunThreadTraj()
         j.Form.ThreadTraj.Join()
         j.Form.CreateThreadForTimeLog()
         j.Form.ThreadTime.Join()
+        j.Form.CreateThreadForRTSlide()
+        j.Form.ThreadRTSlide.Join()
         j.Form.CallShineItDll()
     End Sub
 
@@ -119,7 +121,7 @@ Public Class NavLiveTests
 
     ''' <summary>
     ''' Job 67: the time log grows while the loop runs (rotating from 2000 ft to 2030, then a slide and rotation); the
-    ''' virtual curve, tied on at the last survey, follows the hole depth. A survey posted at 2050 ft is analysed by the
+    ''' virtual curve, tied on at the last survey, follows the hole depth, and the slide is found on it. A survey posted at 2050 ft is analysed by the
     ''' loop: the motor-yield grid shows the course 2000-2050 with its slide and a motor yield, from the data points the
     ''' loop kept on the server.
     ''' A yield another DD approves then reaches this DD's input at the DD's next poll.
@@ -135,6 +137,9 @@ Public Class NavLiveTests
                 Drill(j, 60, 89, True)
                 Drill(j, 90, 100, False)
                 Assert.Equal(2050.0, VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last.MD, 1)
+                Dim slides = CurXSurveys(indexWorkCurve).SlideStuff(-9999.95)
+                Assert.Equal({2030.0, 2044.5}, {slides.First.MD, slides.Last.MD})
+                Assert.All(slides, Sub(s) Assert.Equal(90.0, s.TF))
 
                 PostSurvey(j, 2050, 11.5, 51)
                 Tick(j, True)
