@@ -161,4 +161,43 @@ Public Class NavLiveTests
             End Try
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Job 71: the slide report card. The job is loaded with the time log of a course drilled rotating from 2000 ft, sliding
+    ''' at GTF 90 from 2030 ft and rotating from 2045 ft, and the survey at 2050 ft; on the loop's hole depth the DD loads
+    ''' the new survey data and recalculates the course, which rewrites the day's KPI sheet with its drill modes. Show
+    ''' Slide Report on the slide's pointer writes the slide's rows to SelectedSlide.csv and draws its toolface card.
+    ''' </summary>
+    <Fact>
+    Public Sub SlideReportCardOfTheSlideDrilled()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Dim kpi As String = Path.Combine(ApplicationPath, "KPIData", "Rtload 1H")
+            Try
+                Feed(j, 0, 59, False) : Feed(j, 60, 89, True) : Feed(j, 90, 100, False)
+                PostSurvey(j, 2050, 11.5, 51)
+                LoadJob(j)
+                j.Form.ThreadSurveyAnalysis.Join()
+                blnForm3DLoading = False
+                Tick(j)
+                RTJobFixture.Click(j.Form.btnLoadNewSurveyData)
+                NAV_Module.ThreadDoSurveysAnalysis.Join()
+                Tick(j)
+                j.Form.gridMY.CurrentCell = j.Form.gridMY.DataRows(0).Cells("StartSurvey")
+                RTJobFixture.Click(j.Form.btnReCalculateMY)
+                NAV_Module.ThreadRecalculateSurveysAnalysis.Join()
+
+                j.Form.mnuShowRigMesh.Text = "Show Slide Report"
+                j.Form.mnuShowRigMesh.Tag = "2030|" & Times(60).ToString
+                GetType(Windows.Forms.ToolStripItem).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(j.Form.mnuShowRigMesh, {EventArgs.Empty})
+                Assert.Empty(j.Shown)
+                Dim rows = File.ReadAllLines(Path.Combine(kpi, "SelectedSlide.csv")).Skip(3).Select(Function(l) l.Split(","c))
+                Assert.Contains("Slide", rows.Select(Function(r) r(16)))
+                Assert.All(rows, Sub(r) Assert.InRange(CDbl(r(1)), 2030, 2045))
+                Assert.Contains(" to 2044.5 Ft</text>", File.ReadAllText(Path.Combine(kpi, "selectedSLide.svg")))
+            Finally
+                Reset()
+                Directory.Delete(Path.Combine(ApplicationPath, "KPIData"), True)
+            End Try
+        End Using
+    End Sub
 End Class

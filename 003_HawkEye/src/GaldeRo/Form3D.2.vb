@@ -184,7 +184,7 @@ Partial Public Class Form3D
                     If Not Directory.Exists(ApplicationPath & "\KPIData\") Then Directory.CreateDirectory(ApplicationPath & "\KPIData\")
                     Dim strWellKPIDir$ = ApplicationPath & "\KPIData\" & LT_Viewer.curJob.wellname & "\"
                     If Not Directory.Exists(strWellKPIDir) Then Directory.CreateDirectory(strWellKPIDir)
-                    Dim strSlideCSV$ = strWellKPIDir & "selectedslide.csv"
+                    Dim strSlideCSV$ = strWellKPIDir & "SelectedSlide.csv"
                     Dim strSLideSVG$ = strWellKPIDir & "selectedSLide.svg"
 
                     If File.Exists(strSlideCSV) Then
