@@ -200,4 +200,36 @@ Public Class NavLiveTests
             End Try
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Job 66, the next set point in the live loop: the DD (who is also the driller here) approves a slide to 2030 ft and
+    ''' the rotation after it to 2100 ft; the driller's poll shows both, and when the time log's hole depth reaches 2030 ft
+    ''' the loop hands the driller the next set point as the current one.
+    ''' </summary>
+    <Fact>
+    Public Sub NextSetPointBecomesTheDrillersCurrentAtItsDepth()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Try
+                Dim page As String = Path.Combine(j.Folder, "signin.json")
+                File.WriteAllText(page, File.ReadAllText(page).Replace("""role"":3", """role"":" & UserRightsEnum.DD_Driller))
+                Feed(j, 0, 50, False)
+                LoadJob(j)
+                blnForm3DLoading = False
+                Dim f As Form3D = j.Form
+                f.cmbActInput.Text = "Slide" : f.txtEndMDInput.Text = "2030" : f.txtTargetTFInput.Text = "45" : f.txtWOBInput.Text = "20"
+                f.txtDiffPressInput.Text = "300" : f.txtRPMInput.Text = "0" : f.txtSPM1Input.Text = "90" : f.txtMYInput.Text = "12"
+                RTJobFixture.Click(f.btnAcceptCurSP)
+                f.cmbActNextInput.Text = "Rotate" : f.txtStartMDNextInput.Text = "2030" : f.txtEndMDNextInput.Text = "2100"
+                f.txtWOBNextInput.Text = "25" : f.txtDiffPressNextInput.Text = "350" : f.txtRPMNextInput.Text = "120"
+                RTJobFixture.Click(f.btnAcceptNextSP)
+                Tick(f.TimerDriller)
+                Assert.Equal({"Slide", "2030", "2030", "2100"}, {f.DCurActivity.Text, f.DCurEndMD.Text, f.DNextStartMD.Text, f.DNextEndMD.Text})
+
+                Drill(j, 51, 61, True)
+                Assert.Equal({"Rotate", "2100", ""}, {f.DCurActivity.Text, f.DCurEndMD.Text, f.DNextEndMD.Text})
+            Finally
+                Reset()
+            End Try
+        End Using
+    End Sub
 End Class
