@@ -5,7 +5,7 @@ Imports System.Reflection
 ''' <summary>
 ''' HawkEye NAV's steering tools fed by the live loop, on a job brought up as the NAV start brings it up (RTJobFixture):
 ''' the rig's time log grows in the store while the loop runs, a survey arrives, and the virtual curve, the motor-yield
-''' analysis, the slides and the slide report card follow from them.
+''' analysis, the slides, the set points and the slide report card follow from them.
 ''' </summary>
 Public Class NavLiveTests
 
@@ -121,9 +121,9 @@ Public Class NavLiveTests
 
     ''' <summary>
     ''' Job 67: the time log grows while the loop runs (rotating from 2000 ft to 2030, then a slide and rotation); the
-    ''' virtual curve, tied on at the last survey, follows the hole depth, and the slide is found on it. A survey posted at 2050 ft is analysed by the
-    ''' loop: the motor-yield grid shows the course 2000-2050 with its slide and a motor yield, from the data points the
-    ''' loop kept on the server.
+    ''' virtual curve, tied on at the last survey, follows the hole depth, and the slide is found on it (the NAV slides of
+    ''' the loop). A survey posted at 2050 ft is analysed by the loop: the motor-yield grid shows the course 2000-2050 with
+    ''' its slide and a motor yield, from the data points the loop kept on the server.
     ''' A yield another DD approves then reaches this DD's input at the DD's next poll.
     ''' </summary>
     <Fact>
