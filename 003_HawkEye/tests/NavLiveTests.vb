@@ -67,11 +67,12 @@ Public Class NavLiveTests
         Start(j)
     End Sub
 
-    ''' <summary>The threads Form3D_Load starts for a NAV job (the last, the slides of the analysed courses), waited for.</summary>
+    ''' <summary>The threads Form3D_Load starts for a NAV job (with the analysis the trajectory check starts, and the slides of the analysed courses), waited for.</summary>
     Private Shared Sub Start(ByVal j As RTJobFixture)
         LT_Viewer.CountSkip = 0 : LT_Viewer.CountBadResult = 0
         j.Form.RunThreadTraj()
         j.Form.ThreadTraj.Join()
+        If j.Form.ThreadSurveyAnalysis IsNot Nothing Then j.Form.ThreadSurveyAnalysis.Join()
         j.Form.CreateThreadForTimeLog()
         j.Form.ThreadTime.Join()
         j.Form.CreateThreadForRTSlide()
@@ -176,7 +177,6 @@ Public Class NavLiveTests
                 Feed(j, 0, 59, False) : Feed(j, 60, 89, True) : Feed(j, 90, 100, False)
                 PostSurvey(j, 2050, 11.5, 51)
                 LoadJob(j)
-                j.Form.ThreadSurveyAnalysis.Join()
                 blnForm3DLoading = False
                 Tick(j)
                 RTJobFixture.Click(j.Form.btnLoadNewSurveyData)
