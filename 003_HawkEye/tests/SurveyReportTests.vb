@@ -86,6 +86,12 @@ Public Class SurveyReportTests
             CurveJobTests.OpenWithTwoWells(p)
             indexCurrentCurve = "3"
             Dim csv As String = Path.Combine(p.Folder, "I.csv"), crit, dist As Integer, least As Double()()
+            ' The user ticks well B alone among the compared curves (the project's other curves are listed ticked).
+            Dim compareB = Sub(r As frmSurveyReport)
+                               For i As Integer = 0 To r.chlProComparedCurves.Items.Count - 1
+                                   r.chlProComparedCurves.SetItemChecked(i, CStr(r.chlProComparedCurves.Items(i).ToString) = "Wells - Curve4")
+                               Next
+                           End Sub
             Dim rows = Function(r As frmSurveyReport) CType(GetType(frmSurveyReport).GetField("CompRows", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(r), Data.DataRow())
             OnReport(p, Function() csv, Sub(r)
                                             r.txtIncrement.Text = "250"
@@ -94,12 +100,12 @@ Public Class SurveyReportTests
                                             r.radCriticalPoints.PerformClick()
                                             crit = r.Curve.XSurvey.Count
                                             r.radLeastDist.PerformClick()
-                                            r.chlProComparedCurves.SetItemChecked(r.chlProComparedCurves.Items.IndexOf("Wells - Curve4"), True)
+                                            compareB(r)
                                             r.btnCreateReport.PerformClick()
                                             least = rows(r).Select(Function(x) x.ItemArray.OfType(Of Double).Select(Function(v) Math.Round(v, 2)).ToArray).ToArray   ' the next report clears the rows
                                             Application.DoEvents()                                       ' the preview drawn
                                             r.radDistanceReport.PerformClick()
-                                            r.chlProComparedCurves.SetItemChecked(r.chlProComparedCurves.Items.IndexOf("Wells - Curve4"), True)
+                                            compareB(r)
                                             r.btnCreateReport.PerformClick()
                                             dist = rows(r).Length
                                             Application.DoEvents()
