@@ -328,6 +328,9 @@ Public Class SceneTests
     Public Sub HelpAndUpdatesUseTheDownloadSiteOfTheSettings()
         Dim keys() As String = {"Server", "Hosts", "QuickstartGuideLink"}
         Dim saved() As String = keys.Select(Function(k) GetSetting(strAppName, "Download", k, "")).ToArray, drive As String = DriveName
+        ' The guide's file name as the program ships it (Mono's settings Save, as after a magnetics edit, empties it).
+        Dim guide As String = Global.HawkEye.My.MySettings.Default.QuickStart
+        Global.HawkEye.My.MySettings.Default.QuickStart = "QuickstartGuide.pdf"
         Dim root As String = Path.Combine(Path.GetTempPath, "HawkEyeHelp" & Guid.NewGuid.ToString("N")), site As String = Path.Combine(root, "site", "HawkEye_Download")
         Directory.CreateDirectory(Path.Combine(site, "Startup"))
         File.WriteAllText(Path.Combine(site, "QuickstartGuide.pdf"), "%PDF-1.4")
@@ -387,6 +390,7 @@ Public Class SceneTests
             End Using
         Finally
             DriveName = drive
+            Global.HawkEye.My.MySettings.Default.QuickStart = guide
             server.Close()
             For i As Integer = 0 To keys.Length - 1
                 SaveSetting(strAppName, "Download", keys(i), saved(i))

@@ -259,7 +259,7 @@ Partial Public Class TargetPlanTests
 
     ''' <summary>
     ''' A projection saved from its menu in the scene (a right click on the MD projection): as a target plane at its
-    ''' end, and as a new proposal, named MD plan in the curve dialog, whose stations are the projection's. Reopened,
+    ''' end, and as a new proposal, named MD plan on Alpha's slot in the curve dialog, whose stations are the projection's. Reopened,
     ''' the file holds both where the projection put them.
     ''' </summary>
     <Fact>
@@ -275,7 +275,8 @@ Partial Public Class TargetPlanTests
             WithDialogs(p, Function(f)
                                If TypeOf f IsNot AddNewWellPath Then Return False
                                Dim w As AddNewWellPath = CType(f, AddNewWellPath)
-                               w.txtName.Text = "MD plan" : w.radProposal.Checked = True
+                               ' The slot list starts on the slot selected in the tree (Beta's, pasted last): the user picks Alpha's, the projection's well.
+                               w.txtName.Text = "MD plan" : w.radProposal.Checked = True : w.cmbSlot.SelectedValue = CurXSurveys(CStr(indexWorkCurve)).SlotID
                                w.btnOK.PerformClick()
                                Return True
                            End Function, Sub() p.Form.tolSetAsNewProposal.PerformClick())
