@@ -31,7 +31,7 @@ Public Class ImportTests
     End Sub
 
     ''' <summary>The controls of a window, at every depth.</summary>
-    Private Shared Function Parts(ByVal c As Control) As IEnumerable(Of Control)
+    Friend Shared Function Parts(ByVal c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Parts(x)))
     End Function
 
@@ -44,7 +44,7 @@ Public Class ImportTests
     End Function
 
     ''' <summary>The rows of a table of the open project file.</summary>
-    Private Shared Function Rows(ByVal Table As String) As DataRow()
+    Friend Shared Function Rows(ByVal Table As String) As DataRow()
         Dim t As New DataTable
         Using da As New SqlClient.SqlDataAdapter("SELECT * FROM [" & Table & "]", ConnectString)
             da.Fill(t)

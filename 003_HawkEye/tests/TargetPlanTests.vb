@@ -91,41 +91,14 @@ Partial Public Class TargetPlanTests
         Return file
     End Function
 
-    ''' <summary>The rows of a table of the open project file.</summary>
-    Private Shared Function Rows(ByVal Table As String) As DataRow()
-        Dim t As New DataTable
-        Using da As New SqlClient.SqlDataAdapter("SELECT * FROM [" & Table & "]", ConnectString)
-            da.Fill(t)
-        End Using
-        Return t.Select
-    End Function
-
-    ''' <summary>A control or field of a form that the program's own files reach as Private or Friend.</summary>
-    Private Shared Function Part(ByVal Owner As Object, ByVal Name As String) As Object
-        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
-        Dim p As PropertyInfo = Owner.GetType.GetProperty(Name, flags)
-        Return If(p IsNot Nothing, p.GetValue(Owner), Owner.GetType.GetField(Name, flags).GetValue(Owner))
-    End Function
-
-    Private Shared Sub Dump(ByVal n As Object, ByVal depth As Integer, ByVal sb As Text.StringBuilder)
-        sb.AppendLine(New String(" "c, depth * 2) & n.Text & " tag=" & If(n.Tag Is Nothing, "", Left(n.Tag.ToString, 20)))
-        For Each c In n.Items
-            Dump(c, depth + 1, sb)
-        Next
-    End Sub
-
-    ''' <summary>The controls of a window, at every depth.</summary>
-    Private Shared Function Parts(ByVal c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Parts(x)))
-    End Function
 
     ''' <summary>Add Lease Line on the ribbon, the line named Name where the program asks for it; returns the editor it opens.</summary>
     Private Shared Function AddLeaseLine(ByVal p As TestProject, ByVal Name As String) As LeaseLineEditor
         WithDialogs(p, Function(f)
-                           Dim t As TextBox = Parts(f).OfType(Of TextBox).FirstOrDefault
+                           Dim t As TextBox = ImportTests.Parts(f).OfType(Of TextBox).FirstOrDefault
                            If t Is Nothing Then Return False
                            t.Text = Name
-                           Parts(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
+                           ImportTests.Parts(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
                            Return True
                        End Function, Sub() Click(p.Form.rbAddLeaseLine))
         Return Application.OpenForms.OfType(Of LeaseLineEditor).Single
@@ -149,9 +122,9 @@ Partial Public Class TargetPlanTests
             Click(ed.btnUpdate)
             ed.Close()
             p.Form.OpenHawkEyeFile(file)
-            Dim line As DataRow = Rows("TARGETS").Single(Function(r) CStr(r("NAME")) = "North lease")
+            Dim line As DataRow = ImportTests.Rows("TARGETS").Single(Function(r) CStr(r("NAME")) = "North lease")
             Assert.Equal("LEASE LINE", line("SHAPE"))
-            Dim pts = Rows("TARGPOLY").Where(Function(r) r("TARG ID").Equals(line("TARG_ID"))).OrderBy(Function(r) CInt(r("ORDER"))).Select(Function(r) CDbl(r("X Point")) & "," & CDbl(r("Y Point")))
+            Dim pts = ImportTests.Rows("TARGPOLY").Where(Function(r) r("TARG ID").Equals(line("TARG_ID"))).OrderBy(Function(r) CInt(r("ORDER"))).Select(Function(r) CDbl(r("X Point")) & "," & CDbl(r("Y Point")))
             Assert.Equal({"-500,-500", "1500,-500", "1500,1500", "-500,1500", "-500,-500"}, pts)
         End Using
     End Sub
@@ -281,7 +254,7 @@ Partial Public Class TargetPlanTests
                                Return True
                            End Function, Sub() p.Form.tolSetAsNewProposal.PerformClick())
             p.Form.OpenHawkEyeFile(file)
-            Dim plane As DataRow = Rows("TARGETS").Single(Function(r) CStr(r("TargetType")) = "PLANE")
+            Dim plane As DataRow = ImportTests.Rows("TARGETS").Single(Function(r) CStr(r("TargetType")) = "PLANE")
             Assert.Equal({ends.EW, ends.NS, ends.TVD}, {CDbl(plane("Easting")), CDbl(plane("Northing")), CDbl(plane("TVD"))})
             Dim plan As Surveys.XSurv = Enumerable.Range(1, CurXSurveys.Count).Select(Function(i) CurXSurveys(i)).Single(Function(c) c.Curvename = "MD plan")
             Assert.Equal("PROPOSAL", plan.SurveyType)
@@ -392,7 +365,7 @@ Partial Public Class TargetPlanTests
                                Return True
                            End Function, Sub() Click(p.Form.rbTargetList_2))
             p.Form.OpenHawkEyeFile(file)
-            Dim saved = Rows("TARGETS").Select(Function(r) CStr(r("NAME")) & "|" & CStr(r("SHAPE")) & "|" & Math.Round(CDbl(r("TVD")), 2) & "|" & Math.Round(CDbl(r("Northing")), 2)).ToArray
+            Dim saved = ImportTests.Rows("TARGETS").Select(Function(r) CStr(r("NAME")) & "|" & CStr(r("SHAPE")) & "|" & Math.Round(CDbl(r("TVD")), 2) & "|" & Math.Round(CDbl(r("Northing")), 2)).ToArray
             Dim last As Surveys.Survey = CurXSurveys("1").XSurvey(3)
             Assert.Equal({"Alpha Target|CYLINDER|5000|1000", "Entry|CYLINDER|" & Math.Round(last.TVD, 2) & "|" & Math.Round(last.NS, 2), "Target Plane 4|LITH|2500|" & Math.Round(last.NS, 2)}, saved)
             Assert.Equal({"Alpha Target", "Entry", "Target Plane 4"}, Enumerable.Range(1, p.Form.XTARGETS.Count).Select(Function(i) p.Form.XTARGETS(i).TargetInfo.NAME))
@@ -443,7 +416,7 @@ Partial Public Class TargetPlanTests
             ProjectMD(p, 500)
             Dim finer() As Double = Nothing
             QuickPlot(p, Function(f) False, Sub(qp)
-                                                Assert.Equal("Actual", Part(qp, "LEASE_WELL"))
+                                                Assert.Equal("Actual", Form3DTests.Part(qp, "LEASE_WELL"))
                                                 Assert.True(curXProjections(2).plotflag)
                                                 Dim was As Double = MyGraphs.VScale
                                                 qp.numericupdown1.Value -= 1
@@ -515,7 +488,7 @@ Partial Public Class TargetPlanTests
                                            Assert.Equal({"20", "0", "30"}, list.tblData.Rows(0).ItemArray.Take(3).Select(Function(v) CStr(v)))
                                        End Sub)
             Assert.Equal("Casing Editor For Curve ""Actual""", title)
-            Dim row As DataRow = Rows("tblWellPathCasing").Single
+            Dim row As DataRow = ImportTests.Rows("tblWellPathCasing").Single
             Assert.Equal({1.0, 30}, {CDbl(row("Well_ID")), CDbl(row("Set Depth"))})
         End Using
     End Sub
