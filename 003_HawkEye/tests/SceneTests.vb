@@ -166,6 +166,8 @@ Public Class SceneTests
     Public Sub RightClickOnAWellOpensItsMenu()
         Using p As TestProject = OpenTwoWells()
             Dim f As Form3D = p.Form
+            ' The file opens on the well heads close up (the work curve's saved view): the user zooms out to see both wells.
+            sngRadius = 500
             f.RenderTV(0, True)
             Clipboard.Clear()
             Mouse(f, "Down", MouseButtons.Right, 5, 5)
