@@ -564,6 +564,7 @@ Public Class ProjectFileTests
     <Fact>
     Public Sub GeodeticsListTheSystemsAndConvert()
         Dim saved As String = Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
+        Dim savedGeodetics As String = GetSetting(strAppName, "Form3DSettings", "DefaultGeodetcis", "")   ' the program keeps the last geodetics for new projects
         Using p As New TestProject, a As New Answers(p)
             Try
                 Dim alpha As String = Open(p, "Alpha")
@@ -597,6 +598,7 @@ Public Class ProjectFileTests
                 Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
             Finally
                 Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = saved
+                If savedGeodetics <> "" Then SaveSetting(strAppName, "Form3DSettings", "DefaultGeodetcis", savedGeodetics) Else DeleteSetting(strAppName, "Form3DSettings", "DefaultGeodetcis")
             End Try
         End Using
     End Sub
