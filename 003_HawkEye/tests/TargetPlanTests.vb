@@ -344,6 +344,7 @@ Partial Public Class TargetPlanTests
         Using p As New TestProject
             Dim file As String = OpenTwoWells(p)
             Click(p.Form.rbSwitchCurve)
+            p.Form.GoToMD(1, 3000)                                  ' the view moved to the work curve's last station
             p.Form.RenderTV(0, True)
             Click(p.Form.rbAddQuickTarget)
             p.Form.tbtTargetName.Text = "Entry"
