@@ -218,7 +218,7 @@ Partial Public Class Form3D
         If Nodes = "" Then Nodes = "~"
     End Sub
 
-    ''' <summary>Keeps the open project's view, and its targets' deletions and changes, in the file (blnAsk asks first) before another file or project opens.</summary>
+    ''' <summary>Keeps the open project's view, its annotations, and its targets' deletions and changes, in the file (blnAsk asks first) before another file or project opens.</summary>
     Public Sub UpdateSettingsForProjectNode(ByVal blnAsk As Boolean)
         If CurProject Is Nothing OrElse CurProject.Project_ID <= 0 Then Exit Sub
         If blnAsk AndAlso MessageBox.Show("Save the settings of the current project?", strProgramName, MessageBoxButtons.YesNo) <> DialogResult.Yes Then Exit Sub
@@ -226,6 +226,7 @@ Partial Public Class Form3D
             UpdateTblProjects()
             UpdateWinSURV3DSettings()
             SaveSettingForEachCurve()
+            UpdateAnnotationForCurves()
             RefreshTargetsData()
         Catch ex As Exception
             LogException(ex, "UpdateSettingsForProjectNode", "")

@@ -73,7 +73,7 @@ Partial Public Class Form3D
     Public NextDrillModeChangedByNAV, blnAutoSaving, blnWarningLeaseLine, blnViewTarget, blnHighSide, UseNBRProj, flagGetBackFromTargetEditor, blnLoadingProjectNode As Boolean
     Public ProcessCD, blnDrawEllipsesOnChart, DrawingWorkingSight, MD_NeedToRebuild, MD_RebuildingSlides, blnRedrawEllipses, OnTargetCurve, OnDrillCurve As Boolean
     Public ExpandPnlProximity, blnSHOWCRITICALPOINTS, ShowCurves3DLines, blnShowEllipses, ShowWholeGrid, ShowLeftPanel, blnQueryingWFCurveData, AlreadyLoadedSimulator_NAV As Boolean
-    Public RescaleSlideMesh, blnErrorModelCalculating, blnCalculateProximityLast, blnShowEllipseLines, blnAnnotationOn, blnCalcProximityIsOK, blnPreviousNorth, blnPreviousEast As Boolean
+    Public RescaleSlideMesh, blnErrorModelCalculating, blnCalculateProximityLast, blnShowEllipseLines, blnCalcProximityIsOK, blnPreviousNorth, blnPreviousEast As Boolean
     Public blnTargetListWorking, VS_ViewModeMD, blnCancelCalculateProj, blnSendFrom2DSWell, blnShowLinks, blnTurnOnVer3DLines, blnDeletingPlanRows, NeedToUpdateSettings As Boolean
     Public GetNewestTimeLogForWFCurveData, GetNewestTimeLogFor2TimeLog, TestTFLogicForGauge, RebuiltDC_NewSurvey, blnShowCasingsLabels, blnChangeLimitRange As Boolean
     Public PlaneEnable(10) As Boolean

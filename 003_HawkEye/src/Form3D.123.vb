@@ -24,10 +24,13 @@ Partial Public Class Form3D
         mesh.SetMaterial(m, -1)
     End Sub
 
-    ''' <summary>Comment texts show where blnShow3DTextForComments, the curve's comments and the curve are on; blnAllOff hides them all.</summary>
+    ''' <summary>Comment texts show where blnShow3DTextForComments, the curve's comments and the curve are on, annotations where blnShow3DTextFor3DAnnotations; blnAllOff hides them all.</summary>
     Public Sub Set3DTextVisibilityForComments(ByVal blnAllOff As Boolean)
         For Each kv As KeyValuePair(Of Integer, List(Of TVMesh)) In CurveCommentMeshes
             OnOfCurveCommentMeshes(kv.Key, Not blnAllOff, False)
+        Next
+        For i As Integer = 0 To DataSet_Target.AnnotationForCurves.Rows.Count - 1
+            Create3DTextForAnnoOrComment(i, Not blnAllOff, 0)
         Next
     End Sub
 
@@ -68,11 +71,22 @@ Partial Public Class Form3D
         vtCollidedPosition = ImpactPoint
         CollisionTestMeshName = Mesh.GetMeshName
         Collision3CharMN = Strings.Left(CollisionTestMeshName, 3)
-        ' A right click on a projection opens the projection menu on it.
-        If Mesh.Tag IsNot Nothing AndAlso Mesh.Tag.StartsWith("PROJECTION|") Then
+        ' A right click on a projection opens the projection menu on it; on an annotation's text, the menu's annotation
+        ' items on it ("annotation index|WellID|MD", as mnuCurve_Click reads the menu's Tag).
+        Dim anno As Boolean = CollisionTestMeshName.StartsWith("AnnoText")
+        If anno OrElse (Mesh.Tag IsNot Nothing AndAlso Mesh.Tag.StartsWith("PROJECTION|")) Then
             If tmpMouseB2 = 0 Then Exit Sub
-            curContextMenuProjection = CInt(Mesh.Tag.Split("|"c)(1))
             SetContextMenuForProjections()
+            For Each item As ToolStripItem In ContextMenuForProjections.Items
+                item.Available = (intViewer = TypeUsage.Field OrElse item.Available) AndAlso anno = (item Is mnuAnnoEdit OrElse item Is mnuAnnoOnOff OrElse item Is mnuDeleteAnnotation)
+            Next
+            If anno Then
+                SetContextMenuForAnnoMarks()
+                Dim r As DataRow = DataSet_Target.AnnotationForCurves.Rows(CInt(CollisionTestMeshName.Substring(8)))
+                ContextMenuForProjections.Tag = CollisionTestMeshName.Substring(8) & "|" & CStr(r("WellID")) & "|" & CStr(r("MD"))
+            Else
+                curContextMenuProjection = CInt(Mesh.Tag.Split("|"c)(1))
+            End If
             Picture0.ContextMenuStrip = ContextMenuForProjections
             Exit Sub
         End If

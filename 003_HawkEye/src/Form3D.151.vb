@@ -79,7 +79,8 @@ Partial Public Class Form3D
         AnnotationText(Index) = Scene.CreateMeshBuilder("AnnoText" & Index)
         AnnotationText(Index).SetPosition(x + CSng(Val(g(0)) * 0.05), y + CSng(Val(g(1)) * 0.05), z + CSng(Val(g(2)) * 0.05))
         AnnotationText(Index).Tag = "AnnoMark" & Index & "|AnnoText" & Index & "|" & CStr(r("Content"))
-        Dim show As Boolean = blnShow AndAlso blnAnnotationOn AndAlso xs.plotflag AndAlso g(3) <> "False"
+        AnnotationText(Index).ScaleMesh(1, 1, 1)
+        Dim show As Boolean = blnShow AndAlso blnShow3DTextFor3DAnnotations AndAlso xs.plotflag AndAlso g(3) <> "False"
         AnnotationText(Index).Enable(show) : AnnotationMark(Index).Enable(show)
     End Sub
 
@@ -210,7 +211,7 @@ Partial Public Class Form3D
                 a.Shape.Color = Color.FromArgb(intBackColorMarks)
                 SetAnnoProperties(a, intCrv, i, -xs.LineColor, Styles.PointerStyles.Sphere)
                 pair.Annos(i, intCrv) = a
-                MoveAnnotation(pair.Chart, pair.Lines, a, i, intCrv, show, Mode = 1, blnAnnotationOn, False, False, 0)
+                MoveAnnotation(pair.Chart, pair.Lines, a, i, intCrv, show, Mode = 1, True, False, False, 0)
             Next
         Next
     End Sub

@@ -350,7 +350,7 @@ Partial Public Class Form3D
         End If
     End Sub
     Private Sub DrawTextForAnnotations()
-        If blnAnnotationOn = False Then Exit Sub
+        If blnShow3DTextFor3DAnnotations = False Then Exit Sub
         Dim SizeOfAnnotations As Integer
         SizeOfAnnotations = DataSet_Target.AnnotationForCurves.Rows.Count
         If SizeOfAnnotations = 0 Then Exit Sub

@@ -307,4 +307,57 @@ Public Class CurveJobTests
             Assert.Equal("Sand A", CStr(Rows("SELECT Name FROM tblWellpathFormation WHERE Struct_ID = 3").Single()(0)))
         End Using
     End Sub
+    ''' <summary>
+    ''' Job 25: a plan of well A's shape imported as a proposal and set as the proposal from its tree menu gets Auto
+    ''' Comments from the ribbon (begin curve, begin hold, PBHL); an annotation typed at 2500 ft of well A (Create Annotation).
+    ''' Opening the file again keeps both: the comments with the plan's stations, the annotation in the file and as its 3-D text;
+    ''' deleted from its menu in the 3-D view, it is gone from the file.
+    ''' </summary>
+    <Fact>
+    Public Sub CommentsAndAnnotationsAreSavedWithTheCurve()
+        Using p As New TestProject
+            Dim file As String = OpenWithTwoWells(p)
+            Dim f As Form3D = p.Form
+            Run(f, "InitChart2D")                                                 ' the display settings, as the form's Load reads them
+            Dim csv As String = Path.Combine(p.Folder, "plan.csv")
+            IO.File.WriteAllText(csv, WellA)
+            Using New Answering(p).Answer(Of AddNewWellPath)(Sub(d)
+                                                                 d.radProposal.Checked = True
+                                                                 d.btnOK.PerformClick()
+                                                             End Sub)
+                f.ShowImportCSVForm(csv)
+            End Using
+            CurContextCurve = 5 : f.mnuProposalSet.PerformClick()
+            Click(f.rbAutoComments)
+            indexCurrentCurve = "3" : f.GoToMD(1, 2500)
+            Using New Answering(p).Answer(Of Form)(Sub(d)
+                                                       d.Controls.OfType(Of TextBox).First.Text = "Casing point"
+                                                       d.AcceptButton.PerformClick()
+                                                   End Sub)
+                Click(f.rbCreateAnnotation)
+            End Using
+            f.OpenHawkEyeFile(file)
+            Assert.Equal({"1000@Begin Curve @ 1000.00 MD", "2000@Begin Hold @ 2000.00 MD", "3000@PBHL @ 3000.00 MD"},
+                         Rows("SELECT MD, Comment FROM SURVEYS WHERE Well_ID = 5 AND Comment <> '' ORDER BY MD").Select(Function(r) r(0) & "@" & CStr(r(1)).Split(","c)(0)).ToArray)
+            Dim a As DataRow = Rows("SELECT WellID, MD, Content FROM AnnotationForCurves").Single
+            Assert.Equal({3, 2500.0, "Casing point"}, {CInt(a(0)), CDbl(a(1)), a(2)})
+            Assert.EndsWith("|Casing point", CStr(f.AnnotationText(0).Tag))
+            ' A right click on the annotation's text in the 3-D view and Delete Annotation: the file opened again has none.
+            f.Picture0.Dock = DockStyle.None : f.Picture0.Size = New Drawing.Size(800, 600)
+            f.RenderTV(0, True)
+            Dim at As DxVBLibA.D3DVECTOR = f.AnnotationText(0).GetPosition
+            at.x += 0.4F : at.y += 0.4F                                           ' the label's upper part, clear of the well
+            Dim pt As Drawing.Point = SceneTests.ScreenOf(f, at)
+            f.Form3DLoaded = True : blnForm3DLoading = False                      ' the start over, as the form's Load leaves it
+            Try
+                SceneTests.Mouse(f, "Down", MouseButtons.Right, pt.X, pt.Y)
+            Finally
+                blnForm3DLoading = True
+            End Try
+            Assert.Same(f.ContextMenuForProjections, f.Picture0.ContextMenuStrip)
+            f.mnuDeleteAnnotation.PerformClick()
+            f.OpenHawkEyeFile(file)
+            Assert.Empty(Rows("SELECT WellID FROM AnnotationForCurves"))
+        End Using
+    End Sub
 End Class

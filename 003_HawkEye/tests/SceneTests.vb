@@ -65,7 +65,7 @@ Public Class SceneTests
     ''' The mouse over the 3-D view, as Windows Forms delivers it: the message that the input engine reads first, then the
     ''' control's event. Down and Up press and release Button at (X, Y), Move goes to (X, Y), Wheel turns Delta there.
     ''' </summary>
-    Private Shared Sub Mouse(ByVal f As Form3D, ByVal Kind As String, ByVal Button As MouseButtons, ByVal X As Integer, ByVal Y As Integer, Optional ByVal Delta As Integer = 0)
+    Friend Shared Sub Mouse(ByVal f As Form3D, ByVal Kind As String, ByVal Button As MouseButtons, ByVal X As Integer, ByVal Y As Integer, Optional ByVal Delta As Integer = 0)
         Dim b As Integer = If(Button = MouseButtons.Left, 0, If(Button = MouseButtons.Right, 3, 6))
         If Kind <> "Move" Then Filter(f, &H200, 0, X, Y)
         Filter(f, If(Kind = "Down", &H201 + b, If(Kind = "Up", &H202 + b, If(Kind = "Wheel", &H20A, &H200))), Delta << 16, X, Y)
@@ -84,7 +84,7 @@ Public Class SceneTests
     End Sub
 
     ''' <summary>Where the 3-D view shows a point of the scene, as the user sees it: the camera of the last frame drawn, its field of view and roll.</summary>
-    Private Shared Function ScreenOf(ByVal f As Form3D, ByVal W As DxVBLibA.D3DVECTOR) As Drawing.Point
+    Friend Shared Function ScreenOf(ByVal f As Form3D, ByVal W As DxVBLibA.D3DVECTOR) As Drawing.Point
         Dim cam As _TVCamera = Viewports(0).GetCamera, m As New TVMathLibrary
         Dim fov As Single = CSng(GetType(_TVCamera).GetField("fieldOfView", Flags).GetValue(cam)), roll As Single = CSng(GetType(_TVCamera).GetField("roll", Flags).GetValue(cam))
         Dim fw, r As DxVBLibA.D3DVECTOR, d As DxVBLibA.D3DVECTOR = m.VSubtract(W, cam.GetPosition)
