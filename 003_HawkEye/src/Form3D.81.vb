@@ -187,10 +187,10 @@ Partial Public Class Form3D
             If Not CritPtsDrillCurve Is Nothing AndAlso CritPtsDrillCurve.XSurvey.Count > 0 Then
                 Dim endIndex = CritPtsDrillCurve.XSurvey.Count - 1
                 If QuickSurveyCalculator.VirtualSurveys IsNot Nothing AndAlso QuickSurveyCalculator.VirtualSurveys.Count > 1 Then
-                    ' This picks the first critical point, in list order, whose MD is shallower
-                    ' than the last virtual survey. It needs at least two virtual surveys. If none
-                    ' match, intIndex stays -1.
-                    For i = 0 To endIndex
+                    ' This picks the deepest critical point whose MD is shallower than the last
+                    ' virtual survey, the start of the section the bit is in. It needs at least two
+                    ' virtual surveys. If none match, intIndex stays -1.
+                    For i = endIndex To 0 Step -1
                         Dim dblLastSurvey_MD = QuickSurveyCalculator.VirtualSurveys(QuickSurveyCalculator.VirtualSurveys.Count - 1).MD
                         Dim drillpointMD As Double = CritPtsDrillCurve.XSurvey(i).MD
 

@@ -74,9 +74,10 @@ Partial Public Class Form3D
 End Class
 
 Partial Public Class QuickSurveyCalculator
-    ''' <summary>The critical points of the plan (its straight and curved sections), which the slide planning walks.</summary>
+    ''' <summary>The critical points of the plan (its straight and curved sections), which the slide planning walks; the live loop takes its set points from them (HasNewSetPoint).</summary>
     Public Shared Sub GetCriticalPtsFromPlan()
         If Not CurXSurveys.IsContain(CStr(indexProposalCurve)) Then Exit Sub
         Proximity.GetCriticalPoints(CurXSurveys(CStr(indexProposalCurve)), LT_Viewer.frm3D.CritPtsDrillCurve)
+        HasNewSetPoint = True
     End Sub
 End Class

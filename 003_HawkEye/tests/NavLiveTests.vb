@@ -91,7 +91,7 @@ Public Class NavLiveTests
     End Sub
 
     ''' <summary>A tick of a timer of the form, as the running program gets it.</summary>
-    Private Shared Sub Tick(ByVal Timer As Windows.Forms.Timer)
+    Friend Shared Sub Tick(ByVal Timer As Windows.Forms.Timer)
         GetType(Windows.Forms.Timer).GetMethod("OnTick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Timer, {EventArgs.Empty})
     End Sub
 

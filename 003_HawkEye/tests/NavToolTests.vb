@@ -28,6 +28,30 @@ Public Class NavToolTests
     End Sub
 
     ''' <summary>
+    ''' The job loaded by a DD with a plan in the store (vertical to 1000 ft, built to 40° at 45° by 3000 ft, then held to
+    ''' 6000 ft), and the virtual curve tied on at the last survey (2000 ft) and drilled on to 2060 ft; returns the form.
+    ''' </summary>
+    Private Shared Function DrillOnThePlan(ByVal j As RTJobFixture) As Form3D
+        Dim plan = XElement.Parse("<trajectory uidWell=""W-RT1"" uidWellbore=""B-RT1"" uid=""T-PLAN""><nameWell>Rtload 1H</nameWell><name>Plan 1</name>" &
+            String.Concat({"0|0|0", "1000|0|45", "3000|40|45", "6000|40|45"}.Select(Function(s, i) "<trajectoryStation uid=""P" & i & """><md uom=""ft"">" & s.Split("|"c)(0) &
+            "</md><incl uom=""dega"">" & s.Split("|"c)(1) & "</incl><azi uom=""dega"">" & s.Split("|"c)(2) & "</azi></trajectoryStation>")) &
+            "<commonData><itemState>plan</itemState></commonData></trajectory>")
+        For Each e In plan.DescendantsAndSelf
+            e.Name = XNamespace.Get("http://www.witsml.org/schemas/131") + e.Name.LocalName
+        Next
+        plan.Save(Path.Combine(j.Folder, "witsml", "trajectory", "W-RT1", "B-RT1", "T-PLAN.xml"))
+        SignInAs(j, UserRightsEnum.DD)
+        curNAVMotorYield = 10 : DoneToLoadVirtualPts = True : HadTieInForVirtualSurveys = False
+        QuickSurveyCalculator.HistoryVirtSurveys.Clear()
+        ResetVirtualSurveys(False)
+        j.Form.LoadNewPointForVirtualSurveys(True, 2030, 0, 0, 0, 0, "2024-05-01T10:10:00", True)
+        j.Form.LoadNewPointForVirtualSurveys(True, 2060, 0, 120, 5, 50, "2024-05-01T10:40:00", True)
+        HadTieInForVirtualSurveys = False
+        ResetVirtualSurveys(False)
+        Return j.Form
+    End Function
+
+    ''' <summary>
     ''' Job 66: the DD accepts the current set point, the driller's poll shows it, the driller confirms, and the DD's
     ''' poll shows the acknowledgement; the server keeps the set point with both accounts.
     ''' </summary>
@@ -87,23 +111,7 @@ Public Class NavToolTests
     Public Sub ActivePlanShotSentAndUndone()
         Using j As New RTJobFixture(TypeUsage.NAV)
             Try
-                Dim plan = XElement.Parse("<trajectory uidWell=""W-RT1"" uidWellbore=""B-RT1"" uid=""T-PLAN""><nameWell>Rtload 1H</nameWell><name>Plan 1</name>" &
-                    String.Concat({"0|0|0", "1000|0|45", "3000|40|45", "6000|40|45"}.Select(Function(s, i) "<trajectoryStation uid=""P" & i & """><md uom=""ft"">" & s.Split("|"c)(0) &
-                    "</md><incl uom=""dega"">" & s.Split("|"c)(1) & "</incl><azi uom=""dega"">" & s.Split("|"c)(2) & "</azi></trajectoryStation>")) &
-                    "<commonData><itemState>plan</itemState></commonData></trajectory>")
-                For Each e In plan.DescendantsAndSelf
-                    e.Name = XNamespace.Get("http://www.witsml.org/schemas/131") + e.Name.LocalName
-                Next
-                plan.Save(Path.Combine(j.Folder, "witsml", "trajectory", "W-RT1", "B-RT1", "T-PLAN.xml"))
-                SignInAs(j, UserRightsEnum.DD)
-                Dim f As Form3D = j.Form
-                curNAVMotorYield = 10 : DoneToLoadVirtualPts = True : HadTieInForVirtualSurveys = False
-                QuickSurveyCalculator.HistoryVirtSurveys.Clear()
-                ResetVirtualSurveys(False)
-                f.LoadNewPointForVirtualSurveys(True, 2030, 0, 0, 0, 0, "2024-05-01T10:10:00", True)
-                f.LoadNewPointForVirtualSurveys(True, 2060, 0, 120, 5, 50, "2024-05-01T10:40:00", True)
-                HadTieInForVirtualSurveys = False
-                ResetVirtualSurveys(False)
+                Dim f As Form3D = DrillOnThePlan(j)
 
                 f.txtActivePlanDLS.Text = "6"
                 RTJobFixture.Click(f.btnAPCreate)
@@ -120,6 +128,29 @@ Public Class NavToolTests
                 RTJobFixture.Click(f.bntSaveVCBCDDCurves)
                 Assert.Equal(DrillCurve.XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD), ReadNAVDrillCurve().XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD))
             Finally
+                DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False
+                QuickSurveyCalculator.HistoryVirtSurveys.Clear()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 66, the set points the plan gives: with the virtual curve drilled on to 2060 ft, the next tick of the live loop
+    ''' offers the DD the plan's section the bit is in as the current set point (a slide from 1000 to 3000 ft) and the
+    ''' hold after it as the next one (rotating from 3000 to 6000 ft), both to accept.
+    ''' </summary>
+    <Fact>
+    Public Sub LiveLoopOffersThePlansSectionAtTheBitAsSetPoints()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Try
+                Dim f As Form3D = DrillOnThePlan(j)
+                blnForm3DLoading = False
+                NavLiveTests.Tick(f.Timer12)
+                Assert.Equal({"Slide", "1000.00", "3000.00", "Rotate", "3000.00", "6000.00", "Accept"},
+                             {f.cmbActCur.Text, f.txtStartMDCur.Text, f.txtEndMDCur.Text, f.cmbActNextNAV.Text, f.txtStartMDNextNAV.Text, f.txtEndMDNextNAV.Text, f.btnAcceptCurSP.Text})
+                Assert.False(HasNewSetPoint)
+            Finally
+                blnForm3DLoading = True
                 DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False
                 QuickSurveyCalculator.HistoryVirtSurveys.Clear()
             End Try
