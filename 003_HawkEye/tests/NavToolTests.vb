@@ -112,7 +112,6 @@ Public Class NavToolTests
         Using j As New RTJobFixture(TypeUsage.NAV)
             Try
                 Dim f As Form3D = DrillOnThePlan(j)
-
                 f.txtActivePlanDLS.Text = "6"
                 RTJobFixture.Click(f.btnAPCreate)
                 Assert.Equal({"40.0", "45.0"}, {f.targ1INC.Text, f.Targ1AZM.Text})
