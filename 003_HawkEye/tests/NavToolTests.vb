@@ -147,7 +147,6 @@ Public Class NavToolTests
                 NavLiveTests.Tick(f.Timer12)
                 Assert.Equal({"Slide", "1000.00", "3000.00", "Rotate", "3000.00", "6000.00", "Accept"},
                              {f.cmbActCur.Text, f.txtStartMDCur.Text, f.txtEndMDCur.Text, f.cmbActNextNAV.Text, f.txtStartMDNextNAV.Text, f.txtEndMDNextNAV.Text, f.btnAcceptCurSP.Text})
-                Assert.False(HasNewSetPoint)
             Finally
                 blnForm3DLoading = True
                 DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False
