@@ -318,7 +318,6 @@ Public Class CurveJobTests
         Using p As New TestProject
             Dim file As String = OpenWithTwoWells(p)
             Dim f As Form3D = p.Form
-            Run(f, "InitChart2D")                                                 ' the display settings, as the form's Load reads them
             Dim csv As String = Path.Combine(p.Folder, "plan.csv")
             IO.File.WriteAllText(csv, WellA)
             Using New Answering(p).Answer(Of AddNewWellPath)(Sub(d)
@@ -344,12 +343,15 @@ Public Class CurveJobTests
             Assert.EndsWith("|Casing point", CStr(f.AnnotationText(0).Tag))
             ' A right click on the annotation's text in the 3-D view and Delete Annotation: the file opened again has none.
             f.Picture0.Dock = DockStyle.None : f.Picture0.Size = New Drawing.Size(800, 600)
+            indexCurrentCurve = "3" : f.GoToMD(1, 0)                            ' the view on well A's head, at the program's
+            sngRadius = 200 : sngAngle = 0.85 : sngVerAngle = -1.32               ' first distance and angles
             f.RenderTV(0, True)
             Dim at As DxVBLibA.D3DVECTOR = f.AnnotationText(0).GetPosition
             at.x += 0.4F : at.y += 0.4F                                           ' the label's upper part, clear of the well
             Dim pt As Drawing.Point = SceneTests.ScreenOf(f, at)
             f.Form3DLoaded = True : blnForm3DLoading = False                      ' the start over, as the form's Load leaves it
             Try
+                f.chkShowAnnotations.Checked = False : f.chkShowAnnotations.Checked = True   ' Show Annotations ticked (3-D options)
                 SceneTests.Mouse(f, "Down", MouseButtons.Right, pt.X, pt.Y)
             Finally
                 blnForm3DLoading = True

@@ -149,6 +149,7 @@ Friend NotInheritable Class RTJobFixture
         intViewer = TypeUsage.Field
         LT_Viewer.ConnectedToWITSML = False
         LT_Viewer.ConnectedToSQL = False
+        LT_Viewer.TurnOnProjection9 = False                    ' the job's bit-to-sensor projection, which the next file would show
         strSQLLocalDB = SavedConnection
         SaveSetting(strAppName, "RT", "SignInPage", SavedPage)
         Data.SqlClient.SqlConnection.ClearAllPools()
