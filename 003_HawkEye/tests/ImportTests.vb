@@ -12,14 +12,18 @@ Imports Xceed.SmartUI.Controls.TreeView
 Public Class ImportTests
     ''' <summary>
     ''' While Job runs, the modal windows that come up are handed to Answer (filled in and closed by it when it knows
-    ''' them); the others are closed as the fixture closes them, their text kept in Shown.
+    ''' them); the others get the fixture's Answer button where they have it, else are cancelled, their text kept in Shown.
     ''' </summary>
     Friend Shared Sub WithDialogs(ByVal p As TestProject, ByVal Answer As Func(Of Form, Boolean), ByVal Job As Action)
         Dim fixture As Timer = CType(GetType(TestProject).GetField("_Closer", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(p), Timer)
         Dim mine As New Timer With {.Interval = 100}
         AddHandler mine.Tick, Sub()
                                   For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible).ToArray
-                                      If Not Answer(f) Then p.Shown.Add(f.Text) : f.Close()
+                                      If Not Answer(f) Then
+                                          Dim b As Button = f.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text.Replace("&", "") = p.Answer)
+                                          p.Shown.Add(f.Text)
+                                          If b IsNot Nothing Then b.PerformClick() Else f.DialogResult = DialogResult.Cancel
+                                      End If
                                   Next
                               End Sub
         fixture.Stop() : mine.Start()

@@ -14,30 +14,6 @@ Partial Public Class TargetPlanTests
         CurXSurveys.Clear() : curXProjections.Clear() : ClassProjection = New clsProjection
     End Sub
 
-    ''' <summary>
-    ''' While Job runs, the modal windows that come up go to Answer (which fills them in and closes them when it knows
-    ''' them); the others are closed as the fixture closes them, their text kept in Shown.
-    ''' </summary>
-    Private Shared Sub WithDialogs(ByVal p As TestProject, ByVal Answer As Func(Of Form, Boolean), ByVal Job As Action)
-        Dim fixture As Timer = CType(GetType(TestProject).GetField("_Closer", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(p), Timer)
-        Dim mine As New Timer With {.Interval = 100}
-        AddHandler mine.Tick, Sub()
-                                  For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.Visible).ToArray
-                                      If Not Answer(f) Then
-                                          Dim b As Button = f.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text.Replace("&", "") = p.Answer)
-                                          p.Shown.Add(f.Text)
-                                          If b IsNot Nothing Then b.PerformClick() Else f.DialogResult = DialogResult.Cancel
-                                      End If
-                                  Next
-                              End Sub
-        fixture.Stop() : mine.Start()
-        Try
-            Job()
-        Finally
-            mine.Dispose() : fixture.Start()
-        End Try
-    End Sub
-
     ''' <summary>The user clicks Button, as the button raises it (the form is not shown, so PerformClick would not).</summary>
     Private Shared Sub Click(ByVal Button As Object)
         Button.GetType.GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Button, {EventArgs.Empty})
@@ -70,10 +46,10 @@ Partial Public Class TargetPlanTests
         Clipboard.SetText(String.Join(vbCr, "0" & vbTab & "0" & vbTab & "0", "1000" & vbTab & "0" & vbTab & "0", "2000" & vbTab & "20" & vbTab & "45", "3000" & vbTab & "40" & vbTab & "45"))
         RightClick(p, Find(p.Root, "CUR`1"))
         p.Answer = "Yes"
-        WithDialogs(p, Function(f) False, Sub() p.Form.mnuPasteList.PerformClick())
+        ImportTests.WithDialogs(p, Function(f) False, Sub() p.Form.mnuPasteList.PerformClick())
         Clipboard.SetText(String.Join(vbCr, "0" & vbTab & "0" & vbTab & "0", "1500" & vbTab & "0" & vbTab & "0", "2500" & vbTab & "15" & vbTab & "90"))
         RightClick(p, Find(p.Root, "CUR`1"))
-        WithDialogs(p, Function(f)
+        ImportTests.WithDialogs(p, Function(f)
                            If TypeOf f Is frmSlotEditor Then
                                Dim s As frmSlotEditor = CType(f, frmSlotEditor)
                                s.txtName.Text = "Beta" : s.txtEasting.Text = "200" : s.txtNorthing.Text = "0"
@@ -94,7 +70,7 @@ Partial Public Class TargetPlanTests
 
     ''' <summary>Add Lease Line on the ribbon, the line named Name where the program asks for it; returns the editor it opens.</summary>
     Private Shared Function AddLeaseLine(ByVal p As TestProject, ByVal Name As String) As LeaseLineEditor
-        WithDialogs(p, Function(f)
+        ImportTests.WithDialogs(p, Function(f)
                            Dim t As TextBox = ImportTests.Parts(f).OfType(Of TextBox).FirstOrDefault
                            If t Is Nothing Then Return False
                            t.Text = Name
@@ -245,7 +221,7 @@ Partial Public Class TargetPlanTests
             p.Form.ProcessCollidedMesh(TVGlobalsForForm3D.GetMesh("Proj,0,2"), New DxVBLibA.D3DVECTOR)
             Assert.Same(p.Form.ContextMenuForProjections, p.Form.Picture0.ContextMenuStrip)
             p.Form.mnuProjMakeTargetPlane.PerformClick()
-            WithDialogs(p, Function(f)
+            ImportTests.WithDialogs(p, Function(f)
                                If TypeOf f IsNot AddNewWellPath Then Return False
                                Dim w As AddNewWellPath = CType(f, AddNewWellPath)
                                ' The slot list starts on the slot selected in the tree (Beta's, pasted last): the user picks Alpha's, the projection's well.
@@ -357,7 +333,7 @@ Partial Public Class TargetPlanTests
             p.Answer = "Yes"
             p.Form.mnuTarDelete.PerformClick()
             Click(p.Form.rbAddTargetPlane)
-            WithDialogs(p, Function(f)
+            ImportTests.WithDialogs(p, Function(f)
                                If TypeOf f IsNot frmTargetsList Then Return False
                                Dim g As DataGridView = CType(f, frmTargetsList).gridAuthor
                                g.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells("NAME").Value).StartsWith("Target Plane")).Cells("TVD").Value = 2500
@@ -382,7 +358,7 @@ Partial Public Class TargetPlanTests
         Dim main As FieldInfo = forms.GetType.GetField("m_Form3D", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance), before As Object = main.GetValue(forms)
         main.SetValue(forms, p.Form)
         Dim seen As QP_frmPlot = Nothing, failed As Exception = Nothing
-        WithDialogs(p, Function(f)
+        ImportTests.WithDialogs(p, Function(f)
                            If TypeOf f IsNot QP_frmPlot Then Return Answer(f)
                            If seen Is Nothing Then
                                seen = CType(f, QP_frmPlot)
