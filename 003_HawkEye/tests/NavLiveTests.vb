@@ -113,7 +113,7 @@ Public Class NavLiveTests
     End Sub
 
     ''' <summary>The state the loop leaves in the program's modules, as before the job was loaded.</summary>
-    Private Shared Sub Reset()
+    Friend Shared Sub Reset()
         blnForm3DLoading = True
         DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False : GetTieInFromOPCTest = False : LoadedVirtualCurve = False
         QuickSurveyCalculator.HistoryVirtSurveys.Clear()

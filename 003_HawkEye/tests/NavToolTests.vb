@@ -96,8 +96,7 @@ Public Class NavToolTests
                 Assert.Equal(14, curNAVMotorYield)
                 Assert.Equal({2000.0, 10, 50}, {VirtualCurve.XSurvey(0).MD, VirtualCurve.XSurvey(0).Inc, VirtualCurve.XSurvey(0).Azm})
             Finally
-                DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False
-                QuickSurveyCalculator.HistoryVirtSurveys.Clear()
+                NavLiveTests.Reset()
             End Try
         End Using
     End Sub
@@ -127,8 +126,7 @@ Public Class NavToolTests
                 RTJobFixture.Click(f.bntSaveVCBCDDCurves)
                 Assert.Equal(DrillCurve.XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD), ReadNAVDrillCurve().XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD))
             Finally
-                DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False
-                QuickSurveyCalculator.HistoryVirtSurveys.Clear()
+                NavLiveTests.Reset()
             End Try
         End Using
     End Sub
@@ -148,9 +146,7 @@ Public Class NavToolTests
                 Assert.Equal({"Slide", "1000.00", "3000.00", "Rotate", "3000.00", "6000.00", "Accept"},
                              {f.cmbActCur.Text, f.txtStartMDCur.Text, f.txtEndMDCur.Text, f.cmbActNextNAV.Text, f.txtStartMDNextNAV.Text, f.txtEndMDNextNAV.Text, f.btnAcceptCurSP.Text})
             Finally
-                blnForm3DLoading = True
-                DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False
-                QuickSurveyCalculator.HistoryVirtSurveys.Clear()
+                NavLiveTests.Reset()
             End Try
         End Using
     End Sub
