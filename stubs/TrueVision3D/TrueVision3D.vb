@@ -461,14 +461,19 @@ Namespace TrueVision3D
         Private Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
             If m.Msg = &H100 Then keysDown.Add(m.WParam.ToInt32())
             If m.Msg = &H101 Then keysDown.Remove(m.WParam.ToInt32())
-            If m.Msg = &H20A Then roll += CShort((m.WParam.ToInt64() >> 16) And &HFFFF) \ 120
+            If m.Msg = &H20A Then roll += SignedWord(m.WParam.ToInt64() >> 16) \ 120
             If m.Msg >= &H200 AndAlso m.Msg <= &H208 Then
                 ' Mouse move, then down and up of the left (201, 202), right (204, 205) and middle (207, 208) button.
                 Dim c As Control = Control.FromHandle(m.HWnd), l As Integer = m.LParam.ToInt32()
-                If c IsNot Nothing AndAlso Not c.IsDisposed AndAlso TVEngine.Window IsNot Nothing AndAlso Not TVEngine.Window.IsDisposed Then mouse = TVEngine.Window.PointToClient(c.PointToScreen(New Point(CShort(l And &HFFFF), CShort((l >> 16) And &HFFFF))))
+                If c IsNot Nothing AndAlso Not c.IsDisposed AndAlso TVEngine.Window IsNot Nothing AndAlso Not TVEngine.Window.IsDisposed Then mouse = TVEngine.Window.PointToClient(c.PointToScreen(New Point(SignedWord(l), SignedWord(l >> 16))))
                 If m.Msg > &H200 Then buttons((m.Msg - &H201) \ 3) = ((m.Msg - &H201) Mod 3 = 0)
             End If
             Return False
+        End Function
+
+        ''' <summary>The low 16 bits of a message word as the signed number they hold (wheel delta, client coordinates).</summary>
+        Private Shared Function SignedWord(v As Long) As Integer
+            Return (CInt(v And &HFFFF) Xor &H8000) - &H8000
         End Function
 
         Public Function IsKeyPressed(key As CONST_TV_KEY) As Boolean
