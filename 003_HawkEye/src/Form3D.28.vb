@@ -271,12 +271,12 @@ Partial Public Class Form3D
                     If dr = DialogResult.No Then
                         Exit Sub
                     End If
-                    ' This is the last curve's Well_ID before adding. If it is the same
-                    ' afterwards, no curve was added and nothing more is done.
-                    Dim curCurveId As Integer = CurXSurveys(CurXSurveys.Count).Well_ID
+                    ' This is the last curve's Well_ID before adding (-1 for a job with no curve yet). If
+                    ' it is the same afterwards, no curve was added and nothing more is done.
+                    Dim curCurveId As Integer = If(CurXSurveys.Count = 0, -1, CurXSurveys(CurXSurveys.Count).Well_ID)
                     AddNewOrEditCurrentCurve(True, 0, 0, 0, -9999.9999999, 0, 0, False, True)
 
-                    If CType(CurXSurveys(CurXSurveys.Count).Well_ID, Double) <> curCurveId Then
+                    If CurXSurveys.Count > 0 AndAlso CType(CurXSurveys(CurXSurveys.Count).Well_ID, Double) <> curCurveId Then
                         Dim newCurveId As Integer = CType(CurXSurveys(CurXSurveys.Count).Well_ID, Integer)
                         ProcessSetWorkCurve(newCurveId)
                         If intViewer <> TypeUsage.Field Then

@@ -18,7 +18,7 @@ Partial Module GeneralModule
     ''' <summary>
     ''' Gives curve WellID its name, job, calculation method, elevation (RKB), colour, tie-in, VS
     ''' direction and slot elevation, recalculates it, keeps them in its survinfo row (the tie-in
-    ''' turned to true north) and saves its stations.
+    ''' turned to true north) and saves its stations; the survey grid showing it shows them again.
     ''' </summary>
     Public Sub ProcessEditingSelectedCurve(ByVal WellID As Integer, ByVal CurveName As String, ByVal JobNo As String, ByVal CalculationType As Integer,
                                            ByVal Elevation As Double, ByVal LineColor As Integer, ByVal TieEW As Double, ByVal TieNS As Double,
@@ -47,6 +47,7 @@ Partial Module GeneralModule
             End Using
         End Using
         LT_Viewer.frm3D.ReadAndUpdateSurvey(WellID)
+        If CStr(LT_Viewer.frm3D.GridWellData.Tag) = CStr(WellID) Then LT_Viewer.frm3D.FillGrids(WellID)
     End Sub
 End Module
 

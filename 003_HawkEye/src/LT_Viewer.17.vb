@@ -105,7 +105,7 @@ Partial Module LT_Viewer
                                 End If
                             End If
                         End If
-                        If istaReadConfig = True Then
+                If istaReadConfig = True Then
                             ' count is ByRef and incremented before use. Starting from 0, the
                             ' first queued trajectory lands in column 1, with row 0 holding the
                             ' SurveyID and row 1 the trajectory.
@@ -171,9 +171,13 @@ Partial Module LT_Viewer
                 Dim inc_RT As Double = curSurconSurveyList(last_RT_index).Inc
                 Dim azm_RT As Double = curSurconSurveyList(last_RT_index).Azm
                 Dim last_local_index As Integer = CurXSurveys(CStr(Index)).XSurvey.Count - 1
-                Dim MD_local As Double = CurXSurveys(CStr(Index)).XSurvey(last_local_index).MD
-                Dim inc_local As Double = CurXSurveys(CStr(Index)).XSurvey(last_local_index).Inc
-                Dim azm_local As Double = CurXSurveys(CStr(Index)).XSurvey(last_local_index).Azm
+                ' A curve that has no station yet (as Retrieve Real Time Curve makes it) takes them all.
+                Dim MD_local, inc_local, azm_local As Double
+                If last_local_index >= 0 Then
+                    MD_local = CurXSurveys(CStr(Index)).XSurvey(last_local_index).MD
+                    inc_local = CurXSurveys(CStr(Index)).XSurvey(last_local_index).Inc
+                    azm_local = CurXSurveys(CStr(Index)).XSurvey(last_local_index).Azm
+                End If
                 Dim index_measure_md As Integer = 0
                 Dim index_traj_MDIssued As Integer = -1
 

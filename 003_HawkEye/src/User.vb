@@ -7,7 +7,8 @@ Option Strict Off
 Public Class UserRights
     Public Role As Integer = UserRightsEnum.Admin
 
-    ' Planning rights: the admin (engineer) and the well planner.
+    ' Planning rights: the admin (engineer) and the well planner (geo). Adding curves, pasting in the tree and
+    ' editing surveys: these and the directional drillers too (the forms' "engineer, geo, mud").
     Public AddCurve, ModifyCurve, DeleteCurve, SetProposal, AddTarget, ModifyTarget, CreateTargetPlan, TargetLines,
            AddHardLeaseLine, ModifyHardLeaseLine, AddSideTrackFromPlan, PlanAutoComments, PlanClearComments,
            EditStructure, DeleteStructure, EditSlot, DeleteSlot, SetReferenceSlot, TreeviewPaste, CutFromHere,
@@ -25,12 +26,12 @@ Public Class UserRights
     Public Sub SetUserProperties()
         Dim plan As Boolean = (Role = UserRightsEnum.Admin OrElse Role = UserRightsEnum.WellPlanner)
         Dim drill As Boolean = (Role = UserRightsEnum.Admin OrElse Role = UserRightsEnum.DD OrElse Role = UserRightsEnum.DD_Driller)
-        AddCurve = plan : ModifyCurve = plan : DeleteCurve = plan : SetProposal = plan : AddTarget = plan : ModifyTarget = plan
+        AddCurve = plan OrElse drill : ModifyCurve = plan : DeleteCurve = plan : SetProposal = plan : AddTarget = plan : ModifyTarget = plan
         CreateTargetPlan = plan : TargetLines = plan : AddHardLeaseLine = plan : ModifyHardLeaseLine = plan
         AddSideTrackFromPlan = plan : PlanAutoComments = plan : PlanClearComments = plan : EditStructure = plan
-        DeleteStructure = plan : EditSlot = plan : DeleteSlot = plan : SetReferenceSlot = plan : TreeviewPaste = plan
+        DeleteStructure = plan : EditSlot = plan : DeleteSlot = plan : SetReferenceSlot = plan : TreeviewPaste = AddCurve
         CutFromHere = plan : EditCasing = plan : DeleteCasing = plan : ImportFiles = plan : ExportFiles = plan
-        AddSurvey = drill : ModifySurvey = drill : ModifySurveyGrid = drill : DeleteSurvey = drill
+        AddSurvey = drill : ModifySurvey = AddCurve : ModifySurveyGrid = drill : DeleteSurvey = drill
         AddSideTrackFromWork = drill : WorkClearComments = drill : ConfigureJob = drill : GetBHA = drill : SaveToServer = drill
         AddAnno = plan OrElse drill : EditAnnotation = AddAnno : DeleteAnnotation = AddAnno
     End Sub
