@@ -109,8 +109,8 @@ Public Class RTJobTests
 
     ''' <summary>
     ''' Job 57 in HawkEye NAV: the job's working trajectory is its SurCon server, whose settings the server keeps
-    ''' (WriteToSurconServerSettings); the job loaded again reads them, and the work curve that takes the job's
-    ''' trajectory (as Retrieve Real Time Curve gives it) takes the SurCon stand-in's stations.
+    ''' (WriteToSurconServerSettings); the job loaded again reads them, the DD retrieves the real-time curve on the
+    ''' job's slot, and the new curve takes the SurCon stand-in's stations, none while the password is wrong.
     ''' </summary>
     <Fact>
     Public Sub NavJobTakesItsSurconServerFromTheServer()
@@ -129,10 +129,28 @@ Public Class RTJobTests
                 j.SignIn("dd1", "secret")
                 Assert.True(j.Load())
                 Assert.Equal({"-1", "WB-7", "dd"}, {LT_Viewer.curJob.trajuid, LT_Viewer.curJob.wellboreIdOnSurcon, NAVSurconWellbore.UN})
-                CurXSurveys(indexWorkCurve).TrajUid = LT_Viewer.curJob.trajuid
+
+                Dim slot = All(j.Form.SmartTreeView1.Items).First(Function(n) Convert.ToString(n.Tag).StartsWith("SLO"))
+                GetType(Form3D).GetMethod("SmartTreeView1_ItemMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(j.Form,
+                    {j.Form.SmartTreeView1, New Xceed.SmartUI.SmartItemMouseEventArgs(slot, New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Right, 1, 0, 0, 0))})
+                Dim retrieve = j.Form.SmartTreeView1.ContextMenuStrip.Items("mnuRetrieveRealTimeCurve")
+                Assert.True(retrieve.Available)
+                j.Answer = "Yes"
+                Using ok As New Windows.Forms.Timer With {.Interval = 50}
+                    AddHandler ok.Tick, Sub() Windows.Forms.Application.OpenForms.OfType(Of AddNewWellPath).ToList.ForEach(Sub(d) d.btnOK.PerformClick())
+                    ok.Start()
+                    retrieve.PerformClick()
+                End Using
+                Dim curve As XSurv = CurXSurveys(indexWorkCurve)
+                Assert.Equal({"-1", "0"}, {curve.TrajUid, CStr(curve.XSurvey.Count)})
+
+                NAVSurconWellbore.PD = "wrong"
+                LT_Viewer.CheckTrajChanged()
+                Assert.False(LT_Viewer.blnUpdateTrajectory)
+                NAVSurconWellbore.PD = "secret"
                 LT_Viewer.CheckTrajChanged()
                 j.Form.UpdateTrajectory()
-                Assert.Equal({0, 0, 0, 1000, 2.5, 45, 2100, 12, 52}, CurXSurveys(indexWorkCurve).XSurvey.Cast(Of Survey).SelectMany(Function(s) {s.MD, s.Inc, s.Azm}))
+                Assert.Equal({0, 0, 0, 1000, 2.5, 45, 2100, 12, 52}, curve.XSurvey.Cast(Of Survey).SelectMany(Function(s) {s.MD, s.Inc, s.Azm}))
             End Using
         Finally
             NAVSurconWellbore = New NAV_SurconWellbore
@@ -140,6 +158,15 @@ Public Class RTJobTests
             File.Delete(data)
         End Try
     End Sub
+
+    Private Shared Iterator Function All(ByVal Items As Xceed.SmartUI.SmartItemCollection) As IEnumerable(Of Xceed.SmartUI.SmartItem)
+        For Each n As Xceed.SmartUI.SmartItem In Items
+            Yield n
+            For Each d In All(n.Items)
+                Yield d
+            Next
+        Next
+    End Function
 
     ''' <summary>
     ''' Job 64 at a job's first load: the store lacks the job's well, the user agrees to initialize it, and the store
