@@ -105,7 +105,7 @@ Partial Module LT_Viewer
                                 End If
                             End If
                         End If
-                If istaReadConfig = True Then
+                        If istaReadConfig = True Then
                             ' count is ByRef and incremented before use. Starting from 0, the
                             ' first queued trajectory lands in column 1, with row 0 holding the
                             ' SurveyID and row 1 the trajectory.
@@ -221,7 +221,7 @@ Partial Module LT_Viewer
 
                 ' This source only raises the update flag. It queues nothing in arrTraj and leaves
                 ' no count to return.
-                If istaReadConfig = True Then
+                        If istaReadConfig = True Then
                     blnUpdateTrajectory = True
                 End If
             End If
