@@ -141,7 +141,7 @@ Partial Public Class Form3D
                     ' curve, so nothing is shown.
                     If ContextMenuItem.Owner.Tag Is Nothing Then Return
 
-                    Dim rkbValue As String = CurXSurveys(ContextMenuItem.Owner.Tag).Rkb.ToString() ' rkb value based on tag
+                    Dim rkbValue As String = CurXSurveys(CStr(ContextMenuItem.Owner.Tag)).Rkb.ToString() ' rkb value based on tag
 
                     ' Kept so the RKB panel buttons know which curve the edited value belongs to.
                     CurrentPublicTag = CType(ContextMenuItem.Owner.Tag, String) 'Get Current Tag Value

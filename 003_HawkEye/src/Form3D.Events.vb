@@ -129,4 +129,20 @@ Partial Public Class Form3D
         TV8.Init3DWindowedMode(Picture0.Handle)
         RenderTV(0, True)
     End Sub
+
+    ' The RKB panel of the curve menus (the curve's key in CurrentPublicTag): OK gives the curve the RKB typed, its slot's
+    ' elevation kept, and saves it as the curve's edit does; Cancel puts the value it opened with back. Both close it.
+    Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
+        If IsNumeric(txtRKBValue.Text) AndAlso CurXSurveys.IsContain(CurrentPublicTag) Then
+            With CurXSurveys(CurrentPublicTag)
+                ProcessEditingSelectedCurve(CInt(CurrentPublicTag), .Curvename, .Jobno, .CalculationType, CDbl(txtRKBValue.Text), .LineColor, .TieEW, .TieNS, .TieTVD, .VSP, .RefTVDtosubsea - .Rkb)
+            End With
+        End If
+        RKBGROUP.Visible = False
+    End Sub
+
+    Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
+        txtRKBValue.Text = CStr(btnCancel.Tag)
+        RKBGROUP.Visible = False
+    End Sub
 End Class
