@@ -137,9 +137,9 @@ Public Class CurveJobTests
     End Class
 
     ''' <summary>
-    ''' Job 45: well B edited to a new name from its tree menu and its magnetics typed into the magnetics window (Home >
-    ''' Magnetics on it as the current curve); well A deleted from its tree menu. The file opened again holds well B
-    ''' so named, with that declination, and no well A.
+    ''' Job 45: well B edited to a new name from its tree menu, its RKB typed into the RKB panel of that menu, and its
+    ''' magnetics typed into the magnetics window (Home > Magnetics on it as the current curve); well A deleted from its
+    ''' tree menu. The file opened again holds well B so named, with that RKB and declination, and no well A.
     ''' </summary>
     <Fact>
     Public Sub CurveEditedDeletedAndItsMagneticsAreReadBack()
@@ -153,6 +153,10 @@ Public Class CurveJobTests
                                                              End Sub)
                 f.mnuEditWorkCurve.PerformClick()
             End Using
+            f.ContextMenuForWorkCurve.Tag = 4
+            f.mnuWorkRKB.PerformClick()
+            f.txtRKBValue.Text = "250"
+            Click(f.btnOK)
             indexCurrentCurve = "4"
             Using New Answering(p).Answer(Of Form)(Sub(d)
                                              d.Controls.OfType(Of TextBox).First.Text = "4.5"
@@ -169,6 +173,7 @@ Public Class CurveJobTests
             f.OpenHawkEyeFile(file)
             Assert.False(CurXSurveys.IsContain(3))
             Assert.Equal("Well B2", CurXSurveys("4").Curvename)
+            Assert.Equal(250, CurXSurveys("4").Rkb)
             Assert.Equal(4.5, CDbl(Rows("SELECT Magnetic_Declination FROM survinfo WHERE Well_ID = 4")(0)(0)))
             Assert.Empty(Rows("SELECT Well_ID FROM survinfo WHERE Well_ID = 3"))
         End Using

@@ -31,6 +31,21 @@ Public Class StartTests
                 Assert.True(f.Controls.Find(name, True).Single.Visible, name)
             Next
             Assert.Single(f.Controls.Find("SmartTreeView1", True))
+            ' The desktop planner's display, autosave, help and WinSurv3 controls: each on a ribbon tab that the planner keeps
+            ' (or over the ribbon), shown there with its caption.
+            For Each c As Control In {f.chkAutoSave, f.cmbAutoSaveMinutes, f.MinimizeButton, f.btnDisplaySettings, f.btnAdvancedDisplay, f.ErrorDisplayMode, f.CheckforUpdates, f.DownloadUSshapeFiles, f.DownloadFlagsFolder, f.ShowHotKeyMap,
+                                      f.btnSendJobToServer, f.chkShowRig, f.trbZoomFactor, f.trbTranslucency, f.cmbDistance, f.radGradient, f.radSolid, f.btnBackColor, f.btnFloorColor, f.btnTargetFont, f.btnInfoFont, f.btn3DAxisFont, f.btnGraColor1, f.btnSolidColor}
+                Dim page As Control = c
+                Do Until page Is Nothing OrElse TypeOf page Is TabPage
+                    page = page.Parent
+                Loop
+                If page IsNot Nothing Then
+                    Assert.Contains(CType(page, TabPage), f.c1Ribbon1.TabPages.Cast(Of TabPage))
+                    f.c1Ribbon1.SelectedTab = CType(page, TabPage)
+                End If
+                Assert.True(c.Visible, c.Name)
+                If TypeOf c Is ButtonBase Then Assert.NotEqual("", c.Text)
+            Next
         Finally
             closer.Stop()
             f.Hide()
