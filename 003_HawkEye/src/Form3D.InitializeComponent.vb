@@ -1719,7 +1719,7 @@ Partial Public Class Form3D
         Next
         ' WinSurv3 and sending its job to the server, on the panel that the start shows in the planner only.
         Me.pnlWinSurv3.AutoSize = True : Me.pnlWinSurv3.AutoSizeMode = AutoSizeMode.GrowAndShrink
-        Me.pnlWinSurv3.Controls.Add(Flow(DockStyle.None, Me.btnCallWinSurv3, Me.btnSendJobToServer))
+        Me.pnlWinSurv3.Controls.Add(Flow(DockStyle.None, Me.btnCallWinSurv3, Me.btnSendJobToServer)) : Me.btnCallWinSurv3.AutoSize = True : Me.btnSendJobToServer.AutoSize = True
         Me.FlowLayoutHome.Controls.Add(Me.pnlWinSurv3)
         ' The ribbon's minimize button at its top right corner (RelocateMinimizeButton), the ribbon being at its full height at the start.
         Me.MinimizeButton.Size = New Size(42, 42) : Me.MinimizeButton.Tag = 1 : Me.MinimizeButton.BackgroundImage = My.Resources._42x42_Maximize : Me.MinimizeButton.BackgroundImageLayout = ImageLayout.Stretch

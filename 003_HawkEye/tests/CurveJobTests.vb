@@ -367,4 +367,34 @@ Public Class CurveJobTests
             Assert.Empty(Rows("SELECT WellID FROM AnnotationForCurves"))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Job 19: with WinSurv3 where the program looks for it (a file of that Windows name in the working directory, here),
+    ''' Home's Call Win Surv3 opens it on the project file and the work curve's job and BHA, and Send Job To Server puts
+    ''' that job into WinSurv3's outbox.
+    ''' </summary>
+    <Fact>
+    Public Sub WinSurv3OpensOnTheWorkCurvesJob()
+        ' Copied as the README says: Mono's own writes would take the backslashes for folders, its File.Exists does not.
+        Const dll As String = "C:\ElleNex\WinSurv3\WinSurvWPF.dll"
+        Process.Start("cp", """" & GetType(WinSurvWPF.CoreInterface).Assembly.Location & """ """ & dll & """").WaitForExit()
+        Try
+            Using p As New TestProject
+                Dim file As String = OpenWithTwoWells(p)
+                Dim f As Form3D = p.Form
+                CurContextCurve = 3 : f.curCheckBoxCurve = CurXSurveys("3").CheckBoxCurve
+                f.mnuWorkSet.PerformClick()
+                CurXSurveys("3").Jobno = "J-19"
+                Click(f.btnCallWinSurv3)
+                Assert.Equal({file, "J-19", CStr(CurXSurveys("3").XSurvey(CurXSurveys("3").XSurvey.Count - 1).BHAno)}, {f.ws3.DBFilePath, f.ws3.SelJobID, CStr(f.ws3.SelBHANo)})
+                Application.OpenForms.Cast(Of Form).Single(Function(x) x.Text = "WinSurv3 (stand-in)").Close()
+                Dim job As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "WinSurv3", "Outbox", "Job_J-19.job")
+                IO.File.Delete(job)
+                Click(f.btnSendJobToServer)
+                Assert.True(IO.File.Exists(job))
+            End Using
+        Finally
+            Process.Start("rm", """" & dll & """").WaitForExit()
+        End Try
+    End Sub
 End Class
