@@ -1976,7 +1976,7 @@ Partial Public Class Form3D
         AddHandler Me.mnuWorkLithology.Click, AddressOf ItemContextMenuForWorkCurve_Click
         AddHandler Me.mnuWorkCasing.Click, AddressOf ItemContextMenuForWorkCurve_Click
         AddHandler Me.mnuWorkJob.Click, AddressOf ItemContextMenuForWorkCurve_Click
-        For Each it As ToolStripMenuItem In {Me.mnuWorkRKB, Me.mnuProposalRKB, Me.mnuWorkCurveList, Me.mnuProposalCurveList, Me.mnuPropSaveProjection, Me.mnuEditPropCurve, Me.mnuDeleteProposalCurve, Me.mnuAddProposalSurvey}
+        For Each it As ToolStripMenuItem In {Me.mnuWorkRKB, Me.mnuProposalRKB, Me.mnuWorkCurveList, Me.mnuProposalCurveList, Me.mnuPropSaveProjection, Me.mnuEditPropCurve, Me.mnuDeleteProposalCurve, Me.mnuAddProposalSurvey, Me.mnuPropTA, Me.mnuPropTreeAutoComments, Me.mnuPropTreeSurveyReport, Me.mnuWorkClearComments, Me.mnuEditPropCurveTL}
             AddHandler it.Click, AddressOf ItemContextMenuForWorkCurve_Click
         Next
         AddHandler Me.mnuTVDSight.Click, AddressOf mnuNormalSight_Click
