@@ -137,9 +137,9 @@ Public Class CurveJobTests
     End Class
 
     ''' <summary>
-    ''' Job 45: well B edited to a new name from its tree menu and its magnetics typed into the magnetics window (Home >
-    ''' Magnetics on it as the current curve); well A deleted from its tree menu. The file opened again holds well B
-    ''' so named, with that declination, and no well A.
+    ''' Job 45: well B edited to a new name from its tree menu, its RKB typed into the RKB panel of that menu, and its
+    ''' magnetics typed into the magnetics window (Home > Magnetics on it as the current curve); well A deleted from its
+    ''' tree menu. The file opened again holds well B so named, with that RKB and declination, and no well A.
     ''' </summary>
     <Fact>
     Public Sub CurveEditedDeletedAndItsMagneticsAreReadBack()
@@ -153,6 +153,10 @@ Public Class CurveJobTests
                                                              End Sub)
                 f.mnuEditWorkCurve.PerformClick()
             End Using
+            f.ContextMenuForWorkCurve.Tag = 4
+            f.mnuWorkRKB.PerformClick()
+            f.txtRKBValue.Text = "250"
+            Click(f.btnOK)
             indexCurrentCurve = "4"
             Using New Answering(p).Answer(Of Form)(Sub(d)
                                              d.Controls.OfType(Of TextBox).First.Text = "4.5"
@@ -169,6 +173,7 @@ Public Class CurveJobTests
             f.OpenHawkEyeFile(file)
             Assert.False(CurXSurveys.IsContain(3))
             Assert.Equal("Well B2", CurXSurveys("4").Curvename)
+            Assert.Equal(250, CurXSurveys("4").Rkb)
             Assert.Equal(4.5, CDbl(Rows("SELECT Magnetic_Declination FROM survinfo WHERE Well_ID = 4")(0)(0)))
             Assert.Empty(Rows("SELECT Well_ID FROM survinfo WHERE Well_ID = 3"))
         End Using
@@ -361,5 +366,35 @@ Public Class CurveJobTests
             f.OpenHawkEyeFile(file)
             Assert.Empty(Rows("SELECT WellID FROM AnnotationForCurves"))
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 19: with WinSurv3 where the program looks for it (a file of that Windows name in the working directory, here),
+    ''' Home's Call Win Surv3 opens it on the project file and the work curve's job and BHA, and Send Job To Server puts
+    ''' that job into WinSurv3's outbox.
+    ''' </summary>
+    <Fact>
+    Public Sub WinSurv3OpensOnTheWorkCurvesJob()
+        ' Copied as the README says: Mono's own writes would take the backslashes for folders, its File.Exists does not.
+        Const dll As String = "C:\ElleNex\WinSurv3\WinSurvWPF.dll"
+        Process.Start("cp", """" & GetType(WinSurvWPF.CoreInterface).Assembly.Location & """ """ & dll & """").WaitForExit()
+        Try
+            Using p As New TestProject
+                Dim file As String = OpenWithTwoWells(p)
+                Dim f As Form3D = p.Form
+                CurContextCurve = 3 : f.curCheckBoxCurve = CurXSurveys("3").CheckBoxCurve
+                f.mnuWorkSet.PerformClick()
+                CurXSurveys("3").Jobno = "J-19"
+                Click(f.btnCallWinSurv3)
+                Assert.Equal({file, "J-19", CStr(CurXSurveys("3").XSurvey(CurXSurveys("3").XSurvey.Count - 1).BHAno)}, {f.ws3.DBFilePath, f.ws3.SelJobID, CStr(f.ws3.SelBHANo)})
+                Application.OpenForms.Cast(Of Form).Single(Function(x) x.Text = "WinSurv3 (stand-in)").Close()
+                Dim job As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "WinSurv3", "Outbox", "Job_J-19.job")
+                IO.File.Delete(job)
+                Click(f.btnSendJobToServer)
+                Assert.True(IO.File.Exists(job))
+            End Using
+        Finally
+            Process.Start("rm", """" & dll & """").WaitForExit()
+        End Try
     End Sub
 End Class
