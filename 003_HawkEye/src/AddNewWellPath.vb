@@ -48,6 +48,7 @@ Public Class AddNewWellPath
                 .Curvename = txtName.Text.Trim
                 .SlotID = SlotID
                 .IsModified = True
+                If .CheckBoxCurve IsNot Nothing Then .CheckBoxCurve.Text = .Curvename
             End With
         End If
         If SearchSlotNode Then LT_Viewer.frm3D.SearchSlotNode(CurProject.LastStructure, SlotID)

@@ -74,11 +74,11 @@ Partial Public Class Form3D
         Return first
     End Function
 
-    ''' <summary>Fills a node's children the first time it opens (its only child is the placeholder).</summary>
+    ''' <summary>Fills a node's children the first time it opens (its first child is the placeholder, with any node added beside it since).</summary>
     Private Sub node_ExpandedChanging(ByVal sender As Object, ByVal e As EventArgs)
         Dim n As Node = TryCast(sender, Node)
         If n Is Nothing OrElse n.Expanded Then Exit Sub
-        If n.Items.Count = 1 AndAlso n.Items(0).Tag Is DummyNodeTag Then FillNode_WinSURV3D(n)
+        If n.Items.Count > 0 AndAlso n.Items(0).Tag Is DummyNodeTag Then FillNode_WinSURV3D(n)
     End Sub
 
     ''' <summary>Closes the open project before another of the file opens: its settings are kept, its objects dropped.</summary>

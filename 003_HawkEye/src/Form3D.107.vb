@@ -127,8 +127,9 @@ Partial Public Class Form3D
                 t.Rows.Add(Nothing, WellID, s(0), s(1), s(2), Nothing, DefaultSurveyTool, "", Now)
             Next
             Call New Dataset_TargetTableAdapters.SURVEYSTableAdapter().Update(t)
+            SearchSlotNode(CurProject.LastStructure, CurProject.CurSlotReference)
             GetInputFromWinsurv3D_UsingXSurv(CurProject.Project_ID, WellID, True, True, False, True, False)
-            SearchSlotNode(CurXSurveys(CStr(WellID)).STRUCTID, CurXSurveys(CStr(WellID)).SlotID)
+            FillGrids(WellID)
             ActivateRenderTV()
         Catch ex As Exception
             LogException(ex, "DropAndDragSAYFile", FilePath)

@@ -343,6 +343,7 @@ Partial Public Class Form3D
         End If
         currentMD = If(xs.LookAtMD > 0 OrElse xs.XSurvey.Count = 0, xs.LookAtMD, xs.XSurvey(xs.XSurvey.Count - 1).MD)
         If Not blnLoading Then FillGrids(id)
+        EnablerbPasteAndAppendToCurve()
         LoopTime = 0
         If blnRender Then ActivateRenderTV()
     End Sub

@@ -258,6 +258,7 @@ Partial Public Class Form3D
             ' ConnectString must be set before ProcessInputFormatChanged, which receives no path
             ' of its own.
             ConnectString = strAccess97 & HawkEyeFilePath
+            SetConnectString(ConnectString)
             ProcessInputFormatChanged(blnGetFieldIDProjectIDFormDB, strOpenedFieldIDProjectID)
         Catch ex As Exception
             LogException(ex)

@@ -6,6 +6,7 @@ Partial Public Class Form3D
     Private Sub SetReferenceSlot(ByVal SlotID As Integer, ByVal OldSlotNode As Node, ByVal NewSlotNode As Node)
         CurProject.CurSlotReference = SlotID
         CurProject.LastDrillingSite = SlotID
+        If NewSlotNode IsNot Nothing Then CurProject.LastStructure = CInt(CStr(NewSlotNode.ParentItem.Tag).Split("`"c)(1))
         ExecuteProjectSql("UPDATE tblProjects SET LastDrillingSite = @p WHERE ProjectID = @f", CurProject.Project_ID, SlotID)
         If OldSlotNode IsNot Nothing AndAlso NormalTreeviewFont IsNot Nothing Then OldSlotNode.Font = NormalTreeviewFont
         If NewSlotNode IsNot Nothing AndAlso BoldTreeviewFont IsNot Nothing Then NewSlotNode.Font = BoldTreeviewFont

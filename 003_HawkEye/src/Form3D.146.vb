@@ -12,6 +12,7 @@ Partial Public Class Form3D
         End With
         ReadAndUpdateSurvey(CurveID, -1)
         GetInputFromWinsurv3D_UsingXSurv(CInt(CurProject.Project_ID), CurveID, False, True, False, False)
+        If CStr(GridWellData.Tag) = CStr(CurveID) Then FillGrids(CurveID)
         RenderTV(0, True)
     End Sub
 

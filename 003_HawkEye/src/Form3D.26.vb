@@ -175,6 +175,7 @@ Partial Public Class Form3D
         If dlg.DialogResult = Windows.Forms.DialogResult.OK Then
             ' Changes are applied only when the edited project is the current project.
             If dlg.ProjectID = CurProject.Project_ID Then
+                CurProject.Project_Name = dlg.txtName.Text.Trim : OpenedProjectNode.Text = CurProject.Project_Name
                 ' A full reprocess (last argument True) happens only when the north reference,
                 ' length unit, geodetic unit or casing unit changed, or when the reference TVD to
                 ' MSL changed.
@@ -360,6 +361,7 @@ Partial Public Class Form3D
 
                     If fForm.DialogResult = Windows.Forms.DialogResult.OK Then
                         fForm.Dispose()
+                        ProcessInputFormat(2, False, CurProject.FieldID & "|" & CurProject.Project_ID, True)
                     End If
 
                 Case "mnuProCreateNewStruct"

@@ -416,8 +416,11 @@ Partial Public Class Form3D
                 LogException(ex, "", "")
             End Try
 
-            ' Only children tagged "CUR" are touched. Their curves are flagged IsDeleted and
-            ' hidden, keyed by field 1 of the child's tag.
+            ' The slot's curves leave the file, whether or not its node was ever opened; the children
+            ' tagged "CUR" are unticked and hidden, keyed by field 1 of the child's tag.
+            For ind As Integer = 1 To CurXSurveys.Count
+                If CurXSurveys(ind).SlotID = IDSlot AndAlso Not CurXSurveys(ind).IsDeleted Then CurXSurveys(ind).IsDeleted = True : DeleteCurveFromDB(CInt(CurXSurveys(ind).Well_ID), False)
+            Next
             For i As Integer = 0 To CType(GeneralModule.selectedNode, Xceed.SmartUI.SmartItem).Items.Count - 1
                 Dim subNd As Object = CType(GeneralModule.selectedNode, Xceed.SmartUI.SmartItem).Items.Item(i)
                 Dim strNodeInfo() As String = subNd.Tag.ToString.Split("`")
@@ -474,7 +477,7 @@ Partial Public Class Form3D
                 PasteDataFromCopiedCurve(indexCurrentCurve)
             Case "mnuWorkAppend", "mnuPropAppend"
                 AppendDataFromCopiedCurve(CurContextCurve)
-            Case "rbAppendToThisCurve"
+            Case "rbAppendtoThisCurve"
                 AppendDataFromCopiedCurve(indexCurrentCurve)
             Case "mnuEmptyPaste"
                 ' selectedNode is pointed at the current curve's parent item before pasting,

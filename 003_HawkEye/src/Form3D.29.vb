@@ -86,6 +86,7 @@ Partial Public Class Form3D
 
                 Case "mnuWorkSaveProjection", _
                 "mnuPropSaveProjection"
+                    curContextMenuProjection = curTurnOnProjection
                     SaveProjectionAsNewProposal()
 
                 Case "mnuProp3DAutoComments", _

@@ -411,9 +411,8 @@ Partial Public Class Form3D
         Dim intLookFor As Integer
 
         If CurXSurveys.IsContain(CStr(WellID)) Then
-            ' With no checkbox yet, the structure node "STR" & STRUCTID is expanded, and its first
-            ' still-collapsed child is expanded and returned. If every child is already expanded,
-            ' Nothing comes back.
+            ' With no checkbox yet, the structure node "STR" & STRUCTID is expanded, and the curve's
+            ' slot node "SLO" & SlotID is expanded and returned.
             If CurXSurveys(CStr(WellID)).CheckBoxCurve Is Nothing Then
                 intLookFor = CurXSurveys(CStr(WellID)).STRUCTID
                 For i As Integer = 0 To OpenedProjectNode.Items.Count - 1
@@ -424,7 +423,7 @@ Partial Public Class Form3D
                         End If
                         For t As Integer = 0 To tmpNode.Items.Count - 1
                             Dim tmpCNode As Node = CType(tmpNode.Items(t), Node)
-                            If Not tmpCNode.Expanded Then
+                            If tmpCNode.Key = "SLO" & CurXSurveys(CStr(WellID)).SlotID Then
                                 tmpCNode.Expanded = True
                                 Return tmpCNode
                             End If

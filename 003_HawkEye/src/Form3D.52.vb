@@ -404,6 +404,7 @@ Partial Public Class Form3D
                 Next
                 TblWellPlanningTableAdapter.Update(DataSet_Target.tblWellPlanning)
             End If
+            ExecuteProjectSql("DELETE FROM SURVEYS WHERE Well_ID = @f", CurveID)
 
         Catch ex As Exception
             ' Errors are only logged here, without a message, so callers cannot tell whether the

@@ -47,6 +47,7 @@ Public Class frmSlotEditor
             .Item("Northing") = CDbl(txtNorthing.Text)
             .Item("ELEVATION") = CDbl(txtElevation.Text)
             .Item("dbl1") = CDbl(txtElevation.Text)
+            .Item("bln1") = True
         End With
         ta.Update(ds.Slots)
         Me.DialogResult = DialogResult.OK
