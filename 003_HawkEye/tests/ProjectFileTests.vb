@@ -130,7 +130,7 @@ Public Class ProjectFileTests
 
     ''' <summary>
     ''' Open from the ribbon, then from the recent files list and the recent projects list: each opens its file, and the
-    ''' lists show the newest file and project on top.
+    ''' lists show the newest file and project on top; Alpha's target is read from Alpha, not from the file open before.
     ''' </summary>
     <Fact>
     Public Sub OpenFromTheRibbonAndTheRecentLists()
@@ -139,6 +139,7 @@ Public Class ProjectFileTests
             a.File(alpha)
             p.Form.OpenHawkDB.PerformClick()
             Assert.Equal("Alpha.HawkEye.mdf", p.Root.Text)
+            Assert.Equal("Alpha Target", p.Form.XTARGETS(1).TargetInfo.NAME)
             Dim files = p.Form.rbRecentFiles.DropDownItems.Cast(Of ToolStripItem).ToArray
             Assert.Equal({alpha, beta}, files.Take(2).Select(Function(i) i.Text).ToArray)
             files(1).PerformClick()
@@ -301,7 +302,8 @@ Public Class ProjectFileTests
 
     ''' <summary>
     ''' Edit project from the project's menu, to true north keeping the curves' azimuths: the project and every curve of it
-    ''' that is loaded take the new north reference in the file, and the project is opened again with it.
+    ''' that is loaded take the new north reference in the file, and the project is opened again with it; a new name alone
+    ''' shows in the tree at once.
     ''' </summary>
     <Fact>
     Public Sub EditProjectRewritesTheNorthReference()
@@ -315,6 +317,9 @@ Public Class ProjectFileTests
             Assert.Equal({"-1"}, Column(alpha, "SELECT NorthRef FROM tblProjects WHERE Project_Name = 'Alpha East'"))
             Assert.Equal({"-1"}, Column(alpha, "SELECT DISTINCT NorthReference FROM survinfo WHERE Well_ID IN (" & loaded & ")"))
             Assert.Equal(-1, CurProject.NorthRef)
+            a.Fill("AddNewProject", "btnOK", "txtName", "Alpha West")
+            Menu(p, Find(p, "Alpha East", "PRO"), "mnuEditProject")
+            Assert.Equal("Alpha West", Find(p, "Alpha West", "PRO").Text)
             Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
         End Using
     End Sub
@@ -350,7 +355,7 @@ Public Class ProjectFileTests
 
     ''' <summary>
     ''' A slot's menu: edit the slot, add a survey and a plan to it, make it the reference slot, paste a copied curve into
-    ''' it, delete another slot: each change is in the file and in the tree.
+    ''' it, delete another slot with its curves: each change is in the file and in the tree.
     ''' </summary>
     <Fact>
     Public Sub SlotMenu()
@@ -375,6 +380,7 @@ Public Class ProjectFileTests
             SaveSetting(strAppName, "Form3DSettings", "SVYFolder", say)
             a.File(say)
             p.Form.ImportSAYfile.PerformClick()
+            Assert.Equal(CStr(CurveID(p, "B-1 MWD")), CStr(p.Form.GridWellData.Tag))
             Menu(p, Find(p, "B-1 MWD", "CUR"), "mnuWorkTreeCopy")
             a.Fill("AddNewWellPath", "btnOK", "txtName", "B-1 MWD Copy")
             Menu(p, Find(p, "Default Slot", "SLO"), "mnuPasteCopiedCurve")
@@ -384,8 +390,37 @@ Public Class ProjectFileTests
             Menu(p, Find(p, "Default Slot", "SLO"), "mnuDeleteThisSlot")
             Assert.Equal({"Delete Selected Slot"}, p.Shown.Select(Function(t) t.Split(":"c)(0)).ToArray)
             Assert.Empty(Column(alpha, "SELECT Slot_ID FROM Slots WHERE Slot_Name = 'Default Slot'"))
+            Assert.Empty(Column(alpha, "SELECT Well_ID FROM SURVEYS WHERE Well_ID NOT IN (SELECT Well_ID FROM survinfo) UNION SELECT Well_ID FROM survinfo WHERE Wellpath_NAME = 'B-1 MWD Copy'"))
             Assert.False(Find(p, "Default Slot", "SLO").Visible)
             Assert.True(a.AllUsed)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' In the file opened again, nodes never opened: Set Reference Slot on Pad B's Default Slot makes it the one bold slot,
+    ''' and Pad B the structure that can't be removed; a slot added to Pad B closed is listed with the others, at the
+    ''' elevation typed.
+    ''' </summary>
+    <Fact>
+    Public Sub ReferenceSlotAndNewSlotInNodesNeverOpened()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha")
+            AddPadB(p, a)
+            p.Form.NormalTreeviewFont = p.Form.SmartTreeView1.Font : p.Form.BoldTreeviewFont = New Drawing.Font(p.Form.SmartTreeView1.Font, Drawing.FontStyle.Bold)     ' as the start sets them
+            p.Form.OpenHawkEyeFile(alpha)
+            Expand(Find(p, "Pad B", "STR"))
+            Menu(p, Find(p, "Default Slot", "SLO"), "mnuSetReferenceSlot")
+            Assert.Equal({"Default Slot"}, All(p.Root).Where(Function(n) CStr(n.Tag).StartsWith("SLO") AndAlso n.Font IsNot Nothing AndAlso n.Font.Bold).Select(Function(n) n.Text).ToArray)
+            Menu(p, Find(p, "Pad B", "STR"), "mnuRemoveStructure")
+            Assert.StartsWith("Remove Platform/Pad From Project: This Platform/Pad has the referenced Slot/Wellhead.", p.Shown.Single)
+            p.Form.OpenHawkEyeFile(alpha)
+            a.Fill("frmSlotEditor", "btnOK", "txtName", "B-2")
+            Menu(p, Find(p, "Pad B", "STR"), "mnuAddNewSlot")
+            Expand(Find(p, "Pad B", "STR"))
+            Assert.Equal({"B-1", "B-2", "Default Slot"}, Find(p, "Pad B", "STR").Items.Cast(Of SmartItem).Select(Function(n) n.Text).OrderBy(Function(t) t).ToArray)
+            a.Fill("frmSlotEditor", "btnOK", "txtName", "B-3", "txtElevation", "25")
+            Menu(p, Find(p, "Pad B", "STR"), "mnuAddNewSlot")
+            Assert.Equal({"25"}, Column(alpha, "SELECT dbl1 FROM Slots WHERE Slot_Name = 'B-3'"))
         End Using
     End Sub
 
@@ -516,8 +551,9 @@ Public Class ProjectFileTests
             Assert.Equal(120000, p.Form.Timer17.Interval)
             Assert.True(p.Form.Timer17.Enabled)
             a.Fill("AddNewWellPath", "btnOK", "txtName", "B-1 Survey Renamed")
+            Dim id As Integer = CurveID(p, "B-1 Survey")
             Menu(p, Find(p, "B-1 Survey", "CUR"), "mnuEditWorkCurve")
-            Dim named = Function() Column(alpha, "SELECT Wellpath_NAME FROM survinfo WHERE Well_ID = " & CurveID(p, "B-1 Survey"))
+            Dim named = Function() Column(alpha, "SELECT Wellpath_NAME FROM survinfo WHERE Well_ID = " & id)
             Assert.Equal({"B-1 Survey"}, named())
             Run(p.Form, "Timer17_Tick", p.Form.Timer17, EventArgs.Empty)
             Assert.Equal({"B-1 Survey Renamed"}, named())

@@ -239,6 +239,54 @@ Partial Public Class TargetPlanTests
         End Using
     End Sub
 
+    ''' <summary>The MD projection saved from the work curve's menu in the tree: the new proposal holds its stations.</summary>
+    <Fact>
+    Public Sub ProjectionSavedAsProposalFromTheTree()
+        Using p As New TestProject
+            OpenTwoWells(p)
+            ProjectMD(p, 500)
+            RightClick(p, Find(p.Root, "CUR`1"))
+            ImportTests.WithDialogs(p, Function(f)
+                               If TypeOf f IsNot AddNewWellPath Then Return False
+                               Dim w As AddNewWellPath = CType(f, AddNewWellPath)
+                               w.txtName.Text = "Tree plan" : w.radProposal.Checked = True : w.cmbSlot.SelectedValue = CurXSurveys(CStr(indexWorkCurve)).SlotID
+                               w.btnOK.PerformClick()
+                               Return True
+                           End Function, Sub() p.Form.mnuWorkSaveProjection.PerformClick())
+            Dim plan As Surveys.XSurv = Enumerable.Range(1, CurXSurveys.Count).Select(Function(i) CurXSurveys(i)).Single(Function(c) c.Curvename = "Tree plan")
+            Assert.Equal({3000.0, 3500}, plan.XSurvey.Select(Function(s) s.MD))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Home's curve buttons: a list pasted over the work curve from its menu, renamed in the dialog, shows at once in the
+    ''' tree and the grid; Copy This Curve on it, then Switch Curve to the plan, offers Paste and Append To This Curve, and
+    ''' Append gives the plan the copied stations below its own.
+    ''' </summary>
+    <Fact>
+    Public Sub ListPastedThenCurveCopiedAndAppended()
+        Using p As New TestProject
+            OpenTwoWells(p)
+            Click(p.Form.rbSwitchCurve)
+            Clipboard.SetText(String.Join(vbCr, "0" & vbTab & "0" & vbTab & "0", "1000" & vbTab & "0" & vbTab & "0", "2000" & vbTab & "10" & vbTab & "90"))
+            RightClick(p, Find(p.Root, "CUR`1"))
+            p.Answer = "Yes"
+            ImportTests.WithDialogs(p, Function(f)
+                               If TypeOf f IsNot AddNewWellPath Then Return False
+                               CType(f, AddNewWellPath).txtName.Text = "Alpha MWD" : CType(f, AddNewWellPath).btnOK.PerformClick()
+                               Return True
+                           End Function, Sub() p.Form.mnuPasteList.PerformClick())
+            Assert.Equal("Alpha MWD", Find(p.Root, "CUR`1").Text)
+            Assert.Equal(3, p.Form.GridWellData.DataRows.Count)
+            Click(p.Form.rbCopyThisCurve)
+            Click(p.Form.rbSwitchCurve)
+            Assert.True(p.Form.rbPasteToThisCurve.Enabled AndAlso p.Form.rbAppendtoThisCurve.Enabled)
+            ImportTests.WithDialogs(p, Function(f) False, Sub() Click(p.Form.rbAppendtoThisCurve))
+            Assert.Equal({0.0, 1000, 2000}, CurXSurveys(CStr(indexProposalCurve)).XSurvey.Select(Function(s) s.MD))
+            Assert.Equal(3, p.Form.GridWellData.DataRows.Count)
+        End Using
+    End Sub
+
     ''' <summary>
     ''' Switching the work and proposal curve: Switch Curve goes from the plan to Alpha's work curve (the grid follows);
     ''' Beta's curve set as work curve from its menu in the tree makes Beta's slot the reference slot; reopened, the
