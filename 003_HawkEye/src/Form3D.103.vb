@@ -94,7 +94,7 @@ Partial Public Class Form3D
             Dim FileName As String = ""
 
             If QuickSurveyCalculator.CheckFolderPath("C:\HawkEye\NAV\", LT_Viewer.curJob.wellname, FileName) Then
-                FileName = FileName & "\AllSurveys_Analysis.csv"
+                FileName = LocalPath(FileName & "\AllSurveys_Analysis.csv")
                 Dim wr As New StreamWriter(FileName)
 
                 Dim line As String = ""

@@ -14,6 +14,13 @@ Public Module GeneralModule
     Public strProgramName As String = "HawkEye"
     Public ApplicationPath As String = Application.StartupPath
     Public DriveName As String = Path.GetPathRoot(ApplicationPath)
+
+    ''' <summary>A path written for Windows ("C:\HawkEye\...") as this machine names it: on Mono the drive is the program's (/) and \ is /.</summary>
+    Public Function LocalPath(ByVal WinPath As String) As String
+        If Path.DirectorySeparatorChar = "\"c OrElse WinPath Is Nothing Then Return WinPath
+        If WinPath Like "[A-Za-z]:\*" Then WinPath = DriveName & WinPath.Substring(3)
+        Return WinPath.Replace("\"c, Path.DirectorySeparatorChar)
+    End Function
     ''' <summary>Viewer mode (a TypeUsage), read from the command line when the module is first used.</summary>
     Public intViewer As Integer = ViewerFromCommandLine(Environment.GetCommandLineArgs)
     Public ThisHawkeye As TypeHawkeye = TypeHawkeye.Field

@@ -266,6 +266,7 @@ Namespace Global.Geo_Hawk
                                       ByVal Longitude As Double, ByVal ConvergenceRad As Double, Optional ByRef Declination As Double = 0,
                                       Optional ByRef BField As Double = 0, Optional ByRef Dip As Double = 0, Optional ByRef Mag As clsGeoMag = Nothing,
                                       Optional ByRef UseOverride As Boolean = False, Optional ByRef OverrideValues() As Double = Nothing)
+            MagFile = HawkEye.GeneralModule.LocalPath(MagFile)
             If UseOverride AndAlso OverrideValues IsNot Nothing AndAlso OverrideValues.Length >= 3 Then
                 Mag = New clsGeoMag With {.magDeclination = OverrideValues(0), .magFieldStrength = OverrideValues(1), .MAGDIP = OverrideValues(2)}
             ElseIf Not File.Exists(If(MagFile, "")) Then

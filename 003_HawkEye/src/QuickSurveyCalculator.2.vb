@@ -4,7 +4,7 @@ Imports System.IO
 Partial Public Class QuickSurveyCalculator
     ''' <summary>Path becomes the well's folder under Root, made when missing; True when it is there.</summary>
     Public Shared Function CheckFolderPath(ByVal Root As String, ByVal WellName As String, ByRef Path As String) As Boolean
-        Path = Root & WellName
+        Path = LocalPath(Root & WellName)
         Try
             If Not Directory.Exists(Path) Then Directory.CreateDirectory(Path)
         Catch ex As Exception
@@ -18,7 +18,7 @@ Partial Public Class QuickSurveyCalculator
                                    ByVal Columns As String, ByVal Lines As String)
         Dim folder As String = ""
         If Not CheckFolderPath(Location, WellName, folder) Then Exit Sub
-        Using w As New StreamWriter(folder & "\" & FileName, False)
+        Using w As New StreamWriter(LocalPath(folder & "\" & FileName), False)
             If Header <> "" Then w.WriteLine(Header)
             w.WriteLine(Columns)
             w.Write(Lines)

@@ -561,9 +561,10 @@ Public Class ProjectFileTests
         End Using
     End Sub
 
-    ''' <summary>The geodetic database at this test's place (Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath), made as the start makes it.</summary>
+    ''' <summary>The geodetic database at its default place (C:\HawkEye\UTM_HAWKEYE.mdf), this test's folder standing for the drive, made as the start makes it.</summary>
     Private Shared Function GeodeticDatabase(ByVal p As TestProject) As String
-        Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = Path.Combine(p.Folder, "UTM_HAWKEYE.mdf")
+        DriveName = p.Folder & "/"
+        Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = "C:\HawkEye\UTM_HAWKEYE.mdf"
         Run(p.Form, "CheckUTM_HawkEye")
         Return Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
     End Function
@@ -587,7 +588,7 @@ Public Class ProjectFileTests
                 Assert.Equal("HARN", count("SELECT CALCULATION FROM tbkDATUMS WHERE DATUMID = 'MARCO_GEOCENTRICO_NACIONAL_DE_REFERENCIA'"))
                 Assert.True(CInt(count("SELECT COUNT(*) FROM TBKSYSTEM")) > 100)
             Finally
-                Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = saved
+                Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = saved : DriveName = Path.GetPathRoot(GeneralModule.ApplicationPath)
             End Try
         End Using
     End Sub
@@ -633,7 +634,7 @@ Public Class ProjectFileTests
                 Next
                 Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
             Finally
-                Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = saved
+                Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = saved : DriveName = Path.GetPathRoot(GeneralModule.ApplicationPath)
                 If savedGeodetics <> "" Then SaveSetting(strAppName, "Form3DSettings", "DefaultGeodetcis", savedGeodetics) Else DeleteSetting(strAppName, "Form3DSettings", "DefaultGeodetcis")
             End Try
         End Using

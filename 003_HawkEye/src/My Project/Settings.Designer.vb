@@ -21,7 +21,7 @@ Namespace My
          Global.System.Configuration.DefaultSettingValueAttribute("C:\HawkEye\UTM_HAWKEYE.mdf")>
         Public Property UTM_HAWKEYEFilePath() As String
             Get
-                Return CType(Me("UTM_HAWKEYEFilePath"), String)
+                Return LocalPath(CType(Me("UTM_HAWKEYEFilePath"), String))
             End Get
             Set
                 Me("UTM_HAWKEYEFilePath") = Value
@@ -32,7 +32,7 @@ Namespace My
          Global.System.Configuration.DefaultSettingValueAttribute("C:\HawkEye\ISCWSA.mdf")>
         Public Property ISCWSAFilePath() As String
             Get
-                Return CType(Me("ISCWSAFilePath"), String)
+                Return LocalPath(CType(Me("ISCWSAFilePath"), String))
             End Get
             Set
                 Me("ISCWSAFilePath") = Value
