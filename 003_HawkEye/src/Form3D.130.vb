@@ -135,7 +135,7 @@ Partial Public Class Form3D
         If XTARGETS Is Nothing Then Exit Sub
         Dim cmb As ComboBox = If(TargetNo = 1, rbFirstTarget, rbSecondTarget)
         Dim bound As DataTable = TryCast(cmb.DataSource, DataTable)
-        Dim ids = Function(d As DataTable) String.Join(",", d.Rows.Cast(Of DataRow).Select(Function(r) r("TARG_ID").ToString))
+        Dim ids = Function(d As DataTable) String.Join(",", d.Rows.Cast(Of DataRow).Select(Function(r) r("TARG_ID").ToString & "|" & r("NAME").ToString))
         If bound Is Nothing OrElse ids(bound) <> ids(ListableTargets()) Then FillTargetsComboboxes() : Exit Sub
         Dim id As Integer = If(TargetNo = 1, XTARGETS.FirstIndex, XTARGETS.SecondIndex)
         Dim old As Boolean = blnSetingDataSource
