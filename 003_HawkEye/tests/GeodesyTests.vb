@@ -60,10 +60,13 @@ Public Class GeodesyTests
         Assert.Equal("95" & Chr(176) & " 30' 0.00"" W", g.DecimaltoDMS(-95.5, False))
     End Sub
 
+    ''' <summary>The model file named as the setting's default names it, C:\HawkEye\WMM2015.MIF, a temporary folder standing for the drive.</summary>
     <Fact>
     Public Sub MagneticsFromModelFile()
-        Dim f As String = Path.GetTempFileName()
-        File.WriteAllLines(f, {"    2015.0            TEST              12/15/2014",
+        Dim drive As String = HawkEye.GeneralModule.DriveName, f As String = "C:\HawkEye\WMM2015.MIF"
+        HawkEye.GeneralModule.DriveName = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N")) & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(Path.Combine(HawkEye.GeneralModule.DriveName, "HawkEye"))
+        File.WriteAllLines(Path.Combine(HawkEye.GeneralModule.DriveName, "HawkEye", "WMM2015.MIF"), {"    2015.0            TEST              12/15/2014",
                                "  1  0  -30000.0       0.0       10.0        0.0",
                                "  1  1       0.0   -5000.0        0.0        0.0",
                                "999999999999999999999999999999999999999999999999"})
@@ -82,6 +85,7 @@ Public Class GeodesyTests
         g.CalculateMagnetics(g, Today, f, 0, 0, 0, decl, field, dip, mag, True, {1.5, 48000, 60})
         Assert.Equal(1.5, decl)
         Assert.Equal(60, mag.MAGDIP)
-        File.Delete(f)
+        Directory.Delete(HawkEye.GeneralModule.DriveName, True)
+        HawkEye.GeneralModule.DriveName = drive
     End Sub
 End Class
