@@ -378,6 +378,7 @@ Public Module GeneralModule
     End Function
 
     Public Sub WriteTextToAFile(ByVal FilePath As String, ByVal Text As String)
+        FilePath = LocalPath(FilePath)
         Try
             Dim dir As String = Path.GetDirectoryName(FilePath)
             If dir <> "" AndAlso Not Directory.Exists(dir) Then Directory.CreateDirectory(dir)
