@@ -11,6 +11,13 @@ Namespace My
 
         Private Shared defaultInstance As MySettings = CType(Global.System.Configuration.ApplicationSettingsBase.Synchronized(New MySettings()), MySettings)
 
+        ''' <summary>Each setting is written with its value: Mono's Save writes one never assigned empty (the paths of the next start were lost).</summary>
+        Private Sub MySettings_SettingsSaving(ByVal sender As Object, ByVal e As Global.System.ComponentModel.CancelEventArgs) Handles Me.SettingsSaving
+            For Each p As Global.System.Configuration.SettingsProperty In Properties
+                Me(p.Name) = Me(p.Name)
+            Next
+        End Sub
+
         Public Shared ReadOnly Property [Default]() As MySettings
             Get
                 Return defaultInstance
@@ -21,7 +28,7 @@ Namespace My
          Global.System.Configuration.DefaultSettingValueAttribute("C:\HawkEye\UTM_HAWKEYE.mdf")>
         Public Property UTM_HAWKEYEFilePath() As String
             Get
-                Return CType(Me("UTM_HAWKEYEFilePath"), String)
+                Return LocalPath(CType(Me("UTM_HAWKEYEFilePath"), String))
             End Get
             Set
                 Me("UTM_HAWKEYEFilePath") = Value
@@ -32,7 +39,7 @@ Namespace My
          Global.System.Configuration.DefaultSettingValueAttribute("C:\HawkEye\ISCWSA.mdf")>
         Public Property ISCWSAFilePath() As String
             Get
-                Return CType(Me("ISCWSAFilePath"), String)
+                Return LocalPath(CType(Me("ISCWSAFilePath"), String))
             End Get
             Set
                 Me("ISCWSAFilePath") = Value
