@@ -404,7 +404,7 @@ Partial Public Class Form3D
     Private Sub btnCallWinSurv3_Click(sender As Object, e As EventArgs) Handles btnCallWinSurv3.Click
         Try
             ' The DLL is looked for at this fixed install path before any initialisation.
-            Dim Path As String = "C:\ElleNex\WinSurv3\WinSurvWPF.dll"
+            Dim Path As String = LocalPath("C:\ElleNex\WinSurv3\WinSurvWPF.dll")
             If Not File.Exists(Path) Then
                 MessageBox.Show("Please install WinSurv3.")
                 Exit Sub

@@ -16,7 +16,7 @@ Partial Public Class Form3D
         Try
             ' The assembly resolver is hooked only when this file exists; otherwise the button
             ' is hidden. Any failure here is swallowed and load continues.
-            Dim win2Path As String = "C:\ElleNex\WinSurv3\WinSurvWPF.dll"
+            Dim win2Path As String = LocalPath("C:\ElleNex\WinSurv3\WinSurvWPF.dll")
             If (System.IO.File.Exists(win2Path) = False) Then
                 Me.btnCallWinSurv3.Visible = False
             Else

@@ -369,15 +369,16 @@ Public Class CurveJobTests
     End Sub
 
     ''' <summary>
-    ''' Job 19: with WinSurv3 where the program looks for it (a file of that Windows name in the working directory, here),
+    ''' Job 19: with WinSurv3 where the program looks for it (C:\ElleNex\WinSurv3 on the program's drive, here),
     ''' Home's Call Win Surv3 opens it on the project file and the work curve's job and BHA, and Send Job To Server puts
     ''' that job into WinSurv3's outbox.
     ''' </summary>
     <Fact>
     Public Sub WinSurv3OpensOnTheWorkCurvesJob()
-        ' Copied as the README says: Mono's own writes would take the backslashes for folders, its File.Exists does not.
-        Const dll As String = "C:\ElleNex\WinSurv3\WinSurvWPF.dll"
-        Process.Start("cp", """" & GetType(WinSurvWPF.CoreInterface).Assembly.Location & """ """ & dll & """").WaitForExit()
+        ' Copied as the README says.
+        Dim dll As String = LocalPath("C:\ElleNex\WinSurv3\WinSurvWPF.dll")
+        Directory.CreateDirectory(Path.GetDirectoryName(dll))
+        IO.File.Copy(GetType(WinSurvWPF.CoreInterface).Assembly.Location, dll, True)
         Try
             Using p As New TestProject
                 Dim file As String = OpenWithTwoWells(p)
@@ -394,7 +395,7 @@ Public Class CurveJobTests
                 Assert.True(IO.File.Exists(job))
             End Using
         Finally
-            Process.Start("rm", """" & dll & """").WaitForExit()
+            IO.File.Delete(dll)
         End Try
     End Sub
 End Class
