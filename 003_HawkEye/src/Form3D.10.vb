@@ -12,7 +12,7 @@ Partial Public Class Form3D
 
     Public Function GetVirtSurveysFromFile(ByVal FileName As String) As List(Of clsQuickSurvey)
 
-        Dim filePath As String = "C:\HawkEye\Data\"
+        Dim filePath As String = LocalPath("C:\HawkEye\Data\")
         Try
             ' FileName is given without extension; ".csv" is appended here.
             Using streamReader As StreamReader = New StreamReader(filePath & FileName & ".csv")
@@ -264,7 +264,7 @@ Partial Public Class Form3D
                                                         "," & CStr(curDP.Torque) & "," & CStr(curDP.FlowRate) & "," & CStr(curDP.TimeStamp) & "," & CStr(curJob.RunNo) & "," & "True" & vbCrLf
                                         curDP = Nothing
                                     Next
-                                    Dim directoryName As String = "C:\HawkEye\Data\" & curJob.wellname
+                                    Dim directoryName As String = LocalPath("C:\HawkEye\Data\" & curJob.wellname)
                                     If Not Directory.Exists(directoryName) Then Directory.CreateDirectory(directoryName)
                                     If Directory.Exists(directoryName) Then _
                                         WriteTextToAFile(directoryName & "\DataPoints_" & CInt(LastSurveyMD) & ".txt", AllTextLines)
@@ -322,7 +322,7 @@ Partial Public Class Form3D
                                                     "," & CStr(curDP.Torque) & "," & CStr(curDP.FlowRate) & "," & CStr(curDP.TimeStamp) & "," & CStr(curJob.RunNo) & "," & "True" & vbCrLf
                                     curDP = Nothing
                                 Next
-                                Dim directoryName As String = "C:\HawkEye\Data\" & curJob.wellname
+                                Dim directoryName As String = LocalPath("C:\HawkEye\Data\" & curJob.wellname)
                                 If Not Directory.Exists(directoryName) Then Directory.CreateDirectory(directoryName)
                                 WriteTextToAFile(directoryName & "\DataPoints_" & CInt(curNavHoleDepth) & ".txt", AllTextLines) 'Nothing will be returned
                             End If
@@ -343,7 +343,7 @@ Partial Public Class Form3D
                                         "," & CStr(curDP.Torque) & "," & CStr(curDP.FlowRate) & "," & CStr(curDP.TimeStamp) & "," & CStr(curJob.RunNo) & "," & "True" & vbCrLf
                         curDP = Nothing
                     Next
-                    Dim directoryName As String = "C:\HawkEye\Data\" & curJob.wellname
+                    Dim directoryName As String = LocalPath("C:\HawkEye\Data\" & curJob.wellname)
                     If Not Directory.Exists(directoryName) Then Directory.CreateDirectory(directoryName)
                     WriteTextToAFile(directoryName & "\DataPoints.txt", AllTextLines) 'Nothing will be returned
                 End If

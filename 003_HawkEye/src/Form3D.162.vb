@@ -400,8 +400,8 @@ Partial Public Class Form3D
     Public Sub WriteHistoryVirSurveys()
         Dim h = QuickSurveyCalculator.HistoryVirtSurveys
         If h Is Nothing Then Exit Sub
-        IO.Directory.CreateDirectory("C:\HawkEye\Data\")
-        Using w As New IO.StreamWriter("C:\HawkEye\Data\HistoryVirSurveys.csv")
+        IO.Directory.CreateDirectory(LocalPath("C:\HawkEye\Data\"))
+        Using w As New IO.StreamWriter(LocalPath("C:\HawkEye\Data\HistoryVirSurveys.csv"))
             For Each v In h
                 Dim mode As String = If(v.SurveyMode = clsQuickSurvey.Survgenmode.Rotate, "Rotary", v.SurveyMode.ToString)
                 w.Write(String.Join(",", {CStr(v.MD), CStr(v.TFO), CStr(v.DLS), mode}) & vbCrLf)
