@@ -265,7 +265,7 @@ Partial Public Class Form3D
                                 End With
                         End Select
                         ' Separate from the tab rules: only these roles lose the plan and
-                        ' take-control buttons. Drillers and superintendents keep them.
+                        ' take-control buttons, the roles whose clicks on them are turned away.
                         Select Case User.Role
                             Case NAVROLE.NAVSuperviserUser, NAVROLE.NAVDirectionalDriller, NAVROLE.NAVSalePerson
                                 btnActivePlan.Visible = False

@@ -1,10 +1,15 @@
-''' <summary>The NAV roles that User.Role may hold, beside UserRightsEnum.</summary>
+''' <summary>
+''' The NAV roles that User.Role may hold, beside UserRightsEnum. Their values follow the roles' uses: the roles that
+''' lose Active Plan and Take Control at the NAV start are those that btnTakeControl_Click and btnactiveplan_Click turn
+''' away (2, 4, 5); the driller's set-point page goes to the role that keeps the DD's page only with UpdateDDInterface,
+''' and the DD's page to the roles that keep the driller's page only with UpdateDrillerInterface.
+''' </summary>
 Public Enum NAVROLE
-    NAVDirectionalDriller = UserRightsEnum.DD
-    NAVDrillerUser = UserRightsEnum.Driller
+    NAVDirectionalDriller = UserRightsEnum.Driller
+    NAVDrillerUser = UserRightsEnum.DD
     NAVSuperviserUser = UserRightsEnum.Viewer
-    NAVSuperintendant = 7
-    NAVSalePerson = 8
+    NAVSuperintendant = UserRightsEnum.DD_Driller
+    NAVSalePerson = UserRightsEnum.WellPlanner
 End Enum
 
 ''' <summary>The state of the NAV job; Status follows the job status read at login (LT_Viewer.JobStatus).</summary>

@@ -25,6 +25,7 @@ Public Class NavToolTests
         File.WriteAllText(page, File.ReadAllText(page).Replace("""role"":3", """role"":" & Role))
         Assert.Equal("", j.SignIn("dd1", "secret"))
         Assert.True(j.Load())
+        j.Form.SetupInterfacesForHawkEyeRT()
     End Sub
 
     ''' <summary>
@@ -63,12 +64,12 @@ Public Class NavToolTests
             f.cmbActInput.Text = "Slide" : f.txtEndMDInput.Text = "2100" : f.txtTargetTFInput.Text = "45" : f.txtWOBInput.Text = "20"
             f.txtDiffPressInput.Text = "300" : f.txtRPMInput.Text = "0" : f.txtSPM1Input.Text = "90" : f.txtMYInput.Text = "12"
             f.rtbDDComment.Text = "hold 45R"
-            RTJobFixture.Click(f.btnAcceptCurSP)
+            RTJobFixture.ClickPlaced(f.btnAcceptCurSP)
             Assert.Equal("Waiting To Acknowledge", f.txtDrillerACK.Text)
 
             f.CheckNewSetPointsForDriller(1)
             Assert.Equal({"Slide", "2100", "45", "hold 45R", "Confirm"}, {f.DCurActivity.Text, f.DCurEndMD.Text, f.DCurTargetTF.Text, f.txtDDComment.Text, f.btnDrillerConfirm.Text})
-            RTJobFixture.Click(f.btnDrillerConfirm)
+            RTJobFixture.ClickPlaced(f.btnDrillerConfirm)
             f.CheckConfirmationFromDriller(1)
             Assert.Equal("Acknowledged", f.txtDrillerACK.Text)
             Assert.Equal({"1|1|dd1|dd1"}, Rows("SELECT SmallInt1, Acknowledge, DDAcct, DrillerAcct FROM NavSetPts"))
@@ -85,14 +86,15 @@ Public Class NavToolTests
             Try
                 SignInAs(j, UserRightsEnum.DD)
                 j.Form.txtMYInput.Text = "14"
-                RTJobFixture.Click(j.Form.btnDDApply)
+                RTJobFixture.ClickPlaced(j.Form.btnDDApply)
                 Assert.Equal("Approved", j.Form.btnDDApply.Text)
                 Assert.Equal({"1_L-TIME|14|dd1"}, Rows("SELECT ObjID, MotorYield, DDAcct FROM NAVMotorYield"))
 
                 curNAVMotorYield = 0
                 QuickSurveyCalculator.HistoryVirtSurveys.Clear()
-                DoneToLoadVirtualPts = True : HadTieInForVirtualSurveys = False
-                ResetVirtualSurveys(False)
+                DoneToLoadVirtualPts = True
+                RTJobFixture.ClickPlaced(j.Form.btnReloadVC)
+                RTJobFixture.ClickPlaced(j.Form.btnRefreshVC)
                 Assert.Equal(14, curNAVMotorYield)
                 Assert.Equal({2000.0, 10, 50}, {VirtualCurve.XSurvey(0).MD, VirtualCurve.XSurvey(0).Inc, VirtualCurve.XSurvey(0).Azm})
             Finally
@@ -112,20 +114,44 @@ Public Class NavToolTests
             Try
                 Dim f As Form3D = DrillOnThePlan(j)
                 f.txtActivePlanDLS.Text = "6"
-                RTJobFixture.Click(f.btnAPCreate)
+                RTJobFixture.ClickPlaced(f.btnAPCreate)
                 Assert.Equal({"40.0", "45.0"}, {f.targ1INC.Text, f.Targ1AZM.Text})
                 Dim tangent As String = f.txtNavTangent.Text
-                RTJobFixture.Click(f.btnAPSave)
+                RTJobFixture.ClickPlaced(f.btnAPSave)
                 Assert.Equal({indexWorkCurve & "_L-TIME|dd1"}, Rows("SELECT objid, DDAcct FROM NavBackbone"))
                 f.txtActivePlanDLS.Text = "9"
-                RTJobFixture.Click(f.btnAPCreate)
+                RTJobFixture.ClickPlaced(f.btnAPCreate)
                 Assert.NotEqual(tangent, f.txtNavTangent.Text)
-                RTJobFixture.Click(f.btnAPUndo)
+                RTJobFixture.ClickPlaced(f.btnAPUndo)
                 Assert.Equal({"6", tangent}, {f.txtActivePlanDLS.Text, f.txtNavTangent.Text})
                 f.ShootDrillCurve()
-                RTJobFixture.Click(f.bntSaveVCBCDDCurves)
+                RTJobFixture.ClickPlaced(f.bntSaveVCBCDDCurves)
                 Assert.Equal(DrillCurve.XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD), ReadNAVDrillCurve().XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD))
             Finally
+                NavLiveTests.Reset()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 42: the static target frame at the active plan's end, unticked where the NAV start places its box, leaves the
+    ''' scene, and the next start finds it off.
+    ''' </summary>
+    <Fact>
+    Public Sub StaticTargetFrameTurnedOffStaysOff()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Try
+                SignInAs(j, UserRightsEnum.DD)
+                j.Form.LoadTargetFrameControls()
+                j.Form.CreateTargetFrames(50, 20)
+                blnForm3DLoading = False
+                RTJobFixture.ClickPlaced(j.Form.chkStaticFrame)
+                Assert.False(OuterTarWindow_End.IsMeshEnabled)
+                blnForm3DLoading = True
+                j.Form.LoadTargetFrameControls()
+                Assert.False(j.Form.chkStaticFrame.Checked)
+            Finally
+                SaveSetting(strAppName, "Form3DSettings", "blnStaticFrame", "True")
                 NavLiveTests.Reset()
             End Try
         End Using
@@ -193,7 +219,7 @@ Public Class NavToolTests
         Using j As New RTJobFixture(TypeUsage.NAV)
             Try
                 SignInAs(j, UserRightsEnum.DD)
-                RTJobFixture.Click(j.Form.btnTakeControl)
+                RTJobFixture.ClickPlaced(j.Form.btnTakeControl)
                 Assert.Equal("You Have Control", j.Form.btnTakeControl.Text)
                 Assert.Equal({"dd1"}, Rows("SELECT DDAccount FROM NAVActiveDD"))
 
@@ -227,9 +253,9 @@ Public Class NavToolTests
                 cmd.ExecuteNonQuery()
             End Using
 
-            RTJobFixture.Click(j.Form.rbGetBHA)
+            RTJobFixture.ClickPlaced(j.Form.rbGetBHA)
             Assert.Contains(j.Shown, Function(m) m.Contains("BHA No = 2") AndAlso m.Contains("M-7" & vbTab & "Motor") AndAlso m.Contains("1500" & vbTab & "500"))
-            RTJobFixture.Click(j.Form.btnHydraulics)
+            RTJobFixture.ClickPlaced(j.Form.btnHydraulics)
             Dim w As Form = Application.OpenForms.Cast(Of Form).Single(Function(x) x.Text = "BHA Hydraulics - flow 500 gpm")
             Dim grid As DataGridView = w.Controls.OfType(Of DataGridView).Single
             Assert.Equal({"2", "1969.00", "6.75", "8.5", "459.2"}, grid.Rows(1).Cells.Cast(Of DataGridViewCell).Select(Function(x) CStr(x.Value)))

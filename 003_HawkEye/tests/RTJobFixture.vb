@@ -134,6 +134,26 @@ Friend NotInheritable Class RTJobFixture
         GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Control, {EventArgs.Empty})
     End Sub
 
+    ''' <summary>
+    ''' Clicks a control where the program places it, as the user reaches it: each tab page on its way is one that its tab
+    ''' control keeps (it is selected), each other container on its way is shown, and the control is enabled.
+    ''' </summary>
+    Public Shared Sub ClickPlaced(ByVal Control As Control)
+        Dim shown As FieldInfo = GetType(Control).GetField("is_visible", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim c As Control = Control
+        Do Until TypeOf c Is Form
+            If TypeOf c Is TabPage Then
+                Assert.True(c.Parent IsNot Nothing, c.Name & " is removed")
+                CType(c.Parent, TabControl).SelectedTab = CType(c, TabPage)
+            Else
+                Assert.True(CBool(shown.GetValue(c)) AndAlso c.Parent IsNot Nothing, c.Name & " is hidden")
+            End If
+            c = c.Parent
+        Loop
+        Assert.True(Control.Enabled, Control.Name & " is disabled")
+        Click(Control)
+    End Sub
+
     Private Sub Closer_Tick(sender As Object, e As EventArgs) Handles Closer.Tick
         For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType.Name = "MessageBoxForm").ToArray
             Dim fi = o.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
