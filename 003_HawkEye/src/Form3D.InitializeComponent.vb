@@ -1723,6 +1723,33 @@ Partial Public Class Form3D
         Me.tabDrillerSP.Controls.Add(Flow(DockStyle.Fill, Me.txtActivity2, Me.txtDate2, Me.txtTime2, Me.txtWOBDriller, Me.txtDiffPressDriller, Me.txtRPMDriller, Me.txtSPM3Driller, Me.txtSPM1Driller, Me.txtSPM2Driller, Me.txtOffBotTFDriller, Me.txtDrillerACK, Me.txtStartMDDriller, Me.txtTargetTFDriller, Me.txtEndMDDriller, Me.txtActDriller, Me.btnDrillerViewBottom, Me.btnDrillerConfirm, Me.txtHoleDepthDriller, Me.txtSuggestSurveyDriller, Me.txtDistToNextDriller))
         Me.tabGauges.Controls.Add(Flow(DockStyle.Top, Me.CheckBox6, Me.CheckBox7, Me.CheckBox8, Me.ROP, Me.GroupBox3, Me.TableLayoutReadings, Me.AZM, Me.lblIntervalUnit, Me.txtToolFace2, Me.Gamma, Me.txtHoleDepth2, Me.txtBitDepth2, Me.txtDeltaPess2, Me.txtPipePress2, Me.txtBottomPress, Me.LayoutReadings, Me.GTF, Me.RPM, Me.lblHoleDepthUnit, Me.lblIncUnit, Me.lblAzmUnit, Me.lblFlowRateUnit, Me.lblBitDepthUnit, Me.lblPipePressUnit, Me.lblHookLoadUnit, Me.lblWOBUnit, Me.lblRPMUnit, Me.lblROPUnit, Me.lblTorqueUnit, Me.lblDeltaPressUnit, Me.lblToolFaceUnit, Me.lblGammaUnit, Me.lblOffBottomPressUnit, Me.txtInc2, Me.txtAzm2, Me.txtFlowRate2, Me.txtHookLoad2, Me.txtWOB2, Me.txtRPM2, Me.txtROP2, Me.txtTorque2, Me.txtGamma2))
         Me.TabSetPoints.Controls.Add(Flow(DockStyle.Fill, Me.DCurActivity, Me.DNextActivity, Me.DNextStartMD, Me.DNextEndMD, Me.DNextTargetTF, Me.DNextOFfBOtTF, Me.DCurTFEfficiency, Me.DCurWOB, Me.DCurPump3, Me.DCurDiffPress, Me.DCurStringRPM, Me.DCurPump2, Me.DCurPump1, Me.DNextPump3, Me.DNextPump1, Me.DNextPump2, Me.DNextWOB, Me.DNextDiffPress, Me.DNextStringRPM, Me.DCurStartMD, Me.DCurEndMD, Me.DCurTargetTF, Me.DCurOffBotTF, Me.lblBlockHeightUnit, Me.txtBlockHeight, Me.LayoutDDSetPoints, Me.txtDistToNextDD, Me.txtHoleDepthDD, Me.btnAcceptNextSP, Me.lblMotorYield, Me.txtMYInput, Me.txtWRInput, Me.txtBRInput, Me.btnDDApply, Me.txtMYCur, Me.txtBRCur, Me.txtWRCur, Me.btnAcceptCurSP, Me.chkPump3SP, Me.chkPump2SP, Me.chkPump1SP, Me.txtSPM3Input, Me.txtSPM3Cur, Me.txtSPM2Input, Me.txtSPM2Cur, Me.txtSPM1Input, Me.txtDiffPressInput, Me.txtRPMInput, Me.txtSPM1Cur, Me.txtRPMCur, Me.txtWOBInput, Me.txtDiffPressCur, Me.txtWOBCur, Me.txtWOBNextInput, Me.txtDiffPressNextInput, Me.txtWOBNextNAV, Me.txtRPMNextInput, Me.txtSPM3NextInput, Me.txtDiffPressNextNAV, Me.txtSPM1NextInput, Me.txtSPM3NextNAV, Me.txtRPMNextNAV, Me.txtSPM2NextInput, Me.txtSPM2NextNAV, Me.txtSPM1NextNAV, Me.cmbActNextInput, Me.cmbActNextNAV, Me.txtOffBotTFNextNAV, Me.txtOffBotTFNextInput, Me.txtTargetTFNextNAV, Me.txtStartMDNextInput, Me.txtTargetTFNextInput, Me.txtEndMDNextInput, Me.txtStartMDNextNAV, Me.txtEndMDNextNAV, Me.txtOffBotTFInput, Me.txtEndMDInput, Me.txtTargetTFInput, Me.txtStartMDCur, Me.txtEndMDCur, Me.cmbActInput, Me.txtOffBotTFCur, Me.cmbActCur, Me.txtTargetTFCur, Me.txtSuggestSurveyDD, Me.chkAutoApproveCur, Me.butShowDDComments, Me.rtbDDComment))
+        ' The DD's set points in labelled rows on LayoutDDSetPoints: the current and next ones the live loop offers (NAV)
+        ' and those the DD enters and accepts, the pumps each with its box, then the motor yield and the rates to apply.
+        Dim spRows(,) As Object = {{"", "Current (NAV)", "Current (DD)", "Next (NAV)", "Next (DD)"},
+            {"Activity", Me.cmbActCur, Me.cmbActInput, Me.cmbActNextNAV, Me.cmbActNextInput},
+            {"Start MD", Me.txtStartMDCur, Nothing, Me.txtStartMDNextNAV, Me.txtStartMDNextInput},
+            {"End MD", Me.txtEndMDCur, Me.txtEndMDInput, Me.txtEndMDNextNAV, Me.txtEndMDNextInput},
+            {"Target TF", Me.txtTargetTFCur, Me.txtTargetTFInput, Me.txtTargetTFNextNAV, Me.txtTargetTFNextInput},
+            {"Off-bottom TF", Me.txtOffBotTFCur, Me.txtOffBotTFInput, Me.txtOffBotTFNextNAV, Me.txtOffBotTFNextInput},
+            {"WOB", Me.txtWOBCur, Me.txtWOBInput, Me.txtWOBNextNAV, Me.txtWOBNextInput},
+            {"Diff. pressure", Me.txtDiffPressCur, Me.txtDiffPressInput, Me.txtDiffPressNextNAV, Me.txtDiffPressNextInput},
+            {"String RPM", Me.txtRPMCur, Me.txtRPMInput, Me.txtRPMNextNAV, Me.txtRPMNextInput},
+            {Me.chkPump1SP, Me.txtSPM1Cur, Me.txtSPM1Input, Me.txtSPM1NextNAV, Me.txtSPM1NextInput},
+            {Me.chkPump2SP, Me.txtSPM2Cur, Me.txtSPM2Input, Me.txtSPM2NextNAV, Me.txtSPM2NextInput},
+            {Me.chkPump3SP, Me.txtSPM3Cur, Me.txtSPM3Input, Me.txtSPM3NextNAV, Me.txtSPM3NextInput},
+            {Nothing, Nothing, Me.btnAcceptCurSP, Nothing, Me.btnAcceptNextSP},
+            {Me.lblMotorYield, Me.txtMYCur, Me.txtMYInput, Me.btnDDApply, Nothing},
+            {"Build rate", Me.txtBRCur, Me.txtBRInput, "Hole depth", Me.txtHoleDepthDD},
+            {"Walk rate", Me.txtWRCur, Me.txtWRInput, "To next", Me.txtDistToNextDD}}
+        Me.lblMotorYield.Text = "Mot. Yield" : Me.LayoutDDSetPoints.AutoSize = True : Me.LayoutDDSetPoints.ColumnCount = 5
+        For r As Integer = 0 To spRows.GetUpperBound(0)
+            For c As Integer = 0 To 4
+                Dim cell As Object = spRows(r, c)
+                If TypeOf cell Is String Then cell = New Label With {.Text = CStr(cell), .AutoSize = True, .Anchor = AnchorStyles.Left}
+                If TypeOf cell Is ButtonBase Then CType(cell, ButtonBase).AutoSize = True
+                If cell IsNot Nothing Then Me.LayoutDDSetPoints.Controls.Add(CType(cell, Control), c, r)
+            Next
+        Next
         ' Control and the active plan at the foot of the DD's set-point page.
         Me.TabSetPoints.Controls.Add(Flow(DockStyle.Bottom, Me.btnTakeControl, Me.btnActivePlan, Me.txtActivePlanDLS, Me.btnAPCreate, Me.txtNavPreHold, Me.txtNavTangent, Me.txtTarg1LeftRight, Me.BUTT1UP, Me.BUTT1LEFT, Me.BUTT1CENT, Me.BUTT1RIGHT, Me.BUTT1DOWN, Me.targ1INC, Me.butResetINC, Me.BUTLESSINC, Me.BUTMOREINC, Me.BUTLESSAZM, Me.Targ1AZM, Me.BUTMOREAZM, Me.butResetAZM, Me.txtTarg1UpDown, Me.txtMDonPlan, Me.btnAPSave, Me.chkActivePlanFromLastSurvey, Me.btnAPUndo, Me.btnSendDrillCurve))
         Me.TabCurves.Controls.Add(Flow(DockStyle.Fill, Me.updVSPAngle, Me.butShowLayoutArrows, Me.LayoutArrows, Me.radProjection, Me.txtGoTVD, Me.txtGoMD, Me.radOtherCurve, Me.chkFromLastSurvey, Me.txtCurveVSDir, Me.cmbWellTrans))
