@@ -194,6 +194,19 @@ Partial Public Class Form3D
         Return panel
     End Function
 
+    ' Lays the cells out on the table by rows: a string is a label of that text, a button is as wide as its caption.
+    Private Shared Sub Rows(table As TableLayoutPanel, cells(,) As Object)
+        table.AutoSize = True : table.ColumnCount = cells.GetLength(1)
+        For r As Integer = 0 To cells.GetUpperBound(0)
+            For c As Integer = 0 To cells.GetUpperBound(1)
+                Dim cell As Object = cells(r, c)
+                If TypeOf cell Is String Then cell = New Label With {.Text = CStr(cell), .AutoSize = True, .Anchor = AnchorStyles.Left}
+                If TypeOf cell Is ButtonBase Then CType(cell, ButtonBase).AutoSize = True
+                If cell IsNot Nothing Then table.Controls.Add(CType(cell, Control), c, r)
+            Next
+        Next
+    End Sub
+
     ' Buttons, boxes, pages and menu items that no line gives a caption show their name in words: "rbAddSurvey" shows "Add Survey".
     Private Shared Function Caption(name As String) As String
         name = System.Text.RegularExpressions.Regex.Replace(name, "^[a-z]+\d*(?=[A-Z])|_\d+$", "").Replace("_", " ")
@@ -1740,16 +1753,16 @@ Partial Public Class Form3D
             {Nothing, Nothing, Me.btnAcceptCurSP, Nothing, Me.btnAcceptNextSP},
             {Me.lblMotorYield, Me.txtMYCur, Me.txtMYInput, Me.btnDDApply, Nothing},
             {"Build rate", Me.txtBRCur, Me.txtBRInput, "Hole depth", Me.txtHoleDepthDD},
-            {"Walk rate", Me.txtWRCur, Me.txtWRInput, "To next", Me.txtDistToNextDD}}
-        Me.lblMotorYield.Text = "Mot. Yield" : Me.LayoutDDSetPoints.AutoSize = True : Me.LayoutDDSetPoints.ColumnCount = 5
-        For r As Integer = 0 To spRows.GetUpperBound(0)
-            For c As Integer = 0 To 4
-                Dim cell As Object = spRows(r, c)
-                If TypeOf cell Is String Then cell = New Label With {.Text = CStr(cell), .AutoSize = True, .Anchor = AnchorStyles.Left}
-                If TypeOf cell Is ButtonBase Then CType(cell, ButtonBase).AutoSize = True
-                If cell IsNot Nothing Then Me.LayoutDDSetPoints.Controls.Add(CType(cell, Control), c, r)
-            Next
-        Next
+            {"Walk rate", Me.txtWRCur, Me.txtWRInput, "To next", Me.txtDistToNextDD},
+            {"Block height", Me.txtBlockHeight, Me.lblBlockHeightUnit, "To survey", Me.txtSuggestSurveyDD}}
+        Me.lblMotorYield.Text = "Mot. Yield"
+        Rows(Me.LayoutDDSetPoints, spRows)
+        ' The driller's set point in labelled rows on TableLayoutPanel18, its buttons below them.
+        Rows(Me.TableLayoutPanel18, {{"Activity", Me.txtActDriller, "WOB", Me.txtWOBDriller}, {"Start MD", Me.txtStartMDDriller, "Diff. pressure", Me.txtDiffPressDriller},
+            {"End MD", Me.txtEndMDDriller, "String RPM", Me.txtRPMDriller}, {"Target TF", Me.txtTargetTFDriller, "SPM 1", Me.txtSPM1Driller},
+            {"Off-bottom TF", Me.txtOffBotTFDriller, "SPM 2", Me.txtSPM2Driller}, {"Hole depth", Me.txtHoleDepthDriller, "SPM 3", Me.txtSPM3Driller},
+            {"To next", Me.txtDistToNextDriller, "To survey", Me.txtSuggestSurveyDriller}, {Me.btnDrillerViewBottom, Nothing, Me.btnDrillerConfirm, Me.txtDrillerACK}})
+        Me.tabDrillerSP.Controls(0).Controls.Add(Me.TableLayoutPanel18)
         ' Control and the active plan at the foot of the DD's set-point page.
         Me.TabSetPoints.Controls.Add(Flow(DockStyle.Bottom, Me.btnTakeControl, Me.btnActivePlan, Me.txtActivePlanDLS, Me.btnAPCreate, Me.txtNavPreHold, Me.txtNavTangent, Me.txtTarg1LeftRight, Me.BUTT1UP, Me.BUTT1LEFT, Me.BUTT1CENT, Me.BUTT1RIGHT, Me.BUTT1DOWN, Me.targ1INC, Me.butResetINC, Me.BUTLESSINC, Me.BUTMOREINC, Me.BUTLESSAZM, Me.Targ1AZM, Me.BUTMOREAZM, Me.butResetAZM, Me.txtTarg1UpDown, Me.txtMDonPlan, Me.btnAPSave, Me.chkActivePlanFromLastSurvey, Me.btnAPUndo, Me.btnSendDrillCurve))
         Me.TabCurves.Controls.Add(Flow(DockStyle.Fill, Me.updVSPAngle, Me.butShowLayoutArrows, Me.LayoutArrows, Me.radProjection, Me.txtGoTVD, Me.txtGoMD, Me.radOtherCurve, Me.chkFromLastSurvey, Me.txtCurveVSDir, Me.cmbWellTrans))
@@ -1759,7 +1772,7 @@ Partial Public Class Form3D
         Me.tblLayout_RS_TF.Controls.Add(Me.txtRS_TF_VC) : Me.tblLayout_RS_TF.AutoSize = True
         Me.pnlBot3DForNAV.Controls.Add(Flow(DockStyle.Fill, Me.btnReloadVC, Me.btnRefreshVC, Me.btnLoadNotUsedSurveys, Me.bntSaveVCBCDDCurves, Me.chkRotarySteerable, Me.tblLayout_RS_TF, Me.btnHydraulics))
         ' Their buttons and boxes, and those of the DD's set-point page, are as wide as their captions.
-        Me.pnlShowSlideTFO.Bounds = New Rectangle(0, 0, 320, 100) : Me.pnlBot3DForNAV.Bounds = New Rectangle(0, 0, 320, 100)
+        Me.pnlShowSlideTFO.Bounds = New Rectangle(Me.pnlCurveMenu.Right, 0, 320, 100) : Me.pnlBot3DForNAV.Bounds = New Rectangle(0, 0, 320, 100)
         For Each pnl In {Me.pnlShowSlideTFO, Me.pnlBot3DForNAV, Me.TabSetPoints}
             For Each c In pnl.Controls.Cast(Of Control).SelectMany(Function(f) f.Controls.OfType(Of ButtonBase)) : c.AutoSize = True : Next
         Next
