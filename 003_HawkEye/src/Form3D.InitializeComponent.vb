@@ -1769,6 +1769,7 @@ Partial Public Class Form3D
         ' NAV's tools on the 3-D view, which NAV keeps: the view's options and the target frames on the slide panel, the
         ' virtual curve and BHA hydraulics on the NAV panel (the active plan is on the DD's set-point page).
         Me.pnlShowSlideTFO.Controls.Add(Flow(DockStyle.Fill, Me.chkShowSlides3d, Me.chkShowCompass3d, Me.chkShowGauges3d, Me.lblGradChannel, Me.cmbGradientChannel, Me.chkFloatFrame, Me.chkStaticFrame, Me.chkUseHighSideForFrame))
+        For Each chk In {Me.chkFloatFrame, Me.chkStaticFrame, Me.chkUseHighSideForFrame} : chk.Visible = False : Next    ' shown by the NAV start (OnOffTaretFrameControls)
         Me.tblLayout_RS_TF.Controls.Add(Me.txtRS_TF_VC) : Me.tblLayout_RS_TF.AutoSize = True
         Me.pnlBot3DForNAV.Controls.Add(Flow(DockStyle.Fill, Me.btnReloadVC, Me.btnRefreshVC, Me.btnLoadNotUsedSurveys, Me.bntSaveVCBCDDCurves, Me.chkRotarySteerable, Me.tblLayout_RS_TF, Me.btnHydraulics))
         ' Their buttons and boxes, and those of the DD's set-point page, are as wide as their captions.
