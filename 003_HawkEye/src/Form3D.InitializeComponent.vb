@@ -1771,6 +1771,7 @@ Partial Public Class Form3D
         Me.pnlShowSlideTFO.Controls.Add(Flow(DockStyle.Fill, Me.chkShowSlides3d, Me.chkShowCompass3d, Me.chkShowGauges3d, Me.lblGradChannel, Me.cmbGradientChannel, Me.chkFloatFrame, Me.chkStaticFrame, Me.chkUseHighSideForFrame))
         For Each chk In {Me.chkFloatFrame, Me.chkStaticFrame, Me.chkUseHighSideForFrame} : chk.Visible = False : Next    ' shown by the NAV start (OnOffTaretFrameControls)
         Me.tblLayout_RS_TF.Controls.Add(Me.txtRS_TF_VC) : Me.tblLayout_RS_TF.AutoSize = True
+        AddHandler Me.btnSendDrillCurve.Click, Sub() SaveDataToNavDrillCurve()    ' the drill curve to the server, as Send To Viewers sends the active plan
         Me.pnlBot3DForNAV.Controls.Add(Flow(DockStyle.Fill, Me.btnReloadVC, Me.btnRefreshVC, Me.btnLoadNotUsedSurveys, Me.bntSaveVCBCDDCurves, Me.chkRotarySteerable, Me.tblLayout_RS_TF, Me.btnHydraulics))
         ' Their buttons and boxes, and those of the DD's set-point page, are as wide as their captions.
         Me.pnlShowSlideTFO.Bounds = New Rectangle(Me.pnlCurveMenu.Right, 0, 320, 100) : Me.pnlBot3DForNAV.Bounds = New Rectangle(0, 0, 320, 100)
