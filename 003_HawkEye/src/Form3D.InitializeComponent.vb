@@ -1773,7 +1773,7 @@ Partial Public Class Form3D
         Me.tblLayout_RS_TF.Controls.Add(Me.txtRS_TF_VC) : Me.tblLayout_RS_TF.AutoSize = True
         AddHandler Me.btnSendDrillCurve.Click, Sub() SaveDataToNavDrillCurve()    ' the drill curve to the server, as Send To Viewers sends the active plan
         Me.pnlBot3DForNAV.Controls.Add(Flow(DockStyle.Fill, Me.btnReloadVC, Me.btnRefreshVC, Me.btnLoadNotUsedSurveys, Me.bntSaveVCBCDDCurves, Me.chkRotarySteerable, Me.tblLayout_RS_TF, Me.btnHydraulics))
-        ' Their buttons and boxes, and those of the DD's set-point page, are as wide as their captions.
+        ' The two panels' room; their buttons and boxes, and the buttons of the DD's set-point page, as wide as their captions.
         Me.pnlShowSlideTFO.Bounds = New Rectangle(Me.pnlCurveMenu.Right, 0, 320, 100) : Me.pnlBot3DForNAV.Bounds = New Rectangle(0, 0, 320, 100)
         For Each pnl In {Me.pnlShowSlideTFO, Me.pnlBot3DForNAV, Me.TabSetPoints}
             For Each c In pnl.Controls.Cast(Of Control).SelectMany(Function(f) f.Controls.OfType(Of ButtonBase)) : c.AutoSize = True : Next
