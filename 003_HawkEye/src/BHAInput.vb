@@ -16,6 +16,10 @@ Public Class BHAInput
     Private Sub BHAInput_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         taJob.Fill(ds.tblJOB)
         taBHA.Fill(ds.tblBHAINFO)
+        ' A row added in the grids is for the work curve's job, under which GetBHAData reads the BHA.
+        Dim job As String = If(indexWorkCurve = -1, Nothing, CurXSurveys(CStr(indexWorkCurve)).Jobno)
+        ds.tblJOB.Columns("Job ID").DefaultValue = job
+        ds.tblBHAINFO.Columns("job no id").DefaultValue = job
         gridJob.DataSource = ds.tblJOB
         gridBHA.DataSource = ds.tblBHAINFO
     End Sub

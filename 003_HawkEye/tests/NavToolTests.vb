@@ -236,4 +236,34 @@ Public Class NavToolTests
             w.Close()
         End Using
     End Sub
+
+    ''' <summary>Job 70: a job row and a BHA row begun in BHA Input's grids (as the user types into the new row) are saved under the work curve's job.</summary>
+    <Fact>
+    Public Sub BhaInputSavesTheRowsUnderTheJob()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            SignInAs(j, UserRightsEnum.DD)
+            RTJobFixture.Click(j.Form.BHAInput)
+            Dim f As BHAInput = Application.OpenForms.OfType(Of BHAInput).Single
+            For Each g In {f.gridJob, f.gridBHA}
+                f.TabControl1.SelectedTab = CType(g.Parent, TabPage)
+                g.CurrentCell = g.Rows(g.NewRowIndex).Cells(2)
+                g.BeginEdit(False)
+                g.NotifyCurrentCellDirty(True)
+                g.EndEdit()
+            Next
+            f.btnOK.PerformClick()
+            f.Close()
+            Dim saved As New List(Of String)
+            Using con As New SqlConnection(ConnectString), cmd As New SqlCommand("SELECT [Job ID] FROM tblJOB; SELECT [job no id] FROM tblBHAINFO", con)
+                con.Open()
+                Using r = cmd.ExecuteReader
+                    Do
+                        While r.Read : saved.Add(CStr(r(0))) : End While
+                    Loop While r.NextResult
+                End Using
+            End Using
+            Dim job As String = CurXSurveys(CStr(indexWorkCurve)).Jobno
+            Assert.Equal({job, job}, saved)
+        End Using
+    End Sub
 End Class
