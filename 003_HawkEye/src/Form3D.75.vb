@@ -113,7 +113,9 @@ Partial Public Class Form3D
                     Dim i3 As Integer = Me.StructTableAdapter.Update(ds.Tables("Struct"))
                     Dim i4 As Integer = Me.SlotsTableAdapter.Update(ds.Tables("Slots"))
                     Dim i5 As Integer = Me.SurvinfoTableAdapter.Update(ds.Tables("Survinfo"))
-                    Dim i6 As Integer = Me.SURVEYSTableAdapter.Update(ds.Tables("SURVEYS"))
+                    ' The stations are written in the order of their numbers, so each takes its own number back
+                    ' (a station saved after the plan's is listed with its curve, before them).
+                    Dim i6 As Integer = Me.SURVEYSTableAdapter.Update(ds.Tables("SURVEYS").Select("", "MD_ID"))
                     Dim i7 As Integer = Me.AnnotationForCurvesTableAdapter.Update(ds.Tables("AnnotationForCurves"))
                     Dim i8 As Integer = Me.TblprojectitemsTableAdapter.Update(ds.Tables("Tblprojectitems"))
                     Dim i9 As Integer = Me.TARGETSTableAdapter1.Update(ds.Tables("TARGETS"))

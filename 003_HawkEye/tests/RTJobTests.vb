@@ -157,4 +157,34 @@ Public Class RTJobTests
             Assert.Equal({"W-RT1.hawkeye.mdf", "WITSML", "WITSML", "Rtload 1H", "Rtload 1H"}, Texts(j.Form.SmartTreeView1.Items))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Job 55 after job 56: a survey that arrived at the MWD curve in a session after the plan was loaded (its SURVEYS
+    ''' row numbered after the plan's) was saved with the job; the job opens again from the server's saved project, with it.
+    ''' </summary>
+    <Fact>
+    Public Sub JobWhoseSessionSavedANewSurveyOpensAgainWithIt()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Dim w As XNamespace = "http://www.witsml.org/schemas/131"
+            Dim plan = XElement.Parse(RTJobFixture.StoreFiles("trajectory/W-RT1/B-RT1/T-RT1").Replace("T-RT1", "T-PLAN").Replace("actual", "plan"))
+            For Each e In plan.DescendantsAndSelf
+                e.Name = w + e.Name.LocalName
+            Next
+            plan.Save(Path.Combine(j.Folder, "witsml", "trajectory", "W-RT1", "B-RT1", "T-PLAN.xml"))
+            j.SignIn("dd1", "secret")
+            Assert.True(j.Load())
+            Dim t As DataTable = New Dataset_Target().Tables("SURVEYS")
+            Dim r As DataRow = t.NewRow
+            r("Well_ID") = 1 : r("MD") = 2100 : r("Inc") = 12 : r("AZIMUTH") = 52 : r("Type") = DefaultSurveyTool : r("Comment") = " " : r("Date") = Now
+            t.Rows.Add(r)
+            j.Form.SURVEYSTableAdapter.Update(t)
+            RTJobFixture.Click(j.Form.mnuSaveData)
+
+            j.Store.Close()
+            j.Restart()
+            j.SignIn("dd1", "secret")
+            Assert.True(j.Load())
+            Assert.Equal({0, 1000, 2000, 2100}, CurXSurveys(1).XSurvey.Cast(Of Survey).Select(Function(s) s.MD))
+        End Using
+    End Sub
 End Class
