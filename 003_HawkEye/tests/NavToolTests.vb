@@ -152,6 +152,28 @@ Public Class NavToolTests
     End Sub
 
     ''' <summary>
+    ''' Job 66 for a DD&amp;Driller: the polls of both roles (TimerDD, TimerDriller) on the job's server leave the window
+    ''' thread at least half of its time: twenty ticks of each take less than ten of their intervals.
+    ''' </summary>
+    <Fact>
+    Public Sub PollsOfTheDDAndTheDrillerLeaveTheWindowThreadTime()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Try
+                SignInAs(j, UserRightsEnum.DD_Driller)
+                blnForm3DLoading = False
+                Dim watch = Diagnostics.Stopwatch.StartNew
+                For i As Integer = 1 To 20
+                    NavLiveTests.Tick(j.Form.TimerDD)
+                    NavLiveTests.Tick(j.Form.TimerDriller)
+                Next
+                Assert.InRange(watch.ElapsedMilliseconds, 0, 10 * j.Form.TimerDriller.Interval)
+            Finally
+                NavLiveTests.Reset()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Job 71: the KPI sheets that NAV's start collects: from the day's time log (as the time-log thread keeps it, its
     ''' channels those of the job's configuration) the day's KPI sheet and the whole job's, with the channel names, the
     ''' units, the local log time and the time between rows.

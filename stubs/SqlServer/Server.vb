@@ -153,6 +153,9 @@ Public Class Server
     End Function
 
     Private Sub Serve(ByVal client As TcpClient)
+        ' Each packet goes out as it is written: held back for the client's delayed acknowledgement, every
+        ' answer took some 40 ms, and the NAV timers' queries then filled all of the window thread's time.
+        client.NoDelay = True
         Dim stream As NetworkStream = client.GetStream
         Dim session As New Session(Me)
         Dim packetSize As Integer = 4096
