@@ -99,6 +99,11 @@ Public Module LT_LogModule
         Do While F.LogList.Count <= RT_Template.RealtimeTemplate6
             F.LogList.Add(ReadLogTemplate(F, Mode, F.LogList.Count))
         Loop
+        ' A curve of the default templates that had no samples when they were made (the job's load makes them
+        ' before the day's log is read) takes its scale from the samples now loaded.
+        For Each S As LT_LogTrackSettings In F.LogList.SelectMany(Function(Def) Def.TracksCollection).SelectMany(Function(T) T.LogTrackSettings)
+            If S.Leftval = "" AndAlso S.RTLogCurveInfo > 0 AndAlso S.RTLogCurveInfo < F.CurveData.Count Then ScaleToData(S, F.CurveData(S.RTLogCurveInfo))
+        Next
         If Not Mode.StartsWith("Time") AndAlso F.CurveData(0).LASCurveData.Count > 0 Then
             For Each Def As LT_LogDefinition In F.LogList
                 Def.MinDepth = CSng(F.CurveData(0).LASCurveData.Min(Function(P) P.MD))
@@ -124,11 +129,19 @@ Public Module LT_LogModule
             If T.LogTrackSettings.Count = Colors.Length Then Exit For
             If String.IsNullOrEmpty(F.CurveData(k).TrackSettings.Mnemonic) Then Continue For
             Dim C As LT_Curve = F.CurveData(k)
-            Dim Vals = C.LASCurveData.Where(Function(P) P.Value <> -999.25).Select(Function(P) P.Value).DefaultIfEmpty(0)
-            T.LogTrackSettings.Add(New LT_LogTrackSettings With {.Mnemonic = C.TrackSettings.Mnemonic, .Units = C.Units, .RTLogCurveInfo = k,
-                                   .CurveColor = Colors(T.LogTrackSettings.Count), .Leftval = Format(Math.Floor(Vals.Min), "0"), .RightVal = Format(Math.Ceiling(Math.Max(Vals.Max, Vals.Min + 1)), "0")})
+            Dim S As New LT_LogTrackSettings With {.Mnemonic = C.TrackSettings.Mnemonic, .Units = C.Units, .RTLogCurveInfo = k, .CurveColor = Colors(T.LogTrackSettings.Count), .Leftval = ""}
+            ScaleToData(S, C)
+            T.LogTrackSettings.Add(S)
         Next
         Def.TracksCollection.Add(T)
         Return Def
     End Function
+
+    ''' <summary>The curve's scale, the whole numbers around its samples; none (Leftval "") while it has no samples.</summary>
+    Private Sub ScaleToData(ByVal S As LT_LogTrackSettings, ByVal C As LT_Curve)
+        Dim Vals = C.LASCurveData.Where(Function(P) P.Value <> -999.25).Select(Function(P) P.Value).ToList
+        If Vals.Count = 0 Then Exit Sub
+        S.Leftval = Format(Math.Floor(Vals.Min), "0")
+        S.RightVal = Format(Math.Ceiling(Math.Max(Vals.Max, Vals.Min + 1)), "0")
+    End Sub
 End Module

@@ -125,8 +125,9 @@ Public Class RTLiveTests
 
     ''' <summary>
     ''' Job 60: the job's time log of today, fetched day by day by the start's time-log thread, opens in the log viewer
-    ''' that RT Log shows: its first template's track holds the log's channels with the rows' values, and the viewer
-    ''' lists a readout for each mapped channel (the log's DEPT as the hole depth).
+    ''' that RT Log shows: its first template's track holds the log's channels with the rows' values, on scales that
+    ''' hold them (the template was made at the job's load, before the day's rows came), and the viewer lists a readout
+    ''' for each mapped channel (the log's DEPT as the hole depth).
     ''' </summary>
     <Fact>
     Public Sub RTLogShowsTheJobsLogInTheLogViewer()
@@ -141,6 +142,7 @@ Public Class RTLiveTests
                 Dim track = HawkeyeLog.CurrentLogDefinition.TracksCollection(1).LogTrackSettings
                 Assert.Equal({"DEPT", "BDEP", "WOB", "GTF"}, track.Select(Function(s) s.Mnemonic))
                 Assert.Equal(Enumerable.Range(0, 12).Select(Function(i) 2150 + i / 2), HawkeyeLog.CurrentDataFile.CurveData(track(0).RTLogCurveInfo).LASCurveData.Select(Function(p) CDbl(p.Value)))
+                Assert.Equal({"2150|2156", "2150|2156", "20|21", "80|91"}, track.Select(Function(s) s.Leftval & "|" & s.RightVal))
                 Assert.Contains("1|Hole Depth", LoggerScreen.pnlChannels.Controls.Cast(Of Windows.Forms.Control).Select(Function(c) CStr(c.Tag)))
             End Using
         End Using
