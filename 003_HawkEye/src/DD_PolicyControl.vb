@@ -49,6 +49,9 @@ Public Class DD_PolicyControl
 
             PG(CNT) = New DD_PolicyGrid
             PG(CNT).Font = New Font("Arial", 12, FontStyle.Bold)
+            ' Each policy's grid fills its phase's column, under the policy's label.
+            PG(CNT).Dock = DockStyle.Fill
+            TableLayoutPanel1.Controls.Add(PG(CNT), CNT, 1)
             AddHandler PG(CNT).PropertyChanged, AddressOf PolicyPropertyChanged
             AddHandler PG(CNT).DoubleClick, AddressOf PGDOUBLECLICK
             AddHandler PG(CNT).PropertySelected, AddressOf PropertySelected

@@ -169,4 +169,16 @@ Public Class SupportTests
         Assert.Equal("Per Policy - Drilling to KOP without DD correction...", p.CheckonStatus())
         Assert.Equal("0", p.Status)
     End Sub
+
+    ''' <summary>Job 72: the DD policy editor put on a form shows a policy grid under each phase's label, each with a policy of its own.</summary>
+    <Fact>
+    Public Sub DDPolicyControlShowsEachPhasesPolicy()
+        Using f As New Form, c As New DD_PolicyControl With {.Dock = DockStyle.Fill}
+            f.Controls.Add(c)
+            f.Show()
+            Dim policies = Enumerable.Range(0, 4).Select(Function(i) CType(c.TableLayoutPanel1.GetControlFromPosition(i, 1), DD_PolicyGrid).SelectedObject).ToList
+            Assert.All(policies, Sub(p) Assert.IsType(Of clsDDPolicy)(p))
+            Assert.Equal(4, policies.Distinct.Count)
+        End Using
+    End Sub
 End Class
