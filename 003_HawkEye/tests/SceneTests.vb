@@ -121,8 +121,8 @@ Public Class SceneTests
 
     ''' <summary>
     ''' The scene holds a tube for each course of both wells, where the course lies (a twentieth of the feet, TVD up, EW
-    ''' towards -z). The wheel zooms out and a drag with the left button turns the view round the look-at point; the view is
-    ''' kept in the file and comes back when it is opened again.
+    ''' towards -z). The wheel zooms out, and in when turned toward the user; a drag with the left button turns the view
+    ''' round the look-at point; the view is kept in the file and comes back when it is opened again.
     ''' </summary>
     <Fact>
     Public Sub SceneOfTheWellsIsNavigatedAndTheViewKeptWithTheProject()
@@ -138,6 +138,10 @@ Public Class SceneTests
             Mouse(f, "Wheel", MouseButtons.None, 200, 200, 120)
             f.RenderTV(0, True)
             Assert.True(sngRadius > radius)
+            radius = sngRadius
+            Mouse(f, "Wheel", MouseButtons.None, 200, 200, -120)
+            f.RenderTV(0, True)
+            Assert.True(sngRadius < radius)
             Assert.Equal(sngRadius, Distance(cam.GetPosition, cam.GetLookAt), 2)
             Dim angle As Single = sngAngle, verAngle As Single = sngVerAngle, look As DxVBLibA.D3DVECTOR = cam.GetLookAt
             Mouse(f, "Down", MouseButtons.Left, 200, 200)
