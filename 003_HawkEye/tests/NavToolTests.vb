@@ -178,6 +178,28 @@ Public Class NavToolTests
     End Sub
 
     ''' <summary>
+    ''' Job 66 for a DD&amp;Driller: the polls of both roles (TimerDD, TimerDriller) on the job's server leave the window
+    ''' thread at least half of its time: twenty ticks of each take less than ten of their intervals.
+    ''' </summary>
+    <Fact>
+    Public Sub PollsOfTheDDAndTheDrillerLeaveTheWindowThreadTime()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Try
+                SignInAs(j, UserRightsEnum.DD_Driller)
+                blnForm3DLoading = False
+                Dim watch = Diagnostics.Stopwatch.StartNew
+                For i As Integer = 1 To 20
+                    NavLiveTests.Tick(j.Form.TimerDD)
+                    NavLiveTests.Tick(j.Form.TimerDriller)
+                Next
+                Assert.InRange(watch.ElapsedMilliseconds, 0, 10 * j.Form.TimerDriller.Interval)
+            Finally
+                NavLiveTests.Reset()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Job 71: the KPI sheets that NAV's start collects: from the day's time log (as the time-log thread keeps it, its
     ''' channels those of the job's configuration) the day's KPI sheet and the whole job's, with the channel names, the
     ''' units, the local log time and the time between rows.
@@ -260,6 +282,36 @@ Public Class NavToolTests
             Dim grid As DataGridView = w.Controls.OfType(Of DataGridView).Single
             Assert.Equal({"2", "1969.00", "6.75", "8.5", "459.2"}, grid.Rows(1).Cells.Cast(Of DataGridViewCell).Select(Function(x) CStr(x.Value)))
             w.Close()
+        End Using
+    End Sub
+
+    ''' <summary>Job 70: a job row and a BHA row begun in BHA Input's grids (as the user types into the new row) are saved under the work curve's job.</summary>
+    <Fact>
+    Public Sub BhaInputSavesTheRowsUnderTheJob()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            SignInAs(j, UserRightsEnum.DD)
+            RTJobFixture.Click(j.Form.BHAInput)
+            Dim f As BHAInput = Application.OpenForms.OfType(Of BHAInput).Single
+            For Each g In {f.gridJob, f.gridBHA}
+                f.TabControl1.SelectedTab = CType(g.Parent, TabPage)
+                g.CurrentCell = g.Rows(g.NewRowIndex).Cells(2)
+                g.BeginEdit(False)
+                g.NotifyCurrentCellDirty(True)
+                g.EndEdit()
+            Next
+            f.btnOK.PerformClick()
+            f.Close()
+            Dim saved As New List(Of String)
+            Using con As New SqlConnection(ConnectString), cmd As New SqlCommand("SELECT [Job ID] FROM tblJOB; SELECT [job no id] FROM tblBHAINFO", con)
+                con.Open()
+                Using r = cmd.ExecuteReader
+                    Do
+                        While r.Read : saved.Add(CStr(r(0))) : End While
+                    Loop While r.NextResult
+                End Using
+            End Using
+            Dim job As String = CurXSurveys(CStr(indexWorkCurve)).Jobno
+            Assert.Equal({job, job}, saved)
         End Using
     End Sub
 End Class
