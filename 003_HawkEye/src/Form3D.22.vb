@@ -703,7 +703,7 @@ Partial Public Class Form3D
                             End If
                         End If
                         'Process for Survey Uncertainty
-                        Hmnp = curPoint.Surv.IndexCurve
+                        If curPoint.Surv IsNot Nothing Then Hmnp = curPoint.Surv.IndexCurve
                         PositionEllipsoid(indexCurrentCurve, indexCurrentStation, currentMD, curIndexCurveType, Show3DAxes, 0, blnShowEllipsoidHL, blnShowEllipsoidNE, blnShowEllipsoid3D, lookAtX, lookAtY, lookAtZ, Nothing, Nothing)
                         ' The arrows are indexed 0 to 2 and are assumed present whenever the first
                         ' one is.

@@ -89,8 +89,8 @@ Partial Public Class Form3D
                                             ' are read back below as horizontal angle, vertical
                                             ' angle, radius, MD, station index and curve id. This
                                             ' sets angles 0.85 and -1.32, radius 200, and follows
-                                            ' the plan curve.
-                                            Dim strSetup As String = 0 & "|" & 0 & "|" & 0 & "|" & 0 & "|" & 0 & "|" & 0 & "|" & 0.85 & "|" & -1.32 & "|" & 200 & "|" & 0 & "|" & 0 & "|" & indexProposalCurve
+                                            ' the work curve found before it, else the plan curve.
+                                            Dim strSetup As String = 0 & "|" & 0 & "|" & 0 & "|" & 0 & "|" & 0 & "|" & 0 & "|" & 0.85 & "|" & -1.32 & "|" & 200 & "|" & 0 & "|" & 0 & "|" & If(blnCountWork, indexWorkCurve, indexProposalCurve)
                                             CurProject.CameraSetup = strSetup
                                             strCameraLookat = strSetup.Split("|")
                                             blnCountProposal = True
@@ -355,23 +355,25 @@ Partial Public Class Form3D
                         curIndexCurveType = 0
                     Else
                         ' Field 11 of the camera string names the curve the camera follows. If
-                        ' that curve is gone, the camera goes to the last station of the first
-                        ' curve with default angles, and the saved camera fields are not used.
+                        ' that curve is gone, the camera goes to the last station of the work
+                        ' curve (else the plan curve) with default angles, and the saved camera
+                        ' fields are not used.
                         If Not CurXSurveys.IsContain(strCameraLookat(11)) Then
                             blnHasCameraSetup = False
                             Dim xLongKk As Integer = CurXSurveys.Count
 
                             If CurXSurveys.Count >= 1 Then
-                                Dim xLongLK As Integer = CurXSurveys.Item(1).XSurvey.Count
+                                Dim xsFirst As XSurv = CurXSurveys.Item(CStr(If(indexWorkCurve = -1, indexProposalCurve, indexWorkCurve)))
+                                Dim xLongLK As Integer = xsFirst.XSurvey.Count
                                 If xLongLK > 0 Then
                                     ' Stations are zero based, so Count - 1 is the last one.
-                                    Dim xsurvTemp As Survey = CurXSurveys.Item(1).XSurvey.Item(xLongLK - 1)
+                                    Dim xsurvTemp As Survey = xsFirst.XSurvey.Item(xLongLK - 1)
                                     currentMD = xsurvTemp.MD
                                     indexCurrentStation = xLongLK - 1
                                     sngRadius = 200
                                     sngAngle = 0.85
                                     sngVerAngle = -1.32
-                                    indexCurrentCurve = CurXSurveys.Item(1).SurveyID
+                                    indexCurrentCurve = xsFirst.SurveyID
                                     intSurveyID = indexCurrentCurve
                                     xsurvTemp = Nothing
                                 Else

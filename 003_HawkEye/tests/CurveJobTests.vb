@@ -71,7 +71,7 @@ Public Class CurveJobTests
             Dim file As String = OpenWithTwoWells(p)
             Dim f As Form3D = p.Form
             CurContextCurve = 3 : f.mnuWorkSet.PerformClick()
-            f.radOtherCurve.Checked = True : f.radWorkCurve.Checked = True
+            f.radProposalCurve.Checked = True : f.radWorkCurve.Checked = True
             Dim v As DataGridView = f.GridWellData.Controls.OfType(Of DataGridView).First(Function(g) g.DataSource Is CurXSurveys("3").XSurvey)
             v.CreateControl() : v.Dock = DockStyle.None : v.Size = New Drawing.Size(900, 400)   ' as the Surveys tab sizes it on the screen
             f.AddSurvey.PerformClick()

@@ -19,7 +19,7 @@ Public Class SceneTests
     ''' The project of these tests: a new file, on the main form with the 3-D scene and display settings as its Load leaves
     ''' them (its start then over). Two wells come from survey
     ''' lists on the clipboard through the 3-D view's menu (a right click on empty space): the first pasted over the work
-    ''' curve (made current with Switch Curve), the second as a new curve in a new slot; then the file is opened again and its slots opened in the tree.
+    ''' curve (current in a new file), the second as a new curve in a new slot; then the file is opened again and its slots opened in the tree.
     ''' </summary>
     Private Shared Function OpenTwoWells() As TestProject
         Dim p As New TestProject
@@ -29,8 +29,6 @@ Public Class SceneTests
         GetType(Form3D).GetMethod("InitChart2D", Flags).Invoke(p.Form, Nothing)
         Dim file As String = p.Open("Scene")
         p.Form.Form3DLoaded = True : blnForm3DLoading = False
-        ' The new file opens on its plan curve: the user switches to the work curve first.
-        Click(p.Form.rbSwitchCurve)
         For Each w In {New With {.List = "0 0 0|1000 0 0|2000 20 45|3000 40 45", .Item = p.Form.mnuPasteList, .Answer = "Yes"},
                        New With {.List = "0 0 0|1500 0 0|2500 30 225|3500 50 225", .Item = p.Form.mnuAddNewCurveInNewSlot, .Answer = "OK"}}
             Clipboard.SetText(w.List.Replace(" ", vbTab).Replace("|", vbCrLf))

@@ -261,7 +261,7 @@ Namespace Xceed.Grid
         End Property
         Public ReadOnly Property IsBeingEdited As Boolean
             Get
-                Return R IsNot Nothing AndAlso R.DataGridView.IsCurrentCellInEditMode AndAlso R.DataGridView.CurrentRow Is R
+                Return R IsNot Nothing AndAlso R.DataGridView IsNot Nothing AndAlso R.DataGridView.IsCurrentCellInEditMode AndAlso R.DataGridView.CurrentRow Is R
             End Get
         End Property
         Public Property ErrorDescription As String
@@ -380,7 +380,7 @@ Namespace Xceed.Grid
             V.RowTemplate.DefaultCellStyle.BackColor = mBack
             If G IsNot Nothing Then G.ApplyHeaders()
         End Sub
-        ''' Hands the typed values to RowInserted as a new data row, then empties the row.
+        ''' Empties the row and hands the typed values to RowInserted as a new data row (once: a Leave inside the handler finds the row empty).
         Public Overrides Sub EndEdit()
             If V.IsCurrentCellInEditMode Then V.EndEdit()
             Dim ce As New CancelEventArgs
@@ -390,10 +390,10 @@ Namespace Xceed.Grid
             For i = 0 To Cells.Count - 1
                 nr.Cells(i).Value = Cells(i).Value
             Next
-            RaiseEvent RowInserted(Me, New RowInsertedEventArgs(nr))
             For Each c In Cells
                 c.Value = Nothing
             Next
+            RaiseEvent RowInserted(Me, New RowInsertedEventArgs(nr))
         End Sub
     End Class
 
