@@ -432,14 +432,14 @@ Partial Public Class QP_frmPlot
                     'now print the text
 
                     'NOTE: p starts from 0
-                    xpos = CInt(GeneralModule.MarginLeft + nextPosition + arrColumnWidth(p) / 2)
+                    xpos = CInt(nextPosition + arrColumnWidth(p) / 2)
 
-                    rightpos = CInt(GeneralModule.MarginLeft + nextPosition + arrColumnWidth(p))
+                    rightpos = CInt(nextPosition + arrColumnWidth(p))
 
                     ' ypos is a horizontal position: the left edge of column p plus 5, used for
                     ' left-aligned text. Numbers are right-aligned to rightpos, the column's right
                     ' edge.
-                    ypos = GeneralModule.MarginLeft + nextPosition + 5
+                    ypos = nextPosition + 5
                     Dim convarr As Object = curGridTable.Rows(IDinc)(arrnewIndex(p))
 
                     ' DBNull is tested first. After that, IsNumeric also accepts text that parses

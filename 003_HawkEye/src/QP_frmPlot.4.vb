@@ -140,8 +140,8 @@ Partial Public Class QP_frmPlot
                 boundsize = 0.85 * XC
                 circsize = boundsize / 2
                 P = boundsize / 10
-                XOFF = CInt(XC / 2)
-                YOFF = CInt(YC / 2)
+                XOFF = CInt(W / 2)
+                YOFF = CInt(H / 2)
                 c = PP
                 Dim arcsize As Single
                 ' Five rings at radii P..5P. The fifth is the boundary and uses the major-line pen
