@@ -221,7 +221,12 @@ Partial Public Class frmSurveyReport
             frm3D.RenderTV(0, True)
             If PrintDialog1.ShowDialog = DialogResult.OK Then
                 PageNo = 0
-                PrintPreviewControl1.Document.Print()
+                ' The document goes to the printer, not through the preview's own controller (Mono's
+                ' preview control gives the document its controller, whose new pages would drop the
+                ' images the preview still shows); the preview then takes the document back.
+                pd.PrintController = New Printing.StandardPrintController
+                pd.Print()
+                PrintPreviewControl1.Document = pd
             End If
 
         Catch ex As System.ComponentModel.Win32Exception
