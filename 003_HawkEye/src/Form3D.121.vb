@@ -183,7 +183,7 @@ Partial Public Class Form3D
         Next
     End Sub
 
-    ''' <summary>Reads the curve's casings (tblWellPathCasing) into curXCasings and draws them.</summary>
+    ''' <summary>Reads the curve's casings (tblWellPathCasing) into curXCasings, four stations each as CreateCasingPath reads them (shoe, set depth, top, and below it), and draws them.</summary>
     Public Sub CreateXCasings(ByVal ProjectID As Integer, ByVal WellID As Integer, ByVal blnNewWell As Boolean)
         Try
             TblWellPathCasingTableAdapter.Connection.ConnectionString = ConnectString
@@ -205,8 +205,12 @@ Partial Public Class Form3D
                 Dim sizes As New List(Of String)
                 For Each r As DataRow In t.Select("", "[Top Depth]")
                     Dim col As Double = If(IsDBNull(r("Color")), -Color.Black.ToArgb, CDbl(r("Color")))
-                    AddCasingStation(xc, src, CDbl(r("Top Depth")), 2, col)
-                    AddCasingStation(xc, src, CDbl(r("Set Depth")), 1, col)
+                    Dim top As Double = CDbl(r("Top Depth")), bottom As Double = CDbl(r("Set Depth")), part As Double = (bottom - top) / 10
+                    ' The shoe's piece (its last tenth) and then the top's (its first tenth), each a marked station and the next.
+                    AddCasingStation(xc, src, bottom - part, 1, col)
+                    AddCasingStation(xc, src, bottom, 0, col)
+                    AddCasingStation(xc, src, top, 2, col)
+                    AddCasingStation(xc, src, top + part, 0, col)
                     sizes.Add(CStr(r("Size")))
                 Next
                 xc.CasingSizes = String.Join("|", sizes)

@@ -194,6 +194,36 @@ Public Class SceneTests
     End Sub
 
     ''' <summary>
+    ''' Job 26: two casings saved on the work curve (13 3/8 in from the surface to 1000 ft, 9 5/8 in to 2500 ft) are drawn
+    ''' when the file opens, a shoe and a top piece each, the deeper shoe deeper in the scene; Home > Show Casings hides them
+    ''' and shows them again.
+    ''' </summary>
+    <Fact>
+    Public Sub CasingsOfTheFileAreShownAndHidden()
+        Using p As TestProject = OpenTwoWells()
+            Dim f As Form3D = p.Form
+            Using con As New Data.SqlClient.SqlConnection(ConnectString)
+                con.Open()
+                For Each c In {New With {.Size = "13 3/8", .Depth = 1000}, New With {.Size = "9 5/8", .Depth = 2500}}
+                    Using cmd As New Data.SqlClient.SqlCommand("INSERT INTO tblWellPathCasing (Well_ID, Size, [Top Depth], [Set Depth]) VALUES (1, @s, 0, @d)", con)
+                        cmd.Parameters.AddWithValue("@s", c.Size) : cmd.Parameters.AddWithValue("@d", c.Depth)
+                        cmd.ExecuteNonQuery()
+                    End Using
+                Next
+            End Using
+            f.OpenHawkEyeFile(Path.Combine(p.Folder, "Scene.HawkEye.mdf"))
+            Dim k As Integer = Enumerable.Range(1, curXCasings.Count).Single(Function(i) curXCasings(i).Well_ID = 1)
+            Dim pieces() As TVMesh = {f.CasingMesh(0, k), f.CasingMesh(2, k), f.CasingMesh(4, k), f.CasingMesh(6, k)}
+            Assert.DoesNotContain(Nothing, pieces)
+            Assert.True(pieces(2).GetPosition.y < pieces(0).GetPosition.y)
+            For Each shown As Boolean In {False, True, False}
+                f.rbShowCasings.Checked = shown
+                Assert.All(pieces, Sub(m) Assert.Equal(shown, m.IsMeshEnabled))
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Display options of the 3-D Screen tab change the scene and are kept in the settings: the walls and the compass off,
     ''' the rig off (its pointer at the rig floor instead), and a narrower field of view (zoom), which draws a station deep in
     ''' the other well further from the middle of the view.
