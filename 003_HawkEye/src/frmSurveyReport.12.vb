@@ -32,7 +32,12 @@ Partial Public Class frmSurveyReport
         ' The column array is filled before this check, but nothing is exported when no file name
         ' comes back.
         If strExportFileName = "" Then Exit Sub
-        LASFILE.ExportColumns(Curve, strExportFileName, tmparr, HEADINGS, True)
+        ' The anticollision report exports its rows, as the preview shows them; the other reports the curve's stations.
+        If radLeastDist.Checked Then
+            File.WriteAllLines(strExportFileName, {String.Join(",", tmparr.Select(Function(c) HEADINGS(c)))}.Concat(LeastDistanceRows(tmparr)))
+        Else
+            LASFILE.ExportColumns(Curve, strExportFileName, tmparr, HEADINGS, True)
+        End If
 
         Dim ShowLasFile As New frmTextViewer
         Dim SR As StreamReader

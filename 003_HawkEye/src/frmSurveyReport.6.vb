@@ -523,96 +523,7 @@ Partial Public Class frmSurveyReport
                         ' drCount picks the style for the current cell. It is reset per column so
                         ' one cell's highlight does not carry to the next.
                         drCount = 0
-                        Dim ListRow = dr
-                        Select Case HD1(ListofSelectedColumns(m - 1)).Itemstr
-                            Case "From MD "
-                                Ruticz = (Format(ListRow("MD"), "0.00"))
-                            Case "From NS "
-                                Ruticz = (Format(IIf(IsDBNull(ListRow("NS1")), 0, ListRow("NS1")), "0.00"))
-                            Case "From EW "
-                                Ruticz = (Format(IIf(IsDBNull(ListRow("EW1")), 0, ListRow("EW1")), "0.00"))
-                            Case "From TVD "
-                                Ruticz = (Format(IIf(IsDBNull(ListRow("TVD1")), 0, ListRow("TVD1")), "0.00"))
-                            Case "Criticality/ Warning "
-                                Dim CritColor As SolidBrush = Nothing
-                                ' Criticality 2 to 5 maps to green, gray, pink and magenta fills.
-                                ' Values of 1 or below get no fill.
-                                If ListRow("Criticality") > 1 Then
-                                    Select Case ListRow("Criticality")
-                                        Case 2
-                                            drCount = 2
-                                        Case 3
-                                            drCount = 3
-                                        Case 4
-                                            drCount = 4
-                                        Case 5
-                                            drCount = 5
-                                    End Select
-                                End If
-
-                                Ruticz = ListRow("Warning")
-                            Case "Between Centers "
-                                ' A row flagged as the minimum centre-to-centre distance gets the
-                                ' red bold border.
-                                If ListRow("minCC") = False Then
-                                    Ruticz = (Format(ListRow("Dist"), "0.00"))
-                                Else
-                                    Ruticz = (Format(ListRow("Dist"), "0.00"))
-                                    drCount = 1
-                                End If
-                            Case "Between Ellipses "
-                                If ListRow("minES") = True Then
-                                    ' The ellipse separation is Dist minus both sigmas. For
-                                    ' example, Dist 20 with sigmas 3 and 4 gives 13.00.
-                                    Ruticz =
-                                        Format(ListRow("Dist") - (ListRow("Sigma1") + ListRow("Sigma2")), "0.00")
-                                    drCount = 1
-                                Else
-                                    Ruticz = Format(ListRow("Dist") - (ListRow("Sigma1") + ListRow("Sigma2")), "0.00")
-                                End If
-                            Case "SF "
-                                Dim SigmaRef As Double = ListRow("Sigma1")
-                                Dim SigmaCom As Double = ListRow("Sigma2")
-                                Dim MinSigmaSF As Double = ListRow("minSF")
-                                ' When both sigmas round to 0.00, no separation factor is shown
-                                ' and the minSF highlight is not applied.
-                                If Math.Round(ListRow("Sigma1"), 2) = 0 And Math.Round(ListRow("Sigma2"), 2) = 0 _
-                                    Then
-                                    Ruticz = "------"
-                                ElseIf ListRow("minSF") Then
-                                    Ruticz = (Format(ListRow("SepFactor"), "0.00"))
-                                    drCount = 1
-                                Else
-                                    Ruticz = (Format(ListRow("SepFactor"), "0.00"))
-                                End If
-                            Case "Minimum Separation "
-                                ' The minimum separation is the sum of both well sigmas.
-                                Ruticz = Format(ListRow("Sigma1") + ListRow("Sigma2"), "0.00")
-                            Case "Reference "
-                                Ruticz = (Format((IIf(IsDBNull(ListRow("Sigma1")), 0, ListRow("Sigma1"))), "0.00"))
-                            Case "Offset "
-                                Ruticz = (Format((IIf(IsDBNull(ListRow("Sigma2")), 0, ListRow("Sigma2"))), "0.00"))
-                            Case "To MD "
-                                Ruticz = (Format((IIf(IsDBNull(ListRow("ToMD")), 0, ListRow("ToMD"))), "0.00"))
-                            Case "To NS "
-                                Ruticz = (Format((IIf(IsDBNull(ListRow("NS2")), 0, ListRow("NS2"))), "0.00"))
-                            Case "To EW "
-                                Ruticz = (Format((IIf(IsDBNull(ListRow("EW2")), 0, ListRow("EW2"))), "0.00"))
-                            Case "To TVD "
-                                Dim TempTVD As Double = 0.0
-                                If IsDBNull(ListRow("TVD2")) Then
-                                    TempTVD = 0.0
-                                Else
-                                    ' The offset TVD is shifted by the subsea value of the offset
-                                    ' curve with that CurveID.
-                                    TempTVD = ListRow("TVD2") + CurXSurveys(ListRow("CurveID")).Subsea
-                                End If
-                                Ruticz = (Format(TempTVD, "0.00"))
-                            Case "Highside Toolface "
-                                Ruticz = (Format(CurrenProx.Toolface, "0.00"))
-                            Case "-/+ N-Plane "
-                                Ruticz = (Format(CurrenProx.AH, "0.00"))
-                        End Select
+                        Ruticz = LeastDistanceText(dr, HD1(ListofSelectedColumns(m - 1)).Itemstr, CurrenProx, drCount)
                         ' Every anti-collision value is written as text.
                         ws.Cells(RowStart, m).Value = Ruticz
                         Select Case drCount
@@ -657,5 +568,114 @@ Partial Public Class frmSurveyReport
         End If
         ' This is the number of rows written, counting inserted comment rows.
         Return increment
+    End Function
+
+    ''' <summary>The text of an anticollision row's column as the report shows it; Mark gives its highlight (1 red, 2 to 5 the criticality fills).</summary>
+    Private Function LeastDistanceText(ByVal ListRow As DataRow, ByVal Column As String, ByVal CurrenProx As ProximityStuff, ByRef drCount As Integer) As String
+        Dim Ruticz As String = ""
+        Select Case Column
+            Case "From MD "
+                Ruticz = (Format(ListRow("MD"), "0.00"))
+            Case "From NS "
+                Ruticz = (Format(IIf(IsDBNull(ListRow("NS1")), 0, ListRow("NS1")), "0.00"))
+            Case "From EW "
+                Ruticz = (Format(IIf(IsDBNull(ListRow("EW1")), 0, ListRow("EW1")), "0.00"))
+            Case "From TVD "
+                Ruticz = (Format(IIf(IsDBNull(ListRow("TVD1")), 0, ListRow("TVD1")), "0.00"))
+            Case "Criticality/ Warning "
+                Dim CritColor As SolidBrush = Nothing
+                ' Criticality 2 to 5 maps to green, gray, pink and magenta fills.
+                ' Values of 1 or below get no fill.
+                If ListRow("Criticality") > 1 Then
+                    Select Case ListRow("Criticality")
+                        Case 2
+                            drCount = 2
+                        Case 3
+                            drCount = 3
+                        Case 4
+                            drCount = 4
+                        Case 5
+                            drCount = 5
+                    End Select
+                End If
+
+                Ruticz = ListRow("Warning")
+            Case "Between Centers "
+                ' A row flagged as the minimum centre-to-centre distance gets the
+                ' red bold border.
+                If ListRow("minCC") = False Then
+                    Ruticz = (Format(ListRow("Dist"), "0.00"))
+                Else
+                    Ruticz = (Format(ListRow("Dist"), "0.00"))
+                    drCount = 1
+                End If
+            Case "Between Ellipses "
+                If ListRow("minES") = True Then
+                    ' The ellipse separation is Dist minus both sigmas. For
+                    ' example, Dist 20 with sigmas 3 and 4 gives 13.00.
+                    Ruticz =
+                        Format(ListRow("Dist") - (ListRow("Sigma1") + ListRow("Sigma2")), "0.00")
+                    drCount = 1
+                Else
+                    Ruticz = Format(ListRow("Dist") - (ListRow("Sigma1") + ListRow("Sigma2")), "0.00")
+                End If
+            Case "SF "
+                Dim SigmaRef As Double = ListRow("Sigma1")
+                Dim SigmaCom As Double = ListRow("Sigma2")
+                Dim MinSigmaSF As Double = ListRow("minSF")
+                ' When both sigmas round to 0.00, no separation factor is shown
+                ' and the minSF highlight is not applied.
+                If Math.Round(ListRow("Sigma1"), 2) = 0 And Math.Round(ListRow("Sigma2"), 2) = 0 _
+                    Then
+                    Ruticz = "------"
+                ElseIf ListRow("minSF") Then
+                    Ruticz = (Format(ListRow("SepFactor"), "0.00"))
+                    drCount = 1
+                Else
+                    Ruticz = (Format(ListRow("SepFactor"), "0.00"))
+                End If
+            Case "Minimum Separation "
+                ' The minimum separation is the sum of both well sigmas.
+                Ruticz = Format(ListRow("Sigma1") + ListRow("Sigma2"), "0.00")
+            Case "Reference "
+                Ruticz = (Format((IIf(IsDBNull(ListRow("Sigma1")), 0, ListRow("Sigma1"))), "0.00"))
+            Case "Offset "
+                Ruticz = (Format((IIf(IsDBNull(ListRow("Sigma2")), 0, ListRow("Sigma2"))), "0.00"))
+            Case "To MD "
+                Ruticz = (Format((IIf(IsDBNull(ListRow("ToMD")), 0, ListRow("ToMD"))), "0.00"))
+            Case "To NS "
+                Ruticz = (Format((IIf(IsDBNull(ListRow("NS2")), 0, ListRow("NS2"))), "0.00"))
+            Case "To EW "
+                Ruticz = (Format((IIf(IsDBNull(ListRow("EW2")), 0, ListRow("EW2"))), "0.00"))
+            Case "To TVD "
+                Dim TempTVD As Double = 0.0
+                If IsDBNull(ListRow("TVD2")) Then
+                    TempTVD = 0.0
+                Else
+                    ' The offset TVD is shifted by the subsea value of the offset
+                    ' curve with that CurveID.
+                    TempTVD = ListRow("TVD2") + CurXSurveys(ListRow("CurveID")).Subsea
+                End If
+                Ruticz = (Format(TempTVD, "0.00"))
+            Case "Highside Toolface "
+                Ruticz = (Format(CurrenProx.Toolface, "0.00"))
+            Case "-/+ N-Plane "
+                Ruticz = (Format(CurrenProx.AH, "0.00"))
+        End Select
+        Return Ruticz
+    End Function
+
+    ''' <summary>The anticollision rows the report shows (those within the maximum distance, and ahead only when so asked), as CSV lines of the columns Cols.</summary>
+    Private Function LeastDistanceRows(ByVal Cols() As Integer) As List(Of String)
+        Dim rows As New List(Of String)
+        For Each dr As DataRow In CompRows
+            Dim s1 As New InfoStation With {.Inc = dr("Inc1"), .Azm = dr("Azm1"), .EW = dr("EW1"), .NS = dr("NS1"), .TVD = dr("TVD1")}
+            Dim s2 As New InfoStation With {.Inc = dr("Inc2"), .Azm = dr("Azm2"), .EW = dr("EW2"), .NS = dr("NS2"), .TVD = dr("TVD2")}
+            Dim prox As ProximityStuff = GetProximityInfo(s1, s2)
+            If prox.Distance > Val(txtMaxDist.Text) Then Continue For
+            If chkShowForwardOnly.Checked AndAlso Not (prox.AH < 0.001 OrElse dr("Dist") < dr("Sigma1") * 2) Then Continue For
+            rows.Add(String.Join(",", Cols.Select(Function(c) LeastDistanceText(dr, HD1(c).Itemstr, prox, 0))))
+        Next
+        Return rows
     End Function
 End Class

@@ -188,8 +188,8 @@ Partial Public Class frmSurveyReport
             magdeclStr = " (" & strMagFile & IIf(Curve.MagManual, " - Manual Input", "") & ")"
 
             'outputing GEO header data
+            ' Without a geodetic system there is no grid convergence; the declination is the curve's own.
             If IsNoneForGeo Then
-                DECLINATION = "N/A"
                 CONVERGENCE = "N/A"
             End If
 

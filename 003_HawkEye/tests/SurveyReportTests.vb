@@ -78,14 +78,14 @@ Public Class SurveyReportTests
     ''' Job 47 on well A: Interpolated Survey (250 ft on the straight parts, the 100 ft default in the build) exports
     ''' stations at those steps; Critical Points keeps them; the Anticollision Report against well B (ticked, Create Report,
     ''' regenerate Yes) finds well B 845.71 ft from well A's 2500 ft station, at its 2139.34 ft, as the proximity panel
-    ''' does; the Criticality Report lists the same eight stations.
+    ''' does, and Export CSV writes those distances; the Criticality Report lists the same eight stations.
     ''' </summary>
     <Fact>
     Public Sub InterpolatedCriticalLeastDistanceAndDistanceReports()
         Using p As New TestProject
             CurveJobTests.OpenWithTwoWells(p)
             indexCurrentCurve = "3"
-            Dim csv As String = Path.Combine(p.Folder, "I.csv"), crit, dist As Integer, least As Double()()
+            Dim csv As String = Path.Combine(p.Folder, "I.csv"), target As String = csv, crit, dist As Integer, least As Double()()
             ' The user ticks well B alone among the compared curves (the project's other curves are listed ticked).
             Dim compareB = Sub(r As frmSurveyReport)
                                For i As Integer = 0 To r.chlProComparedCurves.Items.Count - 1
@@ -93,7 +93,7 @@ Public Class SurveyReportTests
                                Next
                            End Sub
             Dim rows = Function(r As frmSurveyReport) CType(GetType(frmSurveyReport).GetField("CompRows", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(r), Data.DataRow())
-            OnReport(p, Function() csv, Sub(r)
+            OnReport(p, Function() target, Sub(r)
                                             r.txtIncrement.Text = "250"
                                             r.radInterpolateSurvey.PerformClick()
                                             r.btnExport.PerformClick()
@@ -101,8 +101,11 @@ Public Class SurveyReportTests
                                             crit = r.Curve.XSurvey.Count
                                             r.radLeastDist.PerformClick()
                                             compareB(r)
+                                            r.txtMaxDist.Text = "2000"                                   ' the rows shown: offsets within 2000 ft
                                             r.btnCreateReport.PerformClick()
                                             least = rows(r).Select(Function(x) x.ItemArray.OfType(Of Double).Select(Function(v) Math.Round(v, 2)).ToArray).ToArray   ' the next report clears the rows
+                                            target = Path.Combine(p.Folder, "L.csv")
+                                            r.btnExport.PerformClick()
                                             Application.DoEvents()                                       ' the preview drawn
                                             r.radDistanceReport.PerformClick()
                                             compareB(r)
@@ -118,6 +121,9 @@ Public Class SurveyReportTests
             Dim at2500 = least.Single(Function(x) x.Contains(2500))
             Assert.Contains(845.71, at2500)
             Assert.Contains(2139.34, at2500)
+            Dim exported = File.ReadAllLines(Path.Combine(p.Folder, "L.csv")), heads = exported(0).Split(","c).ToList
+            Dim row2500 = exported.Skip(1).Select(Function(l) l.Split(","c)).Single(Function(c) c(heads.IndexOf("From MD")) = "2500.00")
+            Assert.Equal({"845.71", "2139.34"}, {row2500(heads.IndexOf("Between Centers")), row2500(heads.IndexOf("To MD"))})
             Assert.Equal(8, dist)
             Assert.DoesNotContain("Error", p.Shown)   ' no page of the previews failed
         End Using
