@@ -172,9 +172,8 @@ Partial Public Class TargetPlanTests
         End Using
     End Sub
 
-    ''' <summary>Switch Curve to the work curve, then its MD projection tool: Length ft added, auto.</summary>
+    ''' <summary>The MD projection tool of the work curve (current in a new file): Length ft added, auto.</summary>
     Private Shared Sub ProjectMD(ByVal p As TestProject, ByVal Length As Double)
-        Click(p.Form.rbSwitchCurve)
         Click(p.Form.rbMDProjection)
         p.Form.tbtAddedMD2.Text = CStr(Length)
         GetType(Control).GetMethod("OnLeave", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p.Form.tbtAddedMD2, {EventArgs.Empty})
@@ -182,7 +181,7 @@ Partial Public Class TargetPlanTests
     End Sub
 
     ''' <summary>
-    ''' The MD projection on the work curve (Switch Curve to it, the MD tool, 500 ft added, auto): it runs from the last
+    ''' The MD projection on the work curve (the MD tool, 500 ft added, auto): it runs from the last
     ''' survey at 40° for 500 ft, in the grid's curve list and on the section chart; reopened, the work curve keeps the
     ''' 500 ft in its projection settings, and auto again projects from the file's last survey.
     ''' </summary>
@@ -240,7 +239,8 @@ Partial Public Class TargetPlanTests
     End Sub
 
     ''' <summary>
-    ''' Switching the work and proposal curve: Switch Curve goes from the plan to Alpha's work curve (the grid follows);
+    ''' Switching the work and proposal curve: the new file opens on Alpha's work curve, Switch Curve goes to the plan and
+    ''' back (the grid follows);
     ''' Beta's curve set as work curve from its menu in the tree makes Beta's slot the reference slot; reopened, the
     ''' file gives back Beta's curve as work and current curve on its slot.
     ''' </summary>
@@ -248,6 +248,8 @@ Partial Public Class TargetPlanTests
     Public Sub WorkCurveSwitchedAndSetIsKept()
         Using p As New TestProject
             Dim file As String = OpenTwoWells(p)
+            Assert.Equal(1, CInt(indexCurrentCurve))
+            Click(p.Form.rbSwitchCurve)
             Assert.Equal(indexProposalCurve, indexCurrentCurve)
             Click(p.Form.rbSwitchCurve)
             Assert.Equal(1, CInt(indexCurrentCurve))
@@ -311,15 +313,15 @@ Partial Public Class TargetPlanTests
     End Sub
 
     ''' <summary>
-    ''' Targets saved to the project file: a quick target at the work curve's last station (Switch Curve to the work
-    ''' curve, Add Quick Target), named in the target panel, cloned and gone to; the clone deleted from its menu in the
+    ''' Targets saved to the project file: a quick target at the work curve's last station (the work curve current and in
+    ''' the grid, Add Quick Target), named in the target panel, cloned and gone to; the clone deleted from its menu in the
     ''' tree; a target plane (Add Target Plane) moved to 2500 ft in the target list. Reopened, the file holds them so.
     ''' </summary>
     <Fact>
     Public Sub TargetsEditedAreSavedToTheFile()
         Using p As New TestProject
             Dim file As String = OpenTwoWells(p)
-            Click(p.Form.rbSwitchCurve)
+            p.Form.radProposalCurve.Checked = True : p.Form.radWorkCurve.Checked = True   ' the grid on the work curve
             p.Form.GoToMD(1, 3000)                                  ' the view moved to the work curve's last station
             p.Form.RenderTV(0, True)
             Click(p.Form.rbAddQuickTarget)
