@@ -314,9 +314,9 @@ Partial Public Class QP_frmPlot
                 Dim rotFont2 As New Font("Arial", 12, FontStyle.Bold)
                 With BufGR
                     Dim x1 As SizeF = .MeasureString(strProjOrientation, rotFont2)
-                    ' The caption is centred on XC / 2, which matches XOFF, and placed 45 px above
+                    ' The caption is centred on XOFF, the grid's centre, and placed 45 px above
                     ' the top of the grid.
-                    .DrawString(strProjOrientation, rotFont2, Brushes.Black, New Point(CInt(StartPt.X + XC / 2 - x1.Width / 2),
+                    .DrawString(strProjOrientation, rotFont2, Brushes.Black, New Point(CInt(StartPt.X + XOFF - x1.Width / 2),
                                                                                 CInt(YOFF + StartPt.Y - halfboundRead - 45)))
 
                 End With
