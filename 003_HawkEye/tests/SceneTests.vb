@@ -19,7 +19,7 @@ Public Class SceneTests
     ''' The project of these tests: a new file, on the main form with the 3-D scene and display settings as its Load leaves
     ''' them (its start then over). Two wells come from survey
     ''' lists on the clipboard through the 3-D view's menu (a right click on empty space): the first pasted over the work
-    ''' curve (made current with Switch Curve), the second as a new curve in a new slot; then the file is opened again and its slots opened in the tree.
+    ''' curve (current in a new file), the second as a new curve in a new slot; then the file is opened again and its slots opened in the tree.
     ''' </summary>
     Private Shared Function OpenTwoWells() As TestProject
         Dim p As New TestProject
@@ -29,8 +29,6 @@ Public Class SceneTests
         GetType(Form3D).GetMethod("InitChart2D", Flags).Invoke(p.Form, Nothing)
         Dim file As String = p.Open("Scene")
         p.Form.Form3DLoaded = True : blnForm3DLoading = False
-        ' The new file opens on its plan curve: the user switches to the work curve first.
-        Click(p.Form.rbSwitchCurve)
         For Each w In {New With {.List = "0 0 0|1000 0 0|2000 20 45|3000 40 45", .Item = p.Form.mnuPasteList, .Answer = "Yes"},
                        New With {.List = "0 0 0|1500 0 0|2500 30 225|3500 50 225", .Item = p.Form.mnuAddNewCurveInNewSlot, .Answer = "OK"}}
             Clipboard.SetText(w.List.Replace(" ", vbTab).Replace("|", vbCrLf))
@@ -196,6 +194,36 @@ Public Class SceneTests
             Assert.Equal({0.0, 1000.0}, mds.Take(2))
             Assert.InRange(mds(2), 1000, 2000)
             Assert.Equal(picked, mds(2), 3)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 26: two casings saved on the work curve (13 3/8 in from the surface to 1000 ft, 9 5/8 in to 2500 ft) are drawn
+    ''' when the file opens, a shoe and a top piece each, the deeper shoe deeper in the scene; Home > Show Casings hides them
+    ''' and shows them again.
+    ''' </summary>
+    <Fact>
+    Public Sub CasingsOfTheFileAreShownAndHidden()
+        Using p As TestProject = OpenTwoWells()
+            Dim f As Form3D = p.Form
+            Using con As New Data.SqlClient.SqlConnection(ConnectString)
+                con.Open()
+                For Each c In {New With {.Size = "13 3/8", .Depth = 1000}, New With {.Size = "9 5/8", .Depth = 2500}}
+                    Using cmd As New Data.SqlClient.SqlCommand("INSERT INTO tblWellPathCasing (Well_ID, Size, [Top Depth], [Set Depth]) VALUES (1, @s, 0, @d)", con)
+                        cmd.Parameters.AddWithValue("@s", c.Size) : cmd.Parameters.AddWithValue("@d", c.Depth)
+                        cmd.ExecuteNonQuery()
+                    End Using
+                Next
+            End Using
+            f.OpenHawkEyeFile(Path.Combine(p.Folder, "Scene.HawkEye.mdf"))
+            Dim k As Integer = Enumerable.Range(1, curXCasings.Count).Single(Function(i) curXCasings(i).Well_ID = 1)
+            Dim pieces() As TVMesh = {f.CasingMesh(0, k), f.CasingMesh(2, k), f.CasingMesh(4, k), f.CasingMesh(6, k)}
+            Assert.DoesNotContain(Nothing, pieces)
+            Assert.True(pieces(2).GetPosition.y < pieces(0).GetPosition.y)
+            For Each shown As Boolean In {False, True, False}
+                f.rbShowCasings.Checked = shown
+                Assert.All(pieces, Sub(m) Assert.Equal(shown, m.IsMeshEnabled))
+            Next
         End Using
     End Sub
 
