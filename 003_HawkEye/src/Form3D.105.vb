@@ -76,13 +76,24 @@ Partial Public Class Form3D
                         strProgramName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
     End Sub
 
-    ''' <summary>Copies UTM_HawkEye.mdf from InstallFiles when it is missing, then adds its newer rows.</summary>
+    ''' <summary>
+    ''' Copies UTM_HawkEye.mdf from InstallFiles when it is missing, then adds its newer rows. Called again by the adding
+    ''' when the file can't be opened (it deletes the file first), it only copies the file anew.
+    ''' </summary>
     Private Sub CheckUTM_HawkEye()
+        Static adding As Boolean
         Try
             Dim utm As String = My.Settings.UTM_HAWKEYEFilePath
             Dim install As String = Path.Combine(ApplicationPath, "InstallFiles", Path.GetFileName(utm))
             If Not File.Exists(utm) AndAlso File.Exists(install) Then Directory.CreateDirectory(Path.GetDirectoryName(utm)) : File.Copy(install, utm)
-            If File.Exists(utm) Then CheckAndAddRows_UTMHawkEye(DriveName)
+            If File.Exists(utm) AndAlso Not adding Then
+                adding = True
+                Try
+                    CheckAndAddRows_UTMHawkEye(DriveName)
+                Finally
+                    adding = False
+                End Try
+            End If
         Catch ex As Exception
             LogException(ex, "CheckUTM_HawkEye", "")
         End Try
