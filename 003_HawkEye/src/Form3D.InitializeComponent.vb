@@ -438,25 +438,25 @@ Partial Public Class Form3D
         Me.Label203 = New Label With {.Name = "Label203"}
         Me.txtTarg1LeftRight = New NAVManager.SizeableTextBox With {.Name = "txtTarg1LeftRight"}
         Me.LayoutTarget1Adjuster = New TableLayoutPanel With {.Name = "LayoutTarget1Adjuster"}
-        Me.BUTT1UP = New Button With {.Name = "BUTT1UP"}
-        Me.BUTT1LEFT = New Button With {.Name = "BUTT1LEFT"}
-        Me.BUTT1CENT = New Button With {.Name = "BUTT1CENT"}
-        Me.BUTT1RIGHT = New Button With {.Name = "BUTT1RIGHT"}
-        Me.BUTT1DOWN = New Button With {.Name = "BUTT1DOWN"}
+        Me.BUTT1UP = New Button With {.Name = "BUTT1UP", .Text = "Up"}
+        Me.BUTT1LEFT = New Button With {.Name = "BUTT1LEFT", .Text = "Left"}
+        Me.BUTT1CENT = New Button With {.Name = "BUTT1CENT", .Text = "Centre"}
+        Me.BUTT1RIGHT = New Button With {.Name = "BUTT1RIGHT", .Text = "Right"}
+        Me.BUTT1DOWN = New Button With {.Name = "BUTT1DOWN", .Text = "Down"}
         Me.TableLayoutPanel35 = New TableLayoutPanel With {.Name = "TableLayoutPanel35"}
         Me.LAYOUTINC = New TableLayoutPanel With {.Name = "LAYOUTINC"}
         Me.targ1INC = New NAVManager.SizeableTextBox With {.Name = "targ1INC"}
         Me.Label197 = New Label With {.Name = "Label197"}
         Me.butResetINC = New Button With {.Name = "butResetINC"}
-        Me.BUTLESSINC = New Button With {.Name = "BUTLESSINC"}
-        Me.BUTMOREINC = New Button With {.Name = "BUTMOREINC"}
+        Me.BUTLESSINC = New Button With {.Name = "BUTLESSINC", .Text = "Less INC"}
+        Me.BUTMOREINC = New Button With {.Name = "BUTMOREINC", .Text = "More INC"}
         Me.Label199 = New Label With {.Name = "Label199"}
         Me.LayoutAzimuth = New TableLayoutPanel With {.Name = "LayoutAzimuth"}
-        Me.BUTLESSAZM = New Button With {.Name = "BUTLESSAZM"}
+        Me.BUTLESSAZM = New Button With {.Name = "BUTLESSAZM", .Text = "Less AZM"}
         Me.LAYOUTAZM = New TableLayoutPanel With {.Name = "LAYOUTAZM"}
         Me.Label195 = New Label With {.Name = "Label195"}
         Me.Targ1AZM = New NAVManager.SizeableTextBox With {.Name = "Targ1AZM"}
-        Me.BUTMOREAZM = New Button With {.Name = "BUTMOREAZM"}
+        Me.BUTMOREAZM = New Button With {.Name = "BUTMOREAZM", .Text = "More AZM"}
         Me.Label196 = New Label With {.Name = "Label196"}
         Me.butResetAZM = New Button With {.Name = "butResetAZM"}
         Me.TableLayoutPanel38 = New TableLayoutPanel With {.Name = "TableLayoutPanel38"}

@@ -266,7 +266,6 @@ Partial Public Class TargetPlanTests
     Public Sub ListPastedThenCurveCopiedAndAppended()
         Using p As New TestProject
             OpenTwoWells(p)
-            Click(p.Form.rbSwitchCurve)
             Clipboard.SetText(String.Join(vbCr, "0" & vbTab & "0" & vbTab & "0", "1000" & vbTab & "0" & vbTab & "0", "2000" & vbTab & "10" & vbTab & "90"))
             RightClick(p, Find(p.Root, "CUR`1"))
             p.Answer = "Yes"
