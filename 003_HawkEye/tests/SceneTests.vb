@@ -199,8 +199,8 @@ Public Class SceneTests
 
     ''' <summary>
     ''' Job 26: two casings saved on the work curve (13 3/8 in from the surface to 1000 ft, 9 5/8 in to 2500 ft) are drawn
-    ''' when the file opens, a shoe and a top piece each, the deeper shoe deeper in the scene; Home > Show Casings hides them
-    ''' and shows them again.
+    ''' when the file opens, a shoe and a top piece each, the deeper shoe deeper in the scene; Home > Show Casings hides and
+    ''' shows them.
     ''' </summary>
     <Fact>
     Public Sub CasingsOfTheFileAreShownAndHidden()
@@ -220,9 +220,10 @@ Public Class SceneTests
             Dim pieces() As TVMesh = {f.CasingMesh(0, k), f.CasingMesh(2, k), f.CasingMesh(4, k), f.CasingMesh(6, k)}
             Assert.DoesNotContain(Nothing, pieces)
             Assert.True(pieces(2).GetPosition.y < pieces(0).GetPosition.y)
-            For Each shown As Boolean In {False, True, False}
-                f.rbShowCasings.Checked = shown
-                Assert.All(pieces, Sub(m) Assert.Equal(shown, m.IsMeshEnabled))
+            ' Turned each way once, from the state the settings left (other tests may have saved it off).
+            For i As Integer = 1 To 2
+                f.rbShowCasings.Checked = Not f.rbShowCasings.Checked
+                Assert.All(pieces, Sub(m) Assert.Equal(f.rbShowCasings.Checked, m.IsMeshEnabled))
             Next
         End Using
     End Sub
