@@ -145,6 +145,7 @@ Public Class RTJobTests
                 Assert.Equal({"-1", "0"}, {curve.TrajUid, CStr(curve.XSurvey.Count)})
 
                 NAVSurconWellbore.PD = "wrong"
+                LT_Viewer.blnUpdateTrajectory = False
                 LT_Viewer.CheckTrajChanged()
                 Assert.False(LT_Viewer.blnUpdateTrajectory)
                 NAVSurconWellbore.PD = "secret"

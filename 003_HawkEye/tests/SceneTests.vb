@@ -153,7 +153,7 @@ Public Class SceneTests
             p.Open("Other")
             sngRadius = 50 : sngAngle = 0
             f.OpenHawkEyeFile(Path.Combine(p.Folder, "Scene.HawkEye.mdf"))
-            Assert.Equal(kept(0), sngRadius, 3)
+            Assert.InRange(sngRadius, kept(0) - 0.001F, kept(0) + 0.001F)
             Assert.Equal(kept(1), sngAngle, 5)
         End Using
     End Sub
