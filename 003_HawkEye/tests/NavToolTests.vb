@@ -97,6 +97,8 @@ Public Class NavToolTests
                 RTJobFixture.ClickPlaced(j.Form.btnRefreshVC)
                 Assert.Equal(14, curNAVMotorYield)
                 Assert.Equal({2000.0, 10, 50}, {VirtualCurve.XSurvey(0).MD, VirtualCurve.XSurvey(0).Inc, VirtualCurve.XSurvey(0).Azm})
+                RTJobFixture.ClickPlaced(j.Form.radVirtualCurve)
+                Assert.Equal(3, CInt(j.Form.GridWellData.Tag))
             Finally
                 NavLiveTests.Reset()
             End Try
