@@ -16,12 +16,22 @@ Public Class BHAInput
     Private Sub BHAInput_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         taJob.Fill(ds.tblJOB)
         taBHA.Fill(ds.tblBHAINFO)
-        ' A row added in the grids is for the work curve's job, under which GetBHAData reads the BHA.
+        ' A row added (Add) is for the work curve's job, under which GetBHAData reads the BHA.
         Dim job As String = If(indexWorkCurve = -1, Nothing, CurXSurveys(CStr(indexWorkCurve)).Jobno)
         ds.tblJOB.Columns("Job ID").DefaultValue = job
         ds.tblBHAINFO.Columns("job no id").DefaultValue = job
         gridJob.DataSource = ds.tblJOB
         gridBHA.DataSource = ds.tblBHAINFO
+    End Sub
+
+    ''' <summary>A new row in the shown grid's table, under the job; the user fills it in the grid.</summary>
+    Private Sub btnAdd_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnAdd.Click
+        Dim t As DataTable = If(TabControl1.SelectedTab Is tabJobInfo, CType(ds.tblJOB, DataTable), ds.tblBHAINFO)
+        Try
+            t.Rows.Add(t.NewRow())
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, Text)
+        End Try
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
@@ -30,6 +40,12 @@ Public Class BHAInput
         taJob.Update(ds.tblJOB)
         taBHA.Update(ds.tblBHAINFO)
         Me.DialogResult = DialogResult.OK
+        Close()
+    End Sub
+
+    ''' <summary>Home's BHA Input shows the form without a dialog loop, where a DialogResult alone closes nothing.</summary>
+    Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
+        Close()
     End Sub
 
 End Class

@@ -251,11 +251,12 @@ Partial Module LT_Viewer
 
     ''' <summary>
     ''' Finds the UniqueJob row for the customer and well uid, or creates it, and stores its ID in
-    ''' curJob.pdtID. In the NAV viewer it also fills in missing job, rig, client and middle-company
-    ''' names and writes them back.
+    ''' curJob.pdtID, and the row's Job (the well uid) in curJob.JobNo, the job of the work curve. In the NAV
+    ''' viewer it also fills in missing job, rig, client and middle-company names and writes them back.
     ''' </summary>
     Public Sub GetPdtUid()
         Dim conn As New SqlConnection(GeneralModule.RTConnect)
+        curJob.JobNo = curJob.welluid
         Try
             Dim sql As String = "SELECT * FROM UniqueJob WHERE Company = @Company AND JOB = @Job"
             GeneralModule.OpenSQL_Connection(conn)

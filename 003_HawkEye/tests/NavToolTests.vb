@@ -285,7 +285,7 @@ Public Class NavToolTests
         End Using
     End Sub
 
-    ''' <summary>Job 70: a job row and a BHA row begun in BHA Input's grids (as the user types into the new row) are saved under the work curve's job.</summary>
+    ''' <summary>Job 70: a job row and a BHA row added in BHA Input and typed into its grids are saved under the signed-in job, the work curve's.</summary>
     <Fact>
     Public Sub BhaInputSavesTheRowsUnderTheJob()
         Using j As New RTJobFixture(TypeUsage.NAV)
@@ -294,24 +294,25 @@ Public Class NavToolTests
             Dim f As BHAInput = Application.OpenForms.OfType(Of BHAInput).Single
             For Each g In {f.gridJob, f.gridBHA}
                 f.TabControl1.SelectedTab = CType(g.Parent, TabPage)
-                g.CurrentCell = g.Rows(g.NewRowIndex).Cells(2)
-                g.BeginEdit(False)
-                g.NotifyCurrentCellDirty(True)
+                f.btnAdd.PerformClick()
+                g.CurrentCell = g.Rows(0).Cells(If(g Is f.gridJob, "Company", "BHA #"))
+                g.BeginEdit(True)
+                g.EditingControl.Text = If(g Is f.gridJob, "Acme", "1")
                 g.EndEdit()
             Next
             f.btnOK.PerformClick()
-            f.Close()
+            Assert.True(f.IsDisposed)
             Dim saved As New List(Of String)
-            Using con As New SqlConnection(ConnectString), cmd As New SqlCommand("SELECT [Job ID] FROM tblJOB; SELECT [job no id] FROM tblBHAINFO", con)
+            Using con As New SqlConnection(ConnectString), cmd As New SqlCommand("SELECT [Job ID], Company FROM tblJOB; SELECT [job no id], [BHA #] FROM tblBHAINFO", con)
                 con.Open()
                 Using r = cmd.ExecuteReader
                     Do
-                        While r.Read : saved.Add(CStr(r(0))) : End While
+                        While r.Read : saved.Add(r(0) & " " & r(1)) : End While
                     Loop While r.NextResult
                 End Using
             End Using
-            Dim job As String = CurXSurveys(CStr(indexWorkCurve)).Jobno
-            Assert.Equal({job, job}, saved)
+            Assert.Equal("W-RT1", CurXSurveys(CStr(indexWorkCurve)).Jobno)
+            Assert.Equal({"W-RT1 Acme", "W-RT1 1"}, saved)
         End Using
     End Sub
 End Class
