@@ -1402,7 +1402,7 @@ Partial Public Class Form3D
         Me.TabCurves = New TabPage With {.Name = "TabCurves"}
         Me.TabPictureBoxes = New TabPage With {.Name = "TabPictureBoxes"}
         Me.tabGauges = New TabPage With {.Name = "tabGauges"}
-        Me.PnlNavigator = New Panel With {.Name = "PnlNavigator"}
+        Me.PnlNavigator = New Panel With {.Name = "PnlNavigator", .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink}
         Me.pnlListOfWells = New Panel With {.Name = "pnlListOfWells"}
         Me.pnlSortSlots = New Panel With {.Name = "pnlSortSlots"}
         Me.pnlMessage = New Panel With {.Name = "pnlMessage"}

@@ -403,7 +403,6 @@ Partial Public Class QP_frmPlot
                 TCPic.Left = 0
                 TCPic.Top = HeaderPic.Height
                 TCPic.Width = HeaderPic.Width
-                TCPic.Height = VertsecPic.Height
                 TCPic.Visible = True
                 VertPlotGroup.Enabled = False
                 HorzGroup.Enabled = False
@@ -415,6 +414,7 @@ Partial Public Class QP_frmPlot
                 End With
 
                 ArrangePicBoxes(TL.Width, TL.Height, RESET)
+                TCPic.Height = VertsecPic.Height
                 CheckBox1.Checked = False
                 TC3DisON = True
 

@@ -518,4 +518,27 @@ Partial Public Class TargetPlanTests
             Assert.Equal({1.0, 30}, {CDbl(row("Well_ID")), CDbl(row("Set Depth"))})
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The quick plot's traveling cylinder on the screen: TC draws its rings centred in its box, which spans the plot's
+    ''' pane, and the outer ring's foot is seen there (the main window's navigator, docked at the box's foot, hid it). The
+    ''' plot is left as it opened, on the plan and section.
+    ''' </summary>
+    <Fact>
+    Public Sub QuickPlotTravelingCylinderShowsItsRings()
+        Using p As New TestProject
+            OpenTwoWells(p)
+            QuickPlot(p, Function(f) False, Sub(qp)
+                                                qp.ButTC.PerformClick()
+                                                Application.DoEvents()
+                                                Dim tc As PictureBox = qp.TCPic, r As Integer = CInt(0.85 * Math.Min(tc.Width, tc.Height) / 2)
+                                                Assert.Equal(qp.VertsecPic.Height, tc.Height)
+                                                Using bmp As New Drawing.Bitmap(tc.Width, tc.Height), g As Drawing.Graphics = Drawing.Graphics.FromImage(bmp)
+                                                    g.CopyFromScreen(tc.PointToScreen(Drawing.Point.Empty), Drawing.Point.Empty, bmp.Size)
+                                                    Assert.Contains(True, From dy In Enumerable.Range(-3, 7) Let c = bmp.GetPixel(tc.Width \ 2 - 10, tc.Height \ 2 + r + dy) Select c.B > 200 AndAlso c.B - c.R > 60)
+                                                End Using
+                                                qp.butPVH.PerformClick()
+                                            End Sub)
+        End Using
+    End Sub
 End Class
