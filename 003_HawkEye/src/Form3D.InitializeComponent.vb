@@ -1564,10 +1564,11 @@ Partial Public Class Form3D
         Me.FlowLayoutWP.Controls.AddRange({Me.grpWellPlanningMode, Me.grpWellPlan, Me.grpWellPlanning})
         Me.RTMode.Dock = DockStyle.Fill : Me.rbRTTab.Controls.Add(Me.RTMode)
         Me.RTMode.Controls.AddRange({Me.grpRT, Me.grpRTConfig, Me.pnlRTSettings})
-        ' The real-time settings, the playback controls and the RT log sit on pnlRTSettings, which RT and NAV move to the Home tab.
+        ' The real-time settings, the RT log and the playback controls sit on pnlRTSettings, which RT and NAV move to the Home tab
+        ' (the RT log ahead of the playback controls, which reach past the ribbon's right edge).
         For Each pnl As Panel In {Me.pnlRTSettings, Me.pnlRTPlayback} : pnl.AutoSize = True : pnl.AutoSizeMode = AutoSizeMode.GrowAndShrink : Next
         Me.pnlRTPlayback.Controls.Add(Me.rbPlayback)
-        Me.pnlRTSettings.Controls.Add(Flow(DockStyle.None, Me.rbRTSettings, Me.pnlRTPlayback, Me.rbRTLog))
+        Me.pnlRTSettings.Controls.Add(Flow(DockStyle.None, Me.rbRTSettings, Me.rbRTLog, Me.pnlRTPlayback))
         Me.FlowLayoutHelp.Dock = DockStyle.Fill : Me.rbHelpTab.Controls.Add(Me.FlowLayoutHelp)
         Me.FlowLayoutHelp.Controls.AddRange({Me.Quickstart, Me.Usersguide, Me.TutorialVideos, Me.AboutHawkEye, Me.CheckforUpdates, Me.DownloadUSshapeFiles, Me.DownloadFlagsFolder, Me.ShowHotKeyMap})
         For Each pnl As Panel In {Me.FlowLayoutHome, Me.FlowLayoutPanel1, Me.FlowLayoutPanel2, Me.grpSpecialTools, Me.FlowLayoutWP, Me.RTMode, Me.FlowLayoutHelp}

@@ -127,16 +127,23 @@ Public Class RTLiveTests
     ''' Job 60: the job's time log of today, fetched day by day by the start's time-log thread, opens in the log viewer
     ''' that RT Log shows: its first template's track holds the log's channels with the rows' values, on scales that
     ''' hold them (the template was made at the job's load, before the day's rows came), and the viewer lists a readout
-    ''' for each mapped channel (the log's DEPT as the hole depth).
+    ''' for each mapped channel (the log's DEPT as the hole depth). RT Log sits on the Home ribbon's row within the
+    ''' form's width left of the ribbon's minimize button, where the RT start puts it.
     ''' </summary>
     <Fact>
     Public Sub RTLogShowsTheJobsLogInTheLogViewer()
         Using j As New RTJobFixture
             Feed(j, True, TodaysRows)
             LoadJob(j)
+            j.Form.SetupInterfacesForHawkEyeRT()
             j.Form.CreateThreadForTimeLog()
             j.Form.ThreadTime.Join()
-            RTJobFixture.Click(j.Form.rbRTLog)
+            Dim ctl As Windows.Forms.Control = j.Form.rbRTLog, x As Integer = 0
+            Do Until ctl Is j.Form.FlowLayoutHome
+                x += ctl.Left : ctl = ctl.Parent
+            Loop
+            Assert.InRange(x + j.Form.rbRTLog.Width, 1, j.Form.ClientSize.Width - j.Form.MinimizeButton.Width)
+            RTJobFixture.ClickPlaced(j.Form.rbRTLog)
             Using LoggerScreen
                 Assert.True(LoggerScreen.Visible)
                 Dim track = HawkeyeLog.CurrentLogDefinition.TracksCollection(1).LogTrackSettings
