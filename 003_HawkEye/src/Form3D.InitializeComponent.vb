@@ -1835,6 +1835,9 @@ Partial Public Class Form3D
         Next
         Me.cmbCriticality.Items.AddRange({"1", "2", "3", "4", "5"})
         Me.cmbSpeed.Items.AddRange({"1 sec", "10 sec", "30 sec", "1 min", "5 min", "10 min", "30 min", "1 hour", "2 hour", "6 hour", "12 hour", "1 day"})
+        For Each cb In {Me.cmbActInput, Me.cmbActNextInput}
+            cb.Items.AddRange({"Rotate", "Slide"})
+        Next
         NameCaptions(Me)
         For Each cms In {Me.ContextMenuForGrid, Me.ContextMenuForProject, Me.ContextMenuForProposalCurve, Me.ContextMenuForTL, Me.ContextMenuForWayPoint, Me.ContextMenu3DProperties, Me.ContextMenuGridFunctions, Me.ContextMenuForTargets, Me.mnuPrimary, Me.mnuEllipsoidMode, Me.mnuISCWSADisplays, Me.ContextMenuSlotNode, Me.ContextMenuForWorkCurve, Me.ContextMenuForStruct, Me.ContextMenuForField, Me.ContextMenuForProjections, Me.ContextMenuForRoot}
             NameCaptions(cms.Items)

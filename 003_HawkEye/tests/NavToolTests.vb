@@ -61,7 +61,7 @@ Public Class NavToolTests
         Using j As New RTJobFixture(TypeUsage.NAV)
             SignInAs(j, UserRightsEnum.DD_Driller)
             Dim f As Form3D = j.Form
-            f.cmbActInput.Text = "Slide" : f.txtEndMDInput.Text = "2100" : f.txtTargetTFInput.Text = "45" : f.txtWOBInput.Text = "20"
+            f.cmbActInput.SelectedItem = "Slide" : f.txtEndMDInput.Text = "2100" : f.txtTargetTFInput.Text = "45" : f.txtWOBInput.Text = "20"
             f.txtDiffPressInput.Text = "300" : f.txtRPMInput.Text = "0" : f.txtSPM1Input.Text = "90" : f.txtMYInput.Text = "12"
             f.rtbDDComment.Text = "hold 45R"
             RTJobFixture.ClickPlaced(f.btnAcceptCurSP)
