@@ -54,7 +54,7 @@ Public Class NavToolTests
 
     ''' <summary>
     ''' Job 66: the DD accepts the current set point, the driller's poll shows it, the driller confirms, and the DD's
-    ''' poll shows the acknowledgement; the server keeps the set point with both accounts.
+    ''' poll shows the acknowledgement; the server keeps the set point with both accounts. The driller sees it on his page.
     ''' </summary>
     <Fact>
     Public Sub SetPointAcceptedByTheDDIsConfirmedByTheDriller()
@@ -69,6 +69,7 @@ Public Class NavToolTests
 
             f.CheckNewSetPointsForDriller(1)
             Assert.Equal({"Slide", "2100", "45", "hold 45R", "Confirm"}, {f.DCurActivity.Text, f.DCurEndMD.Text, f.DCurTargetTF.Text, f.txtDDComment.Text, f.btnDrillerConfirm.Text})
+            Assert.True({f.DCurActivity, f.DCurEndMD, f.txtDDComment, f.btnDrillerConfirm}.All(Function(c) f.tabDrillerSP.Contains(c)) AndAlso f.TabSetPoints.Contains(f.txtDrillerACK), "the driller's set point on his page, the acknowledgement on the DD's")
             RTJobFixture.ClickPlaced(f.btnDrillerConfirm)
             f.CheckConfirmationFromDriller(1)
             Assert.Equal("Acknowledged", f.txtDrillerACK.Text)
