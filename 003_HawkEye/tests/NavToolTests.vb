@@ -54,14 +54,14 @@ Public Class NavToolTests
 
     ''' <summary>
     ''' Job 66: the DD accepts the current set point, the driller's poll shows it, the driller confirms, and the DD's
-    ''' poll shows the acknowledgement; the server keeps the set point with both accounts.
+    ''' poll shows the acknowledgement; the server keeps the set point with both accounts. The driller sees it on his page.
     ''' </summary>
     <Fact>
     Public Sub SetPointAcceptedByTheDDIsConfirmedByTheDriller()
         Using j As New RTJobFixture(TypeUsage.NAV)
             SignInAs(j, UserRightsEnum.DD_Driller)
             Dim f As Form3D = j.Form
-            f.cmbActInput.Text = "Slide" : f.txtEndMDInput.Text = "2100" : f.txtTargetTFInput.Text = "45" : f.txtWOBInput.Text = "20"
+            f.cmbActInput.SelectedItem = "Slide" : f.txtEndMDInput.Text = "2100" : f.txtTargetTFInput.Text = "45" : f.txtWOBInput.Text = "20"
             f.txtDiffPressInput.Text = "300" : f.txtRPMInput.Text = "0" : f.txtSPM1Input.Text = "90" : f.txtMYInput.Text = "12"
             f.rtbDDComment.Text = "hold 45R"
             RTJobFixture.ClickPlaced(f.btnAcceptCurSP)
@@ -69,6 +69,7 @@ Public Class NavToolTests
 
             f.CheckNewSetPointsForDriller(1)
             Assert.Equal({"Slide", "2100", "45", "hold 45R", "Confirm"}, {f.DCurActivity.Text, f.DCurEndMD.Text, f.DCurTargetTF.Text, f.txtDDComment.Text, f.btnDrillerConfirm.Text})
+            Assert.True({f.DCurActivity, f.DCurEndMD, f.txtDDComment, f.btnDrillerConfirm}.All(Function(c) f.tabDrillerSP.Contains(c)) AndAlso f.TabSetPoints.Contains(f.txtDrillerACK), "the driller's set point on his page, the acknowledgement on the DD's")
             RTJobFixture.ClickPlaced(f.btnDrillerConfirm)
             f.CheckConfirmationFromDriller(1)
             Assert.Equal("Acknowledged", f.txtDrillerACK.Text)
