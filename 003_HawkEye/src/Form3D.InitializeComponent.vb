@@ -979,7 +979,7 @@ Partial Public Class Form3D
         Me.rbRecentFiles = New ToolStripMenuItem With {.Name = "rbRecentFiles"}
         Me.rbGCreate = New Button With {.Name = "rbGCreate"}
         Me.ToolStripSeparator19 = New ToolStripSeparator With {.Name = "ToolStripSeparator19"}
-        Me.Saveandexit = New ToolStripMenuItem With {.Name = "Saveandexit"}
+        Me.Saveandexit = New ToolStripMenuItem With {.Name = "Saveandexit", .Text = "Save and Exit"}
         Me.PBPause = New Button With {.Name = "PBPause"}
         Me.PBPlay = New Button With {.Name = "PBPlay"}
         Me.PBMoveForward = New Button With {.Name = "PBMoveForward"}
