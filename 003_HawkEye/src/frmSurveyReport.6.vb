@@ -467,8 +467,8 @@ Partial Public Class frmSurveyReport
             Dim Ruticz As String
             Dim FirstTime As Boolean = False
             Dim drCount As Integer
-            Dim InfoS1 As InfoStation = Nothing
-            Dim InfoS2 As InfoStation = Nothing
+            Dim InfoS1 As New InfoStation
+            Dim InfoS2 As New InfoStation
             ' Each InfoStation is refilled from the current row before GetProximityInfo uses it.
             Do While Not RowsIter + StartSurv > Jb
                 Dim dr = CompRows(RowsIter)

@@ -78,7 +78,7 @@ Public Class SurveyReportTests
     ''' Job 47 on well A: Interpolated Survey (250 ft on the straight parts, the 100 ft default in the build) exports
     ''' stations at those steps; Critical Points keeps them; the Anticollision Report against well B (ticked, Create Report,
     ''' regenerate Yes) finds well B 845.71 ft from well A's 2500 ft station, at its 2139.34 ft, as the proximity panel
-    ''' does, and Export CSV writes those distances; the Criticality Report lists the same eight stations.
+    ''' does, and Export CSV and Excel write those distances; the Criticality Report lists the same eight stations.
     ''' </summary>
     <Fact>
     Public Sub InterpolatedCriticalLeastDistanceAndDistanceReports()
@@ -106,6 +106,8 @@ Public Class SurveyReportTests
                                             least = rows(r).Select(Function(x) x.ItemArray.OfType(Of Double).Select(Function(v) Math.Round(v, 2)).ToArray).ToArray   ' the next report clears the rows
                                             target = Path.Combine(p.Folder, "L.csv")
                                             r.btnExport.PerformClick()
+                                            target = Path.Combine(p.Folder, "L.xlsx")
+                                            r.Button1.PerformClick()
                                             Application.DoEvents()                                       ' the preview drawn
                                             r.radDistanceReport.PerformClick()
                                             compareB(r)
@@ -124,6 +126,9 @@ Public Class SurveyReportTests
             Dim exported = File.ReadAllLines(Path.Combine(p.Folder, "L.csv")), heads = exported(0).Split(","c).ToList
             Dim row2500 = exported.Skip(1).Select(Function(l) l.Split(","c)).Single(Function(c) c(heads.IndexOf("From MD")) = "2500.00")
             Assert.Equal({"845.71", "2139.34"}, {row2500(heads.IndexOf("Between Centers")), row2500(heads.IndexOf("To MD"))})
+            Using x As New OfficeOpenXml.ExcelPackage(New FileInfo(Path.Combine(p.Folder, "L.xlsx")))
+                Assert.Contains(x.Workbook.Worksheets.SelectMany(Function(ws) ws.Cells), Function(c) c.Text = "845.71")
+            End Using
             Assert.Equal(8, dist)
             Assert.DoesNotContain("Error", p.Shown)   ' no page of the previews failed
         End Using
