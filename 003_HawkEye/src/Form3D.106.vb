@@ -524,11 +524,11 @@ Partial Public Class Form3D
         If intViewer = TypeUsage.Field Then CheckAndGetUpdateTips()
     End Sub
 
-    ''' <summary>The split (datasheet) view: the main container under the ribbon, the splitters at their saved distances.</summary>
+    ''' <summary>The split (datasheet) view: the main container under the ribbon, the drill-hole panel as Show Drill Hole leaves it, the splitters at their saved distances.</summary>
     Public Sub SetCaseView7(ByVal strView As String)
         AdjustMainContainer()
         Try
-            SplitContainer1.Panel1Collapsed = False
+            SplitContainer1.Panel1Collapsed = Not ShowDrillHole
             If SplitContainer1Dis > 0 AndAlso SplitContainer1Dis < SplitContainer1.Width Then SplitContainer1.SplitterDistance = SplitContainer1Dis
             Dim d As Integer = If(RightTab.SelectedTab Is tabSurvey, SixthContainerTabSurvey, SixthContainerDis)
             If d > SixthContainer.Panel1MinSize AndAlso d < SixthContainer.Width - SixthContainer.Panel2MinSize Then SixthContainer.SplitterDistance = d
