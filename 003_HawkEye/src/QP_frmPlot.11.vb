@@ -425,6 +425,9 @@ Partial Public Class QP_frmPlot
                 arrangeProjectionForms()
                 SetTC3Dposition(MyGraphs.TC3dPos, TC3DPosition.TCpanel)
         End Select
+        Dim PlotArea As New Size
+        SETORIENTATION(PlotArea.Width, PlotArea.Height)
+        ArrangePicBoxes(PlotArea.Width, PlotArea.Height, RESET)
 
         ' In the 3D view, the vertical and horizontal option groups are swapped for TCGroup, which
         ' takes their combined area.

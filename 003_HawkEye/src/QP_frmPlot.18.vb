@@ -139,8 +139,13 @@ Partial Public Class QP_frmPlot
         H = ClientSize.Height - HeaderPic.Height - FooterPic.Height
     End Sub
 
-    ''' <summary>Places header, plan, section and footer in the plot area: side by side in landscape, stacked in portrait.</summary>
+    ''' <summary>
+    ''' Places header, plan, section and footer in the plot area: side by side in landscape, stacked in portrait, a view
+    ''' of one plot over the whole area. The plan-only and TC views clear the section's border, so its plot and log track
+    ''' header go back into it.
+    ''' </summary>
     Public Sub ArrangePicBoxes(ByVal W As Integer, ByVal H As Integer, ByVal RESET As Boolean)
+        If VertsecPic.Parent IsNot VertBorder Then VertBorder.Controls.AddRange({VertsecPic, TRACKHEADERPIC})
         HeaderPic.SetBounds(0, 0, W, HeaderPic.Height)
         FooterPic.SetBounds(0, HeaderPic.Height + H, W, FooterPic.Height)
         Dim both As Boolean = XYBorder.Visible AndAlso VertBorder.Visible AndAlso MyGraphs.PlotDisplayType <> PlotDisplay.Traveling_Cylinder

@@ -521,14 +521,15 @@ Partial Public Class TargetPlanTests
 
     ''' <summary>
     ''' The quick plot's traveling cylinder on the screen: TC draws its rings centred in its box, which spans the plot's
-    ''' pane, and the outer ring's foot is seen there (the main window's navigator, docked at the box's foot, hid it). The
-    ''' plot is left as it opened, on the plan and section.
+    ''' pane, and the outer ring's foot is seen there (the main window's navigator, docked at the box's foot, hid it). P-VH
+    ''' then shows the plan and section as the plot opened with them (the TC view had taken the section's plot away).
     ''' </summary>
     <Fact>
     Public Sub QuickPlotTravelingCylinderShowsItsRings()
         Using p As New TestProject
             OpenTwoWells(p)
             QuickPlot(p, Function(f) False, Sub(qp)
+                                                Dim opened() As Drawing.Rectangle = {qp.XYBorder.Bounds, qp.VertBorder.Bounds}
                                                 qp.ButTC.PerformClick()
                                                 Application.DoEvents()
                                                 Dim tc As PictureBox = qp.TCPic, r As Integer = CInt(0.85 * Math.Min(tc.Width, tc.Height) / 2)
@@ -538,6 +539,8 @@ Partial Public Class TargetPlanTests
                                                     Assert.Contains(True, From dy In Enumerable.Range(-3, 7) Let c = bmp.GetPixel(tc.Width \ 2 - 10, tc.Height \ 2 + r + dy) Select c.B > 200 AndAlso c.B - c.R > 60)
                                                 End Using
                                                 qp.butPVH.PerformClick()
+                                                Assert.Same(qp.VertBorder, qp.VertsecPic.Parent)
+                                                Assert.Equal(opened, {qp.XYBorder.Bounds, qp.VertBorder.Bounds})
                                             End Sub)
         End Using
     End Sub
