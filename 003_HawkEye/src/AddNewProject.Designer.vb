@@ -8,14 +8,14 @@ Partial Class AddNewProject
         Me.txtName = New TextBox With {.Name = "txtName", .Location = New Point(125, 12), .Size = New Size(190, 20)}
         Me.chkTrueNorth = New RadioButton With {.Name = "chkTrueNorth", .Text = "True north", .Location = New Point(125, 40), .Size = New Size(90, 20)}
         Me.chkGridNorth = New RadioButton With {.Name = "chkGridNorth", .Text = "Grid north", .Location = New Point(220, 40), .Size = New Size(95, 20)}
-        Me.chkKeepCurAzms = New CheckBox With {.Name = "chkKeepCurAzms", .Text = "Keep the azimuths of the curves", .Location = New Point(125, 62), .Size = New Size(190, 20)}
+        Me.chkKeepCurAzms = New CheckBox With {.Name = "chkKeepCurAzms", .Text = "Keep the azimuths of the curves", .Location = New Point(12, 62), .Size = New Size(303, 20)}
         Me.lblLinearUnit = New Label With {.Name = "lblLinearUnit", .Text = "Linear unit:", .Location = New Point(12, 91), .Size = New Size(110, 20)}
         Me.cmbLinearUnit = New ComboBox With {.Name = "cmbLinearUnit", .DropDownStyle = ComboBoxStyle.DropDownList, .Location = New Point(125, 88), .Size = New Size(190, 21)}
         Me.lblGeodeticUnit = New Label With {.Name = "lblGeodeticUnit", .Text = "Geodetic unit:", .Location = New Point(12, 118), .Size = New Size(110, 20)}
         Me.cmbGeodeticUnit = New ComboBox With {.Name = "cmbGeodeticUnit", .DropDownStyle = ComboBoxStyle.DropDownList, .Location = New Point(125, 115), .Size = New Size(190, 21)}
         Me.lblCasingUnit = New Label With {.Name = "lblCasingUnit", .Text = "Casing unit:", .Location = New Point(12, 145), .Size = New Size(110, 20)}
         Me.cmbCasingUnit = New ComboBox With {.Name = "cmbCasingUnit", .DropDownStyle = ComboBoxStyle.DropDownList, .Location = New Point(125, 142), .Size = New Size(190, 21)}
-        Me.lblRefTVD = New Label With {.Name = "lblRefTVD", .Text = "Reference TVD to MSL:", .Location = New Point(12, 172), .Size = New Size(110, 20)}
+        Me.lblRefTVD = New Label With {.Name = "lblRefTVD", .Text = "Reference TVD to MSL:", .Location = New Point(12, 165), .Size = New Size(110, 30)}
         Me.txtRefTVD = New TextBox With {.Name = "txtRefTVD", .Location = New Point(125, 169), .Size = New Size(190, 20)}
         Me.btnSetProjectGeodetics = New Button With {.Name = "btnSetProjectGeodetics", .Text = "Geodetics...", .Location = New Point(12, 200), .Size = New Size(100, 23)}
         Me.btnOK = New Button With {.Name = "btnOK", .Text = "OK", .Location = New Point(159, 200)}

@@ -383,7 +383,7 @@ Partial Public Class Form3D
             Case 1
                 Dim strNewHawkEyeFilePath As String
 
-                strNewHawkEyeFilePath = SaveDialog("Hawkeye.mdf", "Form3DSettings", "DoubleClickedFilePath", "", True, True, "", "Create New Hawkeye Project")
+                strNewHawkEyeFilePath = SaveDialog("HawkEye.mdf", "Form3DSettings", "DoubleClickedFilePath", "", True, True, "", "Create New Hawkeye Project")
 
                 If strNewHawkEyeFilePath <> "" Then
 

@@ -649,7 +649,7 @@ Partial Public Class Form3D
         Me.SlotsTableAdapter = New Dataset_TargetTableAdapters.SlotsTableAdapter
         Me.cmbReferencedCurve = New ComboBox With {.Name = "cmbReferencedCurve"}
         Me.chlProComparedCurves = New CheckedListBox With {.Name = "chlProComparedCurves"}
-        Me.mnuProCreateNewStruct = New ToolStripMenuItem With {.Name = "mnuProCreateNewStruct"}
+        Me.mnuProCreateNewStruct = New ToolStripMenuItem With {.Name = "mnuProCreateNewStruct", .Text = "Create New Structure"}
         Me.mnuAddCurrentStructure = New ToolStripMenuItem With {.Name = "mnuAddCurrentStructure"}
         Me.cmbRefCurveForSepFactor = New ComboBox With {.Name = "cmbRefCurveForSepFactor"}
         Me.mnuToggleAllStruct = New ToolStripMenuItem With {.Name = "mnuToggleAllStruct"}
@@ -940,13 +940,13 @@ Partial Public Class Form3D
         Me.Label168 = New Label With {.Name = "Label168"}
         Me.rbHelpTab = New TabPage With {.Name = "rbHelpTab"}
         Me.AboutHawkEye = New Button With {.Name = "AboutHawkEye"}
-        Me.Usersguide = New Button With {.Name = "Usersguide"}
+        Me.Usersguide = New Button With {.Name = "Usersguide", .Text = "Users Guide"}
         Me.Quickstart = New Button With {.Name = "Quickstart"}
         Me.TutorialVideos = New Button With {.Name = "TutorialVideos"}
         Me.ShowHotKeyMap = New Button With {.Name = "ShowHotKeyMap"}
         Me.DownloadFlagsFolder = New Button With {.Name = "DownloadFlagsFolder"}
-        Me.DownloadUSshapeFiles = New Button With {.Name = "DownloadUSshapeFiles"}
-        Me.CheckforUpdates = New Button With {.Name = "CheckforUpdates"}
+        Me.DownloadUSshapeFiles = New Button With {.Name = "DownloadUSshapeFiles", .Text = "Download US Shape Files"}
+        Me.CheckforUpdates = New Button With {.Name = "CheckforUpdates", .Text = "Check for Updates"}
         Me.MinimizeButton = New Button With {.Name = "MinimizeButton"}
         Me.mnuPrimary = New ContextMenuStrip With {.Name = "mnuPrimary"}
         Me.rbNewProjectWizard = New ToolStripMenuItem With {.Name = "rbNewProjectWizard"}
@@ -962,7 +962,7 @@ Partial Public Class Form3D
         Me.ToolStripSeparator12 = New ToolStripSeparator With {.Name = "ToolStripSeparator12"}
         Me.saveasexportproject = New ToolStripMenuItem With {.Name = "saveasexportproject"}
         Me.SaveCurrentProject = New ToolStripMenuItem With {.Name = "SaveCurrentProject"}
-        Me.ExportoWinserve = New ToolStripMenuItem With {.Name = "ExportoWinserve"}
+        Me.ExportoWinserve = New ToolStripMenuItem With {.Name = "ExportoWinserve", .Text = "Export to WinSERVE"}
         Me.SendToServer = New ToolStripMenuItem With {.Name = "SendToServer"}
         Me.ToolStripSeparator13 = New ToolStripSeparator With {.Name = "ToolStripSeparator13"}
         Me.ExportCurrentCurve = New ToolStripMenuItem With {.Name = "ExportCurrentCurve"}
@@ -971,7 +971,7 @@ Partial Public Class Form3D
         Me.MMS = New ToolStripMenuItem With {.Name = "MMS"}
         Me.SAYWINSERVE = New ToolStripMenuItem With {.Name = "SAYWINSERVE"}
         Me.ExportCurrentToCSV = New ToolStripMenuItem With {.Name = "ExportCurrentToCSV"}
-        Me.ImportSAYfile = New ToolStripMenuItem With {.Name = "ImportSAYfile"}
+        Me.ImportSAYfile = New ToolStripMenuItem With {.Name = "ImportSAYfile", .Text = "Import SAY File"}
         Me.ImportTextFiles = New ToolStripMenuItem With {.Name = "ImportTextFiles"}
         Me.ImportCOMPASSTextFile = New ToolStripMenuItem With {.Name = "ImportCOMPASSTextFile"}
         Me.ToolStripSeparator14 = New ToolStripSeparator With {.Name = "ToolStripSeparator14"}
@@ -1351,10 +1351,10 @@ Partial Public Class Form3D
         Me.MenuItem13 = New Xceed.SmartUI.Controls.MenuBar.MenuItem
         Me.tolSetAsNewProposal = New ToolStripMenuItem With {.Name = "tolSetAsNewProposal"}
         Me.Timer2 = New Timer(components)
-        Me.mnuCallGeoDetics = New ToolStripMenuItem With {.Name = "mnuCallGeoDetics"}
+        Me.mnuCallGeoDetics = New ToolStripMenuItem With {.Name = "mnuCallGeoDetics", .Text = "Geodetics"}
         Me.ContextMenuForProject = New ContextMenuStrip With {.Name = "ContextMenuForProject"}
         Me.mnuEditProject = New ToolStripMenuItem With {.Name = "mnuEditProject"}
-        Me.mnuDeleteThisProject = New ToolStripMenuItem With {.Name = "mnuDeleteThisProject"}
+        Me.mnuDeleteThisProject = New ToolStripMenuItem With {.Name = "mnuDeleteThisProject", .Tag = "Delete This Project"}
         Me.MenuItem11 = New Xceed.SmartUI.Controls.MenuBar.MenuItem
         Me.BittoSensorGroup = New GroupBox With {.Name = "BittoSensorGroup"}
         Me.MenuItem12 = New Xceed.SmartUI.Controls.MenuBar.MenuItem

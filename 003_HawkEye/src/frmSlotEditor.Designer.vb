@@ -12,10 +12,10 @@ Partial Class frmSlotEditor
         Me.txtNorthing = New TextBox With {.Name = "txtNorthing", .Location = New Point(100, 64), .Size = New Size(180, 20)}
         Me.lblElevation = New Label With {.Name = "lblElevation", .Text = "Elevation:", .Location = New Point(12, 93), .Size = New Size(85, 20)}
         Me.txtElevation = New TextBox With {.Name = "txtElevation", .Location = New Point(100, 90), .Size = New Size(180, 20)}
-        Me.chkAddWorkCurve = New CheckBox With {.Name = "chkAddWorkCurve", .Text = "Add survey curve:", .Checked = True, .Location = New Point(12, 120), .Size = New Size(130, 20)}
-        Me.txtSurveyCurveName = New TextBox With {.Name = "txtSurveyCurveName", .Text = "Survey", .Location = New Point(145, 119), .Size = New Size(135, 20)}
-        Me.chkAddProposalCurve = New CheckBox With {.Name = "chkAddProposalCurve", .Text = "Add proposal curve:", .Checked = True, .Location = New Point(12, 146), .Size = New Size(130, 20)}
-        Me.txtPropCurveName = New TextBox With {.Name = "txtPropCurveName", .Text = "Plan", .Location = New Point(145, 145), .Size = New Size(135, 20)}
+        Me.chkAddWorkCurve = New CheckBox With {.Name = "chkAddWorkCurve", .Text = "Add survey curve:", .Checked = True, .Location = New Point(12, 120), .Size = New Size(150, 20)}
+        Me.txtSurveyCurveName = New TextBox With {.Name = "txtSurveyCurveName", .Text = "Survey", .Location = New Point(165, 119), .Size = New Size(115, 20)}
+        Me.chkAddProposalCurve = New CheckBox With {.Name = "chkAddProposalCurve", .Text = "Add proposal curve:", .Checked = True, .Location = New Point(12, 146), .Size = New Size(150, 20)}
+        Me.txtPropCurveName = New TextBox With {.Name = "txtPropCurveName", .Text = "Plan", .Location = New Point(165, 145), .Size = New Size(115, 20)}
         Me.btnOK = New Button With {.Name = "btnOK", .Text = "OK", .Location = New Point(124, 176)}
         Me.btnCancel = New Button With {.Name = "btnCancel", .Text = "Cancel", .DialogResult = DialogResult.Cancel, .Location = New Point(205, 176)}
         Me.Controls.AddRange(New Control() {Me.lblName, Me.txtName, Me.lblEasting, Me.txtEasting, Me.lblNorthing, Me.txtNorthing, Me.lblElevation, Me.txtElevation, Me.chkAddWorkCurve, Me.txtSurveyCurveName, Me.chkAddProposalCurve, Me.txtPropCurveName, Me.btnOK, Me.btnCancel})
