@@ -119,10 +119,10 @@ Public Class ProjectFileTests
             Open(p, "Alpha")
             a.File(Path.Combine(p.Folder, "Beta"))
             p.Form.NewDatabase.PerformClick()
-            Dim beta As String = Path.Combine(p.Folder, "Beta.Hawkeye.mdf")
+            Dim beta As String = Path.Combine(p.Folder, "Beta.HawkEye.mdf")
             Assert.True(File.Exists(beta))
             Assert.Equal(beta, HawkEyeFilePath)
-            Assert.Equal("Beta.Hawkeye.mdf", p.Root.Text)
+            Assert.Equal("Beta.HawkEye.mdf", p.Root.Text)
             Assert.Equal("Beta", p.Root.Items(0).Text)
             Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
         End Using
@@ -169,7 +169,10 @@ Public Class ProjectFileTests
         End Using
     End Function
 
-    ''' <summary>Merge from the File menu: the fields and projects of a second file are added to the open one and shown.</summary>
+    ''' <summary>
+    ''' Merge from the File menu: the fields and projects of a second file are added to the open one and shown; the merged
+    ''' project, never opened, offers only Delete This Project on its menu, which takes it out of the file.
+    ''' </summary>
     <Fact>
     Public Sub MergeASecondProjectFile()
         Using p As New TestProject, a As New Answers(p)
@@ -180,6 +183,11 @@ Public Class ProjectFileTests
             Assert.Equal({"Alpha", "Beta"}, Column(alpha, "SELECT Project_Name FROM tblProjects ORDER BY Project_Name"))
             Assert.Equal({"Alpha", "Beta"}, Column(alpha, "SELECT Field_Name FROM WinField ORDER BY Field_Name"))
             Assert.Equal({"Alpha", "Beta"}, p.Root.Items.Cast(Of SmartItem).Select(Function(n) n.Text).OrderBy(Function(t) t).ToArray)
+            p.Answer = "Yes"
+            Expand(Find(p, "Beta", "FIE"))
+            Menu(p, Find(p, "Beta", "PRO"), "mnuDeleteThisProject")
+            Assert.Equal({"mnuDeleteThisProject"}, p.Form.ContextMenuForProject.Items.Cast(Of ToolStripItem).Where(Function(i) i.Available).Select(Function(i) i.Name).ToArray)
+            Assert.Equal({"Alpha"}, Column(alpha, "SELECT Project_Name FROM tblProjects"))
             Assert.True(a.AllUsed)
         End Using
     End Sub
