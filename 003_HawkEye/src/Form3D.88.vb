@@ -57,7 +57,7 @@ Partial Public Class Form3D
             If OpenedHawkeyeFiles.Count > 0 Then
                 ' This walks backwards so that removing an entry does not shift the indices still
                 ' to be checked.
-                For i = OpenedHawkeyeFiles.Count - 1 To 1 Step -1
+                For i = OpenedHawkeyeFiles.Count To 1 Step -1
                     If OpenedHawkeyeFiles(i).ToString = FilePath Then
                         OpenedHawkeyeFiles.Remove(i)
                     End If

@@ -129,15 +129,18 @@ Public Class ProjectFileTests
     End Sub
 
     ''' <summary>
-    ''' Open from the ribbon, then from the recent files list and the recent projects list: each opens its file, and the
-    ''' lists show the newest file and project on top; Alpha's target is read from Alpha, not from the file open before.
+    ''' Open from the ribbon (twice, the file listed once), then from the recent files list and the recent projects list:
+    ''' each opens its file, and the lists show the newest file and project on top; Alpha's target is read from Alpha, not
+    ''' from the file open before.
     ''' </summary>
     <Fact>
     Public Sub OpenFromTheRibbonAndTheRecentLists()
         Using p As New TestProject, a As New Answers(p)
             Dim alpha As String = Open(p, "Alpha"), beta As String = Open(p, "Beta")
-            a.File(alpha)
-            p.Form.OpenHawkDB.PerformClick()
+            For Each k In {1, 2}
+                a.File(alpha)
+                p.Form.OpenHawkDB.PerformClick()
+            Next
             Assert.Equal("Alpha.HawkEye.mdf", p.Root.Text)
             Assert.Equal("Alpha Target", p.Form.XTARGETS(1).TargetInfo.NAME)
             Dim files = p.Form.rbRecentFiles.DropDownItems.Cast(Of ToolStripItem).ToArray
