@@ -1924,7 +1924,9 @@ Partial Public Class Form3D
         AddHandler Me.GridWellData.MouseWheel, AddressOf Form3D_MouseWheel
         AddHandler Me.Picture0.Resize, AddressOf Picture0_SizeChanged
         AddHandler Me.EDITTARGETGROUP.MouseHover, AddressOf BittoSensorGroup_MouseHover
-        AddHandler Me.mnuEmptyPaste.Click, AddressOf ItemCurves_Click
+        For Each it In {Me.mnuEmptyPaste, Me.mnuWorkPaste, Me.mnuPropPaste, Me.mnuWorkAppend, Me.mnuPropAppend}
+            AddHandler it.Click, AddressOf ItemCurves_Click
+        Next
         For Each btn In {Me.rbMDProjection, Me.TVD, Me.Nudge, Me.Slant, Me.Aligned, Me.Horizontal, Me.BOT, Me.rbAppend, Me.btnFieldMode}
             AddHandler btn.Click, AddressOf ProjectionTools_Click
         Next

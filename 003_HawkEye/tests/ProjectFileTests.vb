@@ -366,7 +366,8 @@ Public Class ProjectFileTests
 
     ''' <summary>
     ''' A slot's menu: edit the slot, add a survey and a plan to it, make it the reference slot, paste a copied curve into
-    ''' it, delete another slot with its curves: each change is in the file and in the tree.
+    ''' it (and append it to a plan from the plan's menu), delete another slot with its curves: each change is in the file
+    ''' and in the tree.
     ''' </summary>
     <Fact>
     Public Sub SlotMenu()
@@ -397,6 +398,8 @@ Public Class ProjectFileTests
             Menu(p, Find(p, "Default Slot", "SLO"), "mnuPasteCopiedCurve")
             Assert.Equal({"0", "500", "1000"}, Column(alpha, "SELECT MD FROM SURVEYS s JOIN survinfo i ON i.Well_ID = s.Well_ID WHERE i.Wellpath_NAME = 'B-1 MWD Copy' ORDER BY MD"))
             Assert.Equal({"B-1 MWD Copy"}, Find(p, "Default Slot", "SLO").Items.Cast(Of SmartItem).Select(Function(n) n.Text).Where(Function(t) t.Contains("Copy")).ToArray)
+            Menu(p, Find(p, "B-1 Plan", "CUR"), "mnuPropAppend")
+            Assert.Equal({"0", "500", "1000"}, Column(alpha, "SELECT MD FROM SURVEYS s JOIN survinfo i ON i.Well_ID = s.Well_ID WHERE i.Wellpath_NAME = 'B-1 Plan' ORDER BY MD"))
             p.Answer = "Yes"
             Menu(p, Find(p, "Default Slot", "SLO"), "mnuDeleteThisSlot")
             Assert.Equal({"Delete Selected Slot"}, p.Shown.Select(Function(t) t.Split(":"c)(0)).ToArray)
