@@ -73,9 +73,9 @@ Partial Public Class Form3D
     Friend WithEvents mnuPropInsertSurvey As ToolStripMenuItem
     Friend WithEvents mnuMainExporterProp As ToolStripMenuItem
     Friend WithEvents mnuImportFile_Prop As ToolStripMenuItem
-    Friend WithEvents mnuPropSepTP As ToolStripMenuItem
+    Friend WithEvents mnuPropSepTP As ToolStripSeparator
     Friend WithEvents mnuProTreeShowTDrag As ToolStripMenuItem
-    Friend WithEvents mnuPropSepTD As ToolStripMenuItem
+    Friend WithEvents mnuPropSepTD As ToolStripSeparator
     Friend WithEvents mnuProTreeCopy As ToolStripMenuItem
     Friend WithEvents mnuWorkTreeCopy As ToolStripMenuItem
     Friend WithEvents mnu2CutFromHere As ToolStripMenuItem
@@ -90,13 +90,13 @@ Partial Public Class Form3D
     Friend WithEvents rbSplitView As Button
     Friend WithEvents mnuPasteCopiedCurve As ToolStripMenuItem
     Friend WithEvents mnuEmptyPaste As ToolStripMenuItem
-    Friend WithEvents mnuWorkSepTD As ToolStripMenuItem
+    Friend WithEvents mnuWorkSepTD As ToolStripSeparator
     Friend WithEvents mnuWorkTreeShowTD As ToolStripMenuItem
     Friend WithEvents mnuWorkRKB, mnuProposalRKB, mnuWorkCurveList, mnuProposalCurveList As ToolStripMenuItem
     Friend WithEvents mnuDeleteThisField As ToolStripMenuItem
     Friend WithEvents mnuTreePaste As ToolStripMenuItem
     Friend WithEvents mnuAddNewField As ToolStripMenuItem
-    Friend WithEvents mnuSurveyGridSep As ToolStripMenuItem
+    Friend WithEvents mnuSurveyGridSep As ToolStripSeparator
     Friend WithEvents mnuPutInCenter As ToolStripMenuItem
     Friend WithEvents mnuSetAsWayPoint As ToolStripMenuItem
     Friend WithEvents mnuSaveAsPermTarget As ToolStripMenuItem
@@ -1433,9 +1433,9 @@ Partial Public Class Form3D
         Me.mnuPropInsertSurvey = New ToolStripMenuItem With {.Name = "mnuPropInsertSurvey"}
         Me.mnuMainExporterProp = New ToolStripMenuItem With {.Name = "mnuMainExporterProp"}
         Me.mnuImportFile_Prop = New ToolStripMenuItem With {.Name = "mnuImportFile_Prop"}
-        Me.mnuPropSepTP = New ToolStripMenuItem With {.Name = "mnuPropSepTP"}
+        Me.mnuPropSepTP = New ToolStripSeparator With {.Name = "mnuPropSepTP"}
         Me.mnuProTreeShowTDrag = New ToolStripMenuItem With {.Name = "mnuProTreeShowTDrag"}
-        Me.mnuPropSepTD = New ToolStripMenuItem With {.Name = "mnuPropSepTD"}
+        Me.mnuPropSepTD = New ToolStripSeparator With {.Name = "mnuPropSepTD"}
         Me.mnuProTreeCopy = New ToolStripMenuItem With {.Name = "mnuProTreeCopy"}
         Me.mnuWorkTreeCopy = New ToolStripMenuItem With {.Name = "mnuWorkTreeCopy"}
         Me.mnu2CutFromHere = New ToolStripMenuItem With {.Name = "mnu2CutFromHere"}
@@ -1452,7 +1452,7 @@ Partial Public Class Form3D
         Me.mnuWorkInsertSurvey = New ToolStripMenuItem With {.Name = "mnuWorkInsertSurvey"}
         Me.mnuPasteCopiedCurve = New ToolStripMenuItem With {.Name = "mnuPasteCopiedCurve"}
         Me.mnuEmptyPaste = New ToolStripMenuItem With {.Name = "mnuEmptyPaste"}
-        Me.mnuWorkSepTD = New ToolStripMenuItem With {.Name = "mnuWorkSepTD"}
+        Me.mnuWorkSepTD = New ToolStripSeparator With {.Name = "mnuWorkSepTD"}
         Me.mnuWorkTreeShowTD = New ToolStripMenuItem With {.Name = "mnuWorkTreeShowTD"}
         Me.mnuWorkRKB = New ToolStripMenuItem With {.Name = "mnuWorkRKB"}
         Me.mnuProposalRKB = New ToolStripMenuItem With {.Name = "mnuProposalRKB"}
@@ -1461,7 +1461,7 @@ Partial Public Class Form3D
         Me.mnuDeleteThisField = New ToolStripMenuItem With {.Name = "mnuDeleteThisField"}
         Me.mnuTreePaste = New ToolStripMenuItem With {.Name = "mnuTreePaste"}
         Me.mnuAddNewField = New ToolStripMenuItem With {.Name = "mnuAddNewField"}
-        Me.mnuSurveyGridSep = New ToolStripMenuItem With {.Name = "mnuSurveyGridSep"}
+        Me.mnuSurveyGridSep = New ToolStripSeparator With {.Name = "mnuSurveyGridSep"}
         Me.mnuPutInCenter = New ToolStripMenuItem With {.Name = "mnuPutInCenter"}
         Me.mnuSetAsWayPoint = New ToolStripMenuItem With {.Name = "mnuSetAsWayPoint"}
         Me.mnuSaveAsPermTarget = New ToolStripMenuItem With {.Name = "mnuSaveAsPermTarget"}
