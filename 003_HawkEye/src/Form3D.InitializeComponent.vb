@@ -1930,6 +1930,9 @@ Partial Public Class Form3D
         For Each btn In {Me.rbMDProjection, Me.TVD, Me.Nudge, Me.Slant, Me.Aligned, Me.Horizontal, Me.BOT, Me.rbAppend, Me.btnFieldMode}
             AddHandler btn.Click, AddressOf ProjectionTools_Click
         Next
+        For Each it In {Me.mnuToggleLithilogy, Me.mnuShowLithology}
+            AddHandler it.Click, Sub() ToggleShowLithologies()    ' as Show Lithologies on the ribbon, whose state they show
+        Next
         AddHandler Me.mnuProTreeCopy.Click, AddressOf mnuPro3DCopy_Click
         AddHandler Me.mnuWorkTreeCopy.Click, AddressOf mnuPro3DCopy_Click
         AddHandler Me.mnuPasteList.Click, AddressOf mnuPasteList_Click

@@ -338,6 +338,7 @@ Public Class ProjectFileTests
     ''' <summary>
     ''' Edit a structure, then take it out of the project from its menu: the file keeps the new name and position, the
     ''' structure leaves the project (not the field) and its node the tree; the reference structure can not be taken out.
+    ''' Toggle Lithology on its menu turns the lithologies on or off as the ribbon's Show Lithologies does.
     ''' </summary>
     <Fact>
     Public Sub EditAndRemoveAStructure()
@@ -347,6 +348,9 @@ Public Class ProjectFileTests
             a.Fill("frmStructEditor", "btnOK", "txtName", "Pad C", "txtEasting", "1500")
             Menu(p, Find(p, "Pad B", "STR"), "mnuEditStruct")
             Assert.Equal({"1500"}, Column(alpha, "SELECT Struct_Easting FROM Struct WHERE Structure_Name = 'Pad C'"))
+            Dim shown As Boolean = p.Form.rbShowLithologies.Checked
+            Menu(p, Find(p, "Pad C", "STR"), "mnuToggleLithilogy")
+            Assert.Equal({Not shown, Not shown}, {p.Form.rbShowLithologies.Checked, p.Form.mnuShowLithology.Checked})
             Menu(p, Find(p, "Alpha", "STR"), "mnuRemoveStructure")
             p.Answer = "Yes"
             Menu(p, Find(p, "Pad C", "STR"), "mnuRemoveStructure")
