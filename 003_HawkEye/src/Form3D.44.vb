@@ -215,7 +215,7 @@ Partial Public Class Form3D
         Finally
         End Try
     End Sub
-    Public Sub RefillBHANoInGrid(ByVal listMaxBHANo As String, ByVal InputWellID As Integer)
+    Public Sub RefillBHANoInGrid(ByVal listMaxBHANo As String, ByVal InputWellID As String)
         ' This runs only when the grid is showing this well and the curve type is 1 or 2.
         If Not indexCurveTypeInDataGrid > 2 AndAlso GridWellData.Tag = InputWellID Then
             Dim intSize As Integer
