@@ -3,6 +3,13 @@
 Imports System.Data.SqlClient
 Imports System.IO
 Partial Public Class Form3D
+    ''' <summary>Tree Paste on a field's menu: the sheet on the clipboard goes into the open file, whose copy is kept to restore on failure.</summary>
+    Private Sub mnuTreePaste_Click(sender As Object, e As EventArgs) Handles mnuTreePaste.Click
+        BackUpDataFile = Path.Combine(Path.GetTempPath, Path.GetFileName(HawkEyeFilePath))
+        File.Copy(HawkEyeFilePath, BackUpDataFile, True)
+        CopyAndPasteSheet()
+    End Sub
+
     ''' <summary>The "label TAB value" lines of a section from FirstLine (labels upper-cased) and its station lines.</summary>
     Private Function ReadSheetSection(ByVal Lines() As String, ByVal FirstLine As Integer, Optional ByVal Stations As List(Of Double()) = Nothing) As Dictionary(Of String, String)
         Dim d As New Dictionary(Of String, String)

@@ -443,6 +443,25 @@ Public Class ProjectFileTests
     End Sub
 
     ''' <summary>
+    ''' Tree Paste on the field: a sheet on the clipboard (a structure, its slot and a well path with its stations) goes
+    ''' into the open file and the tree.
+    ''' </summary>
+    <Fact>
+    Public Sub TreePasteOfASheet()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha")
+            Clipboard.SetText(String.Join(vbCrLf, "[STRUCTURE]" & vbTab & "[Pads]", "Structure Name" & vbTab & "Pad Y", "Elevation" & vbTab & "50",
+                                          "[SLOT/SITE]" & vbTab & "[Pads]", "Slot Name" & vbTab & "Y-1", "Easting" & vbTab & "3010", "Northing" & vbTab & "4010",
+                                          "[WELLPATH]" & vbTab & "[Pads]", "Wellpath Name" & vbTab & "Y-1 MWD", "Survey Type" & vbTab & "Survey", "Job" & vbTab & "J-1", "Tie TVD" & vbTab & "0", "VS" & vbTab & "0",
+                                          "0" & vbTab & "0" & vbTab & "0", "1000" & vbTab & "5" & vbTab & "30", "2000" & vbTab & "15" & vbTab & "35"))
+            Menu(p, Find(p, "Alpha", "FIE"), "mnuTreePaste")
+            Assert.Equal({"0", "1000", "2000"}, Column(alpha, "SELECT MD FROM SURVEYS s JOIN survinfo i ON i.Well_ID = s.Well_ID JOIN Slots l ON l.Slot_ID = i.Slot_ID WHERE i.Wellpath_NAME = 'Y-1 MWD' AND l.Slot_Name = 'Y-1' AND l.Easting = 3010 ORDER BY MD"))
+            Assert.Equal("Y-1 MWD", Find(p, "Y-1", "SLO").Items(0).Text)
+            Assert.Equal({"Successfully pasted data from scratch pad."}, p.Shown.Select(Function(t) t.Substring(t.IndexOf(":") + 2)).ToArray)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Sort slots by name, then by distance: the slots of each structure are ordered by their names, then by their
     ''' distance from the project origin (Pad B: B-1 at 1010/2020 lies farther out than Default Slot at 1000/2000).
     ''' </summary>
