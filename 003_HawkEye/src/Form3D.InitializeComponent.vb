@@ -73,9 +73,9 @@ Partial Public Class Form3D
     Friend WithEvents mnuPropInsertSurvey As ToolStripMenuItem
     Friend WithEvents mnuMainExporterProp As ToolStripMenuItem
     Friend WithEvents mnuImportFile_Prop As ToolStripMenuItem
-    Friend WithEvents mnuPropSepTP As ToolStripMenuItem
+    Friend WithEvents mnuPropSepTP As ToolStripSeparator
     Friend WithEvents mnuProTreeShowTDrag As ToolStripMenuItem
-    Friend WithEvents mnuPropSepTD As ToolStripMenuItem
+    Friend WithEvents mnuPropSepTD As ToolStripSeparator
     Friend WithEvents mnuProTreeCopy As ToolStripMenuItem
     Friend WithEvents mnuWorkTreeCopy As ToolStripMenuItem
     Friend WithEvents mnu2CutFromHere As ToolStripMenuItem
@@ -90,13 +90,13 @@ Partial Public Class Form3D
     Friend WithEvents rbSplitView As Button
     Friend WithEvents mnuPasteCopiedCurve As ToolStripMenuItem
     Friend WithEvents mnuEmptyPaste As ToolStripMenuItem
-    Friend WithEvents mnuWorkSepTD As ToolStripMenuItem
+    Friend WithEvents mnuWorkSepTD As ToolStripSeparator
     Friend WithEvents mnuWorkTreeShowTD As ToolStripMenuItem
     Friend WithEvents mnuWorkRKB, mnuProposalRKB, mnuWorkCurveList, mnuProposalCurveList As ToolStripMenuItem
     Friend WithEvents mnuDeleteThisField As ToolStripMenuItem
     Friend WithEvents mnuTreePaste As ToolStripMenuItem
     Friend WithEvents mnuAddNewField As ToolStripMenuItem
-    Friend WithEvents mnuSurveyGridSep As ToolStripMenuItem
+    Friend WithEvents mnuSurveyGridSep As ToolStripSeparator
     Friend WithEvents mnuPutInCenter As ToolStripMenuItem
     Friend WithEvents mnuSetAsWayPoint As ToolStripMenuItem
     Friend WithEvents mnuSaveAsPermTarget As ToolStripMenuItem
@@ -649,7 +649,7 @@ Partial Public Class Form3D
         Me.SlotsTableAdapter = New Dataset_TargetTableAdapters.SlotsTableAdapter
         Me.cmbReferencedCurve = New ComboBox With {.Name = "cmbReferencedCurve"}
         Me.chlProComparedCurves = New CheckedListBox With {.Name = "chlProComparedCurves"}
-        Me.mnuProCreateNewStruct = New ToolStripMenuItem With {.Name = "mnuProCreateNewStruct"}
+        Me.mnuProCreateNewStruct = New ToolStripMenuItem With {.Name = "mnuProCreateNewStruct", .Text = "Create New Structure"}
         Me.mnuAddCurrentStructure = New ToolStripMenuItem With {.Name = "mnuAddCurrentStructure"}
         Me.cmbRefCurveForSepFactor = New ComboBox With {.Name = "cmbRefCurveForSepFactor"}
         Me.mnuToggleAllStruct = New ToolStripMenuItem With {.Name = "mnuToggleAllStruct"}
@@ -940,13 +940,13 @@ Partial Public Class Form3D
         Me.Label168 = New Label With {.Name = "Label168"}
         Me.rbHelpTab = New TabPage With {.Name = "rbHelpTab"}
         Me.AboutHawkEye = New Button With {.Name = "AboutHawkEye"}
-        Me.Usersguide = New Button With {.Name = "Usersguide"}
+        Me.Usersguide = New Button With {.Name = "Usersguide", .Text = "Users Guide"}
         Me.Quickstart = New Button With {.Name = "Quickstart"}
         Me.TutorialVideos = New Button With {.Name = "TutorialVideos"}
         Me.ShowHotKeyMap = New Button With {.Name = "ShowHotKeyMap"}
         Me.DownloadFlagsFolder = New Button With {.Name = "DownloadFlagsFolder"}
-        Me.DownloadUSshapeFiles = New Button With {.Name = "DownloadUSshapeFiles"}
-        Me.CheckforUpdates = New Button With {.Name = "CheckforUpdates"}
+        Me.DownloadUSshapeFiles = New Button With {.Name = "DownloadUSshapeFiles", .Text = "Download US Shape Files"}
+        Me.CheckforUpdates = New Button With {.Name = "CheckforUpdates", .Text = "Check for Updates"}
         Me.MinimizeButton = New Button With {.Name = "MinimizeButton"}
         Me.mnuPrimary = New ContextMenuStrip With {.Name = "mnuPrimary"}
         Me.rbNewProjectWizard = New ToolStripMenuItem With {.Name = "rbNewProjectWizard"}
@@ -962,7 +962,7 @@ Partial Public Class Form3D
         Me.ToolStripSeparator12 = New ToolStripSeparator With {.Name = "ToolStripSeparator12"}
         Me.saveasexportproject = New ToolStripMenuItem With {.Name = "saveasexportproject"}
         Me.SaveCurrentProject = New ToolStripMenuItem With {.Name = "SaveCurrentProject"}
-        Me.ExportoWinserve = New ToolStripMenuItem With {.Name = "ExportoWinserve"}
+        Me.ExportoWinserve = New ToolStripMenuItem With {.Name = "ExportoWinserve", .Text = "Export to WinSERVE"}
         Me.SendToServer = New ToolStripMenuItem With {.Name = "SendToServer"}
         Me.ToolStripSeparator13 = New ToolStripSeparator With {.Name = "ToolStripSeparator13"}
         Me.ExportCurrentCurve = New ToolStripMenuItem With {.Name = "ExportCurrentCurve"}
@@ -971,7 +971,7 @@ Partial Public Class Form3D
         Me.MMS = New ToolStripMenuItem With {.Name = "MMS"}
         Me.SAYWINSERVE = New ToolStripMenuItem With {.Name = "SAYWINSERVE"}
         Me.ExportCurrentToCSV = New ToolStripMenuItem With {.Name = "ExportCurrentToCSV"}
-        Me.ImportSAYfile = New ToolStripMenuItem With {.Name = "ImportSAYfile"}
+        Me.ImportSAYfile = New ToolStripMenuItem With {.Name = "ImportSAYfile", .Text = "Import SAY File"}
         Me.ImportTextFiles = New ToolStripMenuItem With {.Name = "ImportTextFiles"}
         Me.ImportCOMPASSTextFile = New ToolStripMenuItem With {.Name = "ImportCOMPASSTextFile"}
         Me.ToolStripSeparator14 = New ToolStripSeparator With {.Name = "ToolStripSeparator14"}
@@ -1351,10 +1351,10 @@ Partial Public Class Form3D
         Me.MenuItem13 = New Xceed.SmartUI.Controls.MenuBar.MenuItem
         Me.tolSetAsNewProposal = New ToolStripMenuItem With {.Name = "tolSetAsNewProposal"}
         Me.Timer2 = New Timer(components)
-        Me.mnuCallGeoDetics = New ToolStripMenuItem With {.Name = "mnuCallGeoDetics"}
+        Me.mnuCallGeoDetics = New ToolStripMenuItem With {.Name = "mnuCallGeoDetics", .Text = "Geodetics"}
         Me.ContextMenuForProject = New ContextMenuStrip With {.Name = "ContextMenuForProject"}
         Me.mnuEditProject = New ToolStripMenuItem With {.Name = "mnuEditProject"}
-        Me.mnuDeleteThisProject = New ToolStripMenuItem With {.Name = "mnuDeleteThisProject"}
+        Me.mnuDeleteThisProject = New ToolStripMenuItem With {.Name = "mnuDeleteThisProject", .Tag = "Delete This Project"}
         Me.MenuItem11 = New Xceed.SmartUI.Controls.MenuBar.MenuItem
         Me.BittoSensorGroup = New GroupBox With {.Name = "BittoSensorGroup"}
         Me.MenuItem12 = New Xceed.SmartUI.Controls.MenuBar.MenuItem
@@ -1433,9 +1433,9 @@ Partial Public Class Form3D
         Me.mnuPropInsertSurvey = New ToolStripMenuItem With {.Name = "mnuPropInsertSurvey"}
         Me.mnuMainExporterProp = New ToolStripMenuItem With {.Name = "mnuMainExporterProp"}
         Me.mnuImportFile_Prop = New ToolStripMenuItem With {.Name = "mnuImportFile_Prop"}
-        Me.mnuPropSepTP = New ToolStripMenuItem With {.Name = "mnuPropSepTP"}
+        Me.mnuPropSepTP = New ToolStripSeparator With {.Name = "mnuPropSepTP"}
         Me.mnuProTreeShowTDrag = New ToolStripMenuItem With {.Name = "mnuProTreeShowTDrag"}
-        Me.mnuPropSepTD = New ToolStripMenuItem With {.Name = "mnuPropSepTD"}
+        Me.mnuPropSepTD = New ToolStripSeparator With {.Name = "mnuPropSepTD"}
         Me.mnuProTreeCopy = New ToolStripMenuItem With {.Name = "mnuProTreeCopy"}
         Me.mnuWorkTreeCopy = New ToolStripMenuItem With {.Name = "mnuWorkTreeCopy"}
         Me.mnu2CutFromHere = New ToolStripMenuItem With {.Name = "mnu2CutFromHere"}
@@ -1452,7 +1452,7 @@ Partial Public Class Form3D
         Me.mnuWorkInsertSurvey = New ToolStripMenuItem With {.Name = "mnuWorkInsertSurvey"}
         Me.mnuPasteCopiedCurve = New ToolStripMenuItem With {.Name = "mnuPasteCopiedCurve"}
         Me.mnuEmptyPaste = New ToolStripMenuItem With {.Name = "mnuEmptyPaste"}
-        Me.mnuWorkSepTD = New ToolStripMenuItem With {.Name = "mnuWorkSepTD"}
+        Me.mnuWorkSepTD = New ToolStripSeparator With {.Name = "mnuWorkSepTD"}
         Me.mnuWorkTreeShowTD = New ToolStripMenuItem With {.Name = "mnuWorkTreeShowTD"}
         Me.mnuWorkRKB = New ToolStripMenuItem With {.Name = "mnuWorkRKB"}
         Me.mnuProposalRKB = New ToolStripMenuItem With {.Name = "mnuProposalRKB"}
@@ -1461,7 +1461,7 @@ Partial Public Class Form3D
         Me.mnuDeleteThisField = New ToolStripMenuItem With {.Name = "mnuDeleteThisField"}
         Me.mnuTreePaste = New ToolStripMenuItem With {.Name = "mnuTreePaste"}
         Me.mnuAddNewField = New ToolStripMenuItem With {.Name = "mnuAddNewField"}
-        Me.mnuSurveyGridSep = New ToolStripMenuItem With {.Name = "mnuSurveyGridSep"}
+        Me.mnuSurveyGridSep = New ToolStripSeparator With {.Name = "mnuSurveyGridSep"}
         Me.mnuPutInCenter = New ToolStripMenuItem With {.Name = "mnuPutInCenter"}
         Me.mnuSetAsWayPoint = New ToolStripMenuItem With {.Name = "mnuSetAsWayPoint"}
         Me.mnuSaveAsPermTarget = New ToolStripMenuItem With {.Name = "mnuSaveAsPermTarget"}
@@ -1924,9 +1924,14 @@ Partial Public Class Form3D
         AddHandler Me.GridWellData.MouseWheel, AddressOf Form3D_MouseWheel
         AddHandler Me.Picture0.Resize, AddressOf Picture0_SizeChanged
         AddHandler Me.EDITTARGETGROUP.MouseHover, AddressOf BittoSensorGroup_MouseHover
-        AddHandler Me.mnuEmptyPaste.Click, AddressOf ItemCurves_Click
+        For Each it In {Me.mnuEmptyPaste, Me.mnuWorkPaste, Me.mnuPropPaste, Me.mnuWorkAppend, Me.mnuPropAppend}
+            AddHandler it.Click, AddressOf ItemCurves_Click
+        Next
         For Each btn In {Me.rbMDProjection, Me.TVD, Me.Nudge, Me.Slant, Me.Aligned, Me.Horizontal, Me.BOT, Me.rbAppend, Me.btnFieldMode}
             AddHandler btn.Click, AddressOf ProjectionTools_Click
+        Next
+        For Each it In {Me.mnuToggleLithilogy, Me.mnuShowLithology}
+            AddHandler it.Click, Sub() ToggleShowLithologies()    ' as Show Lithologies on the ribbon, whose state they show
         Next
         AddHandler Me.mnuProTreeCopy.Click, AddressOf mnuPro3DCopy_Click
         AddHandler Me.mnuWorkTreeCopy.Click, AddressOf mnuPro3DCopy_Click

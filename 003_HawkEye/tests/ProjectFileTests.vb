@@ -119,25 +119,28 @@ Public Class ProjectFileTests
             Open(p, "Alpha")
             a.File(Path.Combine(p.Folder, "Beta"))
             p.Form.NewDatabase.PerformClick()
-            Dim beta As String = Path.Combine(p.Folder, "Beta.Hawkeye.mdf")
+            Dim beta As String = Path.Combine(p.Folder, "Beta.HawkEye.mdf")
             Assert.True(File.Exists(beta))
             Assert.Equal(beta, HawkEyeFilePath)
-            Assert.Equal("Beta.Hawkeye.mdf", p.Root.Text)
+            Assert.Equal("Beta.HawkEye.mdf", p.Root.Text)
             Assert.Equal("Beta", p.Root.Items(0).Text)
             Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
         End Using
     End Sub
 
     ''' <summary>
-    ''' Open from the ribbon, then from the recent files list and the recent projects list: each opens its file, and the
-    ''' lists show the newest file and project on top; Alpha's target is read from Alpha, not from the file open before.
+    ''' Open from the ribbon (twice, the file listed once), then from the recent files list and the recent projects list:
+    ''' each opens its file, and the lists show the newest file and project on top; Alpha's target is read from Alpha, not
+    ''' from the file open before.
     ''' </summary>
     <Fact>
     Public Sub OpenFromTheRibbonAndTheRecentLists()
         Using p As New TestProject, a As New Answers(p)
             Dim alpha As String = Open(p, "Alpha"), beta As String = Open(p, "Beta")
-            a.File(alpha)
-            p.Form.OpenHawkDB.PerformClick()
+            For Each k In {1, 2}
+                a.File(alpha)
+                p.Form.OpenHawkDB.PerformClick()
+            Next
             Assert.Equal("Alpha.HawkEye.mdf", p.Root.Text)
             Assert.Equal("Alpha Target", p.Form.XTARGETS(1).TargetInfo.NAME)
             Dim files = p.Form.rbRecentFiles.DropDownItems.Cast(Of ToolStripItem).ToArray
@@ -169,7 +172,10 @@ Public Class ProjectFileTests
         End Using
     End Function
 
-    ''' <summary>Merge from the File menu: the fields and projects of a second file are added to the open one and shown.</summary>
+    ''' <summary>
+    ''' Merge from the File menu: the fields and projects of a second file are added to the open one and shown; the merged
+    ''' project, never opened, offers only Delete This Project on its menu, which takes it out of the file.
+    ''' </summary>
     <Fact>
     Public Sub MergeASecondProjectFile()
         Using p As New TestProject, a As New Answers(p)
@@ -180,6 +186,11 @@ Public Class ProjectFileTests
             Assert.Equal({"Alpha", "Beta"}, Column(alpha, "SELECT Project_Name FROM tblProjects ORDER BY Project_Name"))
             Assert.Equal({"Alpha", "Beta"}, Column(alpha, "SELECT Field_Name FROM WinField ORDER BY Field_Name"))
             Assert.Equal({"Alpha", "Beta"}, p.Root.Items.Cast(Of SmartItem).Select(Function(n) n.Text).OrderBy(Function(t) t).ToArray)
+            p.Answer = "Yes"
+            Expand(Find(p, "Beta", "FIE"))
+            Menu(p, Find(p, "Beta", "PRO"), "mnuDeleteThisProject")
+            Assert.Equal({"mnuDeleteThisProject"}, p.Form.ContextMenuForProject.Items.Cast(Of ToolStripItem).Where(Function(i) i.Available).Select(Function(i) i.Name).ToArray)
+            Assert.Equal({"Alpha"}, Column(alpha, "SELECT Project_Name FROM tblProjects"))
             Assert.True(a.AllUsed)
         End Using
     End Sub
@@ -327,6 +338,7 @@ Public Class ProjectFileTests
     ''' <summary>
     ''' Edit a structure, then take it out of the project from its menu: the file keeps the new name and position, the
     ''' structure leaves the project (not the field) and its node the tree; the reference structure can not be taken out.
+    ''' Toggle Lithology on its menu turns the lithologies on or off as the ribbon's Show Lithologies does.
     ''' </summary>
     <Fact>
     Public Sub EditAndRemoveAStructure()
@@ -336,6 +348,9 @@ Public Class ProjectFileTests
             a.Fill("frmStructEditor", "btnOK", "txtName", "Pad C", "txtEasting", "1500")
             Menu(p, Find(p, "Pad B", "STR"), "mnuEditStruct")
             Assert.Equal({"1500"}, Column(alpha, "SELECT Struct_Easting FROM Struct WHERE Structure_Name = 'Pad C'"))
+            Dim shown As Boolean = p.Form.rbShowLithologies.Checked
+            Menu(p, Find(p, "Pad C", "STR"), "mnuToggleLithilogy")
+            Assert.Equal({Not shown, Not shown}, {p.Form.rbShowLithologies.Checked, p.Form.mnuShowLithology.Checked})
             Menu(p, Find(p, "Alpha", "STR"), "mnuRemoveStructure")
             p.Answer = "Yes"
             Menu(p, Find(p, "Pad C", "STR"), "mnuRemoveStructure")
@@ -355,7 +370,8 @@ Public Class ProjectFileTests
 
     ''' <summary>
     ''' A slot's menu: edit the slot, add a survey and a plan to it, make it the reference slot, paste a copied curve into
-    ''' it, delete another slot with its curves: each change is in the file and in the tree.
+    ''' it (and append it to a plan from the plan's menu), delete another slot with its curves: each change is in the file
+    ''' and in the tree.
     ''' </summary>
     <Fact>
     Public Sub SlotMenu()
@@ -386,6 +402,8 @@ Public Class ProjectFileTests
             Menu(p, Find(p, "Default Slot", "SLO"), "mnuPasteCopiedCurve")
             Assert.Equal({"0", "500", "1000"}, Column(alpha, "SELECT MD FROM SURVEYS s JOIN survinfo i ON i.Well_ID = s.Well_ID WHERE i.Wellpath_NAME = 'B-1 MWD Copy' ORDER BY MD"))
             Assert.Equal({"B-1 MWD Copy"}, Find(p, "Default Slot", "SLO").Items.Cast(Of SmartItem).Select(Function(n) n.Text).Where(Function(t) t.Contains("Copy")).ToArray)
+            Menu(p, Find(p, "B-1 Plan", "CUR"), "mnuPropAppend")
+            Assert.Equal({"0", "500", "1000"}, Column(alpha, "SELECT MD FROM SURVEYS s JOIN survinfo i ON i.Well_ID = s.Well_ID WHERE i.Wellpath_NAME = 'B-1 Plan' ORDER BY MD"))
             p.Answer = "Yes"
             Menu(p, Find(p, "Default Slot", "SLO"), "mnuDeleteThisSlot")
             Assert.Equal({"Delete Selected Slot"}, p.Shown.Select(Function(t) t.Split(":"c)(0)).ToArray)
@@ -421,6 +439,25 @@ Public Class ProjectFileTests
             a.Fill("frmSlotEditor", "btnOK", "txtName", "B-3", "txtElevation", "25")
             Menu(p, Find(p, "Pad B", "STR"), "mnuAddNewSlot")
             Assert.Equal({"25"}, Column(alpha, "SELECT dbl1 FROM Slots WHERE Slot_Name = 'B-3'"))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Tree Paste on the field: a sheet on the clipboard (a structure, its slot and a well path with its stations) goes
+    ''' into the open file and the tree.
+    ''' </summary>
+    <Fact>
+    Public Sub TreePasteOfASheet()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha")
+            Clipboard.SetText(String.Join(vbCrLf, "[STRUCTURE]" & vbTab & "[Pads]", "Structure Name" & vbTab & "Pad Y", "Elevation" & vbTab & "50",
+                                          "[SLOT/SITE]" & vbTab & "[Pads]", "Slot Name" & vbTab & "Y-1", "Easting" & vbTab & "3010", "Northing" & vbTab & "4010",
+                                          "[WELLPATH]" & vbTab & "[Pads]", "Wellpath Name" & vbTab & "Y-1 MWD", "Survey Type" & vbTab & "Survey", "Job" & vbTab & "J-1", "Tie TVD" & vbTab & "0", "VS" & vbTab & "0",
+                                          "0" & vbTab & "0" & vbTab & "0", "1000" & vbTab & "5" & vbTab & "30", "2000" & vbTab & "15" & vbTab & "35"))
+            Menu(p, Find(p, "Alpha", "FIE"), "mnuTreePaste")
+            Assert.Equal({"0", "1000", "2000"}, Column(alpha, "SELECT MD FROM SURVEYS s JOIN survinfo i ON i.Well_ID = s.Well_ID JOIN Slots l ON l.Slot_ID = i.Slot_ID WHERE i.Wellpath_NAME = 'Y-1 MWD' AND l.Slot_Name = 'Y-1' AND l.Easting = 3010 ORDER BY MD"))
+            Assert.Equal("Y-1 MWD", Find(p, "Y-1", "SLO").Items(0).Text)
+            Assert.Equal({"Successfully pasted data from scratch pad."}, p.Shown.Select(Function(t) t.Substring(t.IndexOf(":") + 2)).ToArray)
         End Using
     End Sub
 
