@@ -12,9 +12,9 @@ Partial Class frmFilterCompass
         Me.grpNorth = New GroupBox With {.Name = "grpNorth", .Text = "North reference", .Location = New Point(12, 116), .Size = New Size(250, 46)}
         Me.radGridNorth = New RadioButton With {.Name = "radGridNorth", .Text = "Grid north", .Checked = True, .Location = New Point(10, 18), .Size = New Size(110, 20)}
         Me.radTrueNorth = New RadioButton With {.Name = "radTrueNorth", .Text = "True north", .Location = New Point(120, 18), .Size = New Size(110, 20)}
-        Me.lblMaxDist = New Label With {.Name = "lblMaxDist", .Text = "Maximum distance to wells:", .Location = New Point(12, 173), .Size = New Size(150, 20)}
+        Me.lblMaxDist = New Label With {.Name = "lblMaxDist", .Text = "Max. distance to wells:", .Location = New Point(12, 173), .Size = New Size(150, 20)}
         Me.cmbMaxDist = New ComboBox With {.Name = "cmbMaxDist", .Text = "20000", .Location = New Point(165, 170), .Size = New Size(97, 21)}
-        Me.lblSP = New Label With {.Name = "lblSP", .Text = "Station spacing factor:", .Location = New Point(12, 202), .Size = New Size(150, 20)}
+        Me.lblSP = New Label With {.Name = "lblSP", .Text = "Max. separation factor:", .Location = New Point(12, 202), .Size = New Size(150, 20)}
         Me.txtSP = New TextBox With {.Name = "txtSP", .Text = "2.5", .Location = New Point(165, 199), .Size = New Size(97, 20)}
         Me.btnOK = New Button With {.Name = "btnOK", .Text = "OK", .DialogResult = DialogResult.OK, .Location = New Point(106, 232)}
         Me.btnCancel = New Button With {.Name = "btnCancel", .Text = "Cancel", .DialogResult = DialogResult.Cancel, .Location = New Point(187, 232)}
