@@ -106,7 +106,7 @@ Partial Public Class Form3D
 
                     End If
 
-                    Dim XSurvey As XSurv = CurXSurveys(CurContextCurve)
+                    Dim XSurvey As XSurv = CurXSurveys(CStr(CurContextCurve))
                     XSurvey.IsModified = True
                     'Update Comment 
                     Call ClearComment(CurContextCurve, XSurvey.XSurvey)
@@ -125,7 +125,7 @@ Partial Public Class Form3D
                 Case "mnuWorkTA", _
                      "mnuPropTA"
 
-                    Dim SlotID As Integer = CurXSurveys(CurContextCurve).SlotID
+                    Dim SlotID As Integer = CurXSurveys(CStr(CurContextCurve)).SlotID
                     ShowTargetsList(SlotID, "CURVE", CurContextCurve, True)
 
 
