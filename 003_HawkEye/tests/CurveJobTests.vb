@@ -139,7 +139,8 @@ Public Class CurveJobTests
     ''' <summary>
     ''' Job 45: well B edited to a new name from its tree menu, its RKB typed into the RKB panel of that menu, and its
     ''' magnetics typed into the magnetics window (Home > Magnetics on it as the current curve); well A deleted from its
-    ''' tree menu. The file opened again holds well B so named, with that RKB and declination, and no well A.
+    ''' tree menu. The file opened again holds well B so named, with that RKB and declination, and no well A; well B's
+    ''' targets list opens from its tree menu.
     ''' </summary>
     <Fact>
     Public Sub CurveEditedDeletedAndItsMagneticsAreReadBack()
@@ -176,6 +177,14 @@ Public Class CurveJobTests
             Assert.Equal(250, CurXSurveys("4").Rkb)
             Assert.Equal(4.5, CDbl(Rows("SELECT Magnetic_Declination FROM survinfo WHERE Well_ID = 4")(0)(0)))
             Assert.Empty(Rows("SELECT Well_ID FROM survinfo WHERE Well_ID = 3"))
+            Dim title As String = ""
+            CurContextCurve = 4
+            Using New Answering(p).Answer(Of frmTargetsList)(Sub(d)
+                                                                 title = d.Text : d.Close()
+                                                             End Sub)
+                f.mnuWorkTA.PerformClick()
+            End Using
+            Assert.EndsWith(" - Well B2", title)
         End Using
     End Sub
 
