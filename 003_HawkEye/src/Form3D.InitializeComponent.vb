@@ -225,7 +225,7 @@ Partial Public Class Form3D
 
     Private Shared Sub NameCaptions(items As ToolStripItemCollection)
         For Each it As ToolStripItem In items
-            If it.Text = "" AndAlso TypeOf it Is ToolStripMenuItem Then it.Text = Caption(it.Name)
+            If it.Text = "" AndAlso (TypeOf it Is ToolStripMenuItem OrElse TypeOf it Is ToolStripButton) Then it.Text = Caption(it.Name)
             If TypeOf it Is ToolStripMenuItem Then NameCaptions(CType(it, ToolStripMenuItem).DropDownItems)
         Next
     End Sub
@@ -1668,6 +1668,10 @@ Partial Public Class Form3D
         Me.SlantProjectionGroup.Controls.Add(Flow(DockStyle.Fill, Me.chkSlantAutoCalc2, Me.radSlantDLS2, Me.tbtSlantAngle2, Me.radSlantHoldAngle2, Me.tbtSlantDLS2))
         Me.ALIGNEDPROJECTIONGROUP.Controls.Add(Flow(DockStyle.Fill, Me.chkAlignedAutoCalc2, Me.chkAlignExtensionNextTarget2, Me.tbtAlignExtensionAfter2, Me.chkAlignSameDLS, Me.tbtAlignedDLS12, Me.tbtAlignExtensionBefore2, Me.tbtAlignAzm2, Me.tbtAlignedInc2, Me.tbtAlignedDLS22, Me.chkAligntoTarget2))
         Me.BittoSensorGroup.Controls.Add(Flow(DockStyle.Fill, Me.tbtBitTFO2, Me.tbtBitDLS2, Me.chkBitAutoCalc2, Me.tbtBitExtDLS2, Me.tbtBitToSensor2))
+        ' Their inputs have no labels: each names itself in its tool tip.
+        For Each gb As GroupBox In {Me.MDPROJECTIONGROUP, Me.TVDPROJECTIONGROUP, Me.HORIZONTALPROJECTIONGROUP, Me.QUIJAPROJECTIONGROUP, Me.BOTPROJECTIONGROUP, Me.SlantProjectionGroup, Me.ALIGNEDPROJECTIONGROUP, Me.BittoSensorGroup}
+            For Each c As Control In gb.Controls(0).Controls : Me.ToolTip1.SetToolTip(c, Caption(c.Name)) : Next
+        Next
         Me.RKBGROUP.Controls.Add(Flow(DockStyle.Fill, Me.txtRKBValue, Me.btnOK, Me.btnCancel)) : Me.RKBGROUP.Text = "RKB" : Me.RKBGROUP.Size = New Size(300, 80)
         Me.TLGroup.Controls.Add(Flow(DockStyle.Fill, Me.chkTLToWayPoint, Me.chkTLAutoCalc, Me.tbtTLDLS2, Me.tbtTLDLS1, Me.txtTLTangent, Me.tbtTLMinDist))
         Me.EDITTARGETGROUP.Controls.Add(Flow(DockStyle.Fill, Me.tbtTargetName, Me.ComboBox1, Me.cmbSlotTargets, Me.TVDUpDown, Me.NSUpdown, Me.EWUpDown, Me.ClosureUpdown, Me.Cl_DirUpdown, Me.SideAUpDown, Me.SideBUpDown, Me.ThicknessUpDown, Me.DipUpDown, Me.DirDiPUpDown, Me.XoffUpDown, Me.YoffUpDown, Me.RotationUpDown, Me.OpacityUpDown, Me.DiameterUpDown, Me.DirOffUpDown, Me.radTarLocal, Me.radTarSubsea, Me.pnlTargetColor, Me.lblSideA, Me.lblThickness, Me.lblRotation, Me.lblDiameter, Me.lblSlot))
@@ -1728,7 +1732,7 @@ Partial Public Class Form3D
             grp.AutoSize = True : grp.AutoSizeMode = AutoSizeMode.GrowAndShrink
         Next
         Me.btnDisplaySettings.AutoSize = True
-        For Each c As Control In {Me.trbZoomFactor, Me.trbTranslucency, Me.btnTargetFont, Me.updownTargetSize, Me.btnInfoFont, Me.updownInfoSize, Me.btn3DAxisFont, Me.up3DFontSize, Me.cmbAutoSaveMinutes, Me.cmbIntervalLength, Me.cmbDistance}
+        For Each c As Control In {Me.trbZoomFactor, Me.trbTranslucency, Me.btnTargetFont, Me.updownTargetSize, Me.btnInfoFont, Me.updownInfoSize, Me.btn3DAxisFont, Me.up3DFontSize, Me.cmbAutoSaveMinutes, Me.cmbIntervalLength, Me.cmbDistance, Me.rbGCurve, Me.rbGFromCurve, Me.rbGStartMD, Me.rbGDirection, Me.rbGDip, Me.rbGUpDown}
             Me.ToolTip1.SetToolTip(c, Caption(c.Name))
         Next
         ' WinSurv3 and sending its job to the server, on the panel that the start shows in the planner only.
