@@ -52,9 +52,12 @@ Partial Public Class Form3D
         End If
     End Sub
 
-    ''' <summary>Opens the group beside its button, or closes it when it is open.</summary>
+    ''' <summary>
+    ''' Opens the group beside its button, or closes it when it is open. The buttons of a panel act as one toggle group:
+    ''' while another of its buttons was just clicked (it has the focus), Button's group closes.
+    ''' </summary>
     Public Sub PopupGroup(ByVal Button As Control, ByVal Group As Control)
-        If Group.Visible Then Group.Visible = False Else ShowPopup(Button, Group)
+        If Group.Visible OrElse (Button.Parent IsNot Nothing AndAlso Button.Parent.ContainsFocus AndAlso Not Button.Focused) Then Group.Visible = False Else ShowPopup(Button, Group)
     End Sub
 
     ''' <summary>Shows the group under Anchor (where it stands when it is its own anchor), kept inside its parent.</summary>
