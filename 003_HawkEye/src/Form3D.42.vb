@@ -500,7 +500,10 @@ Partial Public Class Form3D
                             CreateCurveNode(SlotNode, CurProject.CurSlotReference, True, CInt(NewWellID), blnNewWell)
                         Else
                             Dim RootNode As Xceed.SmartUI.Controls.TreeView.Node = Nothing
-                            If CurXSurveys(CStr(indexProposalCurve)).RootPlanID = 0 Then
+                            ' A side-track off the work curve goes under the work curve, as the file's tree puts it.
+                            If CurXSurveys.IsContain(NewWellID) AndAlso CurXSurveys(CStr(NewWellID)).RootPlanID = indexWorkCurve Then
+                                RootNode = CurXSurveys(CStr(indexWorkCurve)).CheckBoxCurve
+                            ElseIf CurXSurveys(CStr(indexProposalCurve)).RootPlanID = 0 Then
                                 RootNode = CurXSurveys(CStr(indexProposalCurve)).CheckBoxCurve
                             Else
                                 RootNode = CType(CurXSurveys(CStr(indexProposalCurve)).CheckBoxCurve.ParentItem, Xceed.SmartUI.Controls.TreeView.Node)

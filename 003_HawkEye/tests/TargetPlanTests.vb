@@ -328,6 +328,7 @@ Partial Public Class TargetPlanTests
             st.txtName.Text = "Beta ST"
             st.txtMD.Text = "2000"
             st.btnOK.PerformClick()
+            Assert.Same(CurXSurveys("3").CheckBoxCurve, CurXSurveys("4").CheckBoxCurve.ParentItem)     ' in the tree under Beta's curve, as reopened
             p.Form.OpenHawkEyeFile(file)
             Dim side As Surveys.XSurv = CurXSurveys("4"), beta As Surveys.XSurv = CurXSurveys("3"), kick As New InfoStation
             CalculateCurrentNED(True, 2000, 0, kick, beta.XSurvey, Nothing, True)
