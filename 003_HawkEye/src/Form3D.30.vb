@@ -271,10 +271,10 @@ Partial Public Class Form3D
         blnChangeRefSlot = True
         Try
             Dim CurNodeSlot = GetCurSlotNode()
-            Dim CurSlotID As Integer = CurXSurveys(CurContextCurve).SlotID
+            Dim CurSlotID As Integer = CurXSurveys(CStr(CurContextCurve)).SlotID
             Dim curve_ids_by_slotID As String = "", work_ids_by_slotID As String = ""
             GetCurvesIDsInSlot(CurSlotID, curve_ids_by_slotID, work_ids_by_slotID)
-            Dim curStructID = "," & CurXSurveys(CurContextCurve).STRUCTID & ","
+            Dim curStructID = "," & CurXSurveys(CStr(CurContextCurve)).STRUCTID & ","
             If CurProject.TurnOnStructures.Contains("," & curStructID & ",") = False Then
                 CurProject.TurnOnStructures += curStructID & ","
             End If

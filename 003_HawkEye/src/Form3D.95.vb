@@ -95,7 +95,7 @@ Partial Public Class Form3D
             ' The last entry in arrGCurveID is handled by calling DeleteTargetLines on its root
             ' plan instead of deleting a single line.
             If CurContextCurve = arrGCurveID(arrGCurveID.GetUpperBound(0)) Then
-                CurContextCurve = CurXSurveys(CurContextCurve).RootPlanID
+                CurContextCurve = CurXSurveys(CStr(CurContextCurve)).RootPlanID
                 DeleteTargetLines(True)
             Else
                 DeleteTargetLine(CurContextCurve)

@@ -221,7 +221,7 @@ Partial Public Class Form3D
         blnCurveFromTree = True
         CurContextCurve = indexCurrentCurve
         If blnCurveFromTree Then
-            With CurXSurveys(CurContextCurve)
+            With CurXSurveys(CStr(CurContextCurve))
                 ' Only SURVEY and PROPOSAL curves take a side track. Any other type clears the
                 ' tree context menu and exits without changing the current indexes.
                 Select Case .SurveyType.ToUpper
