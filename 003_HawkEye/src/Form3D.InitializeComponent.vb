@@ -208,10 +208,12 @@ Partial Public Class Form3D
         Next
     End Sub
 
-    ' Buttons, boxes, pages and menu items that no line gives a caption show their name in words: "rbAddSurvey" shows "Add Survey".
+    ' Buttons, boxes, pages and menu items that no line gives a caption show their name in words: "rbAddSurvey" shows "Add Survey", "rb2DSettings" "2D Settings".
     Private Shared Function Caption(name As String) As String
-        name = System.Text.RegularExpressions.Regex.Replace(name, "^[a-z]+\d*(?=[A-Z])|_\d+$", "").Replace("_", " ")
-        Return System.Text.RegularExpressions.Regex.Replace(name, "(?<=[a-z0-9])(?=[A-Z])|(?<=[A-Z])(?=[A-Z][a-z])", " ")
+        name = System.Text.RegularExpressions.Regex.Replace(name, "^[a-z]+(?=[23]D[A-Z_])|^[a-z]+\d*(?=[A-Z])|_\d+$", "").Replace("_", " ")
+        name = System.Text.RegularExpressions.Regex.Replace(name, "(?<=[a-z0-9])(?=[A-Z])|(?<=[A-Z])(?=[A-Z][a-z])", " ")
+        name = System.Text.RegularExpressions.Regex.Replace(name, "([23]) D\b", "$1D")
+        Return System.Text.RegularExpressions.Regex.Replace(name, "(?<=[a-z])(?=[23]D\b)", " ")
     End Function
 
     Private Shared Sub NameCaptions(ctl As Control)

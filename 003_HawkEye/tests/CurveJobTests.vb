@@ -333,6 +333,7 @@ Public Class CurveJobTests
             End Using
             CurContextCurve = 5 : f.mnuProposalSet.PerformClick()
             Click(f.rbAutoComments)
+            Assert.Equal({"Reset 2D Labels", "2D Settings"}, {f.rbReset2DLabels.Text, f.rb2DSettings.Text})
             indexCurrentCurve = "3" : f.GoToMD(1, 2500)
             Using New Answering(p).Answer(Of Form)(Sub(d)
                                                        d.Controls.OfType(Of TextBox).First.Text = "Casing point"
