@@ -305,6 +305,7 @@ Public Class SceneTests
             Dim f As Form3D = p.Form
             IndTarget = 1
             f.mnuAdjustTarget.PerformClick()
+            Assert.True(f.EDITTARGETGROUP.Contains(f.TextureLabel))                ' the texture on the edit panel, beside the colour
             ' The picker is answered here, not by the fixture, which would close it.
             CType(GetType(TestProject).GetProperty("Closer", Flags).GetValue(p), Timer).Stop()
             Dim user As New Timer With {.Interval = 100}
