@@ -1618,7 +1618,7 @@ Partial Public Class Form3D
             Me.TabPage3D.Controls.Add(pnl) : pnl.BringToFront()
         Next
         Me.TChartVSP.Dock = DockStyle.Fill : Me.TabPageVSP.Controls.Add(Me.TChartVSP) : Me.TChartVSP.Axes.Left.Inverted = True
-        Me.TChartTopView.Dock = DockStyle.Fill : Me.TabPageTopView.Controls.Add(Me.TChartTopView)
+        Me.TChartTopView.Dock = DockStyle.Fill : Me.tabTopView_Right.Controls.Add(Me.TChartTopView)
         Me.ColorLine1 = New Steema.TeeChart.Tools.ColorLine(Me.TChartVSP.Chart) With {.Axis = Me.TChartVSP.Axes.Left, .Value = 0}
         Me.ColorLine2 = New Steema.TeeChart.Tools.ColorLine(Me.TChartVSP.Chart) With {.Axis = Me.TChartVSP.Axes.Bottom, .Value = 0}
         Me.ColorLine3 = New Steema.TeeChart.Tools.ColorLine(Me.TChartTopView.Chart) With {.Axis = Me.TChartTopView.Axes.Left, .Value = 0}

@@ -31,6 +31,9 @@ Public Class StartTests
                 Assert.True(f.Controls.Find(name, True).Single.Visible, name)
             Next
             Assert.Single(f.Controls.Find("SmartTreeView1", True))
+            ' The plan view on the right beside the 3-D view, as the start selects them.
+            Assert.Same(f.tabTopView_Right, f.RightTab.SelectedTab)
+            Assert.True(f.TChartTopView.Visible)
             ' The desktop planner's display, autosave, help and WinSurv3 controls: each on a ribbon tab that the planner keeps
             ' (or over the ribbon), shown there with its caption.
             For Each c As Control In {f.chkAutoSave, f.cmbAutoSaveMinutes, f.MinimizeButton, f.btnDisplaySettings, f.btnAdvancedDisplay, f.ErrorDisplayMode, f.CheckforUpdates, f.DownloadUSshapeFiles, f.DownloadFlagsFolder, f.ShowHotKeyMap,
