@@ -3,7 +3,7 @@ Imports Surveys
 ' Form3D: plan curves from tblWellPlanning, curve editing and the NAV aim-point projections.
 Partial Public Class Form3D
 
-    ''' <summary>Rebuilds plan curve IndexCurve from the rows of tblWellPlanning, in IndexRow order.</summary>
+    ''' <summary>Rebuilds plan curve IndexCurve from the rows of tblWellPlanning, in table order (IndexRow counts the rows within a section).</summary>
     Public Sub BuildXPlans(ByVal IndexCurve As Integer)
         If IndexCurve = -1 OrElse Not CurXSurveys.IsContain(IndexCurve) Then Exit Sub
         Dim key As String = CStr(IndexCurve), known As Boolean = curXPlans.IsContain(key)
@@ -11,11 +11,11 @@ Partial Public Class Form3D
         Dim plan As XSurv = If(known, curXPlans(key), New XSurv)
         CurXSurveys(IndexCurve).CopyProperties(plan, False)
         plan.XSurvey = New SurveyCollection
-        For Each row As DataRow In DataSet_Target.tblWellPlanning.Select("", "IndexRow")
+        For Each row As DataRow In DataSet_Target.tblWellPlanning.Select()
             plan.AddRow(CDbl(row("MD")), CDbl(row("Inc")), CDbl(row("Azm")), 0, CStr(row("ProjectionType")), "", "")
         Next
         If plan.XSurvey.Count = 0 Then Exit Sub
-        Dim first As DataRow = DataSet_Target.tblWellPlanning.Select("", "IndexRow")(0)
+        Dim first As DataRow = DataSet_Target.tblWellPlanning.Select()(0)
         plan.TieTVD = CDbl(first("TVD")) : plan.TieNS = CDbl(first("NS")) : plan.TieEW = CDbl(first("EW"))
         Xsurveycalculation(0, plan, plan.XSurvey.Count - 1, False, True)
         If Not known Then curXPlans.Add(plan, key)
@@ -27,7 +27,7 @@ Partial Public Class Form3D
         If indexProposalCurve = -1 OrElse DataSet_Target.tblWellPlanning.Rows.Count = 0 Then Exit Sub
         BuildXPlans(indexProposalCurve)
         If Not curXPlans.IsContain(CStr(indexProposalCurve)) Then Exit Sub
-        Dim plan As XSurv = curXPlans(CStr(indexProposalCurve)), rows() As DataRow = DataSet_Target.tblWellPlanning.Select("", "IndexRow")
+        Dim plan As XSurv = curXPlans(CStr(indexProposalCurve)), rows() As DataRow = DataSet_Target.tblWellPlanning.Select()
         For i = 0 To rows.Length - 1
             With plan.XSurvey(i)
                 rows(i)("TVD") = .TVD : rows(i)("NS") = .NS : rows(i)("EW") = .EW : rows(i)("DLS") = .DLS
