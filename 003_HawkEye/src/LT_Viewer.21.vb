@@ -157,8 +157,11 @@ Partial Module LT_Viewer
                     Case "targets"
                         ' Refill is honoured only for targets. With False, the in-memory TARGETS
                         ' rows, including edits not yet saved, are written as they are. Every
-                        ' other table is always reloaded from the database first.
+                        ' other table is always reloaded from the database first. The refill
+                        ' updates the rows in place by TARG_ID, as XTARGETS holds them.
+                        frm3D.TARGETSTableAdapter1.ClearBeforeFill = False
                         If Refill Then frm3D.TARGETSTableAdapter1.Fill(frm3D.DataSet_Target.TARGETS)
+                        frm3D.TARGETSTableAdapter1.ClearBeforeFill = True
                         frm3D.DataSet_Target.TARGETS.WriteXml(writer)
                     Case "winsurv3dsettings"
                         frm3D.WinSURV3DSettingsTableAdapter1.Fill(frm3D.DataSet_Target.WinSURV3DSettings)
