@@ -15,6 +15,7 @@ Public Class frmTargetsList
 
     Public Sub ApplyChangesForTargets()
         gridAuthor.EndEdit()
+        BindingContext(ds.TARGETS).EndCurrentEdit()
         ta.Update(ds.TARGETS)
     End Sub
 

@@ -80,19 +80,33 @@ Public Class RTJobTests
     End Sub
 
     ''' <summary>
-    ''' Job 63: the loaded job's target moved and Save Data reach the job's store (the target's new depth, under its uid)
-    ''' and its server (the job's tables and its message); the job then loads from the server's message with the store
-    ''' out of reach.
+    ''' Job 63: the loaded job's target moved (its Easting typed in the Target List, its depth) and Save Data reach the
+    ''' job's store (under the target's uid) and its server (the job's tables and its message), the scene's targets
+    ''' still on the refilled table; the job then loads from the server's message with the store out of reach.
     ''' </summary>
     <Fact>
     Public Sub SavedEditsReachTheStoreAndTheServer()
         Using j As New RTJobFixture
             j.SignIn("dd1", "secret")
             Assert.True(j.Load())
+            Using t As New Windows.Forms.Timer With {.Interval = 50}
+                AddHandler t.Tick, Sub() Windows.Forms.Application.OpenForms.OfType(Of frmTargetsList).ToList.ForEach(
+                    Sub(d)
+                        t.Stop()
+                        d.gridAuthor.CurrentCell = d.gridAuthor.Rows(0).Cells("Easting")
+                        d.gridAuthor.BeginEdit(True)
+                        d.gridAuthor.EditingControl.Text = "420"
+                        d.btnOK.PerformClick()
+                        d.Close()
+                    End Sub)
+                t.Start()
+                RTJobFixture.ClickPlaced(j.Form.rbTargetList_2)
+            End Using
             j.Form.XTARGETS(1).TargetInfo.TVD = 5100
             RTJobFixture.Click(j.Form.mnuSaveData)
+            Assert.Equal(420.0, j.Form.XTARGETS(1).TargetInfo.Easting)
             Dim stored = XElement.Load(Path.Combine(j.Folder, "witsml", "target", "W-RT1", "B-RT1", "TG-1.xml"))
-            Assert.Equal("5100", stored.Elements.First(Function(e) e.Name.LocalName = "tvd").Value)
+            Assert.Equal({"420", "5100"}, {"dispEwCenter", "tvd"}.Select(Function(n) stored.Elements.First(Function(e) e.Name.LocalName = n).Value))
             Dim saved As String = Rows(RTConnect, "SELECT BigStr FROM JobData").Single
             Assert.StartsWith("<![CDATA[", saved)
             Assert.Single(Rows(RTConnect, "SELECT ID FROM TablesTrack WHERE targets IS NOT NULL AND survinfo IS NOT NULL"))
