@@ -193,6 +193,9 @@ Namespace Steema.TeeChart
         Public ReadOnly SubHeader As New ChartTitle With {.Visible = False}
         Public ChartRect As Rectangle
         Public ChartBounds As Rectangle
+        ' What the drawing's own events set up to AfterDraw (labels placed before the series) is drawn in
+        ' the same pass and asks for no repaint.
+        Private drawing As Boolean
 
         Friend Sub New(p As TChart)
             Parent = p
@@ -214,7 +217,7 @@ Namespace Steema.TeeChart
         End Property
 
         Friend Sub Invalidate()
-            If Parent IsNot Nothing Then Parent.Invalidate()
+            If Parent IsNot Nothing AndAlso Not drawing Then Parent.Invalidate()
         End Sub
 
         Public Function Metafile(c As Chart, w As Integer, h As Integer) As System.Drawing.Imaging.Metafile
@@ -235,6 +238,7 @@ Namespace Steema.TeeChart
 
         Friend Sub Draw(g As Graphics, b As Rectangle, Optional background As Boolean = True)
             ChartBounds = b
+            drawing = True
             For Each a In {Axes.Left, Axes.Bottom}
                 If a.Automatic Then a.Fit()
             Next
@@ -277,6 +281,7 @@ Namespace Steema.TeeChart
                     If Legend.Alignment = LegendAlignments.Bottom Then x += 30 + CInt(g.MeasureString(s.Title, f).Width) Else y += 16
                 Next
             End Using
+            drawing = False
             If Parent IsNot Nothing Then Parent.Fire(3, g3)
         End Sub
     End Class
