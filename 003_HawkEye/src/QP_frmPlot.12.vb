@@ -358,6 +358,16 @@ Partial Public Class QP_frmPlot
         PrintPreviewDialog1.Name = "PrintPreviewDialog1"
         PrintPreviewDialog1.MinimumSize = New Size(375, 250)
         PrintPreviewDialog1.UseAntiAlias = True
+        ' Mono's preview leaves its Print button (tag 0) without work: it prints the plot to the chosen printer here,
+        ' through a standard controller (the preview's own would draw the page into the preview again).
+        For Each bar As ToolBar In PrintPreviewDialog1.Controls.OfType(Of ToolBar)()
+            AddHandler bar.ButtonClick, Sub(s, a)
+                                            If Not Equals(a.Button.Tag, 0) Then Return
+                                            PD.PrintController = New StandardPrintController
+                                            PD.Print()
+                                            PrintPreviewDialog1.Document = PD
+                                        End Sub
+        Next
 
     End Sub
 
