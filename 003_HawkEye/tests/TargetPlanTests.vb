@@ -459,14 +459,15 @@ Partial Public Class TargetPlanTests
 
     ''' <summary>
     ''' The quick plot's print preview: one A4 page (at a hundredth of an inch a pixel) on which the plan shows Alpha's
-    ''' work curve in its colour; the 3-D view is back in the main window after the plot closes.
+    ''' work curve in its colour; the preview's Print button prints the page (here to a file); the 3-D view is back in
+    ''' the main window after the plot closes.
     ''' </summary>
     <Fact>
     Public Sub QuickPlotPrintPreviewDrawsThePage()
         Using p As New TestProject
             Dim file As String = OpenTwoWells(p)
             ProjectMD(p, 500)
-            Dim page As Drawing.Bitmap = Nothing
+            Dim page As Drawing.Bitmap = Nothing, printed As String = Path.Combine(p.Folder, "QuickPlot.ps")
             QuickPlot(p, Function(f)
                              If TypeOf f IsNot PrintPreviewDialog Then Return False
                              Dim d As PrintPreviewDialog = CType(f, PrintPreviewDialog)
@@ -474,10 +475,15 @@ Partial Public Class TargetPlanTests
                              If pages Is Nothing OrElse pages.Length = 0 Then Return True
                              Assert.Single(pages)
                              page = New Drawing.Bitmap(pages(0).Image)
+                             d.Document.PrinterSettings.PrintToFile = True
+                             d.Document.PrinterSettings.PrintFileName = printed
+                             Dim bar As ToolBar = d.Controls.OfType(Of ToolBar)().First()
+                             GetType(ToolBar).GetMethod("OnButtonClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(bar, {New ToolBarButtonClickEventArgs(bar.Buttons(0))})
                              d.DialogResult = DialogResult.Cancel
                              Return True
                          End Function, Sub(qp) qp.Button6.PerformClick())
             Assert.Equal(New Drawing.Size(827, 1169), page.Size)
+            Assert.StartsWith("%!PS", IO.File.ReadAllText(printed))
             Dim colour As Drawing.Color = Drawing.Color.FromArgb(-CurXSurveys("1").LineColor)
             Dim near As Integer = 0
             For x = 0 To page.Width - 1 Step 2
