@@ -150,13 +150,14 @@ Partial Public Class Form3D
             Exit Function
         End If
         Try
-            Dim Canlocate As Boolean = True
+            Dim Canlocate As Boolean = False
             Dim xs As Integer
             With curCurve
                 ' The curve is chosen by depth. Up to the last survey the surveys are used. Beyond
                 ' it, the RT viewer uses projection 1 within BittoSensorProj of the last survey
                 ' and projection 9 further out. Other viewers use the virtual curve, clamped at
-                ' its end. An empty XSurvey throws here, and the Catch leaves the result at 0.
+                ' its end; before it has two stations the marker is not moved and 0 is returned.
+                ' An empty XSurvey throws here, and the Catch leaves the result at 0.
                 If SetDepth <= .XSurvey(.XSurvey.Count - 1).MD Then
                     CalculateCurrentNED(True, SetDepth, 0, BitInfo, .XSurvey, CurXSurveys(indexWorkCurve), True)
                     Canlocate = True

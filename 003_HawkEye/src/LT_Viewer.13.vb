@@ -494,6 +494,8 @@ Partial Module LT_Viewer
             If LogListTable.Rows.Count = 0 Then
                 If curJob.timeloguid = "" Then
                     GetLogListForCurJob(WellUid, NeedUpdateJobData)
+                    ' A new job's wellbore is only known now, after step 3: its working trajectory is chosen here.
+                    If curJob.wbuid <> "" AndAlso curJob.trajuid = "" Then curJob.trajuid = GetWorkingTrajectory(curJob.welluid, curJob.wbuid)
                     If NeedTimeSpan Then GetInterval("GetLogListForCurJob", getLocalTime, strTimeSpan)
                 End If
             End If

@@ -46,10 +46,11 @@ Public Class NavLiveTests
     End Sub
 
     ''' <summary>
-    ''' The job as dd1 loads it at the program's second start (the first start chose the job's working trajectory), its
-    ''' channels mapped on its server, with the start's threads: the trajectory check, the days of the time log, the gauges.
+    ''' The job as dd1 loads it at the program's second start (the first start chose the job's working trajectory), or
+    ''' at its first, its channels mapped on its server, with the start's threads: the trajectory check, the days of the
+    ''' time log, the gauges.
     ''' </summary>
-    Private Shared Sub LoadJob(ByVal j As RTJobFixture)
+    Private Shared Sub LoadJob(ByVal j As RTJobFixture, Optional ByVal SecondStart As Boolean = True)
         j.SignIn("dd1", "secret")
         Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("INSERT INTO UniqueJob (ID, Company, Job) VALUES (@ID, '7', 'W-RT1'); " &
                 "INSERT INTO tblLogMaster (ID, wbUID, LogUID, usingUID, strCurveInfos) VALUES (@ID, 'B-RT1', 'L-TIME', 0, @Infos)", con)
@@ -60,10 +61,12 @@ Public Class NavLiveTests
         End Using
         Assert.True(j.Load())
         j.Form.ThreadObjWells.Join()
-        j.Restart()
-        j.SignIn("dd1", "secret")
-        Assert.True(j.Load())
-        j.Form.ThreadObjWells.Join()
+        If SecondStart Then
+            j.Restart()
+            j.SignIn("dd1", "secret")
+            Assert.True(j.Load())
+            j.Form.ThreadObjWells.Join()
+        End If
         Start(j)
     End Sub
 
@@ -115,9 +118,9 @@ Public Class NavLiveTests
     ''' <summary>The state the loop leaves in the program's modules, as before the job was loaded.</summary>
     Friend Shared Sub Reset()
         blnForm3DLoading = True
-        DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False : GetTieInFromOPCTest = False : LoadedVirtualCurve = False
+        DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False : GetTieInFromOPCTest = False : LoadedVirtualCurve = False : VirtualCurve = Nothing
         QuickSurveyCalculator.HistoryVirtSurveys.Clear()
-        curNAVMotorYield = 0 : curNavHoleDepth = -9999.95
+        curNAVMotorYield = 0 : curNavHoleDepth = -9999.95 : LT_Viewer.BitInfo = Nothing
     End Sub
 
     ''' <summary>
@@ -157,6 +160,39 @@ Public Class NavLiveTests
                 UserID = "dd1"
                 Tick(j.Form.TimerDD)
                 Assert.Equal({"7", "7"}, {j.Form.txtMYInput.Text, CStr(curNAVMotorYield)})
+            Finally
+                Reset()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 67 at the job's first start: the working trajectory is chosen with the wellbore, so the trajectory check ties
+    ''' the virtual curve on at the last survey, and the bit's marker, placed at the bit depth as the loop places it,
+    ''' stands on it. Before the tie-in the markers are not moved, and placing them logs no exception.
+    ''' </summary>
+    <Fact>
+    Public Sub FirstStartPlacesTheBitOnTheVirtualCurve()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Dim log As String = Path.Combine(ApplicationPath, "HawkEye_Exceptions.log")
+            Dim logged As Integer = If(File.Exists(log), File.ReadAllText(log).Length, 0)
+            Try
+                Reset()
+                Feed(j, 0, 59, False)
+                LoadJob(j, False)
+                blnForm3DLoading = False
+                Dim before = Bitmesh.GetPosition
+                j.Form.Locate3DBHAItems(2029.5, CurXSurveys(indexWorkCurve))
+                Assert.Equal({before.X, before.Y, before.Z}, {Bitmesh.GetPosition.X, Bitmesh.GetPosition.Y, Bitmesh.GetPosition.Z})
+                Tick(j)
+                Dim v As Surveys.Survey = VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last
+                Assert.Equal(2029.5, v.MD, 1)
+                j.Form.Locate3DBHAItems(2029.5, CurXSurveys(indexWorkCurve))
+                Dim p = Bitmesh.GetPosition
+                Assert.Equal(v.NS / 20, p.X, 3)
+                Assert.Equal((CurXSurveys(indexWorkCurve).RefTVDtosubsea - v.TVD) / 20, p.Y, 3)
+                Assert.Equal(-v.EW / 20, p.Z, 3)
+                Assert.DoesNotContain("LocateMarker", If(File.Exists(log), File.ReadAllText(log).Substring(logged), ""))
             Finally
                 Reset()
             End Try
