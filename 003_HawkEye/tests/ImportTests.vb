@@ -105,6 +105,8 @@ Public Class ImportTests
             Dim node As Node = p.Root.Items.Cast(Of Node).Single(Function(n) n.Text = "North Field")
             Assert.Equal({"Pad A"}, node.Items.Cast(Of Node).Select(Function(n) n.Text))
             Assert.Equal({"Actual", "Plan"}, Enumerable.Range(1, CurXSurveys.Count).Select(Function(k) CurXSurveys(k).Curvename).OrderBy(Function(n) n))
+            ' The wizard's zoom to 100 percent leaves the plan view on its data, so the new project's curves rescale it.
+            Assert.True(p.Form.TChartTopView.Axes.Left.Automatic AndAlso p.Form.TChartTopView.Axes.Bottom.Automatic)
         End Using
     End Sub
 

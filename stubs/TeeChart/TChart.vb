@@ -458,9 +458,11 @@ Namespace Steema.TeeChart
             c = chart
         End Sub
 
-        ' Above 100 the axes close in on their centre, below 100 they widen.
+        ' Above 100 the axes close in on their centre, below 100 they widen; 100 is the unzoomed view, the axes
+        ' back on their data.
         Public Sub ZoomPercent(percent As Double)
             For Each a In {c.Axes.Left, c.Axes.Bottom}
+                If percent = 100 Then a.Automatic = True : Continue For
                 Dim m = (a.Minimum + a.Maximum) / 2, h = (a.Maximum - a.Minimum) / 2 * 100 / percent
                 a.Automatic = False : a.Minimum = m - h : a.Maximum = m + h
             Next
