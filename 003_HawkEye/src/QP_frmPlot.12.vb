@@ -166,7 +166,7 @@ Partial Public Class QP_frmPlot
             End If
 
             'The total height for survey data
-            Dim TotalHeightMM As Single = (HeaderPic.Height + VertBorder.Height + FooterPic.Height) * PrintRat
+            Dim TotalHeightMM As Single = FooterPic.Bottom * PrintRat
 
             'Get starting points (top left corner of page)
             If PageSettings1.Landscape Then
@@ -190,11 +190,10 @@ Partial Public Class QP_frmPlot
             ' start. With PrintRat 2, Left 50 and StartX 100, X is 200.
             Dim RectH As Rectangle = New Rectangle(StartX, StartY, CInt(HeaderPic.Width * PrintRat), CInt(HeaderPic.Height * PrintRat))
             Dim RectF As Rectangle = New Rectangle(StartX, CInt(FooterPic.Top * PrintRat + StartY), CInt(FooterPic.Width * PrintRat), CInt(FooterPic.Height * PrintRat))
-            Dim RectVs As Rectangle = New Rectangle(StartX, CInt(HeaderPic.Height * PrintRat + StartY), CInt(VertBorder.Width * PrintRat), CInt(VertBorder.Height * PrintRat))
-            Dim RectB As Rectangle = New Rectangle(CInt(VertsecPic.Left * PrintRat + StartX), CInt(HeaderPic.Height * PrintRat + StartY), CInt(VertsecPic.Width * PrintRat), CInt(VertsecPic.Height * PrintRat))
-            ' The plan view is right-aligned to the right edge of the vertical-section border.
-            Dim RectXB As Rectangle = New Rectangle(CInt(VertBorder.Width * PrintRat + StartX - (XYBorder.Width * PrintRat)), CInt(HeaderPic.Height * PrintRat + StartY), CInt(XYBorder.Width * PrintRat), CInt(XYBorder.Height * PrintRat))
-            Dim RectB3 As Rectangle = New Rectangle(CInt(VertBorder.Width * PrintRat + StartX - (XYPLOTPic.Width * PrintRat)), CInt(HeaderPic.Height * PrintRat + StartY), CInt(XYPLOTPic.Width * PrintRat), CInt(XYPLOTPic.Height * PrintRat))
+            Dim RectVs As Rectangle = New Rectangle(CInt(VertBorder.Left * PrintRat + StartX), CInt(VertBorder.Top * PrintRat + StartY), CInt(VertBorder.Width * PrintRat), CInt(VertBorder.Height * PrintRat))
+            Dim RectB As Rectangle = New Rectangle(CInt((VertBorder.Left + VertsecPic.Left) * PrintRat + StartX), CInt((VertBorder.Top + VertsecPic.Top) * PrintRat + StartY), CInt(VertsecPic.Width * PrintRat), CInt(VertsecPic.Height * PrintRat))
+            Dim RectXB As Rectangle = New Rectangle(CInt(XYBorder.Left * PrintRat + StartX), CInt(XYBorder.Top * PrintRat + StartY), CInt(XYBorder.Width * PrintRat), CInt(XYBorder.Height * PrintRat))
+            Dim RectB3 As Rectangle = New Rectangle(CInt((XYBorder.Left + XYPLOTPic.Left) * PrintRat + StartX), CInt((XYBorder.Top + XYPLOTPic.Top) * PrintRat + StartY), CInt(XYPLOTPic.Width * PrintRat), CInt(XYPLOTPic.Height * PrintRat))
             Dim RectO As Rectangle = New Rectangle(StartX, CInt(HeaderPic.Height * PrintRat + StartY), CInt(VertBorder.Width * PrintRat), CInt(VertBorder.Height * PrintRat))
 
             Dim UL As Point
@@ -242,9 +241,11 @@ Partial Public Class QP_frmPlot
                 'Paint Vert screen
                 Dim ClipReg As Region = New Region(RectB)
                 ' Replace discards any earlier clip. Header and footer are drawn before any clip
-                ' is set, and the plan view keeps its clip until DrawPBs sets its own.
+                ' is set; the section's clip goes after its paint, since the plan's border lies outside it,
+                ' and the plan view keeps its clip until DrawPBs sets its own.
                 GR.SetClip(RectB, Drawing2D.CombineMode.Replace)
                 PaintVertScreen(GR, Outputto.Printer, RectB)
+                GR.ResetClip()
                 ClipReg.Dispose()
 
                 Select Case MyGraphs.PlotDisplayType

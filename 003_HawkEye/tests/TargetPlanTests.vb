@@ -493,6 +493,8 @@ Partial Public Class TargetPlanTests
                 Next
             Next
             Assert.True(near > 20, near & " points of the curve's colour " & colour.ToString)
+            ' The section's depth axis runs down the page's lower part, at its left (the plan was drawn over the section).
+            Assert.Contains(True, From x In Enumerable.Range(0, page.Width \ 4) Select Enumerable.Range(page.Height * 6 \ 10, page.Height \ 10).All(Function(y) page.GetPixel(x, y).GetBrightness < 0.3))
             Assert.Equal("TabPage3D", p.Form.Picture0.Parent.Name)
         End Using
     End Sub
