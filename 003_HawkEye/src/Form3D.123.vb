@@ -90,6 +90,15 @@ Partial Public Class Form3D
             Picture0.ContextMenuStrip = ContextMenuForProjections
             Exit Sub
         End If
+        ' A right click on a slide's pointer or on the rig shows its data on the 3-D view's menu, with the item that opens
+        ' the slide's report or shows or hides the rig (GetEllipsoidData fills both).
+        Dim kind As String = If(Mesh.Tag IsNot Nothing AndAlso Mesh.Tag.StartsWith("TFPointer|"), "TFPointer", CollisionTestMeshName)
+        If kind = "TFPointer" OrElse kind = "RigMesh" OrElse kind = "RigPointer" Then
+            If tmpMouseB2 = 0 Then Exit Sub
+            GetEllipsoidData(kind, Mesh.Tag)
+            Picture0.ContextMenuStrip = ContextMenu3DProperties
+            Exit Sub
+        End If
         If Mesh.Tag Is Nothing OrElse Mesh.Tag.Split("|"c).Length < 10 Then Exit Sub
         CollisionCurve = Mesh.Tag.Split("|"c)
         If tmpMouseB2 = 0 OrElse Not CurXSurveys.IsContain(CollisionCurve(9)) Then Exit Sub

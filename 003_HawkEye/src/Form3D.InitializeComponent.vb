@@ -1478,7 +1478,7 @@ Partial Public Class Form3D
         Me.mnuAdd3DFormation = New ToolStripMenuItem With {.Name = "mnuAdd3DFormation"}
         Me.OnOffTargetLines = New ToolStripMenuItem With {.Name = "OnOffTargetLines"}
         Me.DeleteAllTargetLines = New ToolStripMenuItem With {.Name = "DeleteAllTargetLines"}
-        Me.LithologyEditorToolStripMenuItem = New ToolStripMenuItem With {.Name = "LithologyEditorToolStripMenuItem"}
+        Me.LithologyEditorToolStripMenuItem = New ToolStripMenuItem With {.Name = "LithologyEditorToolStripMenuItem", .Text = "Lithology Editor"}
         Me.picWITSML = New PictureBox With {.Name = "picWITSML"}
         Me.picSQL = New PictureBox With {.Name = "picSQL"}
         Me.picLithology = New PictureBox With {.Name = "picLithology"}
@@ -1762,6 +1762,7 @@ Partial Public Class Form3D
         Me.ContextMenuForProjections.Items.AddRange({Me.tolProjSet, Me.mnuAnnoOnOff, Me.mnuDeleteAnnotation, Me.mnuAnnoEdit, Me.tolProjShowSurveyReport, Me.mnuProjMakeTargetPlane, Me.tolSetAsNewProposal})
         Me.ContextMenuForStruct.Items.AddRange({Me.mnuEditStruct, Me.mnuAddNewSlot, Me.mnuStructLithology, Me.mnuRemoveStructure, Me.OnOffAllCurvesInSlot, Me.mnuToggleAllSlots, Me.mnuOnOffAllCurves, Me.mnuOnOffAllTargets, Me.mnuStructTargetList, Me.mnuStructureManager, Me.mnuToggleLithilogy, Me.mnuShowLithology, Me.SepAddSlot, Me.SepRemoveFromProject, Me.SepStructHardLeaseLine})
         Me.ContextMenu3DProperties.Items.AddRange({Me.EllRow10, Me.EllRow11, Me.EllRow12, Me.EllRow1, Me.EllRow2, Me.EllRow3, Me.EllRow4, Me.EllRow5, Me.EllRow6, Me.mnuShowRigMesh, Me.ToolStripSeparator15, Me.EllRow7, Me.EllRow8, Me.EllRow9, Me.mnuEditCasings, Me.mnuOnOffCasings, Me.mnuDeleteCasings, Me.mnuAdd3DFormation, Me.LithologyEditorToolStripMenuItem})
+        For Each it As ToolStripItem In {Me.EllRow7, Me.EllRow8, Me.EllRow9, Me.EllRow10, Me.EllRow11, Me.EllRow12, Me.mnuShowRigMesh, Me.ToolStripSeparator15} : it.Visible = False : Next    ' the layout GetEllipsoidData starts from
         Me.ContextMenuForProposalCurve.Items.AddRange({Me.mnuDeleteProposalCurve, Me.mnuAddProposalSurvey, Me.mnuEditPropCurve, Me.mnuPropTreeAutoComments, Me.mnuPropTreeSurveyReport, Me.mnuPropTA, Me.mnuProposalRKB, Me.mnuProposalCurveList, Me.mnuPropSaveProjection, Me.mnuPropPaste, Me.mnuPropAppend, Me.mnuProposalSet, Me.mnuMainExporterProp, Me.mnuImportFile_Prop, Me.mnuPropSepTP, Me.mnuPropSepTD, Me.mnuProTreeCopy, Me.mnu1CutFromHere, Me.mnu1AddAnno, Me.mnu1CreateTargetPlane, Me.mnu1TurnOnComments, Me.mnu1AddSideTrack, Me.mnu1Hide, Me.mnu1SetColor, Me.mnuPropInsertSurvey, Me.mnuProTreeShowTDrag, Me.OnOffTargetLines, Me.DeleteAllTargetLines})
         Me.ContextMenuForField.Items.AddRange({Me.mnuEmptyPaste, Me.mnuDeleteThisField, Me.mnuTreePaste})
         Me.mnuPrimary.Items.AddRange({Me.rbNewProjectWizard, Me.ToolStripSeparator9, Me.NewDatabase, Me.OpenDatabases, Me.rbBackupDB, Me.rbSaveAsNewFile, Me.MergeHawkeyeDatabases, Me.ToolStripSeparator12, Me.saveasexportproject, Me.ToolStripSeparator13, Me.ExportCurrentCurve, Me.ExportCurrentToCSV, Me.ImportSAYfile, Me.ImportTextFiles, Me.ImportCOMPASSTextFile, Me.ToolStripSeparator14, Me.rbRecentProjects, Me.rbRecentFiles, Me.ToolStripSeparator19, Me.Saveandexit})

@@ -222,8 +222,12 @@ Public Class NavLiveTests
                 RTJobFixture.Click(j.Form.btnReCalculateMY)
                 NAV_Module.ThreadRecalculateSurveysAnalysis.Join()
 
-                j.Form.mnuShowRigMesh.Text = "Show Slide Report"
-                j.Form.mnuShowRigMesh.Tag = "2030|" & Times(60).ToString
+                ' A right click on the slide's pointer in the 3-D view (its tag's twelfth field the slide's time).
+                Dim pointer = j.Form.BuildSlideMesh(2030, 15, 90, "0|0|0|0|0|0|0|" & Times(60).ToString)
+                GetType(Form3D).GetField("tmpMouseB2", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(j.Form, 1S)
+                j.Form.ProcessCollidedMesh(pointer, New DxVBLibA.D3DVECTOR)
+                Assert.Same(j.Form.ContextMenu3DProperties, j.Form.Picture0.ContextMenuStrip)
+                Assert.Equal("Show Slide Report", j.Form.mnuShowRigMesh.Text)
                 GetType(Windows.Forms.ToolStripItem).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(j.Form.mnuShowRigMesh, {EventArgs.Empty})
                 Assert.Empty(j.Shown)
                 Dim rows = File.ReadAllLines(Path.Combine(kpi, "SelectedSlide.csv")).Skip(3).Select(Function(l) l.Split(","c))
