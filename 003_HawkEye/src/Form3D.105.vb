@@ -276,9 +276,12 @@ Partial Public Class Form3D
         End Try
     End Sub
 
-    ''' <summary>The real-time log viewer (RT/NAV surface mode, RT Log), made on first use; one the job's load made shows its day as the log now holds it.</summary>
+    ''' <summary>
+    ''' The real-time log viewer (RT/NAV surface mode, RT Log), made on first use and again when the time log's columns
+    ''' were mapped after it was made (a job's first load); else it shows its day as the log now holds it.
+    ''' </summary>
     Private Sub ShowLogViewer()
-        If LoggerScreen Is Nothing OrElse LoggerScreen.IsDisposed Then
+        If LoggerScreen Is Nothing OrElse LoggerScreen.IsDisposed OrElse LoggerScreen.TimeIndex IsNot LT_Viewer.arrTimeIndex Then
             InitLoggerScreen(GetSetting(strAppName, "CompanySettings", "Lastname", ""))
         ElseIf HawkeyeLog IsNot Nothing Then
             HawkeyeLog.RefreshTimeLog()

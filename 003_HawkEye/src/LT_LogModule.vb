@@ -77,9 +77,11 @@ Public Module LT_LogModule
         Loop
         ' Column k holds the channel Names(Index(k)); a column mapped to no channel (index 0 past the time column) has no name.
         Dim Index() As Integer = {LT_Viewer.arrTimeIndex, LT_Viewer.arrSurfDepthIndex, LT_Viewer.arrDepthIndex, Nothing, LT_Viewer.arrTimeIndex2}(Ndx)
+        Dim Renamed As Boolean = False
         If Names IsNot Nothing AndAlso Index IsNot Nothing Then
             For k As Integer = 0 To Math.Min(Index.GetUpperBound(0), 200)
                 Dim Name As String = If((k = 0 OrElse Index(k) > 0) AndAlso Index(k) <= Names.GetUpperBound(0), Names(Index(k)), Nothing)
+                Renamed = Renamed OrElse F.CurveData(k).Mnemonic <> Name
                 F.CurveData(k).TrackSettings.Mnemonic = Name
                 F.CurveData(k).Mnemonic = Name
             Next
@@ -96,9 +98,12 @@ Public Module LT_LogModule
                 LT_Viewer.ClearDataForLAS_File(F)
                 LT_Viewer.FillDataForDetailsFile_LWD(F, LT_Viewer.CurDepthLog, -9999.95, -9999.95, False)
         End Select
+        ' Templates made for other columns (a job's first load makes the viewer before the time log's columns are mapped) are made again for these.
+        If Renamed Then F.LogList.Clear()
         Do While F.LogList.Count <= RT_Template.RealtimeTemplate6
             F.LogList.Add(ReadLogTemplate(F, Mode, F.LogList.Count))
         Loop
+        If Renamed AndAlso HawkeyeLog IsNot Nothing AndAlso HawkeyeLog.CurrentDataFile Is F Then HawkeyeLog.CurrentLogDefinition = F.LogList(CurrentLogListPntr)
         ' A curve of the default templates that had no samples when they were made (the job's load makes them
         ' before the day's log is read) takes its scale from the samples now loaded.
         For Each S As LT_LogTrackSettings In F.LogList.SelectMany(Function(Def) Def.TracksCollection).SelectMany(Function(T) T.LogTrackSettings)

@@ -12,6 +12,8 @@ Public Class frmLoggerScreen
     Friend pnlChannels As New Panel With {.Dock = DockStyle.Fill}
     Private pnlNames As New Panel With {.Dock = DockStyle.Left, .Width = 120}
     Private Const RowHeight As Integer = 24
+    ''' <summary>The time log's column map (LT_Viewer.arrTimeIndex) that the readouts were made for.</summary>
+    Friend TimeIndex() As Integer
 
     Public Sub New()
         Size = New Size(1000, 750)
@@ -45,6 +47,7 @@ Public Class frmLoggerScreen
         pnlChannels.Controls.Clear()
         pnlNames.Controls.Clear()
         Dim Items As New List(Of String)
+        TimeIndex = LT_Viewer.arrTimeIndex
         If LT_Viewer.arrTimeIndex IsNot Nothing Then
             For k As Integer = 0 To LT_Viewer.arrTimeIndex.GetUpperBound(0)
                 If LT_Viewer.arrTimeIndex(k) > 0 Then Items.Add(k & "|" & LT_Viewer.GetChannelName(LT_Viewer.arrTimeIndex(k)) & "|" & LT_Viewer.arrTimeIndex(k))

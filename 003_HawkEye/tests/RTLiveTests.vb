@@ -126,9 +126,9 @@ Public Class RTLiveTests
     ''' <summary>
     ''' Job 60: the job's time log of today, fetched day by day by the start's time-log thread, opens in the log viewer
     ''' that RT Log shows: its first template's track holds the log's channels with the rows' values, on scales that
-    ''' hold them (the template was made at the job's load, before the day's rows came), and the viewer lists a readout
-    ''' for each mapped channel (the log's DEPT as the hole depth). RT Log sits on the Home ribbon's row within the
-    ''' form's width left of the ribbon's minimize button, where the RT start puts it.
+    ''' hold them (at this first load the viewer is made before the rows, older than the live window, map the log's
+    ''' columns), and the viewer lists a readout for each mapped channel (the log's DEPT as the hole depth). RT Log sits
+    ''' on the Home ribbon's row within the form's width left of the ribbon's minimize button, where the RT start puts it.
     ''' </summary>
     <Fact>
     Public Sub RTLogShowsTheJobsLogInTheLogViewer()
@@ -155,9 +155,9 @@ Public Class RTLiveTests
         End Using
     End Sub
 
-    ''' <summary>Twelve rows of today five seconds apart (from a minute before now, or from just after midnight): hole and bit depth 2150 to 2155.5, WOB 20, GTF 80 to 91.</summary>
+    ''' <summary>Twelve rows of today five seconds apart (from half an hour before now, or from just after midnight): hole and bit depth 2150 to 2155.5, WOB 20, GTF 80 to 91.</summary>
     Private Shared Function TodaysRows() As String()
-        Dim t As Date = Date.Now.AddSeconds(-60)
+        Dim t As Date = Date.Now.AddMinutes(-30)
         If t.Date < Date.Today Then t = Date.Today.AddSeconds(1)
         Return Enumerable.Range(0, 12).Select(Function(i) Format(t.AddSeconds(5 * i).ToUniversalTime, "yyyy-MM-ddTHH:mm:ss.000Z") & "," & Str(2150 + i / 2).Trim & "," & Str(2150 + i / 2).Trim & ",20," & (80 + i)).ToArray
     End Function
