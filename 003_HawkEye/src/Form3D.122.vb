@@ -266,6 +266,8 @@ Partial Public Class Form3D
             Dim path As String = DriveName & "HawkEye\GoogleEarth\" & CurProject.Project_Name & ".kml"
             IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(path))
             Dim G As New Geo_Hawk.clsGEOProjection, trs As Boolean
+            ' The project's coordinates are in its unit, as the magnetics take them.
+            If LENUNIT Then G.Output_LinearConversion = 3.2808333333333333 : G.Output_LinearUnit = "USFEET"
             G.InitGeodetics(CurProject.GeoMagnetics, strMagFile, trs)
             Dim sb As New Text.StringBuilder("<?xml version=""1.0"" encoding=""UTF-8""?><kml xmlns=""http://www.opengis.net/kml/2.2""><Document>")
             For i As Integer = 1 To CurXSurveys.Count

@@ -332,8 +332,13 @@ Partial Public Class Form3D
             End If
 
             ' The vertical offset is added to the TVD of the start station, so a non-zero offset
-            ' moves the line up or down from the branch point.
-            EndceOfColv = LT_Viewer.frm3D.AddNewWellPath(GStartPoint.NS, GStartPoint.EW, GStartPoint.TVD + updown, CInt(CurProject.CurSlotReference), CurProject.GeoMagnetics, "GCurve", False, ToCur, CurveColor, Jobno, True, FromMD, dip, dir, " ", CurXSurveys(CStr(FromCurveID)).VSP, MD, dip, dir, CurXSurveys(CStr(FromCurveID)).RootPlanID, True, True)
+            ' moves the line up or down from the branch point. The start station is in the project's frame; the tie-in is
+            ' taken from the slot (where the curve's tie-in station stands less its own tie-in) and kept on true north, as the file keeps it.
+            Dim TieEW, TieNS As Double
+            With CurXSurveys(CStr(FromCurveID))
+                ConvertLocalTieInToTrueNorth(CurProject.NorthRef, .XSurvey(0).EW - .TieEW, .XSurvey(0).NS - .TieNS, GStartPoint.EW, GStartPoint.NS, CurProject.Convergence, 0, 0, TieEW, TieNS)
+            End With
+            EndceOfColv = LT_Viewer.frm3D.AddNewWellPath(TieNS, TieEW, GStartPoint.TVD + updown, CInt(CurProject.CurSlotReference), CurProject.GeoMagnetics, "GCurve", False, ToCur, CurveColor, Jobno, True, FromMD, dip, dir, " ", CurXSurveys(CStr(FromCurveID)).VSP, MD, dip, dir, CurXSurveys(CStr(FromCurveID)).RootPlanID, True, True)
             If EndceOfColv > 0 Then
                 ' The new curve is loaded into CurXSurveys only if it is not already present,
                 ' before its properties are set.

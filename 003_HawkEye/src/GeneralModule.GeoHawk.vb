@@ -54,6 +54,8 @@ Partial Module GeneralModule
         End Using
         Try
             Dim G As New Geo_Hawk.clsGEOProjection, trs As Boolean
+            ' The grid in the project's unit, as the magnetics take it.
+            If LENUNIT Then G.Output_LinearConversion = 3.2808333333333333 : G.Output_LinearUnit = "USFEET"
             G.InitGeodetics(String.Join("|", p), strMagFile, trs)
             G.DoGeodeticCalculations(p(14) = "1")
             p(5) = CStr(G.Grid_Easting_X) : p(6) = CStr(G.Grid_Northing_Y)

@@ -90,9 +90,16 @@ Namespace Global.Geo_Hawk
             End If
             FE = num(29, If(Not Lambert AndAlso num(3, 0) >= 1, 500000, 0))
             FN = num(30, If(UCase(p(3)).EndsWith("S"), 10000000, 0))
+            ' The seconds may carry the hemisphere, as the template's "00N" and "0W": south and west are negative.
+            Dim dms = Function(i As Integer)
+                          Dim sec As String = Trim(p(i + 2)), h As String = UCase(Right(sec, 1))
+                          If h <> "" AndAlso "NSEW".Contains(h) Then sec = sec.Substring(0, sec.Length - 1)
+                          Dim v As Double = DMStoDecimal(num(i, 0), num(i + 1, 0), If(IsNumeric(sec), CDbl(sec), 0))
+                          Return If(h = "S" OrElse h = "W", -Math.Abs(v), v)
+                      End Function
             If num(14, 0) = 1 Then
-                Input_DecLatitude = DMStoDecimal(num(7, 0), num(8, 0), num(9, 0))
-                Input_DecLongitude = DMStoDecimal(num(10, 0), num(11, 0), num(12, 0))
+                Input_DecLatitude = dms(7)
+                Input_DecLongitude = dms(10)
             Else
                 Grid_Easting_X = num(5, 0) : Grid_Northing_Y = num(6, 0)
             End If

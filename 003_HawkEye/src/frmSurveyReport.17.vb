@@ -102,7 +102,7 @@ Partial Public Class frmSurveyReport
         If Crv Is Nothing Then Exit Sub
         JOBID = Crv.Jobno : LEASE_WELL = Crv.Curvename : VSP = Format(Crv.VSP, "0.00") : RKB = Crv.Rkb.ToString
         MAGDATE = Format(Crv.MagDate, "MM/dd/yyyy") : DECLINATION = Format(Crv.Magnetic_Declination, "0.00")
-        BFIELD = Format(Crv.BField, "0.00") : DIPANGLE = Format(Crv.DIP, "0.00")
+        BFIELD = Format(Crv.BField, "0.00") : DIPANGLE = Format(Crv.MDip, "0.00")
         EASTING = Format(Crv.Easting, "0.00") : NORTHING = Format(Crv.Northing, "0.00")
         For Each r As DataRow In frm3D.DataSet_Target.tblJOB.Rows
             If CStr(r("Job ID")) <> CStr(Crv.Jobno) Then Continue For

@@ -16,7 +16,8 @@ Public Class GeoTargetLineTests
     ''' <summary>
     ''' The geological target lines: the plan gets its stations pasted from its tree menu; the From Curve list offers it,
     ''' Start MD 2000 is typed, Create copies the plan as "GC-0 Original" and branches "GC-1 Target Line" from it at
-    ''' 2000 with the plan's Inc and Azm there. Reopened, the file holds both and the list offers them from the start.
+    ''' 2000 with the plan's Inc and Azm there. Reopened, the file holds both and the list offers them from the start, the
+    ''' target line starting at the branch point of the plan's slot, 400 ft north and 300 ft east of the project's origin.
     ''' </summary>
     <Fact>
     Public Sub TargetLineCreatedFromThePlanIsSavedToTheFile()
@@ -24,6 +25,10 @@ Public Class GeoTargetLineTests
             CurProject = Nothing
             p.Form.CreateSceneObjects()
             Dim file As String = p.Open("Alpha")
+            Using con As New Data.SqlClient.SqlConnection(ConnectString), cmd As New Data.SqlClient.SqlCommand("UPDATE Slots SET Easting = 300, Northing = 400; UPDATE tblProjects SET OriginEasting = 0, OriginNorthing = 0", con)
+                con.Open() : cmd.ExecuteNonQuery()
+            End Using
+            p.Form.OpenHawkEyeFile(file)
             Dim f As Form3D = p.Form
             Assert.Equal({"- Select Curve -", "Plan"}, f.rbGFromCurve.Items.Cast(Of String).ToArray)
             Clipboard.SetText(String.Join(vbCr, "0" & vbTab & "0" & vbTab & "0", "1000" & vbTab & "0" & vbTab & "0", "2000" & vbTab & "20" & vbTab & "45", "3000" & vbTab & "40" & vbTab & "45"))
@@ -39,8 +44,12 @@ Public Class GeoTargetLineTests
             Raise(f.rbGCreate, "OnClick")
             f.OpenHawkEyeFile(file)
             Assert.Equal({"- Select Curve -", "GC-1 Target Line", "GC-0 Original", "Plan"}, f.rbGFromCurve.Items.Cast(Of String).ToArray)
+            ' minimum curvature from vertical at 1000 ft to 20° toward 45° at 2000 ft
+            Dim dl As Double = 20 * Math.PI / 180, across As Double = 500 * Math.Sin(dl) * Math.Cos(Math.PI / 4) * 2 / dl * Math.Tan(dl / 2)
             With CurXSurveys(CStr(f.arrGCurveID(0))).XSurvey(0)
                 Assert.Equal({2000.0, 20, 45}, {Math.Round(.MD, 2), Math.Round(.Inc, 2), Math.Round(.Azm, 2)})
+                Assert.Equal(400 + across, .NS, 1)
+                Assert.Equal(300 + across, .EW, 1)
             End With
             Assert.Equal(2000.0, CurXSurveys(CStr(f.arrGCurveID(1))).XSurvey.Last.MD, 2)
         End Using

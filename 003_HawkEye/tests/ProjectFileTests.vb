@@ -632,8 +632,9 @@ Public Class ProjectFileTests
 
     ''' <summary>
     ''' The project's geodetics from its menu: the dialog lists the coordinate systems of the geodetic database; a point
-    ''' given by latitude and longitude in UTM zone 31N and in Utah North (Lambert) gets the easting and northing of the
-    ''' IOGP GIGS tests 5101 and 5103 (metres), kept as the project's origin.
+    ''' given by latitude and longitude in UTM zone 31N and in Utah North (Lambert, its longitude given West by the letter
+    ''' the seconds carry) gets the easting and northing of the IOGP GIGS tests 5101 and 5103 (metres), kept in the
+    ''' project's US feet as its origin.
     ''' </summary>
     <Fact>
     Public Sub GeodeticsListTheSystemsAndConvert()
@@ -644,15 +645,16 @@ Public Class ProjectFileTests
                 Dim alpha As String = Open(p, "Alpha")
                 GeodeticDatabase(p)
                 Dim listed As String() = Nothing
-                For Each k In {New With {.System = "WGS84-UTM-31N", .Lat = "60", .Lon = "5", .E = 611544.042, .N = 6653097.436},
-                               New With {.System = "NAD83-SPCS-4301", .Lat = "41", .Lon = "-110", .E = 626192.266, .N = 1075121.871}}
+                Assert.True(LENUNIT)
+                For Each k In {New With {.System = "WGS84-UTM-31N", .Lat = "60", .Lon = "5", .Sec = "0", .E = 611544.042 * 3937 / 1200, .N = 6653097.436 * 3937 / 1200},
+                               New With {.System = "NAD83-SPCS-4301", .Lat = "41", .Lon = "110", .Sec = "0W", .E = 626192.266 * 3937 / 1200, .N = 1075121.871 * 3937 / 1200}}
                     a.Do("Project geodetics", Sub(f)
                                                   Dim g As DataGridView = f.Controls.OfType(Of DataGridView).Single
                                                   Dim cell = Function(i As Integer) g.Rows.Cast(Of DataGridViewRow).Single(Function(r) CInt(r.Tag) = i).Cells(1)
                                                   Dim systems As ComboBox = f.Controls.OfType(Of ComboBox).Single
                                                   listed = systems.Items.Cast(Of String).ToArray
                                                   systems.SelectedItem = k.System
-                                                  For Each v In {({7, k.Lat}), ({8, "0"}), ({9, "0"}), ({10, k.Lon}), ({11, "0"}), ({12, "0"}), ({14, "1"})}
+                                                  For Each v In {({7, k.Lat}), ({8, "0"}), ({9, "0"}), ({10, k.Lon}), ({11, "0"}), ({12, k.Sec}), ({14, "1"})}
                                                       cell(CInt(v(0))).Value = v(1)
                                                   Next
                                                   Dim ok As Button = f.Controls.OfType(Of Button).Single

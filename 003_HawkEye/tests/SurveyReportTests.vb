@@ -45,21 +45,32 @@ Public Class SurveyReportTests
     ''' <summary>
     ''' Job 46: the survey report of well A opens on the report template the program ships (default.fmt), previews its
     ''' eight stations on one page, and Export CSV and Excel write them: at 3000 ft, TVD 2820.96 and 534.48 ft north
-    ''' and east (30° toward 45° from 2000 ft).
+    ''' and east (30° toward 45° from 2000 ft). Its header gives the dip typed into well A's magnetics window.
     ''' </summary>
     <Fact>
     Public Sub SurveyReportPreviewCsvAndExcel()
         Using p As New TestProject
             CurveJobTests.OpenWithTwoWells(p)
+            indexCurrentCurve = "3"
+            ImportTests.WithDialogs(p, Function(d)
+                                           If Not d.Text.StartsWith("Magnetics") Then Return False
+                                           d.Controls.OfType(Of TextBox).ElementAt(2).Text = "61.2"
+                                           d.Controls.OfType(Of CheckBox).First.Checked = True
+                                           d.AcceptButton.PerformClick()
+                                           Return True
+                                       End Function,
+                                    Sub() GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p.Form.rbMagnetics, {EventArgs.Empty}))
             Dim csv As String = Path.Combine(p.Folder, "A.csv"), xlsx As String = Path.Combine(p.Folder, "A.xlsx"), target As String = csv
-            Dim columns As String = "", pages As String = ""
+            Dim columns As String = "", pages As String = "", dip As String = ""
             OnReport(p, Function() target, Sub(r)
+                                                dip = CStr(GetType(frmSurveyReport).GetField("DIPANGLE", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(r))
                                                 columns = String.Join(",", r.ListBox2.Items.Cast(Of String).Select(Function(c) c.Trim))
                                                 pages = r.Label5.Text
                                                 r.btnExport.PerformClick()
                                                 target = xlsx
                                                 r.Button1.PerformClick()
                                             End Sub)
+            Assert.Equal("61.20", dip)
             Assert.Equal("Measured Depth,INC,AZM,TVD,NS,EW,VS,DLS,Comment", columns)
             Assert.Equal(" of 1", pages)
             Dim rows = CsvRows(csv, 6)
