@@ -242,6 +242,38 @@ Public Class CurveJobTests
     End Sub
 
     ''' <summary>
+    ''' Job 39: Google Earth writes the plotted curves as a KML file. In a US-feet project on UTM zone 15 whose origin and
+    ''' slot stand at that zone's point 500000 m east, 4982950.4 m north (45° N, 93° W), the wells start there.
+    ''' </summary>
+    <Fact>
+    Public Sub GoogleEarthPlacesTheWellsAtTheirLatitudeAndLongitude()
+        Using p As New TestProject
+            Dim file As String = OpenWithTwoWells(p)
+            CurProject.GeoMagnetics = "0|UTM|UTM|15|METERS"   ' kept in the file as the project is closed
+            Using con As New Data.SqlClient.SqlConnection(ConnectString),
+                  cmd As New Data.SqlClient.SqlCommand("UPDATE tblProjects SET OriginEasting = @e, OriginNorthing = @n; UPDATE Slots SET Easting = @e, Northing = @n", con)
+                cmd.Parameters.AddWithValue("@e", 500000 * 3937 / 1200) : cmd.Parameters.AddWithValue("@n", 4982950.4 * 3937 / 1200)
+                con.Open() : cmd.ExecuteNonQuery()
+            End Using
+            p.Form.OpenHawkEyeFile(file)
+            Dim drive As String = DriveName
+            DriveName = p.Folder & "/"
+            Try
+                Click(p.Form.GoogleEarth)
+            Finally
+                DriveName = drive
+            End Try
+            Dim kml As String = IO.File.ReadAllText(Path.Combine(p.Folder, "HawkEye", "GoogleEarth", CurProject.Project_Name & ".kml"))
+            Dim starts = Text.RegularExpressions.Regex.Matches(kml, "<coordinates>(\S+),(\S+),").Cast(Of Text.RegularExpressions.Match).ToArray
+            Assert.NotEmpty(starts)
+            For Each m In starts
+                Assert.Equal(-93, Val(m.Groups(1).Value), 6)
+                Assert.Equal(45, Val(m.Groups(2).Value), 6)
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Job 49: Job on well A's tree menu opens the job window; the user picks Create New Job, types the job ID and its
     ''' company and presses OK. The file opened again holds the job and well A carries it.
     ''' </summary>

@@ -58,7 +58,8 @@ Public Class ImportTests
 
     ''' <summary>
     ''' File > New Project Wizard: a new field and project typed in, the job given in Job Information and the origin in
-    ''' the geodetics; OK saves the field, the project with its geodetics, the job, a structure and slot named after the
+    ''' the geodetics, 32° N 99° W on the default Lambert (the seconds keep the template's "00N" and "0W"): 1.33° east of
+    ''' its central meridian, its grid convergence is n = sin 31° (its standard parallels' middle) times that; OK saves the field, the project with its geodetics, the job, a structure and slot named after the
     ''' project with a survey and a proposal curve of that job, and the tree shows them.
     ''' </summary>
     <Fact>
@@ -77,8 +78,9 @@ Public Class ImportTests
                                ElseIf f.Text = "Project geodetics" Then
                                    Dim g As DataGridView = Parts(f).OfType(Of DataGridView).Single
                                    For Each r As DataGridViewRow In g.Rows
-                                       If CStr(r.Cells(0).Value) = "Grid X (easting)" Then r.Cells(1).Value = "500000"
-                                       If CStr(r.Cells(0).Value) = "Grid Y (northing)" Then r.Cells(1).Value = "3000000"
+                                       If CStr(r.Cells(0).Value) = "Latitude deg" Then r.Cells(1).Value = "32"
+                                       If CStr(r.Cells(0).Value) = "Longitude deg" Then r.Cells(1).Value = "99"
+                                       If CStr(r.Cells(0).Value) = "Input is latitude/longitude (1)" Then r.Cells(1).Value = "1"
                                    Next
                                    CType(f, Form).AcceptButton.PerformClick()
                                Else
@@ -95,7 +97,9 @@ Public Class ImportTests
             Dim field As DataRow = Rows("WinField").Single(Function(r) CStr(r("Field_Name")) = "North Field")
             Dim project As DataRow = Rows("tblProjects").Single(Function(r) CStr(r("Project_Name")) = "Pad A")
             Assert.Equal(field("Field_ID"), project("FieldID"))
-            Assert.Equal({"500000", "3000000"}, CStr(project("GEOMAGNETICS")).Split("|"c).Skip(5).Take(2))
+            Dim geo() As String = CStr(project("GEOMAGNETICS")).Split("|"c)
+            Assert.Equal((100.3333333333 - 99) * Math.Sin(31 * Math.PI / 180), Val(geo(13)), 3)
+            Assert.InRange(Val(geo(5)), 2000000.0 * 3937 / 1200, 2200000.0 * 3937 / 1200)   ' east of the false easting, in US feet
             Dim job As DataRow = Rows("tblJOB").Single
             Assert.Equal({"JOB-7", "Acme Oil", "Rig 12"}, {job("Job ID"), job("Company"), job("Rig Name")})
             Dim struct As DataRow = Rows("Struct").Single(Function(r) CStr(r("Structure_Name")) = "Pad A")
