@@ -18,10 +18,10 @@ Partial Public Class Form3D
 #Region "Inicializar elemento"
     ''' <summary>
     ''' Fonts are scaled from an 18 pt base designed for an 800 x 1024 container, with the minimum
-    ''' ratio taken from TabSetPoints whichever page is passed. With no page given, the whole left
+    ''' ratio taken from TabSetPoints whichever page or panel is passed. With none given, the whole left
     ''' panel of SixthContainer is resized.
     ''' </summary>
-    Public Sub ResizefontsforTabSetPoints(Optional curTabPage As TabPage = Nothing)
+    Public Sub ResizefontsforTabSetPoints(Optional curTabPage As Control = Nothing)
         Try
             FontResizer.BaseTextFontSIze = 18.0
             FontResizer.ContainerDesignSize = New Size(800, 1024)

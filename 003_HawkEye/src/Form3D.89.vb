@@ -321,6 +321,11 @@ Partial Public Class Form3D
             LogException(ex, "", "")
         End Try
     End Sub
+    Private Sub Panel5_Resize(sender As Object, e As EventArgs) Handles Panel5.Resize
+        ' Fonts are not resized until the form has finished loading.
+        If Not Form3DLoaded Then Exit Sub
+        ResizefontsforTabSetPoints(Panel5)
+    End Sub
     Private Sub cmbMessageSince2_SelectedIndexChanged(sender As System.Object, e As System.EventArgs) Handles cmbMessageSince2.SelectedIndexChanged
         Try
             If blnForm3DLoading Then Exit Sub

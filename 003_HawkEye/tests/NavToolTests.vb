@@ -1,4 +1,5 @@
 Imports System.Data.SqlClient
+Imports System.Drawing
 Imports System.IO
 Imports System.Windows.Forms
 
@@ -74,6 +75,30 @@ Public Class NavToolTests
             f.CheckConfirmationFromDriller(1)
             Assert.Equal("Acknowledged", f.txtDrillerACK.Text)
             Assert.Equal({"1|1|dd1|dd1"}, Rows("SELECT SmallInt1, Acknowledge, DDAcct, DrillerAcct FROM NavSetPts"))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 66, the drilling parameters: the DD sets rotate and slide WOB, string RPM and pump 1's strokes where the NAV
+    ''' start places the editor and accepts them; the server keeps them, and a slide picked in the Activity list takes its
+    ''' set point's WOB and strokes from them.
+    ''' </summary>
+    <Fact>
+    Public Sub DrillingParametersAcceptedByTheDDGiveTheSetPoints()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Try
+                SignInAs(j, UserRightsEnum.DD)
+                Dim f As Form3D = j.Form
+                f.Rotate_WOB.Text = "25" : f.Rotate_StringRPM.Text = "60" : f.Slide_WOB.Text = "18"
+                f.chkStroke1.Checked = True : f.Rotate_Stroke1.Text = "90" : f.Slide_Stroke1.Text = "85"
+                RTJobFixture.ClickPlaced(f.btnAccept)
+                Assert.Contains("|Rotate WOB`25.00|Rotate Differential Pressure`0.00|Rotate String RPM`60.00|Rotate Stroke 1`90|Rotate Stroke 2`0|Rotate Stroke 3`0|Slide WOB`18.00|", Rows("SELECT Parameters FROM NavDDSetPoints").Single)
+                blnForm3DLoading = False
+                f.cmbActInput.SelectedItem = "Slide"
+                Assert.Equal({"18", "85"}, {f.txtWOBInput.Text, f.txtSPM1Input.Text})
+            Finally
+                NavLiveTests.Reset()
+            End Try
         End Using
     End Sub
 
@@ -280,6 +305,13 @@ Public Class NavToolTests
 
             RTJobFixture.ClickPlaced(j.Form.rbGetBHA)
             Assert.Contains(j.Shown, Function(m) m.Contains("BHA No = 2") AndAlso m.Contains("M-7" & vbTab & "Motor") AndAlso m.Contains("1500" & vbTab & "500"))
+            j.Form.LeftTab.SelectedTab = j.Form.TabPage3D
+            j.Form.LeftTab.Handle.ToString() : j.Form.LeftTab.PerformLayout()
+            Dim shown As New Rectangle(Point.Empty, j.Form.btnHydraulics.Size), ctl As Control = j.Form.btnHydraulics
+            Do Until ctl Is j.Form.TabPage3D
+                shown.Offset(ctl.Location) : ctl = ctl.Parent
+            Loop
+            Assert.True(j.Form.TabPage3D.ClientRectangle.Contains(shown), "Hydraulics at " & shown.ToString & " lies outside the 3-D view's page")
             RTJobFixture.ClickPlaced(j.Form.btnHydraulics)
             Dim w As Form = Application.OpenForms.Cast(Of Form).Single(Function(x) x.Text = "BHA Hydraulics - flow 500 gpm")
             Dim grid As DataGridView = w.Controls.OfType(Of DataGridView).Single
