@@ -305,6 +305,7 @@ Public Class NavToolTests
 
             RTJobFixture.ClickPlaced(j.Form.rbGetBHA)
             Assert.Contains(j.Shown, Function(m) m.Contains("BHA No = 2") AndAlso m.Contains("M-7" & vbTab & "Motor") AndAlso m.Contains("1500" & vbTab & "500"))
+            ' The 3-D page at the start's window size: the tab control sizes its pages once it has its window, as when the form is shown.
             j.Form.LeftTab.SelectedTab = j.Form.TabPage3D
             j.Form.LeftTab.Handle.ToString() : j.Form.LeftTab.PerformLayout()
             Dim shown As New Rectangle(Point.Empty, j.Form.btnHydraulics.Size), ctl As Control = j.Form.btnHydraulics
