@@ -178,37 +178,37 @@ Public Class clsDDPolicy
                     ' A flag is set only when the current value is strictly greater than the
                     ' limit. A value equal to the limit leaves it False.
                     LowConstrFlags(0) = (Values.CurrentAzimuth > con.LowValue)
-                    [Cstr].Append("Low Limit|Azimuth,")
+                    If LowConstrFlags(0) Then [Cstr].Append("Low Limit|Azimuth,")
                     HighConstrFlags(0) = (Values.CurrentAzimuth > con.HighValue)
-                    [Cstr].Append("High Limit|Azimuth,")
+                    If HighConstrFlags(0) Then [Cstr].Append("High Limit|Azimuth,")
                 Case 3
                     LowConstrFlags(2) = (Values.CurrentDistance > con.LowValue)
-                    [Cstr].Append("Low Limit|Distance,")
+                    If LowConstrFlags(2) Then [Cstr].Append("Low Limit|Distance,")
                     HighConstrFlags(2) = (Values.CurrentDistance > con.HighValue)
 
                 Case 5
                     LowConstrFlags(3) = (Values.CurrentGamma > con.LowValue)
-                    [Cstr].Append("Low Limit|Gamma,")
+                    If LowConstrFlags(3) Then [Cstr].Append("Low Limit|Gamma,")
                     HighConstrFlags(3) = (Values.CurrentGamma > con.HighValue)
 
                 Case 0
                     LowConstrFlags(1) = (Values.CUrrentInclination > con.LowValue)
-                    [Cstr].Append("Low Limit|Inclination,")
+                    If LowConstrFlags(1) Then [Cstr].Append("Low Limit|Inclination,")
                     HighConstrFlags(1) = (Values.CUrrentInclination > con.HighValue)
 
                 Case 6
                     LowConstrFlags(4) = (Values.CurrentResistivity > con.LowValue)
-                    [Cstr].Append("Low Limit|Resistivity,")
+                    If LowConstrFlags(4) Then [Cstr].Append("Low Limit|Resistivity,")
                     HighConstrFlags(4) = (Values.CurrentResistivity > con.HighValue)
 
                 Case 7
                     LowConstrFlags(5) = (Values.CurrentSeparation_Factor > con.LowValue)
-                    [Cstr].Append("Low Limit|Separation_Factor,")
+                    If LowConstrFlags(5) Then [Cstr].Append("Low Limit|Separation_Factor,")
                     HighConstrFlags(5) = (Values.CurrentSeparation_Factor > con.HighValue)
 
                 Case 2
                     LowConstrFlags(6) = (Values.CurrentTotalANgle > con.LowValue)
-                    [Cstr].Append("Low Limit|TotalAngle,")
+                    If LowConstrFlags(6) Then [Cstr].Append("Low Limit|TotalAngle,")
                     HighConstrFlags(6) = (Values.CurrentTotalANgle > con.HighValue)
 
 
@@ -219,8 +219,8 @@ Public Class clsDDPolicy
             If HighConstrFlags(n) = True Then HiCount += 1
         Next
         ' An empty string means no flag was set, and callers test for exactly "" to keep rotating.
-        ' Otherwise the labels come back comma-terminated, as in "Low Limit|Azimuth,High
-        ' Limit|Azimuth,".
+        ' Otherwise the labels of the exceeded limits come back comma-terminated, as in "Low
+        ' Limit|Azimuth,High Limit|Azimuth,".
         If Locount > 0 Or HiCount > 0 Then Return [Cstr].ToString Else Return ""
 
     End Function
@@ -261,7 +261,7 @@ Public Class clsDDPolicy
                                                 ' calculated slide so the slide ends at the
                                                 ' connection. With connection 1000 and slide 15, it
                                                 ' starts at 985.
-                                                CheckonStatus = "Per Policy - Lower Constraint for " & CurrentConstraints.ToString & " for correction exceeded.  Slide is planned to end at next connection. Slide will start at " & CStr(CurrentMDNextConnection - Values.CurrentSlideDistance) & If(Lenunit, " MD", " m")
+                                                CheckonStatus = "Per Policy - Lower Constraint for " & GetConstraints().TrimEnd(","c) & " for correction exceeded.  Slide is planned to end at next connection. Slide will start at " & CStr(CurrentMDNextConnection - Values.CurrentSlideDistance) & If(Lenunit, " MD", " m")
                                             Case "OKMax"
                                                 ' If a full maximum slide ending at the connection
                                                 ' would have to start before StartMD, sliding starts
@@ -287,7 +287,7 @@ Public Class clsDDPolicy
                                     Else
                                         Select Case SetSlideLimit()
                                             Case "OK"
-                                                CheckonStatus = "Per Policy - Lower Constraint for " & CurrentConstraints.ToString & " for correction exceeded.  Slide is planned to end at next connection. Slide will start at " & CStr(CurrentMDNextConnection - Values.CurrentSlideDistance) & If(Lenunit, " MD", " m")
+                                                CheckonStatus = "Per Policy - Lower Constraint for " & GetConstraints().TrimEnd(","c) & " for correction exceeded.  Slide is planned to end at next connection. Slide will start at " & CStr(CurrentMDNextConnection - Values.CurrentSlideDistance) & If(Lenunit, " MD", " m")
                                             Case "OKMax"
                                                 If CurrentMDNextConnection - MaximumSlideDist < _StartMD Then    'put slide start past connection
                                                     CheckonStatus = "Per Policy - Calculated Slide, " & Format(Values.CurrentSlideDistance, "0.0") & ",is greater than distance to next connection, therefor sliding should commence immediately and continue after connection for " & Math.Abs(CurrentMDNextConnection - MaximumSlideDist - _StartMD) & If(Lenunit, " MD", " m")
@@ -305,7 +305,7 @@ Public Class clsDDPolicy
                                     Else
                                         Select Case SetSlideLimit()
                                             Case "OK"
-                                                CheckonStatus = "Per Policy - Lower Constraint for " & CurrentConstraints.ToString & " for correction exceeded.  Begin slide now for " & CStr(Values.CurrentSlideDistance) & If(Lenunit, " MD", " m")
+                                                CheckonStatus = "Per Policy - Lower Constraint for " & GetConstraints().TrimEnd(","c) & " for correction exceeded.  Begin slide now for " & CStr(Values.CurrentSlideDistance) & If(Lenunit, " MD", " m")
                                             Case "OKMax"
                                                 If CurrentMDNextConnection - MaximumSlideDist < _StartMD Then    'put slide start past connection
                                                     CheckonStatus = "Per Policy - Calculated Slide, " & Format(Values.CurrentSlideDistance, "0.0") & ",is greater than distance to next connection, therefor sliding should commence immediately and continue after connection for " & Math.Abs(CurrentMDNextConnection - MaximumSlideDist - _StartMD) & If(Lenunit, " MD", " m")

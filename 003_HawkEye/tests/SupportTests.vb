@@ -143,7 +143,7 @@ Public Class SupportTests
         currentMD = 990
         Assert.Null(p.CheckonStatus())
         currentMD = 1000
-        Assert.EndsWith("Begin slide now for 15 MD", p.CheckonStatus())
+        Assert.Equal("Per Policy - Lower Constraint for Low Limit|Azimuth for correction exceeded.  Begin slide now for 15 MD", p.CheckonStatus())
         Assert.Equal("1", p.Status)
         currentMD = 1015
         Assert.Equal("Slide has been executed", p.CheckonStatus())
