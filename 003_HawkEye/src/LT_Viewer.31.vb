@@ -158,7 +158,11 @@ Partial Module LT_Viewer
     Public Sub WriteResultToFile(ByVal FilePath As String, ByVal Text As String)
         Dim dir As String = Path.GetDirectoryName(FilePath)
         If dir <> "" AndAlso Not Directory.Exists(dir) Then Directory.CreateDirectory(dir)
-        File.WriteAllText(FilePath, Text)
+        ' Written beside the file and swapped in whole, so a reader never gets it half written and
+        ' a reader holding it open can't leave it emptied.
+        Dim tmp As String = FilePath & "." & Path.GetRandomFileName
+        File.WriteAllText(tmp, Text)
+        If File.Exists(FilePath) Then File.Replace(tmp, FilePath, Nothing) Else File.Move(tmp, FilePath)
     End Sub
 
     Public Function IsThereAFile(ByVal FilePath As String) As Boolean

@@ -229,4 +229,38 @@ Public Class RTJobTests
             Assert.Equal({0, 1000, 2000, 2100}, CurXSurveys(1).XSurvey.Cast(Of Survey).Select(Function(s) s.MD))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Job 55 at a NAV reopen: the start's time-log thread rewrites the day's log file while the loop's reader holds it open;
+    ''' the file stays whole, with the day's rows.
+    ''' </summary>
+    <Fact>
+    Public Sub ReopenRewritesTheDaysTimeLogWhileItIsRead()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Dim first As Date = Date.Now.AddSeconds(-61)
+            If first.Date < Date.Today Then first = Date.Today.AddSeconds(1)
+            Dim gap As Double = (Date.Now - first).TotalSeconds / 12
+            Dim log As String = Path.Combine(j.Folder, "witsml", "log", "W-RT1", "B-RT1", "L-TIME.xml")
+            File.WriteAllText(log, Text.RegularExpressions.Regex.Replace(File.ReadAllText(log), "<data>.*</data>", String.Concat(Enumerable.Range(0, 12).Select(
+                Function(n) "<data>" & Format(first.AddSeconds(gap * n).ToUniversalTime, "yyyy-MM-ddTHH:mm:ss.fffZ") & "," & (1990 + n) & ",1985,12.5</data>")), Text.RegularExpressions.RegexOptions.Singleline))
+            j.SignIn("dd1", "secret")
+            Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("INSERT INTO UniqueJob (ID, Company, Job) VALUES (@ID, '7', 'W-RT1'); " &
+                    "INSERT INTO tblLogMaster (ID, wbUID, LogUID, usingUID, strCurveInfos) VALUES (@ID, 'B-RT1', 'L-TIME', 0, '`TIME|`DEPT|`BDEP|`|`WOB')", con)
+                cmd.Parameters.AddWithValue("@ID", Guid.NewGuid)
+                con.Open()
+                cmd.ExecuteNonQuery()
+            End Using
+            Assert.True(j.Load())
+            j.Form.CreateThreadForTimeLog()
+            j.Form.ThreadTime.Join()
+            j.Restart()
+            j.SignIn("dd1", "secret")
+            Assert.True(j.Load())
+            Using reader As New StreamReader(Path.Combine(LT_Viewer.FolderRTJob, "L-TIME", Format(first.ToUniversalTime, "yyyy_MM_dd") & ".xml"))
+                j.Form.CreateThreadForTimeLog()
+                j.Form.ThreadTime.Join()
+            End Using
+            Assert.Equal(12, LT_Viewer.GetTimeLogFromFile(first.ToUniversalTime.Date, "L-TIME").log(0).logData.Count)
+        End Using
+    End Sub
 End Class
