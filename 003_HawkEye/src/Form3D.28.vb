@@ -280,12 +280,13 @@ Partial Public Class Form3D
                         Dim newCurveId As Integer = CType(CurXSurveys(CurXSurveys.Count).Well_ID, Integer)
                         ProcessSetWorkCurve(newCurveId)
                         If intViewer <> TypeUsage.Field Then
-                            ' The WITSML wellbore and trajectory uids are copied only when the new
-                            ' curve actually became the work curve and the current job has both
-                            ' uids.
+                            ' The WITSML wellbore and trajectory uids are copied, and kept in the
+                            ' curve's survinfo row, only when the new curve actually became the
+                            ' work curve and the current job has both uids.
                             If indexWorkCurve = newCurveId AndAlso LT_Viewer.curJob.wbuid <> "" AndAlso LT_Viewer.curJob.trajuid <> "" Then
                                 CurXSurveys(indexWorkCurve).WellboreUid = LT_Viewer.curJob.wbuid
                                 CurXSurveys(indexWorkCurve).TrajUid = LT_Viewer.curJob.trajuid
+                                LT_Viewer.SaveCurveTrajectoryUids(newCurveId, LT_Viewer.curJob.wbuid, LT_Viewer.curJob.trajuid)
                             End If
                         End If
                     End If

@@ -340,6 +340,15 @@ Partial Module LT_Viewer
         End Try
     End Sub
 
+    ''' <summary>Keeps a curve's wellbore and trajectory uids in its survinfo row (text1, trajectoryuid), where the next start reads them.</summary>
+    Public Sub SaveCurveTrajectoryUids(ByVal CurveID As Integer, ByVal WellboreUid As String, ByVal TrajUid As String)
+        Dim ds As New Dataset_Target
+        frm3D.SurvinfoTableAdapter.FillByWellID(ds.survinfo, CurveID)
+        ds.survinfo.Rows(0)("text1") = WellboreUid
+        ds.survinfo.Rows(0)("trajectoryuid") = TrajUid
+        frm3D.SurvinfoTableAdapter.Update(ds.survinfo)
+    End Sub
+
     ''' <summary>
     ''' Makes a well path in the well's slot for each trajectory of wellbore wbCount, with the
     ''' trajectory's uids and stations, and the wellbore's formation layers and casings from the store;
@@ -355,11 +364,8 @@ Partial Module LT_Viewer
             Dim SurveyType As String = If(tr.commonData IsNot Nothing AndAlso tr.commonData.itemState = WITSML_1_3_1_1.ItemState.actual, "SURVEY", "PROPOSAL")
             Dim CurveID As Integer = frm3D.AddNewWellPath(0, 0, 0, SlotID, CurProject.GeoMagnetics, SurveyType, False, tr.name, -Color.Blue.ToArgb, curJob.JobNo, False, -9999.9999, 0, 0, " ", 0.0000001, -9999.9999, 0, 0, 0, True, False)
             If CurveID <= 0 Then Continue For
+            SaveCurveTrajectoryUids(CurveID, wb.uid, tr.uid)
             Dim ds As New Dataset_Target
-            frm3D.SurvinfoTableAdapter.FillByWellID(ds.survinfo, CurveID)
-            ds.survinfo.Rows(0)("text1") = wb.uid
-            ds.survinfo.Rows(0)("trajectoryuid") = tr.uid
-            frm3D.SurvinfoTableAdapter.Update(ds.survinfo)
             For Each st As WITSML_1_3_1_1.cs_trajectoryStation In If(tr.trajectoryStation, {})
                 If st.md Is Nothing OrElse st.incl Is Nothing OrElse st.azi Is Nothing Then Continue For
                 Dim r As System.Data.DataRow = ds.SURVEYS.NewRow

@@ -166,6 +166,15 @@ Public Class RTJobTests
                 LT_Viewer.CheckTrajChanged()
                 j.Form.UpdateTrajectory()
                 Assert.Equal({0, 0, 0, 1000, 2.5, 45, 2100, 12, 52}, curve.XSurvey.Cast(Of Survey).SelectMany(Function(s) {s.MD, s.Inc, s.Azm}))
+
+                RTJobFixture.Click(j.Form.mnuSaveData)
+                j.Restart()
+                j.SignIn("dd1", "secret")
+                Assert.True(j.Load())
+                File.WriteAllText(data, File.ReadAllText(data).Replace("]}]", ",{""md"":2200,""inc"":13,""azi"":53}]}]"))
+                LT_Viewer.CheckTrajChanged()
+                j.Form.UpdateTrajectory()
+                Assert.Equal({"-1", "2200"}, {CurXSurveys(indexWorkCurve).TrajUid, CStr(CurXSurveys(indexWorkCurve).XSurvey.Cast(Of Survey).Last.MD)})
             End Using
         Finally
             NAVSurconWellbore = New NAV_SurconWellbore
