@@ -19,7 +19,7 @@ Partial Public Class Form3D
             .Targ_Id = Row.TARG_ID : .TargetType = Row.TARGETTYPE & "" : .Struct_Id = Row.Struct_ID : .Shape = Row.SHAPE & ""
             .Name = Row.NAME & "" : .Easting = Row.Easting : .Northing = Row.Northing : .TVD = Row.TVD
             .UsingSubseaTVD = Row.Subsea : .Side_A = Row.Side_A : .Side_B = Row.Side_B : .XOffset = Row.Xoffset : .YOffset = Row.Yoffset
-            .Rotation = Row.Rotation : .Thickness = Row.Thickness : .IsInner = CShort(Row.Field6) : .Visible = If(Row.Visible, 1, 0)
+            .Rotation = Row.Rotation : .Thickness = Row.Thickness : .IsInner = CShort(Val(Row("Field6") & "")) : .Visible = If(Row.Visible, 1, 0)
             .Slot_Assigned = Row.SLOT_Assigned : .NorthRef = CInt(Val(Row("NorthRef") & "")) : .TargetRef = CInt(Val(Row("TargetRef") & ""))
             .LocalNS = Row.NS : .LocalEW = Row.EW
             .RKB_Direction = CSng(If(CurProject.NorthRef = -1, Row.RKB_DIRECTION, Row.RKB_DIRECTION - CurProject.Convergence))

@@ -533,6 +533,7 @@ Partial Public Class Form3D
                 drNewRow.AcceptChanges()
                 NumTargets = DataSet_Target.TARGETS.Rows.Count
             End If
+            indexTargetNeedProcessed = NumTargets
 
             If strType.EndsWith("TargetPlane") Then
                 BuildTextureForPlaneTarget(IndexTarget, SideB, StartNS, StartTVD, StartEW, EndNS, EndTVD, EndEW)
@@ -547,6 +548,8 @@ Partial Public Class Form3D
                 ' VB array bounds are inclusive, so sizing to the row count makes index Count
                 ' valid.
                 ReDim Preserve chkBoxTargets(maxTargetWin3D)
+                ReDim Preserve TargetAnnoVSP(maxTargetWin3D)
+                ReDim Preserve TargetAnnoTopView(maxTargetWin3D)
             Else
                 Dim xTarget1 As New XTarget(CType(DataSet_Target.TARGETS.Rows(NumTargets - 1), DataSet_Target.TARGETSRow), NumTargets, CurProject.OriginEasting, CurProject.OriginNorthing, False)
             End If

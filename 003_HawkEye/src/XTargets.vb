@@ -233,7 +233,7 @@ Partial Public Class Form3D
         End Get
     End Property
 
-    ''' <summary>Loads the project's targets and their outlines and builds XTARGETS from them, one per row.</summary>
+    ''' <summary>Loads the project's targets and their outlines and builds XTARGETS from them, one per row, to be drawn on the charts.</summary>
     Public Sub BuildXTargets(ByVal ProjectID As Integer)
         TARGETSTableAdapter1.FillByProjectID(DataSet_Target.TARGETS, ProjectID)
         If XTARGETS Is Nothing Then XTARGETS = New XTargets Else XTARGETS.ClearTargets()
@@ -245,5 +245,8 @@ Partial Public Class Form3D
         ReDim Preserve chkBoxTargets(maxTargetWin3D)
         ReDim Preserve TargetAnnoVSP(maxTargetWin3D)
         ReDim Preserve TargetAnnoTopView(maxTargetWin3D)
+        ' The next pass of the render loop draws every target on the charts.
+        indexTargetNeedProcessed = 0
+        LoopTime = 0
     End Sub
 End Class

@@ -118,7 +118,7 @@ Public Class ImportTests
     ''' <summary>
     ''' A COMPASS transfer file of one project and site (WGS 84 / UTM 15N) with wells W1 and W2 50 ft apart, each with a
     ''' definitive survey to 2000 ft, a scenario and datum; W1's scenario has a 9 5/8" casing set at 1500 ft and two
-    ''' formations. Returns the file's text.
+    ''' formations, and W1 a target. Returns the file's text.
     ''' </summary>
     Private Shared Function TransferFile() As String
         Dim x As New XElement("EXPORT", New XAttribute("version", "5000"),
@@ -143,7 +143,11 @@ Public Class ImportTests
               E("CD_CASE", "case_id", "C1"),
               E("CD_SCENARIO_FORMATION_LINK", "sce_record_id", "SCW1"),
               E("CD_WELLBORE_FORMATION", "wellbore_formation_id", "F1", "sce_record_id", "SCW1", "formation_name", "Frio", "prognosed_tvd", "800", "sequence_no", "1"),
-              E("CD_WELLBORE_FORMATION", "wellbore_formation_id", "F2", "sce_record_id", "SCW1", "formation_name", "Yegua", "prognosed_tvd", "1800", "sequence_no", "2"))
+              E("CD_WELLBORE_FORMATION", "wellbore_formation_id", "F2", "sce_record_id", "SCW1", "formation_name", "Yegua", "prognosed_tvd", "1800", "sequence_no", "2"),
+              E("DP_PROJECT_TARGET", "project_id", "P1", "project_target_id", "T1", "target_name", "Frio Top", "target_geometry", "1", "tolerance_forward", "50", "tolerance_right", "50",
+                "tolerance_up", "10", "tolerance_down", "10", "tolerance_left", "0", "tolerance_back", "0", "geo_map_easting", "0", "geo_map_northing", "0", "geo_latitude", "29.5",
+                "geo_longitude", "-93.2", "target_tvd", "800", "target_inclination", "0", "target_azimuth", "0", "dip_angle", "0"),
+              E("CD_PROJ_TARG_WELL_LINK", "project_target_id", "T1", "well_id", "W1"))
         Return x.ToString
     End Function
 
@@ -195,6 +199,10 @@ Public Class ImportTests
                          OrderBy(Function(r) CDbl(r("Bottom"))).Select(Function(r) r("Name") & "|" & Math.Round(CDbl(r("Top")), 1) & "|" & Math.Round(CDbl(r("Bottom")), 1) & "|" & r("Pattern")))
             Assert.Equal({"Wellbore W1 - Plan 1", "Wellbore W2 - Plan 1"}, Enumerable.Range(1, CurXSurveys.Count).Select(Function(k) CurXSurveys(k).Curvename).OrderBy(Function(s) s))
             Assert.Equal(2000, CurXSurveys(CStr(w1)).XSurvey.Last.MD, 1)
+            ' W1's target, whose row the import leaves without its inner flag, opens in the target panel from its menu.
+            TargetPlanTests.RightClick(p, p.Form.chkBoxTargets(Enumerable.Range(1, p.Form.XTARGETS.Count).Single(Function(i) p.Form.XTARGETS(i).TargetInfo.NAME = "Frio Top")))
+            p.Form.mnuAdjustTarget.PerformClick()
+            Assert.Equal("Frio Top", p.Form.tbtTargetName.Text)
         End Using
     End Sub
 

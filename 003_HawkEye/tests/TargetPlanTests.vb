@@ -20,7 +20,7 @@ Partial Public Class TargetPlanTests
     End Sub
 
     ''' <summary>The user right-clicks the tree node Item, as the tree raises it.</summary>
-    Private Shared Sub RightClick(ByVal p As TestProject, ByVal Item As Xceed.SmartUI.SmartItem)
+    Friend Shared Sub RightClick(ByVal p As TestProject, ByVal Item As Xceed.SmartUI.SmartItem)
         GetType(Form3D).GetMethod("SmartTreeView1_ItemMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p.Form,
             {p.Form.SmartTreeView1, New Xceed.SmartUI.SmartItemMouseEventArgs(Item, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))})
     End Sub
@@ -396,6 +396,36 @@ Partial Public Class TargetPlanTests
             Dim last As Surveys.Survey = CurXSurveys("1").XSurvey(3)
             Assert.Equal({"Alpha Target|CYLINDER|5000|1000", "Entry|CYLINDER|" & Math.Round(last.TVD, 2) & "|" & Math.Round(last.NS, 2), "Target Plane 4|LITH|2500|" & Math.Round(last.NS, 2)}, saved)
             Assert.Equal({"Alpha Target", "Entry", "Target Plane 4"}, Enumerable.Range(1, p.Form.XTARGETS.Count).Select(Function(i) p.Form.XTARGETS(i).TargetInfo.NAME))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A second file made with File > New while the first, with a quick target of its own, is open: the plan view draws
+    ''' only the second file's target. There a quick target and a target plane from the work curve's menu in the scene
+    ''' get their outlines and labels on the plan view, whose labels are then placed without an error.
+    ''' </summary>
+    <Fact>
+    Public Sub NewFileShowsItsOwnTargetsAndLabelsTheNewOnes()
+        Using p As New TestProject
+            CurProject = Nothing
+            p.Form.CreateSceneObjects()
+            p.Open("Alpha")
+            p.Form.radProposalCurve.Checked = True : p.Form.radWorkCurve.Checked = True
+            Click(p.Form.rbAddQuickTarget)
+            p.Form.RenderTV(0, True)
+            p.Open("Beta")
+            p.Form.RenderTV(0, True)
+            Dim series = p.Form.TChartTopView.Series.Cast(Of Steema.TeeChart.Styles.Series)
+            Assert.Equal({"Actual", "Plan", "Beta Target", "Beta Target"}, series.Select(Function(s) s.Title))
+            p.Form.radProposalCurve.Checked = True : p.Form.radWorkCurve.Checked = True
+            Click(p.Form.rbAddQuickTarget)
+            p.Form.RenderTV(0, True)
+            p.Form.mnu2CreateTargetPlane.PerformClick()
+            p.Form.RenderTV(0, True)
+            p.Form.TChartTopViewSetAnnoPositions()
+            Assert.Empty(p.Shown)
+            Assert.Equal({"Beta Target", "Default Target", "Target Plane 3"}, Enumerable.Range(1, 3).Select(Function(i) p.Form.TargetAnnoTopView(i).Text))
+            Assert.All(series, Sub(s) Assert.True(s.Count > 0, s.Title))
         End Using
     End Sub
 

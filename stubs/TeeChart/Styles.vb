@@ -151,8 +151,10 @@ Namespace Steema.TeeChart.Styles
             If Chart IsNot Nothing Then Chart.Invalidate()
         End Sub
 
-        ' Reloads every point from DataSource; an empty DataMember takes the row number, a null skips the row.
+        ' Reloads every point from DataSource; an empty DataMember takes the row number, a null skips the row. A series
+        ' without one keeps the points added to it.
         Public Sub CheckDataSource()
+            If source Is Nothing Then Return
             Clear()
             Dim rows = If(TypeOf source Is DataTable, DirectCast(source, DataTable).DefaultView, TryCast(source, IEnumerable))
             If rows Is Nothing Then Return
