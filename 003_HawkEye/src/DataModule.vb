@@ -7,7 +7,7 @@ Partial Public Module DataModule
     Public blnShow3DObjectForHardLine As Boolean
     Public blnShow3DLinesForHardLine As Boolean = True
     Public SPPlane As TrueVision3D.TVMesh
-    Public EllipsoidNE(0), EllipsoidHL(0), Ellipsoid3D(0) As TrueVision3D.TVMesh
+    Public EllipsoidNE(0), EllipsoidHL(0), Ellipsoid3D(1) As TrueVision3D.TVMesh
 
     ''' <summary>The closure distance and direction (azimuth, degrees) of a local EW/NS offset.</summary>
     Public Sub CalcVS(ByVal EW As Double, ByVal NS As Double, ByRef Closure As Double, ByRef ClDir As Double)

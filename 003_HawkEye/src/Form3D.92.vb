@@ -188,7 +188,7 @@ Partial Public Class Form3D
     Private Sub trbZoomFactor_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles trbZoomFactor.Scroll
         Try
             ZoomFactor3D = Me.trbZoomFactor.Value
-            SaveSetting(strAppName, "Chart2D", "ZoomFactor3d", ZoomFactor3D)
+            SaveSetting(strAppName, "Chart2D", "ZoomFactor3D", ZoomFactor3D)
             ' Only the first frustum argument follows the trackbar; the other two stay fixed.
             CType(Viewports(0).GetCamera(), TrueVision3D._TVCamera).SetViewFrustum(ZoomFactor3D, 10000, 0.25)
             ActivateRenderTV()

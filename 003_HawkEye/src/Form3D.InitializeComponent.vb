@@ -787,7 +787,7 @@ Partial Public Class Form3D
         Me.chkShow3DTextsForTargets = New CheckBox With {.Name = "chkShow3DTextsForTargets"}
         Me.Panel43 = New Panel With {.Name = "Panel43"}
         Me.updownTargetSize = New NumericUpDown With {.Name = "updownTargetSize"}
-        Me.btn3Dtargetcolor = New Button With {.Name = "btn3Dtargetcolor"}
+        Me.btn3Dtargetcolor = New Button With {.Name = "btn3Dtargetcolor", .Text = "3D Target Color"}
         Me.Label133 = New Label With {.Name = "Label133"}
         Me.Label134 = New Label With {.Name = "Label134"}
         Me.btnTargetFont = New ComboBox With {.Name = "btnTargetFont"}
@@ -1769,6 +1769,7 @@ Partial Public Class Form3D
         Me.mnuEllipsoidMode.Items.AddRange({Me.None, Me.Ellipsoid, Me.EllipsoidWireCyl, Me.WireCylinder, Me.EllipSolidCyl, Me.EllipSolidWireCyl, Me.AllSolidCylinders})
         For i As Integer = 0 To Me.mnuEllipsoidMode.Items.Count - 1 : Me.mnuEllipsoidMode.Items(i).Tag = i + 1 : Next
         Me.mnuISCWSADisplays.Items.AddRange({Me.rbISCWSASigma, Me.chkShowEllipsoid, Me.chkShow3DAxes, Me.chkLDEllipses, Me.chkShowSightPlane, Me.chkWithPedalCurves, Me.chkShowEllipsoidCompCurve, Me.chkShowNE, Me.tsLblSigma, Me.chkShowHL})
+        For Each it In {Me.chkShowEllipsoid, Me.chkShow3DAxes, Me.chkLDEllipses, Me.chkShowSightPlane, Me.chkWithPedalCurves, Me.chkShowEllipsoidCompCurve, Me.chkShowNE, Me.chkShowHL} : it.CheckOnClick = True : Next
         Me.ContextMenuForTL.Items.AddRange({Me.mnuEditPropCurveTL, Me.mnuProposalSetTL, Me.mnuDeleteTL, Me.mnu1HideTL, Me.mnuCreateTarPlaneTL})
         Me.ContextMenuForRoot.Items.AddRange({Me.mnuAddNewField})
         Me.ToolStrip2.Items.AddRange({Me.toolSetAsTarget1, Me.toolSetAsTarget2, Me.toolGoToTarget, Me.toolCloneTarget})
@@ -1836,10 +1837,16 @@ Partial Public Class Form3D
         Me.RecalculateModel.Tag = "ISCWSA" : Me.IPM.Tag = "IPM" : Me.rbCalcProximity.Tag = "CalculateProximity"
         Me.updMajorThickness.Tag = "major" : Me.updMinorThickness.Tag = "minor" : Me.btnMajorColor.Tag = "major" : Me.btnMinorColor.Tag = "minor" : Me.updAngle.Tag = "angle" : Me.updAlpha.Tag = "alpha"
         Me.rbFontName.Tag = "2daxesfontname" : Me.btn3DAxisFont.Tag = "3daxesfontname" : Me.btnInfoFont.Tag = "3dinfofontname" : Me.btnTargetFont.Tag = "3dtargetfontname"
+        For Each cb In {Me.rbFontName, Me.btn3DAxisFont, Me.btnInfoFont, Me.btnTargetFont}
+            cb.Items.AddRange(FontFamily.Families.Select(Function(ff) ff.Name).ToArray)
+        Next
         Me.updFontSize.Tag = "2daxesfontsize" : Me.up3DFontSize.Tag = "3daxesfontsize" : Me.updownInfoSize.Tag = "3dinfofontsize" : Me.updownTargetSize.Tag = "3dtargetfontsize"
         Me.btn2DAxesColor.Tag = "2daxesfontcolor" : Me.btn3DFontColor.Tag = "3daxesfontcolor" : Me.btnInfoColor.Tag = "3dinfofontcolor" : Me.btnTextColor.Tag = "3dinfoshadowcolor" : Me.btn3Dtargetcolor.Tag = "3dtargetfontcolor"
         Me.btnSolidColor.Tag = "solidcolor" : Me.btnGraColor1.Tag = "gracolor1" : Me.btnGraColor2.Tag = "gracolor2" : Me.btnGraColor3.Tag = "gracolor3"
         Me.btnFloorColor.Tag = "floorcolor" : Me.btnEWColor.Tag = "ewcolor" : Me.btnNSColor.Tag = "nscolor" : Me.btnBackColor.Tag = "background"
+        For Each b In {Me.btn3Dtargetcolor, Me.btnInfoColor, Me.btnTextColor, Me.btn3DFontColor, Me.btnFloorColor, Me.btnEWColor, Me.btnNSColor, Me.btnBackColor, Me.btn2DAxesColor, Me.btnMajorColor, Me.btnMinorColor, Me.btnSolidColor, Me.btnGraColor1, Me.btnGraColor2, Me.btnGraColor3}    ' each colour button's caption black or white, as its colour lets it be read
+            AddHandler b.BackColorChanged, Sub() b.ForeColor = If(b.BackColor.R * 299 + b.BackColor.G * 587 + b.BackColor.B * 114 < 128000, Color.White, Color.Black)
+        Next
         For Each cb In {Me.cmbMessageSince, Me.cmbMessageSince2}
             cb.Items.AddRange({"the beginning of job", "1 day", "2 days", "3 days", "4 days", "5 days", "6 days", "1 week", "2 weeks", "3 weeks", "4 weeks", "1 month", "2 months"})
         Next

@@ -190,7 +190,8 @@ Public Class CurveJobTests
 
     ''' <summary>
     ''' Job 23: the survey tools of ISCWSA.mdf load as the start loads them and the tools window (IPM) lists them; Recalculate
-    ''' Model gives every station of both wells below the tie-in a position covariance that grows down the well.
+    ''' Model gives every station of both wells below the tie-in a position covariance that grows down the well; a click on Show
+    ''' Ellipsoid in the Advanced Display menu toggles it, keeps it in the settings and the 3-D Axes item with it.
     ''' </summary>
     <Fact>
     Public Sub ToolListAndUncertaintyRecalculation()
@@ -211,6 +212,18 @@ Public Class CurveJobTests
                     Assert.True(st(k).Covar11 + st(k).Covar22 + st(k).Covar33 > st(k - 1).Covar11 + st(k - 1).Covar22 + st(k - 1).Covar33, id & " at " & st(k).MD)
                 Next
             Next
+            Dim kept As String = GetSetting(strAppName, "3DSpace", "ShowEllipsoid3D", "")
+            blnForm3DLoading = False                                              ' as the form's Load leaves it
+            Try
+                Dim was As Boolean = f.chkShowEllipsoid.Checked
+                f.chkShowEllipsoid.PerformClick()
+                Assert.Equal(Not was, f.chkShowEllipsoid.Checked)
+                Assert.Equal(Not was, f.chkShow3DAxes.Enabled)
+                Assert.Equal(CStr(Not was), GetSetting(strAppName, "3DSpace", "ShowEllipsoid3D", ""))
+            Finally
+                blnForm3DLoading = True
+                If kept <> "" Then SaveSetting(strAppName, "3DSpace", "ShowEllipsoid3D", kept) Else If GetSetting(strAppName, "3DSpace", "ShowEllipsoid3D") <> "" Then DeleteSetting(strAppName, "3DSpace", "ShowEllipsoid3D")
+            End Try
         End Using
     End Sub
 

@@ -4,8 +4,8 @@ Imports Surveys
 
 ''' <summary>The well-data grid of Form3D, set up as the start sets it, showing the curve chosen in the tree.</summary>
 Public Class GridTests
-    ''' <summary>Form3D with its engine and grid as Form3D_Load sets them up, in an open project, showing a vertical curve with stations at 0, 1000 and 2000 ft.</summary>
-    Private Shared Function ShowCurve(ByRef v As DataGridView) As Form3D
+    ''' <summary>Form3D with its engine and grid as Form3D_Load sets them up, in an open project, showing a vertical curve with stations every 1000 ft from 0 (three unless told).</summary>
+    Private Shared Function ShowCurve(ByRef v As DataGridView, Optional ByVal Stations As Integer = 3) As Form3D
         GeneralModule.LENUNIT = True
         intViewer = TypeUsage.Field
         CurXSurveys.Clear() : CurProject = New clsProject
@@ -16,7 +16,7 @@ Public Class GridTests
         f.GridWellData.DataSource = empty.XSurvey
         f.FormatGrid(True, "")
         Dim c As New XSurv With {.Curvename = "Work", .SurveyType = "SURVEY", .ListBHANo = "", .Well_ID = 1, .IndexCurve = 1}
-        c.AddRow(0, 0, 0, 0, "") : c.AddRow(1000, 0, 0, 0, "") : c.AddRow(2000, 0, 0, 0, "")
+        For i As Integer = 0 To Stations - 1 : c.AddRow(i * 1000, 0, 0, 0, "") : Next
         Xsurveycalculation(0, c, 2, False, False)
         c.IsModified = False
         CurXSurveys.Add(c, "1")
@@ -65,6 +65,28 @@ Public Class GridTests
             Assert.Equal(1000, CurXSurveys("1").XSurvey(1).MD)
             Assert.Equal(0, CurXSurveys("1").XSurvey(1).Inc)
             Assert.False(CurXSurveys("1").IsModified)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Event GridWellData.MouseWheel: the pointer rests over the rows of a long curve, which the grid shows at its last rows, on a
+    ''' window where the focus was elsewhere; the wheel turned away from the user, which goes to the focused control, scrolls the rows up.
+    ''' </summary>
+    <Fact>
+    Public Sub WheelOverTheGridScrollsItsRows()
+        Dim v As DataGridView = Nothing
+        Using f As Form3D = ShowCurve(v, 60), host As New Form With {.Size = New Drawing.Size(900, 400)}, elsewhere As New TextBox
+            f.GridWellData.Dock = DockStyle.Fill
+            host.Controls.AddRange({elsewhere, f.GridWellData})
+            host.Show() : Application.DoEvents() : elsewhere.Focus()
+            Dim flags = BindingFlags.NonPublic Or BindingFlags.Instance, before As Integer = v.VerticalScrollingOffset
+            GetType(Control).GetMethod("OnMouseHover", flags).Invoke(v, {EventArgs.Empty})
+            Dim focused As Control = host
+            Do While focused.Controls.Cast(Of Control).Any(Function(c) c.ContainsFocus)
+                focused = focused.Controls.Cast(Of Control).First(Function(c) c.ContainsFocus)
+            Loop
+            GetType(Control).GetMethod("OnMouseWheel", flags).Invoke(focused, {New MouseEventArgs(MouseButtons.None, 0, 50, 100, 120)})
+            Assert.True(v.VerticalScrollingOffset < before)
         End Using
     End Sub
 End Class

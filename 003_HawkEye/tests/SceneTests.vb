@@ -230,12 +230,12 @@ Public Class SceneTests
 
     ''' <summary>
     ''' Display options of the 3-D Screen tab change the scene and are kept in the settings: the walls and the compass off,
-    ''' the rig off (its pointer at the rig floor instead), and a narrower field of view (zoom), which draws a station deep in
-    ''' the other well further from the middle of the view.
+    ''' the rig off (its pointer at the rig floor instead), a narrower field of view (zoom), which draws a station deep in
+    ''' the other well further from the middle of the view and is read back as the charts are set up, and a target font picked from the list.
     ''' </summary>
     <Fact>
     Public Sub DisplayOptionsChangeTheSceneAndAreKept()
-        Dim kept = {"Chart2D|blnWallsVisible", "3DSpace|ShowDirectionalCompass", "3DSpace|blnShowRig", "Chart2D|ZoomFactor3d"}.Select(Function(k) New With {.Key = k.Split("|"c), .Value = GetSetting(strAppName, k.Split("|"c)(0), k.Split("|"c)(1), "")}).ToArray
+        Dim kept = {"Chart2D|blnWallsVisible", "3DSpace|ShowDirectionalCompass", "3DSpace|blnShowRig", "Chart2D|ZoomFactor3D", "Chart2D|TargetFontName"}.Select(Function(k) New With {.Key = k.Split("|"c), .Value = GetSetting(strAppName, k.Split("|"c)(0), k.Split("|"c)(1), "")}).ToArray
         Try
             Using p As TestProject = OpenTwoWells()
                 Dim f As Form3D = p.Form
@@ -256,11 +256,16 @@ Public Class SceneTests
                 Assert.Equal((CurProject.RefTVDToMSL + 10) * 0.05, f.RigPointer.GetPosition.y, 3)
                 Dim after As Drawing.Point = ScreenOf(f, deep), middle As New Drawing.Point(f.Picture0.Width \ 2, f.Picture0.Height \ 2)
                 Assert.True(Math.Abs(after.Y - middle.Y) > 1.8 * Math.Abs(before.Y - middle.Y))
-                Assert.Equal({"False", "False", "False", "30"}, kept.Select(Function(k) GetSetting(strAppName, k.Key(0), k.Key(1), "")))
+                Dim font As String = f.btnTargetFont.Items.Cast(Of String).First(Function(n) n <> f.StrTargetFontName)
+                f.btnTargetFont.SelectedIndex = f.btnTargetFont.Items.IndexOf(font)
+                f.ZoomFactor3D = 50
+                GetType(Form3D).GetMethod("InitChart2D", Flags).Invoke(f, Nothing)
+                Assert.Equal(30, f.ZoomFactor3D)
+                Assert.Equal({"False", "False", "False", "30", font}, kept.Select(Function(k) GetSetting(strAppName, k.Key(0), k.Key(1), "")))
             End Using
         Finally
             For Each k In kept
-                SaveSetting(strAppName, k.Key(0), k.Key(1), k.Value)
+                If k.Value <> "" Then SaveSetting(strAppName, k.Key(0), k.Key(1), k.Value) Else If GetSetting(strAppName, k.Key(0), k.Key(1)) <> "" Then DeleteSetting(strAppName, k.Key(0), k.Key(1))
             Next
         End Try
     End Sub

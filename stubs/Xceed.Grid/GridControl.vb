@@ -42,6 +42,15 @@ Namespace Xceed.Grid
             AddHandler V.CellFormatting, AddressOf V_CellFormatting
             AddHandler V.CellMouseClick, Sub(s, e) If e.ColumnIndex < 0 AndAlso e.RowIndex >= 0 Then RaiseSelector(1, e.RowIndex, e)
             AddHandler V.CellMouseDoubleClick, Sub(s, e) If e.ColumnIndex < 0 AndAlso e.RowIndex >= 0 Then RaiseSelector(2, e.RowIndex, e)
+            ' The pointer over the rows is over the grid (while the grid holds the focus, a hover that focuses it would only end the cell's edit).
+            AddHandler V.MouseHover, Sub(s, e) If Not ContainsFocus Then OnMouseHover(e)
+            AddHandler V.MouseLeave, Sub(s, e) OnMouseLeave(e)
+        End Sub
+
+        ''' The focus given to the grid goes to its rows, which the wheel then scrolls.
+        Protected Overrides Sub OnGotFocus(e As EventArgs)
+            MyBase.OnGotFocus(e)
+            V.Focus()
         End Sub
 
         Public Property DataSource As Object
