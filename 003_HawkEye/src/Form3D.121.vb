@@ -25,6 +25,8 @@ Partial Public Class Form3D
         FirstCyl = Scene.CreateMeshBuilder("FirstCyl")
         SecondCyl = Scene.CreateMeshBuilder("SecondCyl")
         TCMesh = Scene.CreateMeshBuilder("TCMesh")
+        ' The uncertainty ellipsoid and its NE and HL ellipses at the look-at station (PositionEllipsoid), shown from Advanced Display.
+        Ellipsoid3D(0) = Scene.CreateMeshBuilder("Ellipsoid3D") : EllipsoidNE(0) = Scene.CreateMeshBuilder("EllipsoidNE") : EllipsoidHL(0) = Scene.CreateMeshBuilder("EllipsoidHL")
         ' The survey tool and the slide pointers (gravity, magnetic and invalid tool face) that BuildSlideMesh duplicates.
         SurveyToolMesh = Scene.CreateMeshBuilder("SurveyToolMesh") : GTFStation = Scene.CreateMeshBuilder("GTFStation")
         MTFStation = Scene.CreateMeshBuilder("MTFStation") : InvalidTFStation = Scene.CreateMeshBuilder("InvalidTFStation")

@@ -146,7 +146,7 @@ Partial Public Class Form3D
             TChartVSP.Walls.Back.Gradient.Angle = sngGradientAngle
 
             TChartTopView.Walls.Back.Gradient.Angle = sngGradientAngle
-            sngGradientAlpha = GetSetting(strAppName, "Chart2D", "sngGradientalpha", 90)
+            sngGradientAlpha = GetSetting(strAppName, "Chart2D", "sngGradientAlpha", 90)
             sngGradientAlpha = 50
             TChartVSP.Walls.Back.Gradient.Transparency = sngGradientAlpha
 
@@ -170,7 +170,7 @@ Partial Public Class Form3D
             EWColor = GetSetting(strAppName, "Chart2D", "EWColor", &HFF00FF80)
 
             NSColor = GetSetting(strAppName, "Chart2D", "NSColor", &HFF0000FF)
-            Background3Dcolor = GetSetting(strAppName, "Chart2D", "Background3dColor", Color.White.ToArgb)
+            Background3Dcolor = GetSetting(strAppName, "Chart2D", "Background3Dcolor", Color.White.ToArgb)
 
             TextColor3D = GetSetting(strAppName, "Chart2D", "TextColor3D", Color.White.ToArgb)
 

@@ -236,7 +236,7 @@ Partial Public Class Form3D
                     ' sender that GetNewColor paints.
                     btnTextColor.BackColor = MyColor
                     TextColor3D = MyColor.ToArgb
-                    SaveSetting(strAppName, "Chart2D", "TextColor3d", TextColor3D)
+                    SaveSetting(strAppName, "Chart2D", "TextColor3D", TextColor3D)
 
                     ActivateRenderTV()
                 Case "3dtargetfontcolor"

@@ -191,7 +191,7 @@ Public Class CurveJobTests
     ''' <summary>
     ''' Job 23: the survey tools of ISCWSA.mdf load as the start loads them and the tools window (IPM) lists them; Recalculate
     ''' Model gives every station of both wells below the tie-in a position covariance that grows down the well; a click on Show
-    ''' Ellipsoid in the Advanced Display menu toggles it, keeps it in the settings and the 3-D Axes item with it.
+    ''' Ellipsoid in the Advanced Display menu toggles it and the ellipsoid, keeps it in the settings and the 3-D Axes item with it.
     ''' </summary>
     <Fact>
     Public Sub ToolListAndUncertaintyRecalculation()
@@ -219,6 +219,7 @@ Public Class CurveJobTests
                 f.chkShowEllipsoid.PerformClick()
                 Assert.Equal(Not was, f.chkShowEllipsoid.Checked)
                 Assert.Equal(Not was, f.chkShow3DAxes.Enabled)
+                Assert.Equal(Not was, Ellipsoid3D(0).IsMeshEnabled)
                 Assert.Equal(CStr(Not was), GetSetting(strAppName, "3DSpace", "ShowEllipsoid3D", ""))
             Finally
                 blnForm3DLoading = True

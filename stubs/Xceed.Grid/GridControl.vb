@@ -42,8 +42,8 @@ Namespace Xceed.Grid
             AddHandler V.CellFormatting, AddressOf V_CellFormatting
             AddHandler V.CellMouseClick, Sub(s, e) If e.ColumnIndex < 0 AndAlso e.RowIndex >= 0 Then RaiseSelector(1, e.RowIndex, e)
             AddHandler V.CellMouseDoubleClick, Sub(s, e) If e.ColumnIndex < 0 AndAlso e.RowIndex >= 0 Then RaiseSelector(2, e.RowIndex, e)
-            ' The pointer over the rows is over the grid (while the grid holds the focus, a hover that focuses it would only end the cell's edit).
-            AddHandler V.MouseHover, Sub(s, e) If Not ContainsFocus Then OnMouseHover(e)
+            ' The pointer over the rows is over the grid (but while a cell is edited, as a hover that focuses the grid would end the edit).
+            AddHandler V.MouseHover, Sub(s, e) If Not {V, Insertion?.V}.Any(Function(g) g IsNot Nothing AndAlso g.IsCurrentCellInEditMode) Then OnMouseHover(e)
             AddHandler V.MouseLeave, Sub(s, e) OnMouseLeave(e)
         End Sub
 
