@@ -89,7 +89,7 @@ Namespace Steema.TeeChart
             If s <> look Then look = s : Invalidate()
         End Sub
         Private Shared Function Snap(o As Object) As String
-            If o Is Nothing OrElse TypeOf o Is IEnumerable Then Return ""
+            If o Is Nothing OrElse TypeOf o Is IEnumerable AndAlso Not TypeOf o Is String Then Return ""
             If Not o.GetType().Namespace.StartsWith("Steema") Then Return o.ToString()
             Return String.Join("|", o.GetType().GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Where(Function(f) f.FieldType IsNot GetType(Chart)).Select(Function(f) Snap(f.GetValue(o))))
         End Function
