@@ -206,8 +206,7 @@ Partial Public Class frmSurveyReport
         With ColorDialog1
             .ShowDialog()
             sender.backcolor = .Color
-            ' Registry names are case-insensitive, so this updates the same value read above.
-            SaveSetting(strAppName, "colors", "HeadColBackcolor", .Color.ToArgb.ToString)
+            SaveSetting(strAppName, "Colors", "HeadColBackColor", .Color.ToArgb.ToString)
             RefreshReport()
         End With
     End Sub
