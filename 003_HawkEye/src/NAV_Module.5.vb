@@ -271,7 +271,8 @@ ContinueCheckDate:
                     UpdateAzureTblLogMaster(curJob.wbuid, curJob.timeloguid, tmpStartDepth)
                 End If
                 checkdate = checkdate.AddDays(-1)
-            Loop Until checkdate < MinDate
+                ' Days, not times: checkdate keeps MaxDate's time of day, so MinDate's day is read however late it began.
+            Loop Until checkdate.Date < MinDate.Date
 
             'Remove ABOVE NavHoleDepth and dont remove below reach point 
             If DataList IsNot Nothing AndAlso DataList.Count > 0 Then

@@ -200,6 +200,34 @@ Public Class NavLiveTests
     End Sub
 
     ''' <summary>
+    ''' Job 67 with a time log begun the day before, later in the day than now: the loop's points start at the log's
+    ''' first row and its first drilled depth reaches the server, as the day walk reads the first day too.
+    ''' </summary>
+    <Fact>
+    Public Sub PointsOfTheTimeLogsFirstDayBegunLaterInTheDay()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Try
+                Dim late As Date = Date.Today.AddDays(-1).Add(Date.Now.TimeOfDay).AddMinutes(5)
+                If late.Date = Date.Today Then late = Date.Today.AddSeconds(-60)
+                For n As Integer = 0 To 29
+                    Times(n) = late.AddSeconds(n).ToUniversalTime
+                Next
+                Feed(j, 0, 59, False)
+                LoadJob(j, False)
+                blnForm3DLoading = False
+                Tick(j)
+                Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("SELECT MinDrilledDepth FROM tblLogMaster WHERE LogUID = 'L-TIME'", con)
+                    con.Open()
+                    Assert.Equal(2000.0, CDbl(cmd.ExecuteScalar))
+                End Using
+                Assert.Equal(2000.0, LT_Viewer.GetDataPointsFromDB(indexWorkCurve & "_L-TIME", 2000, DepthInterval_NavDataPoints)(0).MD)
+            Finally
+                Reset()
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Job 71: the slide report card. The job is loaded with the time log of a course drilled rotating from 2000 ft, sliding
     ''' at GTF 90 from 2030 ft and rotating from 2045 ft, and the survey at 2050 ft; on the loop's hole depth the DD loads
     ''' the new survey data and recalculates the course, which rewrites the day's KPI sheet with its drill modes. Show
