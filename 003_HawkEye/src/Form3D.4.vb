@@ -700,6 +700,8 @@ Partial Public Class Form3D
 
             ' This always runs, so Form3DLoaded becomes True even when load steps failed.
             Me.ResumeLayout()
+            ' The ribbon at its full height, laid out at the form's width with the mode's controls added to Home.
+            SetHeightForc1Ribbon(1)
             Me.Cursor = System.Windows.Forms.Cursors.Default
             Form3DLoaded = True
             If blnDebugVariable Then GetInterval("AFTER Finally", dtUnitLoad, tLastVariable)

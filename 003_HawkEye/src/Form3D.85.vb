@@ -650,6 +650,8 @@ Partial Public Class Form3D
                     Case 1 'Maximize
                         MinimizeButton.Tag = 1
                         MinimizeButton.BackgroundImage = My.Resources._42x42_Maximize
+                        ' Below its tabs, every row of the Home page at the ribbon's width.
+                        intMaxSizeOfc1Ribbon1 = intMinSizeOfc1Ribbon1 + 5 + FlowLayoutHome.GetPreferredSize(New Size(c1Ribbon1.DisplayRectangle.Width, 0)).Height
                         c1Ribbon1.Height = intMaxSizeOfc1Ribbon1
                 End Select
             End If

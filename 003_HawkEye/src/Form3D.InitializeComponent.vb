@@ -1552,7 +1552,8 @@ Partial Public Class Form3D
         ' Layout: the ribbon on top, the left tabs (project tree, 3-D, charts) and the right tabs in SixthContainer.
         Me.SuspendLayout()
         Me.Text = "HawkEye" : Me.Name = "Form3D" : Me.ClientSize = New Size(1280, 860) : Me.KeyPreview = True
-        Me.c1Ribbon1.Dock = DockStyle.Top : Me.c1Ribbon1.Height = 120
+        ' The ribbon's tabs stand as high as the minimize button at their right (intMinSizeOfc1Ribbon1, the ribbon minimized).
+        Me.c1Ribbon1.Dock = DockStyle.Top : Me.c1Ribbon1.Height = 120 : Me.c1Ribbon1.ItemSize = New Size(0, 42)
         Me.c1Ribbon1.TabPages.AddRange({Me.appMenu, Me.rbEditTab, Me.rbViewTab, Me.rb3DScreenTab, Me.rbSpecialToolsTab, Me.rbWPTab, Me.rbRTTab, Me.rbHelpTab})
         Me.appMenu.Text = "File" : Me.rbEditTab.Text = "Home" : Me.rbViewTab.Text = "View" : Me.rb3DScreenTab.Text = "3D Screen" : Me.rbSpecialToolsTab.Text = "Special Tools" : Me.rbWPTab.Text = "Well Planning" : Me.rbRTTab.Text = "Real Time" : Me.rbHelpTab.Text = "Help"
         Me.FlowLayoutHome.Dock = DockStyle.Fill : Me.rbEditTab.Controls.Add(Me.FlowLayoutHome)
@@ -1567,10 +1568,10 @@ Partial Public Class Form3D
         Me.RTMode.Dock = DockStyle.Fill : Me.rbRTTab.Controls.Add(Me.RTMode)
         Me.RTMode.Controls.AddRange({Me.grpRT, Me.grpRTConfig, Me.pnlRTSettings})
         ' The real-time settings, the RT log and the playback controls sit on pnlRTSettings, which RT and NAV move to the Home tab
-        ' (the RT log ahead of the playback controls, which reach past the ribbon's right edge).
+        ' (the RT log ahead of the playback controls, whose buttons stand above the dates and speed to keep within the ribbon's width).
         For Each pnl As Panel In {Me.pnlRTSettings, Me.pnlRTPlayback} : pnl.AutoSize = True : pnl.AutoSizeMode = AutoSizeMode.GrowAndShrink : Next
-        Me.pnlRTPlayback.Controls.Add(Me.rbPlayback)
-        Me.pnlRTSettings.Controls.Add(Flow(DockStyle.None, Me.rbRTSettings, Me.rbRTLog, Me.pnlRTPlayback))
+        Me.pnlRTPlayback.Controls.Add(Me.rbPlayback) : Me.rbPlayback.SetFlowBreak(Me.PBMoveForward, True)
+        Me.pnlRTSettings.Controls.Add(Flow(DockStyle.None, Me.rbRTSettings, Me.rbRTLog, Me.pnlRTPlayback)) : CType(Me.pnlRTSettings.Controls(0), FlowLayoutPanel).AutoSizeMode = AutoSizeMode.GrowAndShrink
         Me.FlowLayoutHelp.Dock = DockStyle.Fill : Me.rbHelpTab.Controls.Add(Me.FlowLayoutHelp)
         Me.FlowLayoutHelp.Controls.AddRange({Me.Quickstart, Me.Usersguide, Me.TutorialVideos, Me.AboutHawkEye, Me.CheckforUpdates, Me.DownloadUSshapeFiles, Me.DownloadFlagsFolder, Me.ShowHotKeyMap})
         For Each pnl As Panel In {Me.FlowLayoutHome, Me.FlowLayoutPanel1, Me.FlowLayoutPanel2, Me.grpSpecialTools, Me.FlowLayoutWP, Me.RTMode, Me.FlowLayoutHelp}
@@ -1739,9 +1740,9 @@ Partial Public Class Form3D
         Next
         ' WinSurv3 and sending its job to the server, on the panel that the start shows in the planner only.
         Me.pnlWinSurv3.AutoSize = True : Me.pnlWinSurv3.AutoSizeMode = AutoSizeMode.GrowAndShrink
-        Me.pnlWinSurv3.Controls.Add(Flow(DockStyle.None, Me.btnCallWinSurv3, Me.btnSendJobToServer)) : Me.btnCallWinSurv3.AutoSize = True : Me.btnSendJobToServer.AutoSize = True
+        Me.pnlWinSurv3.Controls.Add(Flow(DockStyle.None, Me.btnCallWinSurv3, Me.btnSendJobToServer)) : CType(Me.pnlWinSurv3.Controls(0), FlowLayoutPanel).AutoSizeMode = AutoSizeMode.GrowAndShrink : Me.btnCallWinSurv3.AutoSize = True : Me.btnSendJobToServer.AutoSize = True
         Me.FlowLayoutHome.Controls.Add(Me.pnlWinSurv3)
-        ' The ribbon's minimize button at its top right corner (RelocateMinimizeButton), the ribbon being at its full height at the start.
+        ' The ribbon's minimize button at its top right corner beside the tabs (RelocateMinimizeButton), the ribbon being at its full height at the start.
         Me.MinimizeButton.Size = New Size(42, 42) : Me.MinimizeButton.Tag = 1 : Me.MinimizeButton.BackgroundImage = My.Resources._42x42_Maximize : Me.MinimizeButton.BackgroundImageLayout = ImageLayout.Stretch
         Me.MinimizeButton.Anchor = AnchorStyles.Top Or AnchorStyles.Right : Me.MinimizeButton.Location = New Point(Me.ClientSize.Width - 46, 2)
         Me.Controls.Add(Me.MinimizeButton) : Me.MinimizeButton.BringToFront()

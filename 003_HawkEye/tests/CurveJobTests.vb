@@ -381,7 +381,7 @@ Public Class CurveJobTests
     ''' <summary>
     ''' Job 19: with WinSurv3 where the program looks for it (C:\ElleNex\WinSurv3 on the program's drive, here),
     ''' Home's Call Win Surv3 opens it on the project file and the work curve's job and BHA, and Send Job To Server puts
-    ''' that job into WinSurv3's outbox.
+    ''' that job into WinSurv3's outbox. Both show on the Home ribbon at the start's size.
     ''' </summary>
     <Fact>
     Public Sub WinSurv3OpensOnTheWorkCurvesJob()
@@ -396,6 +396,7 @@ Public Class CurveJobTests
                 CurContextCurve = 3 : f.curCheckBoxCurve = CurXSurveys("3").CheckBoxCurve
                 f.mnuWorkSet.PerformClick()
                 CurXSurveys("3").Jobno = "J-19"
+                RTJobFixture.AssertShownOnRibbon(f, f.btnCallWinSurv3, f.btnSendJobToServer)
                 Click(f.btnCallWinSurv3)
                 Assert.Equal({file, "J-19", CStr(CurXSurveys("3").XSurvey(CurXSurveys("3").XSurvey.Count - 1).BHAno)}, {f.ws3.DBFilePath, f.ws3.SelJobID, CStr(f.ws3.SelBHANo)})
                 Application.OpenForms.Cast(Of Form).Single(Function(x) x.Text = "WinSurv3 (stand-in)").Close()

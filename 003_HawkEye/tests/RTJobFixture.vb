@@ -154,6 +154,28 @@ Friend NotInheritable Class RTJobFixture
         Click(Control)
     End Sub
 
+    ''' <summary>
+    ''' The ribbon as the end of the start lays it out (the window up at its size, the ribbon at full height): each control of
+    ''' the Home page lies within the part of the page that shows, clear of the minimize button.
+    ''' </summary>
+    Public Shared Sub AssertShownOnRibbon(ByVal Form As Form3D, ParamArray Controls() As Control)
+        Assert.NotEqual(IntPtr.Zero, Form.c1Ribbon1.Handle)
+        Form.PerformLayout()
+        Form.c1Ribbon1.SelectedTab = Form.rbEditTab
+        Form.SetHeightForc1Ribbon(1)
+        For Each Control As Control In Controls
+            Dim r As Drawing.Rectangle = Control.Bounds, c As Control = Control.Parent
+            Do Until c Is Form.FlowLayoutHome
+                r.Offset(c.Location) : c = c.Parent
+            Loop
+            Assert.True(c.ClientRectangle.Contains(r), Control.Name & " at " & r.ToString & " is out of " & c.ClientRectangle.ToString)
+            Do Until c Is Form
+                r.Offset(c.Location) : c = c.Parent
+            Loop
+            Assert.False(r.IntersectsWith(Form.MinimizeButton.Bounds), Control.Name & " is under the minimize button")
+        Next
+    End Sub
+
     Private Sub Closer_Tick(sender As Object, e As EventArgs) Handles Closer.Tick
         For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType.Name = "MessageBoxForm").ToArray
             Dim fi = o.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)

@@ -87,12 +87,15 @@ Public Class RTLiveTests
     ''' <summary>
     ''' Job 59: the stored log replayed. Playback starts at the log's first row; Play at one minute a tick moves to the
     ''' row of 10:01, Pause holds it, a step back returns to 10:00, the date picker goes to 10:02, and Real Time ends it.
+    ''' The settings and playback controls show on the Home ribbon where the RT start puts them.
     ''' </summary>
     <Fact>
     Public Sub PlaybackReplaysTheStoredLog()
         Using j As New RTJobFixture
             Feed(j, False, "2024-05-01T10:01:00.000Z,1995,1995,15,30", "2024-05-01T10:02:00.000Z,2000,1998,16,40", "2024-05-01T10:03:00.000Z,2004,2004,16,50")
             LoadJob(j)
+            j.Form.SetupInterfacesForHawkEyeRT()
+            RTJobFixture.AssertShownOnRibbon(j.Form, j.Form.radPlayback, j.Form.PBPlay, j.Form.cmbSpeed)
             LT_Viewer.currentTime = LT_Viewer.DefaultTime
             blnForm3DLoading = False
             Try
@@ -127,8 +130,8 @@ Public Class RTLiveTests
     ''' Job 60: the job's time log of today, fetched day by day by the start's time-log thread, opens in the log viewer
     ''' that RT Log shows: its first template's track holds the log's channels with the rows' values, on scales that
     ''' hold them (the template was made at the job's load, before the day's rows came), and the viewer lists a readout
-    ''' for each mapped channel (the log's DEPT as the hole depth). RT Log sits on the Home ribbon's row within the
-    ''' form's width left of the ribbon's minimize button, where the RT start puts it.
+    ''' for each mapped channel (the log's DEPT as the hole depth). RT Log shows on the Home ribbon where the RT start
+    ''' puts it, clear of the ribbon's minimize button.
     ''' </summary>
     <Fact>
     Public Sub RTLogShowsTheJobsLogInTheLogViewer()
@@ -138,11 +141,7 @@ Public Class RTLiveTests
             j.Form.SetupInterfacesForHawkEyeRT()
             j.Form.CreateThreadForTimeLog()
             j.Form.ThreadTime.Join()
-            Dim ctl As Windows.Forms.Control = j.Form.rbRTLog, x As Integer = 0
-            Do Until ctl Is j.Form.FlowLayoutHome
-                x += ctl.Left : ctl = ctl.Parent
-            Loop
-            Assert.InRange(x + j.Form.rbRTLog.Width, 1, j.Form.ClientSize.Width - j.Form.MinimizeButton.Width)
+            RTJobFixture.AssertShownOnRibbon(j.Form, j.Form.rbRTLog)
             RTJobFixture.ClickPlaced(j.Form.rbRTLog)
             Using LoggerScreen
                 Assert.True(LoggerScreen.Visible)

@@ -49,6 +49,13 @@ Public Class StartTests
                 Assert.True(c.Visible, c.Name)
                 If TypeOf c Is ButtonBase Then Assert.NotEqual("", c.Text)
             Next
+            ' The minimize button folds the ribbon to its tabs, the views moving up under them, and opens it again at full height.
+            f.c1Ribbon1.SelectedTab = f.rbEditTab
+            f.MinimizeButton.PerformClick()
+            Assert.Equal({f.intMinSizeOfc1Ribbon1, f.c1Ribbon1.Bottom}, {f.c1Ribbon1.Height, f.SplitContainer1.Top})
+            f.MinimizeButton.PerformClick()
+            Assert.Equal(f.intMaxSizeOfc1Ribbon1, f.c1Ribbon1.Height)
+            RTJobFixture.AssertShownOnRibbon(f, f.btnSendJobToServer)
         Finally
             closer.Stop()
             f.Hide()
