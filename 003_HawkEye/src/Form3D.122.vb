@@ -135,6 +135,7 @@ Partial Public Class Form3D
             Dim index As Integer = CreateNewTargetForProposal(TargetName, "LITH", "DEFAULT|" & CurProject.LastStructure & "|" & CurProject.LastDrillingSite & "|" & CurProject.Project_ID & "|TargetPlane", Size, Size, If(Thickness > 0, Thickness, -1), -1, -1,
                                                               Math.Max(0, ParentTargID), DipAngle, DipDir, E + CurProject.OriginEasting, N + CurProject.OriginNorthing, TVD,
                                                               TargetID:=TargetID, CurveID:=Math.Max(0, CurveID))
+            If index > 0 Then index = XTARGETS(CStr(index)).Index
             If blnShow AndAlso index > 0 AndAlso chkBoxTargets IsNot Nothing AndAlso index <= chkBoxTargets.GetUpperBound(0) AndAlso chkBoxTargets(index) IsNot Nothing Then chkBoxTargets(index).Checked = True
             If Not blnQuiet Then ActivateRenderTV()
             Return index

@@ -131,17 +131,20 @@ Public Class ProjectFileTests
     ''' <summary>
     ''' Open from the ribbon (twice, the file listed once), then from the recent files list and the recent projects list:
     ''' each opens its file, and the lists show the newest file and project on top; Alpha's target is read from Alpha, not
-    ''' from the file open before.
+    ''' from the file open before, and the edit panel left open on Beta's target is closed.
     ''' </summary>
     <Fact>
     Public Sub OpenFromTheRibbonAndTheRecentLists()
         Using p As New TestProject, a As New Answers(p)
             Dim alpha As String = Open(p, "Alpha"), beta As String = Open(p, "Beta")
+            IndTarget = 1
+            p.Form.mnuAdjustTarget.PerformClick()                  ' Beta's target in its edit panel, left open
             For Each k In {1, 2}
                 a.File(alpha)
                 p.Form.OpenHawkDB.PerformClick()
             Next
             Assert.Equal("Alpha.HawkEye.mdf", p.Root.Text)
+            Assert.False(CBool(GetType(Control).GetField("is_visible", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(p.Form.EDITTARGETGROUP)))
             Assert.Equal("Alpha Target", p.Form.XTARGETS(1).TargetInfo.NAME)
             Dim files = p.Form.rbRecentFiles.DropDownItems.Cast(Of ToolStripItem).ToArray
             Assert.Equal({alpha, beta}, files.Take(2).Select(Function(i) i.Text).ToArray)

@@ -363,7 +363,8 @@ Partial Public Class TargetPlanTests
     ''' <summary>
     ''' Targets saved to the project file: a quick target at the work curve's last station (the work curve current and in
     ''' the grid, Add Quick Target), named in the target panel, cloned and gone to; the clone deleted from its menu in the
-    ''' tree; a target plane (Add Target Plane) moved to 2500 ft in the target list. Reopened, the file holds them so.
+    ''' tree; a target plane (Add Target Plane, its edit panel opened on it) moved to 2500 ft in the target list. Reopened,
+    ''' the file holds them so.
     ''' </summary>
     <Fact>
     Public Sub TargetsEditedAreSavedToTheFile()
@@ -383,6 +384,7 @@ Partial Public Class TargetPlanTests
             p.Answer = "Yes"
             p.Form.mnuTarDelete.PerformClick()
             Click(p.Form.rbAddTargetPlane)
+            Assert.Equal("Target Plane 4", p.Form.tbtTargetName.Text)              ' the edit panel on the new plane
             ImportTests.WithDialogs(p, Function(f)
                                If TypeOf f IsNot frmTargetsList Then Return False
                                Dim g As DataGridView = CType(f, frmTargetsList).gridAuthor

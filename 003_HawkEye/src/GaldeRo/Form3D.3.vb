@@ -208,7 +208,7 @@ Partial Public Class Form3D
 
 
     Private Sub rbAddTargetPlane_Click(sender As Object, e As EventArgs) Handles rbAddTargetPlane.Click
-        CreateTargetPlane(False, False, True, -1, -1, "", True, 2000, 0, 0, -9999.9999, -9999.9999, 1000, 0, False)
+        IndTarget = CreateTargetPlane(False, False, True, -1, -1, "", True, 2000, 0, 0, -9999.9999, -9999.9999, 1000, 0, False)
         ProcessAdjustTarget()
         GoToTarget()
     End Sub
