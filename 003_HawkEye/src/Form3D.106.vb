@@ -260,14 +260,16 @@ Partial Public Class Form3D
         Return f("Field_ID")
     End Function
 
-    ''' <summary>A new structure of the project; returns its ID.</summary>
-    Public Function CreateNewStruct(ByVal StructName As String, ByVal FieldID As Integer, ByVal ProjectID As Integer, ByVal Elevation As Double) As Integer
+    ''' <summary>A new structure of the project at grid Easting, Northing; returns its ID.</summary>
+    Public Function CreateNewStruct(ByVal StructName As String, ByVal FieldID As Integer, ByVal ProjectID As Integer, ByVal Elevation As Double,
+                                    Optional ByVal Easting As Double = 0, Optional ByVal Northing As Double = 0) As Integer
         Dim ds As New Dataset_Target
         Dim s As DataRow = ds.Struct.NewRow
         s("Field_ID") = FieldID
         s("Structure_Name") = StructName
         s("Elevation") = Elevation
-        s("EASTING") = 0 : s("NORTHING") = 0
+        s("EASTING") = Easting : s("NORTHING") = Northing
+        s("Struct_Easting") = Easting : s("Struct_Northing") = Northing
         ds.Struct.Rows.Add(s)
         Call New Dataset_TargetTableAdapters.StructTableAdapter().Update(ds.Struct)
         Dim it As DataRow = ds.tblprojectitems.NewRow
@@ -280,8 +282,9 @@ Partial Public Class Form3D
         Return s("Struct_ID")
     End Function
 
-    ''' <summary>A new slot of the structure, at the structure's origin; returns its ID.</summary>
-    Public Function CreateNewHawkeyeSlot(ByVal SlotName As String, ByVal StructID As Integer, ByVal GeoMagnetics As String, ByVal WellUid As String, ByVal Elevation As Double) As Integer
+    ''' <summary>A new slot of the structure, at the structure's origin (grid Easting, Northing); returns its ID.</summary>
+    Public Function CreateNewHawkeyeSlot(ByVal SlotName As String, ByVal StructID As Integer, ByVal GeoMagnetics As String, ByVal WellUid As String, ByVal Elevation As Double,
+                                         Optional ByVal Easting As Double = 0, Optional ByVal Northing As Double = 0) As Integer
         Dim ds As New Dataset_Target
         Dim s As DataRow = ds.Slots.NewRow
         s("Struct_ID") = StructID
@@ -289,9 +292,8 @@ Partial Public Class Form3D
         s("GEOMAGNETICS") = GeoMagnetics
         s("welluid") = WellUid
         s("ELEVATION") = Elevation
-        For Each c As String In {"Easting", "Northing", "North_Offset", "East_Offset"}
-            s(c) = 0
-        Next
+        s("Easting") = Easting : s("Northing") = Northing
+        s("North_Offset") = 0 : s("East_Offset") = 0
         ds.Slots.Rows.Add(s)
         Call New Dataset_TargetTableAdapters.SlotsTableAdapter().Update(ds.Slots)
         Return s("Slot_ID")
@@ -469,8 +471,10 @@ Partial Public Class Form3D
             Call New Dataset_TargetTableAdapters.tblProjectsTableAdapter().FillByProjectID(p, ProjectID)
             If p.Rows.Count = 0 Then Exit Sub
             Dim FieldID As Integer = p.Rows(0)("FieldID")
-            Dim StructID As Integer = CreateNewStruct(ProjectName, FieldID, ProjectID, Elevation)
-            Dim SlotID As Integer = CreateNewHawkeyeSlot(ProjectName, StructID, GeoMagnetics, " ", RKB)
+            ' The structure and slot stand at the grid position of the project's geodetics.
+            Dim Origin As clsGEOInput = FillGEOCLASS(GeoMagnetics)
+            Dim StructID As Integer = CreateNewStruct(ProjectName, FieldID, ProjectID, Elevation, Val(Origin.P05_InputGridX), Val(Origin.P06_InputGridY))
+            Dim SlotID As Integer = CreateNewHawkeyeSlot(ProjectName, StructID, GeoMagnetics, " ", RKB, Val(Origin.P05_InputGridX), Val(Origin.P06_InputGridY))
             ParentWellID = 0
             AddNewWellPath(0, 0, 0, SlotID, GeoMagnetics, "Survey", False, "Actual", -Color.Red.ToArgb, JobID, False, -9999.9999, 0, 0, " ", 0.0000001, -9999.9999, 0, 0, 0, True, True)
             AddNewWellPath(0, 0, 0, SlotID, GeoMagnetics, "Proposal", False, "Plan", -Color.Blue.ToArgb, JobID, False, -9999.9999, 0, 0, " ", 0.0000001, -9999.9999, 0, 0, 0, True, True)

@@ -260,7 +260,7 @@ Partial Public Class Form3D
         ShowQP_frmPlot()
     End Sub
 
-    ''' <summary>Writes the plotted curves as a KML file (longitude, latitude, depth below the surface) and opens it.</summary>
+    ''' <summary>Writes the plotted curves as a KML file (longitude, latitude, depth below the surface in metres) and opens it.</summary>
     Public Sub RunGE()
         Try
             Dim path As String = DriveName & "HawkEye\GoogleEarth\" & CurProject.Project_Name & ".kml"
@@ -279,7 +279,7 @@ Partial Public Class Form3D
                     ConvertLocalTieInToGridNorth(CurProject.NorthRef, 0, 0, st.EW, st.NS, CurProject.Convergence, 0, 0, E, N)
                     G.Grid_Easting_X = E + CurProject.OriginEasting : G.Grid_Northing_Y = N + CurProject.OriginNorthing
                     G.DoGeodeticCalculations(False)
-                    sb.Append(Str(G.Input_DecLongitude).Trim & "," & Str(G.Input_DecLatitude).Trim & "," & Str(-st.TVD).Trim & " ")
+                    sb.Append(Str(G.Input_DecLongitude).Trim & "," & Str(G.Input_DecLatitude).Trim & "," & Str(-st.TVD / G.Output_LinearConversion).Trim & " ")
                 Next
                 sb.Append("</coordinates></LineString></Placemark>")
             Next

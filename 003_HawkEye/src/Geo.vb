@@ -62,12 +62,13 @@ Namespace Global.Geo_Hawk
         End Sub
 
         ''' <summary>
-        ''' Reads the geodetic string: 2 system, 3 zone, 4 input unit, 5/6 grid X/Y, 7-12 latitude and
+        ''' Reads the geodetic string: 2 system, 3 zone, 4 the system's unit, 5/6 grid X/Y, 7-12 latitude and
         ''' longitude in degrees, minutes, seconds, 13 convergence, 14 latitude-or-grid flag,
         ''' 18 projection, 19 flattening (1/f), 20 semi-major axis, 21/22 standard parallels,
         ''' 23/24 origin latitude/longitude, 26 output conversion, 27 UTM latitude of origin,
         ''' 28 central meridian, 29/30 false easting/northing, 31 scale factor, 32 user input flag,
-        ''' 33/34 map X/Y. CalculateTRS tells whether a township/range/section key is asked for.
+        ''' 33/34 map X/Y. CalculateTRS tells whether a township/range/section key is asked for. The user's
+        ''' unit (InputUnitFromUser, the project's) is kept.
         ''' </summary>
         Public Sub InitGeodetics(ByVal GeoString As String, ByVal MagneticsFile As String, ByRef CalculateTRS As Boolean)
             strMagneticsFile = MagneticsFile
@@ -76,7 +77,6 @@ Namespace Global.Geo_Hawk
             Dim num = Function(i As Integer, d As Double) If(IsNumeric(p(i)), CDbl(p(i)), d)
             If num(20, 0) > 0 Then A = num(20, 0)
             If num(19, 0) > 1 Then F = 1 / num(19, 0)
-            If p(4) <> "" Then InputUnitFromUser = p(4)
             Proj_Group = p(1) : Proj_System = Trim(p(2) & " " & p(3))
             Dim proj As String = UCase(p(18) & " " & p(2))
             Lambert = proj.Contains("LAMBERT") OrElse proj.Contains("LCC")

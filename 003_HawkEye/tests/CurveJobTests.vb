@@ -257,7 +257,8 @@ Public Class CurveJobTests
 
     ''' <summary>
     ''' Job 39: Google Earth writes the plotted curves as a KML file. In a US-feet project on UTM zone 15 whose origin and
-    ''' slot stand at that zone's point 500000 m east, 4982950.4 m north (45° N, 93° W), the wells start there.
+    ''' slot stand at that zone's point 500000 m east, 4982950.4 m north (45° N, 93° W), the wells start there; their
+    ''' depths are metres, as KML's altitudes are (well A ends at 2820.96 ft TVD).
     ''' </summary>
     <Fact>
     Public Sub GoogleEarthPlacesTheWellsAtTheirLatitudeAndLongitude()
@@ -284,6 +285,8 @@ Public Class CurveJobTests
                 Assert.Equal(-93, Val(m.Groups(1).Value), 6)
                 Assert.Equal(45, Val(m.Groups(2).Value), 6)
             Next
+            Dim a = Text.RegularExpressions.Regex.Match(kml, "<name>" & CurXSurveys("3").Curvename & "</name>.*?([^,\s]+) </coordinates>")
+            Assert.Equal(-2820.96 * 1200 / 3937, Val(a.Groups(1).Value), 2)
         End Using
     End Sub
 

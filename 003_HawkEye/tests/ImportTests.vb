@@ -104,6 +104,10 @@ Public Class ImportTests
             Assert.Equal({"JOB-7", "Acme Oil", "Rig 12"}, {job("Job ID"), job("Company"), job("Rig Name")})
             Dim struct As DataRow = Rows("Struct").Single(Function(r) CStr(r("Structure_Name")) = "Pad A")
             Dim slot As DataRow = Rows("Slots").Single(Function(r) r("Struct_ID").Equals(struct("Struct_ID")))
+            ' The structure and slot stand at the geodetics' grid position, the project's origin.
+            Assert.Equal({Val(geo(5)), Val(geo(6))}, {CDbl(slot("Easting")), CDbl(slot("Northing"))})
+            Assert.Equal({Val(geo(5)), Val(geo(6))}, {CDbl(struct("Struct_Easting")), CDbl(struct("Struct_Northing"))})
+            Assert.Equal({Val(geo(5)), Val(geo(6))}, {CurProject.OriginEasting, CurProject.OriginNorthing})
             Dim curves = Rows("survinfo").Where(Function(r) r("Slot_ID").Equals(slot("Slot_ID")))
             Assert.Equal({"PROPOSAL|JOB-7", "SURVEY|JOB-7"}, curves.Select(Function(r) r("SurveyType") & "|" & r("JobNO")).OrderBy(Function(s) s))
             Dim node As Node = p.Root.Items.Cast(Of Node).Single(Function(n) n.Text = "North Field")

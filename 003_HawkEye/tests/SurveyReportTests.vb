@@ -45,12 +45,18 @@ Public Class SurveyReportTests
     ''' <summary>
     ''' Job 46: the survey report of well A opens on the report template the program ships (default.fmt), previews its
     ''' eight stations on one page, and Export CSV and Excel write them: at 3000 ft, TVD 2820.96 and 534.48 ft north
-    ''' and east (30° toward 45° from 2000 ft). Its header gives the dip typed into well A's magnetics window.
+    ''' and east (30° toward 45° from 2000 ft). Its header gives the dip typed into well A's magnetics window, and the
+    ''' slot's grid in the project's US feet, as it names them, on a system in metres.
     ''' </summary>
     <Fact>
     Public Sub SurveyReportPreviewCsvAndExcel()
         Using p As New TestProject
-            CurveJobTests.OpenWithTwoWells(p)
+            Dim file As String = CurveJobTests.OpenWithTwoWells(p)
+            CurProject.GeoMagnetics = "0|UTM|UTM|15|METERS"   ' kept in the file as the project is closed
+            Using con As New Data.SqlClient.SqlConnection(ConnectString), cmd As New Data.SqlClient.SqlCommand("UPDATE Slots SET Easting = 1640416.67, Northing = 11615579.44", con)
+                con.Open() : cmd.ExecuteNonQuery()
+            End Using
+            p.Form.OpenHawkEyeFile(file)
             indexCurrentCurve = "3"
             ImportTests.WithDialogs(p, Function(d)
                                            If Not d.Text.StartsWith("Magnetics") Then Return False
@@ -81,6 +87,8 @@ Public Class SurveyReportTests
                 Dim last = Enumerable.Range(1, ws.Dimension.End.Row).Last(Function(i) ws.Cells(i, 2).Value IsNot Nothing)
                 Assert.Equal({"Measured Depth", "INC", "AZM", "TVD", "NS"}, Enumerable.Range(2, 5).Select(Function(j) ws.Cells(2, j).Text))
                 Assert.Equal({3000, 30, 45, 2820.96, 534.48}, Enumerable.Range(2, 5).Select(Function(j) Math.Round(CDbl(ws.Cells(last, j).Value), 2)))
+                Dim meta = x.Workbook.Worksheets("Meta Data")
+                Assert.Contains("Northing (US ft): 11615579.44   Easting (US ft): 1640416.67", Enumerable.Range(1, meta.Dimension.End.Row).Select(Function(i) meta.Cells(i, 1).Text))
             End Using
         End Using
     End Sub
