@@ -143,13 +143,16 @@ Partial Public Class Form3D
         blnRedrawEllipses = True
     End Sub
 
-    ''' <summary>The axis titles' font on both charts.</summary>
+    ''' <summary>The axis titles' font on both charts, kept for the next start.</summary>
     Public Sub SetAxisTitleFont(ByVal FontName As String, ByVal FontSize As Single, ByVal FontColor As Integer)
         For Each ax As Steema.TeeChart.Axis In {TChartVSP.Axes.Left, TChartVSP.Axes.Bottom, TChartTopView.Axes.Left, TChartTopView.Axes.Bottom}
             ax.Title.Font.Name = FontName
             ax.Title.Font.Size = FontSize
             ax.Title.Font.Color = Color.FromArgb(FontColor)
         Next
+        SaveSetting(strAppName, "Chart2D", "strAxisTitleFontName", FontName)
+        SaveSetting(strAppName, "Chart2D", "sngAxisTitleFontSize", FontSize)
+        SaveSetting(strAppName, "Chart2D", "intAxisTitleFontColor", FontColor)
     End Sub
 
     ''' <summary>The axis titles of both charts from strVerX/strVerY and strPlanX/strPlanY.</summary>

@@ -48,7 +48,7 @@ Partial Public Class Form3D
         Dim text As String = CStr(Clipboard.GetDataObject.GetData(DataFormats.Text))
         If text = "" Then Return False
         Dim x As New XSurv, tie As Boolean
-        SearchTieInAndFillData(text.Split(Chr(13)), x, tie, True, 1000000)
+        SearchTieInAndFillData(text.Split(Chr(13), Chr(10)), x, tie, True, 1000000)
         If x.XSurvey.Count = 0 Then Return False
         ReplaceCurveStations(CurveID, x.XSurvey)
         Return True

@@ -334,7 +334,7 @@ Partial Public Class Form3D
                 Return False
             End If
 
-            Dim sLines As String() = clip.Split(CChar(Chr(13)))
+            Dim sLines As String() = clip.Split(Chr(13), Chr(10))
 
             If sLines.GetUpperBound(0) < 0 Then
                 Return False
@@ -498,7 +498,7 @@ Partial Public Class Form3D
 
         Else
 
-            Dim sLines As String() = clip.Split(CChar(Chr(13)))
+            Dim sLines As String() = clip.Split(Chr(13), Chr(10))
 
             If sLines.GetUpperBound(0) < 0 Then
                 Return False

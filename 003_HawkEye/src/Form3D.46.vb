@@ -241,8 +241,7 @@ Partial Public Class Form3D
         Try
             Dim StrText As String = CStr(Clipboard.GetDataObject.GetData(DataFormats.Text))
             If StrText = "" Then Exit Sub
-            ' Rows are split on carriage return only.
-            Dim Rows() As String = StrText.Split(Chr(13))
+            Dim Rows() As String = StrText.Split(Chr(13), Chr(10))
             Dim NewCurve As New XSurv
             Dim blnTieInInList As Boolean = False
             SearchTieInAndFillData(Rows, NewCurve, blnTieInInList, True, 1000000)

@@ -297,7 +297,7 @@ Partial Public Class Form3D
             ' The info board and the bottom message font share the info font name, but the message
             ' font keeps its own size.
             TextFontInfoBoard = CType(ScrT, TrueVision3D._TVScreen2DText).TextureFont_Create("FontKevin", StrInfoFontName, sngInfoFontSize, False, False, False, False)
-            TextFontBottom3DScreen = CType(ScrT, TrueVision3D._TVScreen2DText).TextureFont_Create("MessageFont", StrInfoFontName, sngMessageFontSize, False, False, False, False)
+            TextFontBottom3DScreen = CType(ScrT, TrueVision3D._TVScreen2DText).TextureFont_Create("MessageFont", StrInfoFontName, If(sngMessageFontSize > 0, sngMessageFontSize, 10), False, False, False, False)
             SaveSetting(strAppName, "Chart2D", "InfoFontName", StrInfoFontName)
             SaveSetting(strAppName, "Chart2D", "InfoFontSize", sngInfoFontSize)
             SaveSetting(strAppName, "Chart2D", "InfoFontColor", intInfoFontColor)

@@ -503,9 +503,9 @@ Partial Public Class QP_frmPlot
     End Sub
 
     ''' <summary>
-    ''' The same numeric-only keystroke filter is used by all three 3D range fields.
+    ''' The same numeric-only keystroke filter is used by Max TVD and the three 3D range fields.
     ''' </summary>
-    Private Sub MaxTVD_KeyPress(sender As System.Object, e As System.Windows.Forms.KeyPressEventArgs) Handles txtToMD.KeyPress, txtfromMD.KeyPress, txtMagtoHS.KeyPress
+    Private Sub MaxTVD_KeyPress(sender As System.Object, e As System.Windows.Forms.KeyPressEventArgs) Handles MaxTVD.KeyPress, txtToMD.KeyPress, txtfromMD.KeyPress, txtMagtoHS.KeyPress
         numkeyPress(sender, e)
     End Sub
 

@@ -14,7 +14,7 @@ Partial Public Class QP_frmPlot
 
 #End Region
 
-    Private Sub MaxTVD_Validating(ByVal sender As Object, ByVal e As CancelEventArgs) Handles txtToMD.Validating, txtfromMD.Validating, txtMagtoHS.Validating
+    Private Sub MaxTVD_Validating(ByVal sender As Object, ByVal e As CancelEventArgs) Handles MaxTVD.Validating, txtToMD.Validating, txtfromMD.Validating, txtMagtoHS.Validating
 
         ' While StartForm is set, entries are neither checked nor cleared. Button6_Click sets it
         ' only around CreateReport.

@@ -216,7 +216,7 @@ Public Class ImportTests
     End Function
 
     ''' <summary>
-    ''' A survey list copied from a spreadsheet (a header line, then MD, Inc, Azm) and pasted from the survey grid's menu:
+    ''' A survey list copied from a spreadsheet of this machine (lines ending in a line feed alone; a header line, then MD, Inc, Azm) and pasted from the survey grid's menu:
     ''' over the work curve (once the overwrite is agreed), as a new curve of the slot, and as a new curve in a new slot.
     ''' Each curve's stations are then the list's, in the file.
     ''' </summary>
@@ -224,8 +224,8 @@ Public Class ImportTests
     Public Sub SurveyListPastedOverACurveAsANewCurveAndInANewSlot()
         Using p As New TestProject
             p.Open("Alpha")
-            Clipboard.SetText("MD" & vbTab & "Inc" & vbTab & "Azm" & vbCrLf & "0" & vbTab & "0" & vbTab & "0" & vbCrLf &
-                              "1000" & vbTab & "0" & vbTab & "0" & vbCrLf & "1500" & vbTab & "15" & vbTab & "45" & vbCrLf)
+            Clipboard.SetText("MD" & vbTab & "Inc" & vbTab & "Azm" & vbLf & "0" & vbTab & "0" & vbTab & "0" & vbLf &
+                              "1000" & vbTab & "0" & vbTab & "0" & vbLf & "1500" & vbTab & "15" & vbTab & "45" & vbLf)
             Dim work As Object = indexWorkCurve, name As String = ""
             WithDialogs(p, Function(f)
                                If TypeOf f Is AddNewWellPath Then

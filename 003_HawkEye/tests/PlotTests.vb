@@ -36,9 +36,12 @@ Public Class PlotTests
                     Assert.Contains(True, From dx In Enumerable.Range(-2, 5) From dy In Enumerable.Range(-2, 5) Select IsRed(xy.GetPixel(x + dx, y + dy)))
                     Assert.False(IsRed(xy.GetPixel(CInt(xy.Width / 2 - s.EW / 2 * k), y)))
                 End Using
-                ' Auto (its question closed) fits the section to the well: the axis at the next 1000 below it, the well drawn above the axis.
                 Dim closer As New Timer With {.Interval = 300}
                 AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(o) o.Modal AndAlso o IsNot qp).ToList.ForEach(Sub(o) o.Close())
+                ' A non-number in Max TVD is refused as in the other boxes (its message closed) when the box is left: cleared.
+                closer.Start() : qp.ActiveControl = qp.MaxTVD : qp.MaxTVD.Text = "abc" : qp.ActiveControl = qp.TXTVSP : closer.Stop()
+                Assert.Equal("", qp.MaxTVD.Text)
+                ' Auto (its question closed) fits the section to the well: the axis at the next 1000 below it, the well drawn above the axis.
                 closer.Start() : qp.btnVertAuto.PerformClick() : closer.Stop()
                 Assert.Equal(1000.0, MyGraphs.MaxTVD)
                 Using vs As Bitmap = Snap(qp.VertsecPic)

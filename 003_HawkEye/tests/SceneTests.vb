@@ -231,11 +231,11 @@ Public Class SceneTests
     ''' <summary>
     ''' Display options of the 3-D Screen tab change the scene and are kept in the settings: the walls and the compass off,
     ''' the rig off (its pointer at the rig floor instead), a narrower field of view (zoom), which draws a station deep in
-    ''' the other well further from the middle of the view and is read back as the charts are set up, and a target font picked from the list.
+    ''' the other well further from the middle of the view and is read back as the charts are set up, and a target, 2-D axis and info font picked from their lists.
     ''' </summary>
     <Fact>
     Public Sub DisplayOptionsChangeTheSceneAndAreKept()
-        Dim kept = {"Chart2D|blnWallsVisible", "3DSpace|ShowDirectionalCompass", "3DSpace|blnShowRig", "Chart2D|ZoomFactor3D", "Chart2D|TargetFontName"}.Select(Function(k) New With {.Key = k.Split("|"c), .Value = GetSetting(strAppName, k.Split("|"c)(0), k.Split("|"c)(1), "")}).ToArray
+        Dim kept = {"Chart2D|blnWallsVisible", "3DSpace|ShowDirectionalCompass", "3DSpace|blnShowRig", "Chart2D|ZoomFactor3D", "Chart2D|TargetFontName", "Chart2D|strAxisTitleFontName", "Chart2D|InfoFontName"}.Select(Function(k) New With {.Key = k.Split("|"c), .Value = GetSetting(strAppName, k.Split("|"c)(0), k.Split("|"c)(1), "")}).ToArray
         Try
             Using p As TestProject = OpenTwoWells()
                 Dim f As Form3D = p.Form
@@ -256,12 +256,15 @@ Public Class SceneTests
                 Assert.Equal((CurProject.RefTVDToMSL + 10) * 0.05, f.RigPointer.GetPosition.y, 3)
                 Dim after As Drawing.Point = ScreenOf(f, deep), middle As New Drawing.Point(f.Picture0.Width \ 2, f.Picture0.Height \ 2)
                 Assert.True(Math.Abs(after.Y - middle.Y) > 1.8 * Math.Abs(before.Y - middle.Y))
-                Dim font As String = f.btnTargetFont.Items.Cast(Of String).First(Function(n) n <> f.StrTargetFontName)
-                f.btnTargetFont.SelectedIndex = f.btnTargetFont.Items.IndexOf(font)
+                Dim boxes As ComboBox() = {f.btnTargetFont, f.rbFontName, f.btnInfoFont}, was As String() = {f.StrTargetFontName, f.strAxisTitleFontName, StrInfoFontName}
+                Dim fonts As String() = boxes.Select(Function(b, i) b.Items.Cast(Of String).First(Function(n) n <> was(i))).ToArray
+                For i As Integer = 0 To 2
+                    boxes(i).SelectedIndex = boxes(i).Items.IndexOf(fonts(i))
+                Next
                 f.ZoomFactor3D = 50
                 GetType(Form3D).GetMethod("InitChart2D", Flags).Invoke(f, Nothing)
                 Assert.Equal(30, f.ZoomFactor3D)
-                Assert.Equal({"False", "False", "False", "30", font}, kept.Select(Function(k) GetSetting(strAppName, k.Key(0), k.Key(1), "")))
+                Assert.Equal({"False", "False", "False", "30"}.Concat(fonts), kept.Select(Function(k) GetSetting(strAppName, k.Key(0), k.Key(1), "")))
             End Using
         Finally
             For Each k In kept
