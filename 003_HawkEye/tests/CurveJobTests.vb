@@ -38,15 +38,18 @@ Public Class CurveJobTests
         Return t.Select()
     End Function
 
-    ''' <summary>Runs a private method of the main form, as its control's event would.</summary>
-    Private Shared Function Run(ByVal f As Form3D, ByVal Name As String, ParamArray Args() As Object) As Object
-        Return GetType(Form3D).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(f, Args)
-    End Function
+    ''' <summary>The user presses and releases a mouse button on a cell of the survey grid (Col -1: the row's selector), as the window's messages tell it.</summary>
+    Private Shared Sub Press(ByVal v As DataGridView, ByVal Button As MouseButtons, ByVal Col As Integer, ByVal Row As Integer)
+        Dim r As Drawing.Rectangle = v.GetCellDisplayRectangle(Col, Row, False), down As Integer = If(Button = MouseButtons.Right, &H204, &H201)
+        For Each m As Integer In {down, down + 1}
+            Dim msg As Message = Message.Create(v.Handle, m, New IntPtr(If(m = down, If(Button = MouseButtons.Right, 2, 1), 0)), New IntPtr((r.Y + 5) << 16 Or (r.X + 5)))
+            GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(v, {msg})
+        Next
+    End Sub
 
     ''' <summary>The user right-clicks the row selector of a row of the survey grid, as for its menu.</summary>
     Private Shared Sub RightClickRow(ByVal v As DataGridView, ByVal Row As Integer)
-        v.CurrentCell = Nothing : v.ClearSelection() : v.Rows(Row).Selected = True
-        Run(LT_Viewer.frm3D, "RowSelector_MouseDown", LT_Viewer.frm3D.GridWellData.DataRows(Row).RowSelector, New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0))
+        Press(v, MouseButtons.Right, -1, Row)
     End Sub
 
     ''' <summary>The user clicks a button of the main form (PerformClick needs the form on the screen).</summary>
@@ -56,20 +59,20 @@ Public Class CurveJobTests
 
     ''' <summary>The user clicks a cell of the survey grid.</summary>
     Private Shared Sub ClickCell(ByVal v As DataGridView, ByVal Row As Integer, ByVal Field As String)
-        v.CurrentCell = v.Rows(Row).Cells(Field)
-        GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(v, {New DataGridViewCellEventArgs(v.Columns(Field).Index, Row)})
+        Press(v, MouseButtons.Left, v.Columns(Field).Index, Row)
     End Sub
 
     ''' <summary>
     ''' Job 43: in the survey grid of well A the user adds a survey at the end, inserts one above the fourth row,
-    ''' deletes the second row and types a new Inc at 1300 ft; Save Data keeps them in the file, and the file opened again shows
-    ''' the curve so edited.
+    ''' deletes the second row and types a new Inc at 1300 ft, then deletes the last row from its selector's menu (reached after
+    ''' the cell's click) and adds it again; Save Data keeps them in the file, and the file opened again shows the curve so edited.
     ''' </summary>
     <Fact>
     Public Sub SurveyGridEditsAreReadBackAfterReopening()
         Using p As New TestProject
             Dim file As String = OpenWithTwoWells(p)
             Dim f As Form3D = p.Form
+            f.FormatGrid(True, "")   ' the grid's cell and row selector handlers, as the start joins them
             CurContextCurve = 3 : f.mnuWorkSet.PerformClick()
             f.radProposalCurve.Checked = True : f.radWorkCurve.Checked = True
             Dim v As DataGridView = f.GridWellData.Controls.OfType(Of DataGridView).First(Function(g) g.DataSource Is CurXSurveys("3").XSurvey)
@@ -82,6 +85,11 @@ Public Class CurveJobTests
             RightClickRow(v, 1)
             f.DeleteSurvey.PerformClick()
             ClickCell(v, 3, "Inc") : v.BeginEdit(True) : v.EditingControl.Text = "10" : Assert.True(v.EndEdit())
+            RightClickRow(v, 8)
+            Assert.Same(f.ContextMenuForGrid, f.GridWellData.ContextMenuStrip)
+            f.DeleteSurvey.PerformClick()
+            Assert.Equal(8, f.GridWellData.DataRows.Count)
+            f.AddSurvey.PerformClick()
             Click(f.mnuSaveData)
             f.OpenHawkEyeFile(file)
             Assert.Equal({0.0, 1000, 1150, 1300, 1600, 2000, 2500, 3000, 3100}, CurXSurveys("3").XSurvey.Select(Function(s) s.MD).ToArray)

@@ -281,11 +281,22 @@ Namespace Xceed.Grid
             Dim o = TryCast(R?.DataBoundItem, IEditableObject)
             If o IsNot Nothing Then o.EndEdit()
         End Sub
-        ''' Takes the row out of the grid and out of the list it shows.
+        ''' Takes the row out of the grid and out of the list it shows. The other rows keep their selection: a DataGridView bound to a
+        ''' plain list is refreshed whole, and it selects its current cell alone.
         Public Sub Remove()
             If R Is Nothing OrElse R.Index < 0 Then Return
-            Dim v = R.DataGridView
-            If v.DataSource Is Nothing Then v.Rows.Remove(R) Else CType(v.BindingContext(v.DataSource, v.DataMember), CurrencyManager).RemoveAt(R.Index)
+            Dim v = R.DataGridView, i = R.Index
+            Dim cells = v.SelectedCells.Cast(Of DataGridViewCell).Where(Function(x) x.RowIndex <> i).Select(Function(x) New Point(x.ColumnIndex, If(x.RowIndex > i, x.RowIndex - 1, x.RowIndex))).ToList()
+            Dim rows = v.SelectedRows.Cast(Of DataGridViewRow).Where(Function(x) x.Index <> i).Select(Function(x) If(x.Index > i, x.Index - 1, x.Index)).ToList()
+            If v.DataSource Is Nothing Then
+                v.Rows.Remove(R)
+            Else
+                Dim cm = CType(v.BindingContext(v.DataSource, v.DataMember), CurrencyManager)
+                cm.RemoveAt(i) : cm.Refresh()
+            End If
+            v.ClearSelection()
+            For Each c In cells : v(c.X, c.Y).Selected = True : Next
+            For Each x In rows : v.Rows(x).Selected = True : Next
         End Sub
     End Class
 

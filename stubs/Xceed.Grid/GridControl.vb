@@ -40,6 +40,7 @@ Namespace Xceed.Grid
             AddHandler V.ColumnWidthChanged, Sub(s, e) CopyWidth(e.Column, Insertion?.V)
             AddHandler V.Scroll, AddressOf V_Scroll
             AddHandler V.CellFormatting, AddressOf V_CellFormatting
+            AddHandler V.MouseDown, AddressOf V_MouseDown
             AddHandler V.CellMouseClick, Sub(s, e) If e.ColumnIndex < 0 AndAlso e.RowIndex >= 0 Then RaiseSelector(1, e.RowIndex, e)
             AddHandler V.CellMouseDoubleClick, Sub(s, e) If e.ColumnIndex < 0 AndAlso e.RowIndex >= 0 Then RaiseSelector(2, e.RowIndex, e)
             ' The pointer over the rows is over the grid (but while a cell is edited, as a hover that focuses the grid would end the edit).
@@ -331,17 +332,19 @@ Namespace Xceed.Grid
         End Sub
 
         Private Sub OnCellMouseDown(sender As Object, e As DataGridViewCellMouseEventArgs)
-            Dim g = CType(sender, DataGridView), me2 As New MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta)
-            If g Is V AndAlso e.ColumnIndex < 0 AndAlso e.RowIndex >= 0 Then
-                Dim r = V.Rows(e.RowIndex)
-                If Not r.Selected Then
-                    If ModifierKeys = Keys.None Then V.ClearSelection()
-                    r.Selected = True
-                End If
-                RaiseSelector(0, e.RowIndex, me2)
-            Else
-                CellAt(g, e.RowIndex, e.ColumnIndex)?.Fire(Cell.kMouseDown, me2)
+            CellAt(CType(sender, DataGridView), e.RowIndex, e.ColumnIndex)?.Fire(Cell.kMouseDown, New MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta))
+        End Sub
+
+        ''' A press on a row header (for which Mono's DataGridView raises no CellMouseDown) selects its row and goes to the row selector.
+        Private Sub V_MouseDown(sender As Object, e As MouseEventArgs)
+            Dim h = V.HitTest(e.X, e.Y)
+            If h.Type <> DataGridViewHitTestType.RowHeader OrElse h.RowIndex < 0 Then Return
+            Dim r = V.Rows(h.RowIndex)
+            If Not r.Selected Then
+                If ModifierKeys = Keys.None Then V.ClearSelection()
+                r.Selected = True
             End If
+            RaiseSelector(0, h.RowIndex, e)
         End Sub
 
         ''' Row selector events go through the template row's selector, then the row's own.
