@@ -9,7 +9,7 @@ Namespace Xceed.Grid
         Inherits Control
         Implements ISupportInitialize
 
-        Friend ReadOnly V As New DataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False, .AllowUserToDeleteRows = False,
+        Friend ReadOnly V As New RowsView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False, .AllowUserToDeleteRows = False,
             .EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2, .BackgroundColor = SystemColors.Window}
         Private ReadOnly cache As New Dictionary(Of String, Column)(StringComparer.OrdinalIgnoreCase)
         Private mTemplate As DataRow
@@ -40,7 +40,7 @@ Namespace Xceed.Grid
             AddHandler V.ColumnWidthChanged, Sub(s, e) CopyWidth(e.Column, Insertion?.V)
             AddHandler V.Scroll, AddressOf V_Scroll
             AddHandler V.CellFormatting, AddressOf V_CellFormatting
-            AddHandler V.MouseDown, AddressOf V_MouseDown
+            AddHandler V.RowHeaderMouseDown, Sub(r, e) RaiseSelector(0, r, e)
             AddHandler V.CellMouseClick, Sub(s, e) If e.ColumnIndex < 0 AndAlso e.RowIndex >= 0 Then RaiseSelector(1, e.RowIndex, e)
             AddHandler V.CellMouseDoubleClick, Sub(s, e) If e.ColumnIndex < 0 AndAlso e.RowIndex >= 0 Then RaiseSelector(2, e.RowIndex, e)
             ' The pointer over the rows is over the grid (but while a cell is edited, as a hover that focuses the grid would end the edit).
@@ -335,18 +335,6 @@ Namespace Xceed.Grid
             CellAt(CType(sender, DataGridView), e.RowIndex, e.ColumnIndex)?.Fire(Cell.kMouseDown, New MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta))
         End Sub
 
-        ''' A press on a row header (for which Mono's DataGridView raises no CellMouseDown) selects its row and goes to the row selector.
-        Private Sub V_MouseDown(sender As Object, e As MouseEventArgs)
-            Dim h = V.HitTest(e.X, e.Y)
-            If h.Type <> DataGridViewHitTestType.RowHeader OrElse h.RowIndex < 0 Then Return
-            Dim r = V.Rows(h.RowIndex)
-            If Not r.Selected Then
-                If ModifierKeys = Keys.None Then V.ClearSelection()
-                r.Selected = True
-            End If
-            RaiseSelector(0, h.RowIndex, e)
-        End Sub
-
         ''' Row selector events go through the template row's selector, then the row's own.
         Private Sub RaiseSelector(k As Integer, row As Integer, e As MouseEventArgs)
             Dim rs = RowOf(V.Rows(row)).RowSelector
@@ -484,6 +472,18 @@ Namespace Xceed.Grid
         Protected Overrides Sub ClearItems()
             MyBase.ClearItems()
             G.ApplyStyles()
+        End Sub
+    End Class
+
+    ''' The DataGridView of the data rows. Mono's raises no CellMouseDown for a row header: a press on one is told here, once
+    ''' the DataGridView has selected the row (or, with Ctrl, added or taken it from the selection).
+    Friend Class RowsView
+        Inherits DataGridView
+        Friend Event RowHeaderMouseDown(row As Integer, e As MouseEventArgs)
+        Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+            MyBase.OnMouseDown(e)
+            Dim h = HitTest(e.X, e.Y)
+            If h.Type = DataGridViewHitTestType.RowHeader AndAlso h.RowIndex >= 0 Then RaiseEvent RowHeaderMouseDown(h.RowIndex, e)
         End Sub
     End Class
 End Namespace
