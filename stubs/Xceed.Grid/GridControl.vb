@@ -40,9 +40,7 @@ Namespace Xceed.Grid
             AddHandler V.ColumnWidthChanged, Sub(s, e) CopyWidth(e.Column, Insertion?.V)
             AddHandler V.Scroll, AddressOf V_Scroll
             AddHandler V.CellFormatting, AddressOf V_CellFormatting
-            AddHandler V.RowHeaderMouseDown, Sub(r, e) RaiseSelector(0, r, e)
-            AddHandler V.CellMouseClick, Sub(s, e) If e.ColumnIndex < 0 AndAlso e.RowIndex >= 0 Then RaiseSelector(1, e.RowIndex, e)
-            AddHandler V.CellMouseDoubleClick, Sub(s, e) If e.ColumnIndex < 0 AndAlso e.RowIndex >= 0 Then RaiseSelector(2, e.RowIndex, e)
+            AddHandler V.RowHeaderMouse, AddressOf RaiseSelector
             ' The pointer over the rows is over the grid (but while a cell is edited, as a hover that focuses the grid would end the edit).
             AddHandler V.MouseHover, Sub(s, e) If Not {V, Insertion?.V}.Any(Function(g) g IsNot Nothing AndAlso g.IsCurrentCellInEditMode) Then OnMouseHover(e)
             AddHandler V.MouseLeave, Sub(s, e) OnMouseLeave(e)
@@ -475,15 +473,23 @@ Namespace Xceed.Grid
         End Sub
     End Class
 
-    ''' The DataGridView of the data rows. Mono's raises no CellMouseDown for a row header: a press on one is told here, once
-    ''' the DataGridView has selected the row (or, with Ctrl, added or taken it from the selection).
+    ''' The DataGridView of the data rows. Mono's raises no cell mouse events for a row header: a press (0), click (1) or double
+    ''' click (2) on one is told here, a press once the DataGridView has selected the row (or, with Ctrl, added or taken it from the selection).
     Friend Class RowsView
         Inherits DataGridView
-        Friend Event RowHeaderMouseDown(row As Integer, e As MouseEventArgs)
+        Friend Event RowHeaderMouse(kind As Integer, row As Integer, e As MouseEventArgs)
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
-            MyBase.OnMouseDown(e)
+            MyBase.OnMouseDown(e) : OnRowHeader(0, e)
+        End Sub
+        Protected Overrides Sub OnMouseClick(e As MouseEventArgs)
+            MyBase.OnMouseClick(e) : OnRowHeader(1, e)
+        End Sub
+        Protected Overrides Sub OnMouseDoubleClick(e As MouseEventArgs)
+            MyBase.OnMouseDoubleClick(e) : OnRowHeader(2, e)
+        End Sub
+        Private Sub OnRowHeader(kind As Integer, e As MouseEventArgs)
             Dim h = HitTest(e.X, e.Y)
-            If h.Type = DataGridViewHitTestType.RowHeader AndAlso h.RowIndex >= 0 Then RaiseEvent RowHeaderMouseDown(h.RowIndex, e)
+            If h.Type = DataGridViewHitTestType.RowHeader AndAlso h.RowIndex >= 0 Then RaiseEvent RowHeaderMouse(kind, h.RowIndex, e)
         End Sub
     End Class
 End Namespace
