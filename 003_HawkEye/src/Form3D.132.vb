@@ -185,7 +185,7 @@ Partial Public Class Form3D
         For i As Integer = 1 To XTARGETS.Count
             With XTARGETS(i)
                 If .IsDeleted OrElse .TargetInfo.RowState = DataRowState.Deleted OrElse .TargetInfo.RowState = DataRowState.Detached Then Continue For
-                If .TargetInfo.Field10 = CurveID AndAlso (.TargetInfo.TARGETTYPE = "PLANE") = blnPlane Then Index = i : Return False
+                If Val(.TargetInfo("Field10") & "") = CurveID AndAlso (.TargetInfo.TARGETTYPE = "PLANE") = blnPlane Then Index = i : Return False
             End With
         Next
         Return True

@@ -320,7 +320,7 @@ Partial Public Class Form3D
                     ' arrGCurve(0) has the lowest Index. Its ParentWellID is offered as the last
                     ' From Curve, so a branch can start from the curve outside this tree.
                     Dim firstCurveInTreeID As Integer = arrGCurve(0).WellID
-                    Dim otherCasingSystemID As Object = CurXSurveys(firstCurveInTreeID).ParentWellID
+                    Dim otherCasingSystemID As Object = CurXSurveys(CStr(firstCurveInTreeID)).ParentWellID
                     If otherCasingSystemID IsNot Nothing AndAlso CurXSurveys.IsContain(otherCasingSystemID) Then
                         idx += 1
 

@@ -392,7 +392,7 @@ Partial Public Class Form3D
                 ' deleted.
                 For ii = 1 To iXCount
                     If XTARGETS(ii) IsNot Nothing AndAlso Not XTARGETS.Item(ii).IsDeleted Then
-                        If XTARGETS.Item(ii).TargetInfo.Field10 = CurContextCurve Then
+                        If Val(XTARGETS.Item(ii).TargetInfo("Field10") & "") = CurContextCurve Then
                             IndTarget = CInt(XTARGETS.Item(ii).Index)
                             DeleteSelectedTarget(True)
                         End If

@@ -287,23 +287,23 @@ Partial Public Class Form3D
             Dim indexpbhl As Integer = 0
             Dim blnSearchPBHL As Boolean = SearchPBHLForTL(WellID, indexpbhl)
             Dim sidePBHL As Integer = 0
-            If WellID <> -1 AndAlso CurXSurveys.IsContain(WellID) AndAlso Not CurXSurveys(WellID).IsDeleted Then
-                sidePBHL = CurXSurveys(WellID).RootPlanID
+            If WellID <> -1 AndAlso CurXSurveys.IsContain(WellID) AndAlso Not CurXSurveys(CStr(WellID)).IsDeleted Then
+                sidePBHL = CurXSurveys(CStr(WellID)).RootPlanID
             Else
                 sidePBHL = 0
             End If
             ' No cylinder is built when the curve is missing, deleted or has RootPlanID 0.
             If sidePBHL = 0 Then Exit Sub
             ' Two stations are needed to measure the cylinder length.
-            If CurXSurveys(WellID).XSurvey.Count > 1 Then
+            If CurXSurveys(CStr(WellID)).XSurvey.Count > 1 Then
 
-                Dim targetSurvey As Survey = CurXSurveys(WellID).XSurvey.Item(CurXSurveys(WellID).XSurvey.Count - 1)
+                Dim targetSurvey As Survey = CurXSurveys(CStr(WellID)).XSurvey.Item(CurXSurveys(CStr(WellID)).XSurvey.Count - 1)
                 ' The radius comes from a saved setting. If it was never saved, CDbl("") throws,
                 ' the error is logged and no cylinder is built.
                 Dim radius As Double = CDbl(GetSetting(strAppName, "FrmMakeCircle", "optSizePro", ""))
                 ' Cylinder length is the MD between the last two stations, with offset Dis set to
                 ' minus half of it. Example: 2900 and 3000 give StepD 100 and Dis -50.
-                Dim StepD As Double = targetSurvey.MD - CurXSurveys(WellID).XSurvey.Item(CurXSurveys(WellID).XSurvey.Count - 2).MD
+                Dim StepD As Double = targetSurvey.MD - CurXSurveys(CStr(WellID)).XSurvey.Item(CurXSurveys(CStr(WellID)).XSurvey.Count - 2).MD
                 Dim strAzm As Double
                 ' When NorthRef is -1 the azimuth is used as is. Otherwise convergence is added,
                 ' so Azm 90 with convergence 1.5 gives 91.5.
@@ -315,7 +315,7 @@ Partial Public Class Form3D
                 ' Dip is 180 minus inclination, so Inc 90 gives 90 and Inc 0 gives 180.
                 Dim strDip As Double = 180 - targetSurvey.Inc
                 Dim Dis As Double = -StepD / 2
-                Dim WT_TVD As Double = targetSurvey.TVD - CurXSurveys(WellID).RefTVDtosubsea
+                Dim WT_TVD As Double = targetSurvey.TVD - CurXSurveys(CStr(WellID)).RefTVDtosubsea
                 ' Grid-north local offsets plus the project origin give absolute easting and
                 ' northing.
                 ConvertLocalTieInToGridNorth(CurProject.NorthRef, 0#, 0#, targetSurvey.EW, targetSurvey.NS, CurProject.Convergence, 0, 0, dblTieEW, dblTieNS)

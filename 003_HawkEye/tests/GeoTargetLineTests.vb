@@ -17,7 +17,9 @@ Public Class GeoTargetLineTests
     ''' The geological target lines: the plan gets its stations pasted from its tree menu; the From Curve list offers it,
     ''' Start MD 2000 is typed, Create copies the plan as "GC-0 Original" and branches "GC-1 Target Line" from it at
     ''' 2000 with the plan's Inc and Azm there. Reopened, the file holds both and the list offers them from the start, the
-    ''' target line starting at the branch point of the plan's slot, 400 ft north and 300 ft east of the project's origin.
+    ''' target line starting at the branch point of the plan's slot, 400 ft north and 300 ft east of the project's origin,
+    ''' with its target plane beside a target that names no curve, as a .svy or COMPASS import leaves it. The file's first
+    ''' curve was deleted (both changed while another file is open), so a curve's ID is not its place among the loaded curves.
     ''' </summary>
     <Fact>
     Public Sub TargetLineCreatedFromThePlanIsSavedToTheFile()
@@ -25,7 +27,8 @@ Public Class GeoTargetLineTests
             CurProject = Nothing
             p.Form.CreateSceneObjects()
             Dim file As String = p.Open("Alpha")
-            Using con As New Data.SqlClient.SqlConnection(ConnectString), cmd As New Data.SqlClient.SqlCommand("UPDATE Slots SET Easting = 300, Northing = 400; UPDATE tblProjects SET OriginEasting = 0, OriginNorthing = 0", con)
+            p.Open("Beta")
+            Using con As New Data.SqlClient.SqlConnection(strSQLLocalDB & file), cmd As New Data.SqlClient.SqlCommand("UPDATE Slots SET Easting = 300, Northing = 400; UPDATE tblProjects SET OriginEasting = 0, OriginNorthing = 0; UPDATE TARGETS SET Field10 = NULL; DELETE FROM survinfo WHERE Well_ID = 1", con)
                 con.Open() : cmd.ExecuteNonQuery()
             End Using
             p.Form.OpenHawkEyeFile(file)
@@ -52,6 +55,7 @@ Public Class GeoTargetLineTests
                 Assert.Equal(300 + across, .EW, 1)
             End With
             Assert.Equal(2000.0, CurXSurveys(CStr(f.arrGCurveID(1))).XSurvey.Last.MD, 2)
+            Assert.Contains(ImportTests.Rows("TARGETS"), Function(r) CStr(r("TARGETTYPE")) = "PLANE" AndAlso Val(r("Field10") & "") = f.arrGCurveID(0))
         End Using
     End Sub
 End Class
