@@ -316,7 +316,6 @@ Partial Public Class Form3D
         Dim dragging As Boolean = ChartIsDragging
         ChartIsDragging = False
         MoveAnnotation(curChart, curFastLines, Anno, index, 0, 0, curve, IsCasingAnno, indProj)
-        ChartIsDragging = dragging
         Dim isVSP As Boolean = curChart Is TChartVSP
         Dim dx As Double = 10, dy As Double = 10
         If Not blnReset Then
@@ -349,8 +348,8 @@ Partial Public Class Form3D
                     End If
             End Select
         End If
-        Anno.Left = CInt(Anno.Callout.XPosition + dx)
-        Anno.Top = CInt(Anno.Callout.YPosition + dy)
+        MoveAnnotation(curChart, curFastLines, Anno, index, CInt(Anno.Callout.XPosition + dx), CInt(Anno.Callout.YPosition + dy), curve, IsCasingAnno, indProj)
+        ChartIsDragging = dragging
         If blnIsCritical Then Anno.Shape.Font.Color = Color.Red
         Anno.Callout.Arrow.Visible = blnShowLinks
     End Sub

@@ -425,6 +425,12 @@ Partial Public Class TargetPlanTests
             p.Form.TChartTopViewSetAnnoPositions()
             Assert.Empty(p.Shown)
             Assert.Equal({"Beta Target", "Default Target", "Target Plane 3"}, Enumerable.Range(1, 3).Select(Function(i) p.Form.TargetAnnoTopView(i).Text))
+            ' Drawn, the plan view shows the quick target's label (its black-edged box) at its place.
+            p.Form.TChartTopView.Dock = DockStyle.None : p.Form.TChartTopView.Size = New Drawing.Size(600, 500)
+            Using bm As New Drawing.Bitmap(600, 500)
+                p.Form.TChartTopView.DrawToBitmap(bm, New Drawing.Rectangle(0, 0, 600, 500))
+                Assert.Equal(Drawing.Color.Black.ToArgb, bm.GetPixel(p.Form.TargetAnnoTopView(2).Left, p.Form.TargetAnnoTopView(2).Top).ToArgb)
+            End Using
             Assert.All(series, Sub(s) Assert.True(s.Count > 0, s.Title))
         End Using
     End Sub
