@@ -36,6 +36,9 @@ Public Class XTarget
         TargID = Row.TARG_ID
         TargetUid = (Row("Field3") & "").Trim
         PolySides = Row.Polysides
+        ' The label offsets that dragging saved in Field1, "xVSP|yVSP|xTop|yTop".
+        Dim marks() As String = (Row("Field1") & "").Split("|"c)
+        If marks.Length = 4 Then XVSPMarks = Val(marks(0)) : YVSPMarks = Val(marks(1)) : XTopViewMarks = Val(marks(2)) : YTopViewMarks = Val(marks(3))
         Dim ew, ns As Double
         NorthRefXY(True, CurProject.NorthRef, OriginEasting, OriginNorthing, Row.Easting, Row.Northing, CurProject.Convergence, 0, 0, ew, ns)
         Row.EW = ew : Row.NS = ns
