@@ -88,12 +88,23 @@ Public Module LT_LogModule
         End If
         Select Case Mode
             Case "Time", "Time2"
+                ' The rows the live loop appended (FillTimeDataForLASFile) after the day file's last row stay.
+                Dim Live As List(Of LT_DATAPT)() = F.CurveData.Select(Function(C) C.LASCurveData.ToList).ToArray
                 LT_Viewer.ClearDataForLAS_File(F)
                 Dim uid As String = If(Mode = "Time", LT_Viewer.curJob.timeloguid, LT_Viewer.curJob.timelog2uid)
                 For Each Day As Date In {D.Date, D.Date.AddDays(1)}
                     LT_Viewer.FillDataForDetailsFile_TIME(F, LT_Viewer.GetTimeLogFromFile(Day, uid), -9999.95, -9999.95, D.Date, D.Date, D.Date.AddDays(1))
                 Next
+                Dim Last As Date = If(F.CurveData(0).LASCurveData.Count > 0, F.CurveData(0).LASCurveData.Last.aqTime, D.Date)
+                For k As Integer = 0 To Live.Length - 1
+                    F.CurveData(k).LASCurveData.AddRange(Live(k).Where(Function(P) P.aqTime > Last AndAlso P.aqTime <= D.Date.AddDays(1)))
+                Next
                 Min_RTDateTime = If(F.CurveData(0).LASCurveData.Count > 0, F.CurveData(0).LASCurveData(0).aqTime, D.Date)
+                ' As the depth log's fill does: the live loop appends the newer rows to a file that holds rows.
+                If F.CurveData(0).LASCurveData.Count > 0 Then
+                    HaveValidWFCurveData = True
+                    If Mode = "Time" Then LT_Viewer.frm3D.GetNewestTimeLogForWFCurveData = True Else LT_Viewer.frm3D.GetNewestTimeLogFor2TimeLog = True
+                End If
             Case "Depth"
                 LT_Viewer.ClearDataForLAS_File(F)
                 LT_Viewer.FillDataForDetailsFile_LWD(F, LT_Viewer.CurDepthLog, -9999.95, -9999.95, False)

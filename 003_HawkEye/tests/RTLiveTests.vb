@@ -131,7 +131,8 @@ Public Class RTLiveTests
     ''' that RT Log shows: its first template's track holds the log's channels with the rows' values, on scales that
     ''' hold them (at this first load the viewer is made before the rows, older than the live window, map the log's
     ''' columns), and the viewer lists a readout for each mapped channel (the log's DEPT as the hole depth). RT Log shows
-    ''' on the Home ribbon where the RT start puts it, clear of the ribbon's minimize button.
+    ''' on the Home ribbon where the RT start puts it, clear of the ribbon's minimize button. A row that reaches the store
+    ''' while it is open is appended by the live loop and stays when RT Log is clicked again.
     ''' </summary>
     <Fact>
     Public Sub RTLogShowsTheJobsLogInTheLogViewer()
@@ -150,6 +151,10 @@ Public Class RTLiveTests
                 Assert.Equal(Enumerable.Range(0, 12).Select(Function(i) 2150 + i / 2), HawkeyeLog.CurrentDataFile.CurveData(track(0).RTLogCurveInfo).LASCurveData.Select(Function(p) CDbl(p.Value)))
                 Assert.Equal({"2150|2156", "2150|2156", "20|21", "80|91"}, track.Select(Function(s) s.Leftval & "|" & s.RightVal))
                 Assert.Contains("1|Hole Depth", LoggerScreen.pnlChannels.Controls.Cast(Of Windows.Forms.Control).Select(Function(c) CStr(c.Tag)))
+                Feed(j, False, "-1,2156,2156,21,92")
+                ThreadTick()
+                RTJobFixture.ClickPlaced(j.Form.rbRTLog)
+                Assert.Equal({2155.5, 2156}, HawkeyeLog.CurrentDataFile.CurveData(track(0).RTLogCurveInfo).LASCurveData.Skip(11).Select(Function(p) CDbl(p.Value)))
             End Using
         End Using
     End Sub
