@@ -543,10 +543,8 @@ Partial Public Class Form3D
             Dim maxdate As Date = New Date(curMaxDate2.Year, curMaxDate2.Month, curMaxDate2.Day)
             Dim bln As Boolean = False
             Dim arr As Object() = New Object() {mindate, maxdate, curJob.wbuid, curJob.timelog2uid, bln}
-            ' ThreadTime2 must already exist here. If it is Nothing, the NullReferenceException is
-            ' logged and nothing starts. While the previous fetch is still alive, the new request
-            ' is skipped.
-            If Not ThreadTime2.IsAlive Then
+            ' While the previous fetch is still alive, the new request is skipped.
+            If ThreadTime2 Is Nothing OrElse Not ThreadTime2.IsAlive Then
                 ThreadTime2 = New System.Threading.Thread(New ParameterizedThreadStart(AddressOf CheckAllTblLogDetail))
                 ThreadTime2.CurrentCulture = New Globalization.CultureInfo("en-US", True)
                 ThreadTime2.SetApartmentState(Threading.ApartmentState.STA)
