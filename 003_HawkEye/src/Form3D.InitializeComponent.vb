@@ -1715,7 +1715,7 @@ Partial Public Class Form3D
         Me.rbGrpGeodetics.Controls.AddRange({Me.rbGeodetics, Me.rbMagnetics})
         Me.FlowLayoutHome.Controls.AddRange({Me.mnuSaveData, Me.QuickPlots, Me.Reports, Me.rbWellPlanning, Me.rbSurveyGrid, Me.rbSnapShots, Me.BHAInput})
         Me.grpWellDisplay.Controls.AddRange({Me.rbShow3DLines, Me.rbShow3DObject, Me.rbFixedTVD, Me.rbShowCompass, Me.rbTheme, Me.rbDrillersViewReset, Me.rbSplitView, Me.rbRemoteView})
-        Me.grpLabels.Controls.AddRange({Me.rbCreateAnnotation, Me.rbAutoComments, Me.rbClearComments, Me.rbReset2DLabels, Me.rb2DSettings, Me.rbFontName})
+        Me.grpLabels.Controls.AddRange({Me.rbCreateAnnotation, Me.rbAutoComments, Me.rbClearComments, Me.rbReset2DLabels, Me.rb2DSettings, Me.rbFontName, Flow(DockStyle.None, Me.updFontSize), Me.btn2DAxesColor})
         Me.grpProjections.Controls.AddRange({Me.BittoSensor, Me.TVD, Me.BOT, Me.Nudge, Me.Multinudge, Me.Slant, Me.Aligned, Me.Horizontal, Me.rbMDProjection, Me.rbAppend})
         Me.grpUncertaintyOptions.Controls.AddRange({Me.IPM, Me.RecalculateModel, Me.rbCalcProximity, Me.ErrorDisplayMode, Me.btnAdvancedDisplay})
         ' The 3-D display options that Set3DScreenRibbonToolBar fills sit on the 3D Screen tab (the scene, its colours, its texts), with Display Settings leading to the View tab;

@@ -65,7 +65,8 @@ Public Class CurveJobTests
     ''' <summary>
     ''' Job 43: in the survey grid of well A the user adds a survey at the end, inserts one above the fourth row,
     ''' deletes the second row and types a new Inc at 1300 ft, then deletes the last row from its selector's menu (reached after
-    ''' the cell's click) and adds it again; Save Data keeps them in the file, and the file opened again shows the curve so edited.
+    ''' the cell's click), adds it again and deletes the last two rows picked from the last one's menu; Save Data keeps them in the
+    ''' file, and the file opened again shows the curve so edited.
     ''' </summary>
     <Fact>
     Public Sub SurveyGridEditsAreReadBackAfterReopening()
@@ -90,12 +91,15 @@ Public Class CurveJobTests
             f.DeleteSurvey.PerformClick()
             Assert.Equal(8, f.GridWellData.DataRows.Count)
             f.AddSurvey.PerformClick()
+            v.ClearSelection() : v.Rows(7).Selected = True : v.Rows(8).Selected = True   ' the last two rows picked, then the last one's menu
+            RightClickRow(v, 8)
+            f.DeleteSurvey.PerformClick()
             Click(f.mnuSaveData)
             f.OpenHawkEyeFile(file)
-            Assert.Equal({0.0, 1000, 1150, 1300, 1600, 2000, 2500, 3000, 3100}, CurXSurveys("3").XSurvey.Select(Function(s) s.MD).ToArray)
+            Assert.Equal({0.0, 1000, 1150, 1300, 1600, 2000, 2500}, CurXSurveys("3").XSurvey.Select(Function(s) s.MD).ToArray)
             Assert.Equal(4.5, CurXSurveys("3").XSurvey(2).Inc, 6)
             Assert.Equal(10, CurXSurveys("3").XSurvey(3).Inc, 6)
-            Assert.Equal(9, Rows("SELECT MD FROM SURVEYS WHERE Well_ID = 3").Length)
+            Assert.Equal(7, Rows("SELECT MD FROM SURVEYS WHERE Well_ID = 3").Length)
         End Using
     End Sub
 

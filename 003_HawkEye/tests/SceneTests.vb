@@ -256,6 +256,7 @@ Public Class SceneTests
                 Assert.Equal((CurProject.RefTVDToMSL + 10) * 0.05, f.RigPointer.GetPosition.y, 3)
                 Dim after As Drawing.Point = ScreenOf(f, deep), middle As New Drawing.Point(f.Picture0.Width \ 2, f.Picture0.Height \ 2)
                 Assert.True(Math.Abs(after.Y - middle.Y) > 1.8 * Math.Abs(before.Y - middle.Y))
+                Assert.True({f.rbFontName, f.updFontSize, f.btn2DAxesColor}.All(Function(c) f.rbViewTab.Contains(c)))   ' the 2-D axis font, size and colour on the View page
                 Dim boxes As ComboBox() = {f.btnTargetFont, f.rbFontName, f.btnInfoFont}, was As String() = {f.StrTargetFontName, f.strAxisTitleFontName, StrInfoFontName}
                 Dim fonts As String() = boxes.Select(Function(b, i) b.Items.Cast(Of String).First(Function(n) n <> was(i))).ToArray
                 For i As Integer = 0 To 2
