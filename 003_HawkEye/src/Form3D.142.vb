@@ -101,7 +101,7 @@ Partial Public Class Form3D
         Next
     End Sub
 
-    ''' <summary>Each file of FileNames as a new structure of the open project: its job, a slot with its curves and surveys, and its targets.</summary>
+    ''' <summary>Each file of FileNames as a new structure of the open project, at its origin: its job, a slot with its curves and surveys, and its targets.</summary>
     Private Sub GetDataFromWinSERVEFiles()
         If CurProject Is Nothing OrElse FileNames Is Nothing Then Exit Sub
         Dim temLen As Boolean = LENUNIT
@@ -117,8 +117,8 @@ Partial Public Class Form3D
                 Next
                 job = CopyJobInformationToHawkeyeFromSvyFile(job)
                 If job = "-HavingError" Then job = " "
-                Dim StructID As Integer = CreateNewStruct(name, CurProject.FieldID, CurProject.Project_ID, 0)
-                Dim SlotID As Integer = CreateNewHawkeyeSlot(name, StructID, CurProject.GeoMagnetics, " ", 0)
+                Dim StructID As Integer = CreateNewStruct(name, CurProject.FieldID, CurProject.Project_ID, 0, CurProject.OriginEasting, CurProject.OriginNorthing)
+                Dim SlotID As Integer = CreateNewHawkeyeSlot(name, StructID, CurProject.GeoMagnetics, " ", 0, CurProject.OriginEasting, CurProject.OriginNorthing)
                 ParentWellID = 0
                 For c As Integer = 0 To MaxCurves2
                     If Surv_name(c) Is Nothing OrElse NUMSURV(c) = 0 Then Continue For

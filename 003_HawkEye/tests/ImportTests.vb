@@ -322,4 +322,30 @@ Public Class ImportTests
             Assert.Equal(1600, CurXSurveys(CStr(curve("Well_ID"))).XSurvey.Last.MD)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' File > Open Databases > Open Winserve DB: a WinSERVE .svy file becomes a new structure of the open project, at the
+    ''' project's origin (300 E, 400 N), with its slot, its survey curve and stations, and its target.
+    ''' </summary>
+    <Fact>
+    Public Sub WinServeFileBecomesAStructureAtTheProjectsOrigin()
+        Using p As New TestProject
+            Dim file As String = p.Open("Alpha")
+            Using con As New SqlClient.SqlConnection(ConnectString), cmd As New SqlClient.SqlCommand("UPDATE tblProjects SET OriginEasting = 300, OriginNorthing = 400", con)
+                con.Open() : cmd.ExecuteNonQuery()
+            End Using
+            p.Form.OpenHawkEyeFile(file)
+            Dim svy As String = Path.Combine(p.Folder, "W1.svy")
+            IO.File.WriteAllLines(svy, {"UNIT`-1", "CURVES`0`-1", "CURVE`0`W1 MWD`SURVEY`45`0`0`0`0`0`0", "SURV`0`0`0`0`", "SURV`0`1000`10`45`",
+                                        "TARGET`0`T1`GEOLOGICAL`CIRCLE`500`500`2800`0`100`0`100`20`0`0`0`"})
+            WithDialogs(p, Function(f) FileDialog(f, "", svy), Sub() p.Form.OpenWinserveDB.PerformClick())
+            Dim struct As DataRow = Rows("Struct").Single(Function(r) CStr(r("Structure_Name")) = "W1")
+            Dim slot As DataRow = Rows("Slots").Single(Function(r) r("Struct_ID").Equals(struct("Struct_ID")))
+            Assert.Equal({300.0, 400.0, 300.0, 400.0}, {CDbl(struct("Struct_Easting")), CDbl(struct("Struct_Northing")), CDbl(slot("Easting")), CDbl(slot("Northing"))})
+            Dim curve As DataRow = Rows("survinfo").Single(Function(r) CStr(r("Wellpath_NAME")) = "W1 MWD")
+            Assert.Equal({"SURVEY", CStr(slot("Slot_ID"))}, {CStr(curve("SurveyType")), CStr(curve("Slot_ID"))})
+            Assert.Equal({0.0, 1000.0}, Rows("SURVEYS").Where(Function(r) r("Well_ID").Equals(curve("Well_ID"))).Select(Function(r) CDbl(r("MD"))).OrderBy(Function(d) d))
+            Assert.Contains(Rows("TARGETS"), Function(r) CStr(r("NAME")) = "T1" AndAlso r("Struct_ID").Equals(struct("Struct_ID")))
+        End Using
+    End Sub
 End Class
