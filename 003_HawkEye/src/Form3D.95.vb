@@ -298,9 +298,8 @@ Partial Public Class Form3D
             If CurXSurveys(CStr(WellID)).XSurvey.Count > 1 Then
 
                 Dim targetSurvey As Survey = CurXSurveys(CStr(WellID)).XSurvey.Item(CurXSurveys(CStr(WellID)).XSurvey.Count - 1)
-                ' The radius comes from a saved setting. If it was never saved, CDbl("") throws,
-                ' the error is logged and no cylinder is built.
-                Dim radius As Double = CDbl(GetSetting(strAppName, "FrmMakeCircle", "optSizePro", ""))
+                ' The radius is the proposal sight's size, 50 until the sight editor saves another.
+                Dim radius As Double = CDbl(GetSetting(strAppName, "FrmMakeCircle", "optSizePro", "50"))
                 ' Cylinder length is the MD between the last two stations, with offset Dis set to
                 ' minus half of it. Example: 2900 and 3000 give StepD 100 and Dis -50.
                 Dim StepD As Double = targetSurvey.MD - CurXSurveys(CStr(WellID)).XSurvey.Item(CurXSurveys(CStr(WellID)).XSurvey.Count - 2).MD

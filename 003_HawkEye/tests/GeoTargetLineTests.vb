@@ -18,7 +18,7 @@ Public Class GeoTargetLineTests
     ''' Start MD 2000 is typed, Create copies the plan as "GC-0 Original" and branches "GC-1 Target Line" from it at
     ''' 2000 with the plan's Inc and Azm there. Reopened, the file holds both and the list offers them from the start, the
     ''' target line starting at the branch point of the plan's slot, 400 ft north and 300 ft east of the project's origin,
-    ''' with its target plane beside a target that names no curve, as a .svy or COMPASS import leaves it. The file's first
+    ''' with its target plane and end cylinder beside a target that names no curve, as a .svy or COMPASS import leaves it. The file's first
     ''' curve was deleted (both changed while another file is open), so a curve's ID is not its place among the loaded curves.
     ''' </summary>
     <Fact>
@@ -56,6 +56,7 @@ Public Class GeoTargetLineTests
             End With
             Assert.Equal(2000.0, CurXSurveys(CStr(f.arrGCurveID(1))).XSurvey.Last.MD, 2)
             Assert.Contains(ImportTests.Rows("TARGETS"), Function(r) CStr(r("TARGETTYPE")) = "PLANE" AndAlso Val(r("Field10") & "") = f.arrGCurveID(0))
+            Assert.Contains(ImportTests.Rows("TARGETS"), Function(r) CStr(r("NAME")) = "PBHL Target" AndAlso CStr(r("SHAPE")) = "CYLINDER")
         End Using
     End Sub
 End Class
