@@ -383,8 +383,8 @@ Partial Public Class Form3D
             Dim blnAvailable As Boolean = CurXSurveys.IsContain(CurID)
             If Not blnAvailable Then Return
 
-            If CurXSurveys(CurID).IsDeleted Then Return
-            Dim parentCurveID As Integer = CurXSurveys(CurID).ParentWellID
+            If CurXSurveys(CStr(CurID)).IsDeleted Then Return
+            Dim parentCurveID As Integer = CurXSurveys(CStr(CurID)).ParentWellID
 
             ' A parent ID of zero or less means no parent, and the From Curve selection is left as
             ' it is.

@@ -328,9 +328,9 @@ Partial Public Class Form3D
                     GetCurrentTargetInfo(XTARGETS(IndTarget).TargetInfo, False)
                     indexpbhl = ModifyNormalTarget(sidePBHL, WT_EW, WT_NS, WT_TVD, strAzm, strDip, Dis, StepD, 0, 0)
                 End If
-                If indexpbhl > 0 AndAlso XTARGETS.IsContain(indexpbhl) AndAlso Not chkBoxTargets(XTARGETS.Item(indexpbhl).Index) Is Nothing Then
-                    chkBoxTargets(XTARGETS.Item(indexpbhl).Index).Checked = True
-                    IndTarget = XTARGETS.Item(indexpbhl).Index
+                If indexpbhl > 0 AndAlso XTARGETS.IsContain(indexpbhl) AndAlso Not chkBoxTargets(XTARGETS.Item(CStr(indexpbhl)).Index) Is Nothing Then
+                    chkBoxTargets(XTARGETS.Item(CStr(indexpbhl)).Index).Checked = True
+                    IndTarget = XTARGETS.Item(CStr(indexpbhl)).Index
                     Call SetFirstTarget()
                     indexTargetNeedProcessed = IndTarget
                     LoopTime = 0

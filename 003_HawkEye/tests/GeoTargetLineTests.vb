@@ -16,10 +16,11 @@ Public Class GeoTargetLineTests
     ''' <summary>
     ''' The geological target lines: the plan gets its stations pasted from its tree menu; the From Curve list offers it,
     ''' Start MD 2000 is typed, Create copies the plan as "GC-0 Original" and branches "GC-1 Target Line" from it at
-    ''' 2000 with the plan's Inc and Azm there. Reopened, the file holds both and the list offers them from the start, the
-    ''' target line starting at the branch point of the plan's slot, 400 ft north and 300 ft east of the project's origin,
-    ''' with its target plane and end cylinder beside a target that names no curve, as a .svy or COMPASS import leaves it. The file's first
-    ''' curve was deleted (both changed while another file is open), so a curve's ID is not its place among the loaded curves.
+    ''' 2000 with the plan's Inc and Azm there, its end cylinder the first target. Reopened, the file holds both and the list
+    ''' offers them from the start, picking the target line picks its parent, the target line starting at the branch point
+    ''' of the plan's slot, 400 ft north and 300 ft east of the project's origin, with its target plane and end cylinder
+    ''' beside a target that names no curve, as a .svy or COMPASS import leaves it. The file's first curve was deleted and its
+    ''' target renumbered (both changed while another file is open), so an ID is not a place among the loaded curves or targets.
     ''' </summary>
     <Fact>
     Public Sub TargetLineCreatedFromThePlanIsSavedToTheFile()
@@ -28,7 +29,7 @@ Public Class GeoTargetLineTests
             p.Form.CreateSceneObjects()
             Dim file As String = p.Open("Alpha")
             p.Open("Beta")
-            Using con As New Data.SqlClient.SqlConnection(strSQLLocalDB & file), cmd As New Data.SqlClient.SqlCommand("UPDATE Slots SET Easting = 300, Northing = 400; UPDATE tblProjects SET OriginEasting = 0, OriginNorthing = 0; UPDATE TARGETS SET Field10 = NULL; DELETE FROM survinfo WHERE Well_ID = 1", con)
+            Using con As New Data.SqlClient.SqlConnection(strSQLLocalDB & file), cmd As New Data.SqlClient.SqlCommand("UPDATE Slots SET Easting = 300, Northing = 400; UPDATE tblProjects SET OriginEasting = 0, OriginNorthing = 0; UPDATE TARGETS SET Field10 = NULL, TARG_ID = TARG_ID + 10; DELETE FROM survinfo WHERE Well_ID = 1", con)
                 con.Open() : cmd.ExecuteNonQuery()
             End Using
             p.Form.OpenHawkEyeFile(file)
@@ -45,8 +46,11 @@ Public Class GeoTargetLineTests
             Raise(f.rbGStartMD, "OnLostFocus")
             Assert.Equal("20.00", f.rbGDip.Text)
             Raise(f.rbGCreate, "OnClick")
+            Assert.Equal("PBHL Target", f.XTARGETS(CStr(f.XTARGETS.FirstIndex)).TargetInfo.NAME)
             f.OpenHawkEyeFile(file)
             Assert.Equal({"- Select Curve -", "GC-1 Target Line", "GC-0 Original", "Plan"}, f.rbGFromCurve.Items.Cast(Of String).ToArray)
+            f.rbGCurve.SelectedIndex = 0
+            Assert.Equal("GC-0 Original", f.rbGFromCurve.Text)
             ' minimum curvature from vertical at 1000 ft to 20° toward 45° at 2000 ft
             Dim dl As Double = 20 * Math.PI / 180, across As Double = 500 * Math.Sin(dl) * Math.Cos(Math.PI / 4) * 2 / dl * Math.Tan(dl / 2)
             With CurXSurveys(CStr(f.arrGCurveID(0))).XSurvey(0)
