@@ -130,11 +130,11 @@ Partial Public Class Form3D
             If Not blnAtDepth OrElse TVD = 0 Then TVD = p.TVD
             Dim E, N As Double
             ConvertLocalTieInToGridNorth(CurProject.NorthRef, 0, 0, EW, NS, CurProject.Convergence, 0, 0, E, N)
-            If TargetName = "" Then TargetName = "Target Plane " & (XTARGETS.Count + 1)
             Dim TargetID As Integer = If(blnUpdate AndAlso IndTarget > 0 AndAlso IndTarget <= XTARGETS.Count, XTARGETS(IndTarget).TargetInfo.TARG_ID, 0)
+            If TargetName = "" Then TargetName = If(TargetID > 0, XTARGETS(IndTarget).TargetInfo.NAME, "Target Plane " & (XTARGETS.Count + 1))
             Dim index As Integer = CreateNewTargetForProposal(TargetName, "LITH", "DEFAULT|" & CurProject.LastStructure & "|" & CurProject.LastDrillingSite & "|" & CurProject.Project_ID & "|TargetPlane", Size, Size, If(Thickness > 0, Thickness, -1), -1, -1,
                                                               Math.Max(0, ParentTargID), DipAngle, DipDir, E + CurProject.OriginEasting, N + CurProject.OriginNorthing, TVD,
-                                                              TargetID:=TargetID, CurveID:=Math.Max(0, CurveID))
+                                                              TargetID:=TargetID, IsCurrentTarget:=TargetID > 0, CurveID:=Math.Max(0, CurveID))
             If index > 0 Then index = XTARGETS(CStr(index)).Index
             If blnShow AndAlso index > 0 AndAlso chkBoxTargets IsNot Nothing AndAlso index <= chkBoxTargets.GetUpperBound(0) AndAlso chkBoxTargets(index) IsNot Nothing Then chkBoxTargets(index).Checked = True
             If Not blnQuiet Then ActivateRenderTV()

@@ -6,12 +6,12 @@ Partial Public Class Form3D
 
     ''' <summary>
     ''' Puts chkBoxTargets(Index) under ParentNode, among the other targets there in order of TVD
-    ''' (hard and lease lines last); blnResort first takes it from where it stands.
+    ''' (hard and lease lines last), first taking it from where it stands (a target changed or resorted).
     ''' </summary>
     Public Sub SortTargetNodes(ByVal ParentNode As Node, ByVal NumTargets As Integer, ByVal Index As Integer, ByVal ParentID As Integer, Optional ByVal blnResort As Boolean = False)
         If ParentNode Is Nothing OrElse Index < 1 OrElse Index > chkBoxTargets.GetUpperBound(0) OrElse chkBoxTargets(Index) Is Nothing Then Exit Sub
         Dim item As Xceed.SmartUI.SmartItem = chkBoxTargets(Index)
-        If blnResort AndAlso item.ParentItem IsNot Nothing Then item.ParentItem.Items.Remove(item)
+        If item.ParentItem IsNot Nothing Then item.ParentItem.Items.Remove(item)
         Dim key As Double = TargetSortKey(Index)
         Dim pos As Integer = ParentNode.Items.Count
         For i As Integer = 0 To ParentNode.Items.Count - 1

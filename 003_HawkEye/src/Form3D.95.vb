@@ -14,7 +14,7 @@ Partial Public Class Form3D
                 If arrGCurve.Count > 1 Then
                     GeneralModule.indexProposalCurve = arrGCurveID(1)
                 Else
-                    GeneralModule.indexProposalCurve = CurXSurveys(DeleteCurveID).RootPlanID
+                    GeneralModule.indexProposalCurve = CurXSurveys(CStr(DeleteCurveID)).RootPlanID
                 End If
                 ChangeCurCurve("PROPOSAL", False, True, True)
                 CurProject.LastPropCurve = GeneralModule.indexProposalCurve
@@ -26,23 +26,23 @@ Partial Public Class Form3D
             End If
             ' This check comes after the proposal switch, so deleting an already deleted curve can
             ' still change the current proposal.
-            If CurXSurveys(DeleteCurveID).IsDeleted Then Exit Sub
-            ParentWellID = CurXSurveys(DeleteCurveID).ParentWellID
+            If CurXSurveys(CStr(DeleteCurveID)).IsDeleted Then Exit Sub
+            ParentWellID = CStr(CurXSurveys(CStr(DeleteCurveID)).ParentWellID)
             For iG As Integer = 0 To arrGCurve.Count - 1
                 If CurXSurveys.IsContain(arrGCurve(iG).WellID) Then
                     ' Reparent every live child of the deleted curve to the deleted curve's own
                     ' parent. If several match, WellID keeps only the last one.
-                    If Not CurXSurveys(arrGCurve(iG).WellID).IsDeleted AndAlso CurXSurveys(arrGCurve(iG).WellID).ParentWellID = DeleteCurveID Then
-                        WellID = arrGCurve(iG).WellID
+                    If Not CurXSurveys(CStr(arrGCurve(iG).WellID)).IsDeleted AndAlso CurXSurveys(CStr(arrGCurve(iG).WellID)).ParentWellID = DeleteCurveID Then
+                        WellID = CStr(arrGCurve(iG).WellID)
                         CurXSurveys(WellID).ParentWellID = ParentWellID
                         CurXSurveys(WellID).IsModified = True
                     End If
                 End If
             Next
 
-            CurXSurveys(DeleteCurveID).IsDeleted = True
-            If CurXSurveys(DeleteCurveID).CheckBoxCurve IsNot Nothing Then
-                With CurXSurveys(DeleteCurveID).CheckBoxCurve
+            CurXSurveys(CStr(DeleteCurveID)).IsDeleted = True
+            If CurXSurveys(CStr(DeleteCurveID)).CheckBoxCurve IsNot Nothing Then
+                With CurXSurveys(CStr(DeleteCurveID)).CheckBoxCurve
                     .Checked = False
                     .Visible = False
                 End With
@@ -57,7 +57,7 @@ Partial Public Class Form3D
                 ' it is the first station MD of the reparented child.
                 If WellID Is Nothing Then
                     rbGCurve.SelectedIndex = 0
-                    Dim RootWellID As Object = CurXSurveys(arrGCurve(0).WellID).ParentWellID
+                    Dim RootWellID As Object = CurXSurveys(CStr(arrGCurve(0).WellID)).ParentWellID
                     maxMDAT0 = Me.GetMaxMDFromRootCurve()
                 Else
                     maxMDAT0 = CurXSurveys(WellID).XSurvey.Item(0).MD
@@ -112,7 +112,7 @@ Partial Public Class Form3D
             Dim CurveID As Integer = arrGCurveID(rbGCurve.SelectedIndex)
             ' This assumes combo indexes line up with arrGCurveID indexes.
             If rbGCurve.SelectedIndex = arrGCurveID.GetUpperBound(0) Then
-                CurContextCurve = CurXSurveys(CurveID).RootPlanID
+                CurContextCurve = CurXSurveys(CStr(CurveID)).RootPlanID
                 DeleteTargetLines(True)
             Else
                 DeleteTargetLine(CurveID)
@@ -133,7 +133,7 @@ Partial Public Class Form3D
         End If
         ' The root is the parent of the first target line. dblDefault is returned when there are
         ' no target lines or that parent is missing or deleted.
-        Dim ParentWellID As Object = CurXSurveys(arrGCurve(0).WellID).ParentWellID
+        Dim ParentWellID As Object = CStr(CurXSurveys(CStr(arrGCurve(0).WellID)).ParentWellID)
         If ParentWellID IsNot Nothing AndAlso CurXSurveys.IsContain(ParentWellID) AndAlso Not CurXSurveys(ParentWellID).IsDeleted Then
             Return CurXSurveys(ParentWellID).XSurvey.Item(CurXSurveys(ParentWellID).XSurvey.Count - 1).MD
         Else
@@ -144,18 +144,18 @@ Partial Public Class Form3D
         Try
             CheckValidDataForGCurve()
             If rbGCurve.SelectedIndex = -1 Then Exit Sub
-            Dim CurveID As Integer = arrGCurveID(rbGCurve.SelectedIndex)
+            Dim CurveID As String = CStr(arrGCurveID(rbGCurve.SelectedIndex))
             If CurXSurveys(CurveID).IsDeleted Then Exit Sub
 
             If CurXSurveys.IsContain(CurveID) Then
-                Dim ParentWellID As Object = CurXSurveys(CurveID).ParentWellID
+                Dim ParentWellID As Object = CStr(CurXSurveys(CurveID).ParentWellID)
                 Dim ParentMDAT0 As Double = 0
                 If ParentWellID IsNot Nothing AndAlso CurXSurveys.IsContain(ParentWellID) AndAlso Not CurXSurveys(ParentWellID).IsDeleted Then
                     ParentMDAT0 = CurXSurveys(ParentWellID).XSurvey.Item(0).MD
                 Else
                     Exit Sub
                 End If
-                Dim rootWellID As Object = CurXSurveys(arrGCurve(0).WellID).ParentWellID
+                Dim rootWellID As Object = CurXSurveys(CStr(arrGCurve(0).WellID)).ParentWellID
                 Dim maxMDFromRoot As Double = Me.GetMaxMDFromRootCurve()
                 If maxMDFromRoot = dblDefault Then Exit Sub
 

@@ -21,6 +21,7 @@ Public Class GeoTargetLineTests
     ''' of the plan's slot, 400 ft north and 300 ft east of the project's origin, with its target plane and end cylinder
     ''' beside a target that names no curve, as a .svy or COMPASS import leaves it. The file's first curve was deleted and its
     ''' target renumbered (both changed while another file is open), so an ID is not a place among the loaded curves or targets.
+    ''' Update, at dip 25, turns the target line and moves its plane, making no other.
     ''' </summary>
     <Fact>
     Public Sub TargetLineCreatedFromThePlanIsSavedToTheFile()
@@ -61,6 +62,10 @@ Public Class GeoTargetLineTests
             Assert.Equal(2000.0, CurXSurveys(CStr(f.arrGCurveID(1))).XSurvey.Last.MD, 2)
             Assert.Contains(ImportTests.Rows("TARGETS"), Function(r) CStr(r("TARGETTYPE")) = "PLANE" AndAlso Val(r("Field10") & "") = f.arrGCurveID(0))
             Assert.Contains(ImportTests.Rows("TARGETS"), Function(r) CStr(r("NAME")) = "PBHL Target" AndAlso CStr(r("SHAPE")) = "CYLINDER")
+            f.rbGDip.Text = "25"
+            Raise(f.rbGUpdate, "OnClick")
+            Assert.Equal(25.0, CurXSurveys(CStr(f.arrGCurveID(0))).XSurvey(0).Inc, 2)
+            Assert.Single(ImportTests.Rows("TARGETS").Where(Function(r) CStr(r("TARGETTYPE")) = "PLANE" AndAlso Val(r("Field10") & "") = f.arrGCurveID(0)))
         End Using
     End Sub
 End Class
