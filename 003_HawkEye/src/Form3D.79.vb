@@ -192,16 +192,16 @@ Partial Public Class Form3D
                                     If GetNewestTimeLogForWFCurveData = True Then
                                         ' Only rows newer than the last buffered acquisition time
                                         ' are appended. WF(0) takes the main log and WF(4) the
-                                        ' second log. An empty LASCurveData list makes the index
-                                        ' -1, which throws and is logged by the Catch below.
-                                        Dim BufferLASCurveDataTime As Date = WF(0).CurveData(0).LASCurveData(WF(0).CurveData(0).LASCurveData.Count - 1).aqTime
+                                        ' second log. An empty file (today's, before its first
+                                        ' row) takes the rows from the day's start.
+                                        Dim BufferLASCurveDataTime As Date = If(WF(0).CurveData(0).LASCurveData.Count > 0, WF(0).CurveData(0).LASCurveData.Last.aqTime, Today)
                                         countData = FillTimeDataForLASFile(objLogData, BufferLASCurveDataTime, Today, DefaultDate, "Time")
                                     End If
 
                                     countData2 = 0
                                     If curJob.timelog2uid <> "" AndAlso objLogData2 IsNot Nothing Then    'fill data from timelog2
                                         If GetNewestTimeLogFor2TimeLog = True Then
-                                            Dim BufferLASCurveDataTime2 As Date = WF(4).CurveData(0).LASCurveData(WF(4).CurveData(0).LASCurveData.Count - 1).aqTime
+                                            Dim BufferLASCurveDataTime2 As Date = If(WF(4).CurveData(0).LASCurveData.Count > 0, WF(4).CurveData(0).LASCurveData.Last.aqTime, Today)
                                             countData2 = FillTimeDataForLASFile(objLogData2, BufferLASCurveDataTime2, Today, DefaultDate, "Time2")
                                         End If
                                     End If

@@ -100,8 +100,8 @@ Public Module LT_LogModule
                     F.CurveData(k).LASCurveData.AddRange(Live(k).Where(Function(P) P.aqTime > Last AndAlso P.aqTime <= D.Date.AddDays(1)))
                 Next
                 Min_RTDateTime = If(F.CurveData(0).LASCurveData.Count > 0, F.CurveData(0).LASCurveData(0).aqTime, D.Date)
-                ' As the depth log's fill does: the live loop appends the newer rows to a file that holds rows.
-                If F.CurveData(0).LASCurveData.Count > 0 Then
+                ' As the depth log's fill does: the live loop appends the newer rows to a file that holds rows, or to today's.
+                If F.CurveData(0).LASCurveData.Count > 0 OrElse D.Date = Today Then
                     HaveValidWFCurveData = True
                     If Mode = "Time" Then LT_Viewer.frm3D.GetNewestTimeLogForWFCurveData = True Else LT_Viewer.frm3D.GetNewestTimeLogFor2TimeLog = True
                 End If

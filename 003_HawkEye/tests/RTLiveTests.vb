@@ -159,6 +159,24 @@ Public Class RTLiveTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Job 60 on a job whose rows all precede today: RT Log shows today's empty day, and a row that reaches the store is
+    ''' appended to it by the live loop, as it is on a new day of a running job.
+    ''' </summary>
+    <Fact>
+    Public Sub RTLogAppendsTheFirstRowOfTheDay()
+        Using j As New RTJobFixture
+            LoadJob(j)
+            j.Form.SetupInterfacesForHawkEyeRT()
+            RTJobFixture.ClickPlaced(j.Form.rbRTLog)
+            Using LoggerScreen
+                Feed(j, False, "-1,2156,2156,21,92")
+                ThreadTick()
+                Assert.Equal({2156.0}, HawkeyeLog.CurrentDataFile.CurveData(1).LASCurveData.Select(Function(p) CDbl(p.Value)))
+            End Using
+        End Using
+    End Sub
+
     ''' <summary>Twelve rows of today five seconds apart (from half an hour before now, or from just after midnight): hole and bit depth 2150 to 2155.5, WOB 20, GTF 80 to 91.</summary>
     Private Shared Function TodaysRows() As String()
         Dim t As Date = Date.Now.AddMinutes(-30)
