@@ -6,7 +6,8 @@ Partial Public Class Form3D
 
     ''' <summary>
     ''' Puts chkBoxTargets(Index) under ParentNode, among the other targets there in order of TVD
-    ''' (hard and lease lines last), first taking it from where it stands (a target changed or resorted).
+    ''' (hard and lease lines last), first taking it from where it stands (a target changed or resorted), whatever
+    ''' blnResort its callers pass.
     ''' </summary>
     Public Sub SortTargetNodes(ByVal ParentNode As Node, ByVal NumTargets As Integer, ByVal Index As Integer, ByVal ParentID As Integer, Optional ByVal blnResort As Boolean = False)
         If ParentNode Is Nothing OrElse Index < 1 OrElse Index > chkBoxTargets.GetUpperBound(0) OrElse chkBoxTargets(Index) Is Nothing Then Exit Sub
