@@ -130,8 +130,9 @@ Partial Public Class Form3D
             ReDim Preserve TargetAnnoVSP(Math.Max(Index, XTARGETS.Count))
             ReDim Preserve TargetAnnoTopView(Math.Max(Index, XTARGETS.Count))
         End If
-        ' On the section view only hard and lease lines take a label; the other faces carry their name as the mark of their first point.
+        ' On the section view only hard and lease lines take a label; the other targets carry their name as the mark of their top face's first point.
         Dim isLine As Boolean = x.TargetInfo.SHAPE = "HARD LINE" OrElse x.TargetInfo.SHAPE = "LEASE LINE"
+        TargetTopFaceVSP(Index).Marks.Visible = Not isLine
         For Each label In {New With {.Annos = TargetAnnoVSP, .Chart = TChartVSP, .Kind = -1}, New With {.Annos = TargetAnnoTopView, .Chart = TChartTopView, .Kind = -2}}
             If label.Kind = -1 AndAlso Not isLine Then Continue For
             If label.Annos(Index) Is Nothing Then
@@ -149,6 +150,7 @@ Partial Public Class Form3D
             Lines(Index) = New FastLine(chart.Chart)
             Lines(Index).XValues.Order = ValueListOrder.None
             Lines(Index).YValues.Order = ValueListOrder.None
+            If Lines Is TargetTopFaceVSP Then AddHandler Lines(Index).GetSeriesMark, AddressOf TargetTopFace_GetSeriesMark
         End If
         Return Lines(Index)
     End Function

@@ -404,7 +404,8 @@ Partial Public Class TargetPlanTests
     ''' <summary>
     ''' A second file made with File > New while the first, with a quick target of its own, is open: the plan view draws
     ''' only the second file's target. There a quick target and a target plane from the work curve's menu in the scene
-    ''' get their outlines and labels on the plan view, whose labels are then placed without an error.
+    ''' get their outlines and labels on the plan view, whose labels are then placed without an error, and their names on
+    ''' the vertical section.
     ''' </summary>
     <Fact>
     Public Sub NewFileShowsItsOwnTargetsAndLabelsTheNewOnes()
@@ -434,6 +435,17 @@ Partial Public Class TargetPlanTests
                 Assert.Equal(Drawing.Color.Black.ToArgb, bm.GetPixel(p.Form.TargetAnnoTopView(2).Left, p.Form.TargetAnnoTopView(2).Top).ToArgb)
             End Using
             Assert.All(series, Sub(s) Assert.True(s.Count > 0, s.Title))
+            ' Drawn at the start's exaggeration, the vertical section names each target once, by the mark of its outline's first point.
+            Dim marks As New List(Of String)
+            For Each s As Steema.TeeChart.Styles.Series In p.Form.TChartVSP.Series
+                AddHandler s.GetSeriesMark, Sub(l, e) If e.MarkText <> "" Then marks.Add(e.MarkText)
+            Next
+            p.Form.sngExaggeration = 1
+            p.Form.TChartVSP.Dock = DockStyle.None : p.Form.TChartVSP.Size = New Drawing.Size(600, 500)
+            Using bm As New Drawing.Bitmap(600, 500)
+                p.Form.TChartVSP.DrawToBitmap(bm, New Drawing.Rectangle(0, 0, 600, 500))
+            End Using
+            Assert.Equal({"Beta Target", "Default Target", "Target Plane 3"}, marks)
         End Using
     End Sub
 
