@@ -153,11 +153,15 @@ Public Module LT_LogModule
         Return Def
     End Function
 
-    ''' <summary>The curve's scale, the whole numbers around its samples; none (Leftval "") while it has no samples.</summary>
+    ''' <summary>
+    ''' The curve's scale, the whole numbers around its samples; none (Leftval "") while it has no samples. The
+    ''' viewer's header is drawn again at its next paint to show it.
+    ''' </summary>
     Private Sub ScaleToData(ByVal S As LT_LogTrackSettings, ByVal C As LT_Curve)
         Dim Vals = C.LASCurveData.Where(Function(P) P.Value <> -999.25).Select(Function(P) P.Value).ToList
         If Vals.Count = 0 Then Exit Sub
         S.Leftval = Format(Math.Floor(Vals.Min), "0")
         S.RightVal = Format(Math.Ceiling(Math.Max(Vals.Max, Vals.Min + 1)), "0")
+        If HawkeyeLog IsNot Nothing Then HawkeyeLog.EraseLogHeaderFlag = True
     End Sub
 End Module

@@ -161,7 +161,7 @@ Public Class RTLiveTests
 
     ''' <summary>
     ''' Job 60 on a job whose rows all precede today: RT Log shows today's empty day, and a row that reaches the store is
-    ''' appended to it by the live loop, as it is on a new day of a running job.
+    ''' appended to it by the live loop, as it is on a new day of a running job; the header shows the scale its track takes from it.
     ''' </summary>
     <Fact>
     Public Sub RTLogAppendsTheFirstRowOfTheDay()
@@ -170,9 +170,13 @@ Public Class RTLiveTests
             j.Form.SetupInterfacesForHawkEyeRT()
             RTJobFixture.ClickPlaced(j.Form.rbRTLog)
             Using LoggerScreen
+                Windows.Forms.Application.DoEvents()
                 Feed(j, False, "-1,2156,2156,21,92")
                 ThreadTick()
+                Windows.Forms.Application.DoEvents()
                 Assert.Equal({2156.0}, HawkeyeLog.CurrentDataFile.CurveData(1).LASCurveData.Select(Function(p) CDbl(p.Value)))
+                Dim dept As cntrl_HeaderItem = HawkeyeLog.SC.Panel1.Controls.OfType(Of cntrl_HeaderItem).First(Function(h) h.lblmnem.Text = "DEPT")
+                Assert.Equal("2156|2157", dept.lblLeft.Text & "|" & dept.lblRT.Text)
             End Using
         End Using
     End Sub
