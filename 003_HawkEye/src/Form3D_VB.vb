@@ -215,10 +215,13 @@ Partial Public Class Form3D
             End If
             ' A backbone target and a pending input tangent both override any entered MD on plan.
             If UseBackboneTarget Then nextSurveyMDonPath = -9999.95
-            ' UseInputTangent applies to one shot only and is reset here.
+            ' UseInputTangent applies to one shot only and is reset here; without it the hold is
+            ' the one that reaches the target, not the box's last one.
             If UseInputTangent Then
                 UseInputTangent = False
                 nextSurveyMDonPath = -9999.95
+            Else
+                tan = 0
             End If
 
             clsLimits.ShootActivePlan(clsLimits.BackboneProj.TargetLineAlign, dls1_Lat, dls2_Lat, pre, tan, sumMD, sumInc, sumAzm, sumTVD, sumNS, sumEW, _
@@ -253,8 +256,7 @@ Partial Public Class Form3D
                 .DLS1 = dls1_Lat
                 .DLS2 = dls2_Lat
                 .PreHold = pre
-                ' The stored tangent is BackboneTangent rounded to two decimals, not the tangent
-                ' that was entered.
+                ' The stored tangent is the plan's hold (BackboneTangent) rounded to two decimals.
                 .Tangent = Format(BackboneTangent, "0.00")
                 .UpDown = uD
                 .LeftRight = lR

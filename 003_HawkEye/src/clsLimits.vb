@@ -3,8 +3,8 @@ Option Strict Off
 ''' <summary>
 ''' The NAV plans and their limits. The active plan (TargetCurve) runs from a start station to the target:
 ''' the proposal offset up/down and left/right, or the saved backbone target. It holds PreHold, curves at DLS1
-''' towards the target, holds (BackboneTangent) and, aligned, curves at DLS2 onto the target direction, then
-''' holds Tangent on. The drill curve (DrillCurve) runs from a station of the virtual or work curve straight
+''' towards the target, holds (BackboneTangent: the Tangent given, else the hold that reaches the target) and,
+''' aligned, curves at DLS2 onto the target direction. The drill curve (DrillCurve) runs from a station of the virtual or work curve straight
 ''' to the bit and then at the motor yield onto the active plan; a bit outside the DD boundary window around
 ''' the active plan is reported in BackboneandDrillCurveMessage.
 ''' </summary>
@@ -78,11 +78,11 @@ Public Module clsLimits
     End Function
 
     ''' <summary>
-    ''' Stations (MD, Inc, Azm) from a start at P along T: a curve of radius R1 and a hold onto Q, then with
-    ''' Align a curve of radius R2 that ends at Q on direction TQ, and Extra held on after Q.
+    ''' Stations (MD, Inc, Azm) from a start at P along T: a curve of radius R1 and a hold onto Q (Tangent long where
+    ''' one is given), then with Align a curve of radius R2 that ends at Q on direction TQ.
     ''' </summary>
     Private Function PlanToPoint(ByVal MD As Double, ByVal P() As Double, ByVal T() As Double, ByVal Q() As Double, ByVal TQ() As Double,
-                                 ByVal R1 As Double, ByVal R2 As Double, ByVal Align As Boolean, ByVal Extra As Double, ByRef Hold As Double) As List(Of Double())
+                                 ByVal R1 As Double, ByVal R2 As Double, ByVal Align As Boolean, ByVal Tangent As Double, ByRef Hold As Double) As List(Of Double())
         Dim Aim() As Double = Q, U() As Double = T, b1 As Double, g As Double, L2 As Double
         ' With Align the aim point moves back from Q by the second curve, which depends on the hold's
         ' direction: repeated, half a step at a time, until the aim settles.
@@ -97,18 +97,16 @@ Public Module clsLimits
             Aim = Comb(Aim, 0.5, Moved)
             If Dot(Moved, Moved) < 0.0001 Then Exit For
         Next
+        If Tangent > 0 Then Hold = Tangent
         Dim Out As New List(Of Double())
         Dim i, a As Double
         IncAzm(U, i, a)
         MD += R1 * b1 : Out.Add({MD, i, a})
         MD += Hold : Out.Add({MD, i, a})
-        Dim Last() As Double = U
         If Align AndAlso L2 > 0 Then
             IncAzm(TQ, i, a)
             MD += L2 : Out.Add({MD, i, a})
-            Last = TQ
         End If
-        If Extra > 0 Then IncAzm(Last, i, a) : Out.Add({MD + Extra, i, a})
         Return Out
     End Function
 

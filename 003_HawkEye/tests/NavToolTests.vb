@@ -133,8 +133,9 @@ Public Class NavToolTests
 
     ''' <summary>
     ''' Job 68: with a plan in the store (40° at 45° from 3000 ft) and the virtual curve drilled on 60 ft from the last
-    ''' survey, Create shoots the active plan onto the plan, Send keeps it on the server, a shot at another DLS is
-    ''' undone back to the plan sent, and the drill curve shot onto it is saved with the NAV curves.
+    ''' survey, Create shoots the active plan onto the plan, pressed again it shoots the same plan, Send keeps it on the
+    ''' server, a shot at another DLS is undone back to the plan sent, and the drill curve shot onto it ends on its target
+    ''' and is saved with the NAV curves.
     ''' </summary>
     <Fact>
     Public Sub ActivePlanShotSentAndUndone()
@@ -145,6 +146,14 @@ Public Class NavToolTests
                 RTJobFixture.ClickPlaced(f.btnAPCreate)
                 Assert.Equal({"40.0", "45.0"}, {f.targ1INC.Text, f.Targ1AZM.Text})
                 Dim tangent As String = f.txtNavTangent.Text
+                Dim target() As Double = {f.curBackbone.TargetTVD, f.curBackbone.TargetNS, f.curBackbone.TargetEW}
+                Dim EndsOnTarget = Sub(c As Surveys.XSurv)
+                                       Dim e As Surveys.Survey = c.XSurvey(c.XSurvey.Count - 1)
+                                       Assert.True({e.TVD, e.NS, e.EW}.Zip(target, Function(a, b) Math.Abs(a - b)).Max < 0.1, c.Curvename & " ends at TVD " & e.TVD & ", not on the target at " & target(0))
+                                   End Sub
+                RTJobFixture.ClickPlaced(f.btnAPCreate)
+                Assert.Equal(tangent, f.txtNavTangent.Text)
+                EndsOnTarget(TargetCurve)
                 RTJobFixture.ClickPlaced(f.btnAPSave)
                 Assert.Equal({indexWorkCurve & "_L-TIME|dd1"}, Rows("SELECT objid, DDAcct FROM NavBackbone"))
                 f.txtActivePlanDLS.Text = "9"
@@ -152,7 +161,9 @@ Public Class NavToolTests
                 Assert.NotEqual(tangent, f.txtNavTangent.Text)
                 RTJobFixture.ClickPlaced(f.btnAPUndo)
                 Assert.Equal({"6", tangent}, {f.txtActivePlanDLS.Text, f.txtNavTangent.Text})
+                EndsOnTarget(TargetCurve)
                 f.ShootDrillCurve()
+                EndsOnTarget(DrillCurve)
                 RTJobFixture.ClickPlaced(f.bntSaveVCBCDDCurves)
                 Assert.Equal(DrillCurve.XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD), ReadNAVDrillCurve().XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD))
             Finally
