@@ -4,9 +4,9 @@ Option Strict Off
 ''' The NAV plans and their limits. The active plan (TargetCurve) runs from a start station to the target:
 ''' the proposal offset up/down and left/right, or the saved backbone target. It holds PreHold, curves at DLS1
 ''' towards the target, holds (BackboneTangent: the Tangent given, else the hold that reaches the target) and,
-''' aligned, curves at DLS2 onto the target direction. The drill curve (DrillCurve) runs from a station of the virtual or work curve straight
-''' to the bit and then at the motor yield onto the active plan; a bit outside the DD boundary window around
-''' the active plan is reported in BackboneandDrillCurveMessage.
+''' aligned, curves at DLS2 onto the target direction. The drill curve (DrillCurve) runs from a station of the
+''' virtual or work curve straight to the bit and then at the motor yield onto the active plan; a bit outside the
+''' DD boundary window around the active plan is reported in BackboneandDrillCurveMessage.
 ''' </summary>
 Public Module clsLimits
     Public Class BackboneProjection
