@@ -4,12 +4,12 @@ Imports DxVBLibA
 ' Form3D: the target edit panel (EDITTARGETGROUP) and the target values behind it.
 Partial Public Class Form3D
 
-    ''' <summary>Opens the edit panel on the target at IndTarget.</summary>
+    ''' <summary>Opens the edit panel on the target at IndTarget, over the plot area (under the right-hand tabs), clear of the ribbon.</summary>
     Public Sub ProcessAdjustTarget()
         If XTARGETS Is Nothing OrElse IndTarget < 1 OrElse IndTarget > XTARGETS.Count OrElse XTARGETS(IndTarget).IsDeleted Then Exit Sub
         blnIsLine = False
         GetCurrentTargetInfo(XTARGETS(IndTarget).TargetInfo, True)
-        ShowPopup(EDITTARGETGROUP, EDITTARGETGROUP)
+        ShowPopup(RightTab, EDITTARGETGROUP)
         EDITTARGETGROUP.Tag = False
     End Sub
 

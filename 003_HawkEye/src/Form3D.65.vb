@@ -209,6 +209,14 @@ Partial Public Class Form3D
 
     End Sub
 
+    Private Sub EDITTARGETGROUP_VisibleChanged(sender As Object, e As EventArgs) Handles EDITTARGETGROUP.VisibleChanged
+        ' Hidden, the panel gives up the focus as on Windows (Mono leaves it in the name box), so the name is validated
+        ' while IndTarget is still its target. Mono validates every box when the window closes: a hidden panel's name
+        ' box is left out then, or it would write its name into the target of another file.
+        If Not EDITTARGETGROUP.Visible AndAlso EDITTARGETGROUP.ContainsFocus Then Picture0.Select()
+        tbtTargetName.CausesValidation = EDITTARGETGROUP.Visible
+    End Sub
+
     ''' <summary>
     ''' Procedure to fill combobox with possible targets shapes
     ''' </summary>

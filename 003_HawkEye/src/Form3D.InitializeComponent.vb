@@ -835,7 +835,7 @@ Partial Public Class Form3D
         Me.Timer5 = New Timer(components)
         Me.mnuGridManager = New ToolStripMenuItem With {.Name = "mnuGridManager"}
         Me.TblWellPathCasingTableAdapter = New HawkEye.Dataset_TargetTableAdapters.tblWellPathCasingTableAdapter
-        Me.tbtTargetName = New TextBox With {.Name = "tbtTargetName"}
+        Me.tbtTargetName = New TextBox With {.Name = "tbtTargetName", .CausesValidation = False}
         Me.ContextMenuGridFunctions = New ContextMenuStrip With {.Name = "ContextMenuGridFunctions"}
         Me.Timer13 = New Timer(components)
         Me.CurveID = New DataColumn("CurveID", GetType(Integer))

@@ -138,7 +138,8 @@ Public Class ProjectFileTests
         Using p As New TestProject, a As New Answers(p)
             Dim alpha As String = Open(p, "Alpha"), beta As String = Open(p, "Beta")
             IndTarget = 1
-            p.Form.mnuAdjustTarget.PerformClick()                  ' Beta's target in its edit panel, left open
+            p.Form.mnuAdjustTarget.PerformClick()                  ' Beta's target in its edit panel, left open, clear of the ribbon's menus
+            Assert.False(p.Form.EDITTARGETGROUP.Bounds.IntersectsWith(p.Form.c1Ribbon1.Bounds))
             For Each k In {1, 2}
                 a.File(alpha)
                 p.Form.OpenHawkDB.PerformClick()
@@ -534,12 +535,17 @@ Public Class ProjectFileTests
 
     ''' <summary>
     ''' Save and exit from the File menu: the settings and the open project's view are kept, and the next start reads them
-    ''' back: the file to open, the recent files and projects, the autosave interval; the file keeps the reference slot.
+    ''' back: the file to open, the recent files and projects, the autosave interval; the file keeps the reference slot. A name
+    ''' left unvalidated in the edit panel of the file open before is written into no target of this one.
     ''' </summary>
     <Fact>
     Public Sub SaveAndExitThenStartAgain()
         Using p As New TestProject, a As New Answers(p)
-            Dim beta As String = Open(p, "Beta"), alpha As String = Open(p, "Alpha")
+            Dim beta As String = Open(p, "Beta")
+            IndTarget = 1
+            p.Form.mnuAdjustTarget.PerformClick()
+            p.Form.tbtTargetName.Text = "Foxtrot Target"                ' typed into Beta's edit panel, which the next open hides
+            Dim alpha As String = Open(p, "Alpha")
             AddPadB(p, a)
             ExpandAll(p)
             Menu(p, Find(p, "B-1", "SLO"), "mnuSetReferenceSlot")
@@ -554,6 +560,7 @@ Public Class ProjectFileTests
                                            End Sub
             p.Form.Saveandexit.PerformClick()
             Assert.True(closing)
+            Assert.Equal("Alpha Target", p.Form.XTARGETS(1).TargetInfo.NAME)  ' Mono's close validates every box, not the hidden panel's
             HawkEyeFilePath = ""
             Using f As New Form3D
                 Run(f, "GetSavedSettings")
