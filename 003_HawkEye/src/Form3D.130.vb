@@ -70,7 +70,7 @@ Partial Public Class Form3D
     End Sub
 
     ''' <summary>
-    ''' The node of target line WellID (key and tag "CUR`id", ticked when plotted) under the node of
+    ''' The node of target line WellID (key and tag "CUR`id", its id the tool tip, ticked when plotted) under the node of
     ''' the plan it was made from; an existing node is only renamed unless blnNewWell.
     ''' </summary>
     Public Sub CreateTargetLineNode(ByVal RootNode As Node, ByVal SlotID As Integer, ByVal blnChecked As Boolean, ByVal WellID As Integer, ByVal blnNewWell As Boolean)
@@ -78,7 +78,7 @@ Partial Public Class Form3D
         Dim x As XSurv = CurXSurveys(CStr(WellID))
         If Not blnNewWell AndAlso x.CheckBoxCurve IsNot Nothing Then x.CheckBoxCurve.Text = x.Curvename : Exit Sub
         Dim n As New Xceed.SmartUI.Controls.OptionList.CheckBoxNode(x.Curvename)
-        n.Key = "CUR`" & WellID : n.Tag = n.Key
+        n.Key = "CUR`" & WellID : n.Tag = n.Key : n.ToolTipText = CStr(WellID)
         n.ImageIndex = 13
         n.Checked = blnChecked AndAlso x.plotflag
         AddHandler n.CheckedChanged, AddressOf Curve_CheckedChanged

@@ -211,6 +211,7 @@ Partial Public Class Form3D
             ' Cloned so NormalTreeviewFont does not share the control's Font object.
             NormalTreeviewFont = CType(SmartTreeView1.Font.Clone(), Font)
             BoldTreeviewFont = New System.Drawing.Font(SmartTreeView1.Font, FontStyle.Bold)
+            intCurPropCurveForeColor = SmartTreeView1.ForeColor.ToArgb
         Catch ex As Exception
             LogException(ex)
             If DebugMode Then MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "Error for getting general settings.")

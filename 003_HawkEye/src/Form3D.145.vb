@@ -3,7 +3,7 @@ Imports Xceed.SmartUI.Controls.TreeView
 Imports Xceed.SmartUI.Controls.OptionList
 Partial Public Class Form3D
     ''' <summary>
-    ''' The curve nodes (key and tag "CUR`id", ticked when plotted) of the slot of SlotNode: all its curves for WellID -999, else
+    ''' The curve nodes (key and tag "CUR`id", its id the tool tip, ticked when plotted) of the slot of SlotNode: all its curves for WellID -999, else
     ''' WellID alone (added when blnNewWell, else renamed). Plans with a root plan go under that plan's node.
     ''' </summary>
     Public Sub CreateCurveNode(ByVal SlotNode As Node, ByVal RefSlotID As Integer, ByVal blnChecked As Boolean, ByVal WellID As Integer, ByVal blnNewWell As Boolean)
@@ -17,7 +17,7 @@ Partial Public Class Form3D
                         Where x.SlotID = SlotID AndAlso Not x.IsDeleted AndAlso (WellID = -999 OrElse x.Well_ID = WellID) Order By If(x.RootPlanID > 0, 1, 0) Select x
         For Each x As XSurv In rootFirst
             Dim n As New CheckBoxNode(x.Curvename)
-            n.Key = "CUR`" & x.Well_ID : n.Tag = "CUR`" & x.Well_ID
+            n.Key = "CUR`" & x.Well_ID : n.Tag = "CUR`" & x.Well_ID : n.ToolTipText = CStr(x.Well_ID)
             n.ImageIndex = If(x.SurveyType.ToUpper = "SURVEY", 7, 13)
             n.Checked = blnChecked AndAlso x.plotflag
             If x.IsCurrent AndAlso BoldTreeviewFont IsNot Nothing Then n.Font = BoldTreeviewFont

@@ -21,7 +21,9 @@ Public Class GeoTargetLineTests
     ''' of the plan's slot, 400 ft north and 300 ft east of the project's origin, with its target plane and end cylinder
     ''' beside a target that names no curve, as a .svy or COMPASS import leaves it. The file's first curve was deleted and its
     ''' target renumbered (both changed while another file is open), so an ID is not a place among the loaded curves or targets.
-    ''' Update, at dip 25, turns the target line and moves its plane, making no other.
+    ''' Update, at dip 25, turns the target line and moves its plane, making no other. G Delete of the target line, the
+    ''' current proposal, makes "GC-0 Original" the proposal, and of that last line (all lines of the plan) the plan; each
+    ''' stands in the tree in its colour.
     ''' </summary>
     <Fact>
     Public Sub TargetLineCreatedFromThePlanIsSavedToTheFile()
@@ -66,6 +68,13 @@ Public Class GeoTargetLineTests
             Raise(f.rbGUpdate, "OnClick")
             Assert.Equal(25.0, CurXSurveys(CStr(f.arrGCurveID(0))).XSurvey(0).Inc, 2)
             Assert.Single(ImportTests.Rows("TARGETS").Where(Function(r) CStr(r("TARGETTYPE")) = "PLANE" AndAlso Val(r("Field10") & "") = f.arrGCurveID(0)))
+            GetType(Form3D).GetMethod("GetGeneralSettings", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, Nothing)   ' as the start's Load reads them
+            For Each proposal As String In {"GC-0 Original", "Plan"}
+                f.rbGCurve.SelectedIndex = 0
+                Raise(f.rbGDelete, "OnClick")
+                Assert.Equal(proposal, CurXSurveys(indexProposalCurve).Curvename)
+                Assert.Equal(f.SmartTreeView1.ForeColor.ToArgb, CurXSurveys(indexProposalCurve).CheckBoxCurve.ForeColor.ToArgb)
+            Next
         End Using
     End Sub
 End Class
