@@ -130,7 +130,8 @@ Partial Public Class Form3D
 
     ''' <summary>
     ''' Selects the first (1) or second (2) target of XTARGETS in its ribbon list, without acting on
-    ''' it; the lists are bound again first when they no longer hold the project's targets.
+    ''' it, or shows none (a list bound again empty keeps the name it showed); the lists are bound again first when they
+    ''' no longer hold the project's targets.
     ''' </summary>
     Public Sub SetTargIDForRbCombobox(ByVal TargetNo As Integer)
         If XTARGETS Is Nothing Then Exit Sub
@@ -142,7 +143,7 @@ Partial Public Class Form3D
         Dim old As Boolean = blnSetingDataSource
         blnSetingDataSource = True
         Try
-            If id > 0 AndAlso XTARGETS.IsContain(id) Then cmb.SelectedValue = id Else cmb.SelectedIndex = -1
+            If id > 0 AndAlso XTARGETS.IsContain(id) Then cmb.SelectedValue = id Else cmb.SelectedIndex = -1 : cmb.Text = ""
         Finally
             blnSetingDataSource = old
         End Try

@@ -131,7 +131,8 @@ Public Class ProjectFileTests
     ''' <summary>
     ''' Open from the ribbon (twice, the file listed once), then from the recent files list and the recent projects list:
     ''' each opens its file, and the lists show the newest file and project on top; Alpha's target is read from Alpha, not
-    ''' from the file open before, and the edit panel left open on Beta's target is closed.
+    ''' from the file open before, and the edit panel left open on Beta's target is closed. The ribbon's first target is
+    ''' the open file's: none once Beta has no target.
     ''' </summary>
     <Fact>
     Public Sub OpenFromTheRibbonAndTheRecentLists()
@@ -146,10 +147,15 @@ Public Class ProjectFileTests
             Assert.Equal("Alpha.HawkEye.mdf", p.Root.Text)
             Assert.False(CBool(GetType(Control).GetField("is_visible", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(p.Form.EDITTARGETGROUP)))
             Assert.Equal("Alpha Target", p.Form.XTARGETS(1).TargetInfo.NAME)
+            Assert.Equal("Alpha Target", p.Form.rbFirstTarget.Text)
+            Using con As New Data.SqlClient.SqlConnection(strSQLLocalDB & beta), cmd As New Data.SqlClient.SqlCommand("DELETE FROM TARGETS", con)
+                con.Open() : cmd.ExecuteNonQuery()
+            End Using
             Dim files = p.Form.rbRecentFiles.DropDownItems.Cast(Of ToolStripItem).ToArray
             Assert.Equal({alpha, beta}, files.Take(2).Select(Function(i) i.Text).ToArray)
             files(1).PerformClick()
             Assert.Equal("Beta.HawkEye.mdf", p.Root.Text)
+            Assert.Equal("", p.Form.rbFirstTarget.Text)
             Assert.Equal(beta, p.Form.rbRecentFiles.DropDownItems(0).Text)
             Dim projects = p.Form.rbRecentProjects.DropDownItems.Cast(Of ToolStripItem).ToArray
             Assert.Equal({"Beta", "Alpha"}, projects.Take(2).Select(Function(i) i.Text).ToArray)
