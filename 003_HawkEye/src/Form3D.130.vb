@@ -70,7 +70,7 @@ Partial Public Class Form3D
     End Sub
 
     ''' <summary>
-    ''' The node of target line WellID (key and tag "CUR`id", ticked when plotted) under the node of
+    ''' The node of target line WellID (key and tag "CUR`id", its id the tool tip, ticked when plotted) under the node of
     ''' the plan it was made from; an existing node is only renamed unless blnNewWell.
     ''' </summary>
     Public Sub CreateTargetLineNode(ByVal RootNode As Node, ByVal SlotID As Integer, ByVal blnChecked As Boolean, ByVal WellID As Integer, ByVal blnNewWell As Boolean)
@@ -78,7 +78,7 @@ Partial Public Class Form3D
         Dim x As XSurv = CurXSurveys(CStr(WellID))
         If Not blnNewWell AndAlso x.CheckBoxCurve IsNot Nothing Then x.CheckBoxCurve.Text = x.Curvename : Exit Sub
         Dim n As New Xceed.SmartUI.Controls.OptionList.CheckBoxNode(x.Curvename)
-        n.Key = "CUR`" & WellID : n.Tag = n.Key
+        n.Key = "CUR`" & WellID : n.Tag = n.Key : n.ToolTipText = CStr(WellID)
         n.ImageIndex = 13
         n.Checked = blnChecked AndAlso x.plotflag
         AddHandler n.CheckedChanged, AddressOf Curve_CheckedChanged
@@ -130,7 +130,8 @@ Partial Public Class Form3D
 
     ''' <summary>
     ''' Selects the first (1) or second (2) target of XTARGETS in its ribbon list, without acting on
-    ''' it; the lists are bound again first when they no longer hold the project's targets.
+    ''' it, or shows none (a list bound again empty keeps the name it showed); the lists are bound again first when they
+    ''' no longer hold the project's targets.
     ''' </summary>
     Public Sub SetTargIDForRbCombobox(ByVal TargetNo As Integer)
         If XTARGETS Is Nothing Then Exit Sub
@@ -142,7 +143,7 @@ Partial Public Class Form3D
         Dim old As Boolean = blnSetingDataSource
         blnSetingDataSource = True
         Try
-            If id > 0 AndAlso XTARGETS.IsContain(id) Then cmb.SelectedValue = id Else cmb.SelectedIndex = -1
+            If id > 0 AndAlso XTARGETS.IsContain(id) Then cmb.SelectedValue = id Else cmb.SelectedIndex = -1 : cmb.Text = ""
         Finally
             blnSetingDataSource = old
         End Try
