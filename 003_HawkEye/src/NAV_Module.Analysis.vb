@@ -96,7 +96,8 @@ Partial Public Class QuickSurveyCalculator
     ''' RPM is at most half the rotating one (Given: slide RPM, torque, WOB, rotate RPM, torque, WOB,
     ''' slide ROP, rotate ROP, flow rate, for modes without points). Rotating alone gives the rotate
     ''' build and walk rates; else the current ones are taken off and the rest of the dogleg over the
-    ''' slid length is the motor yield. The stations are then projected from MD1 (Steps parts a point)
+    ''' slid length is the motor yield; without a slide it is PreviousMY (none given: the one saved with
+    ''' the course, else the current yield). The stations are then projected from MD1 (Steps parts a point)
     ''' and MinDistance is their miss of the station at MD2. Without SaveResult (no survey at MD2) the
     ''' current yield and rates stay; with it the points take the projected stations and the course
     ''' is saved with its slides and profile.
@@ -116,6 +117,7 @@ Partial Public Class QuickSurveyCalculator
             For Each p In pts.Where(Function(x) x.SurveyMode <> clsQuickSurvey.Survgenmode.Slide AndAlso x.SurveyMode <> clsQuickSurvey.Survgenmode.Rotate)
                 p.SurveyMode = If(p.RPM <= 0.5 * rotRPM, clsQuickSurvey.Survgenmode.Slide, clsQuickSurvey.Survgenmode.Rotate)
             Next
+            If PreviousMY <= 0 AndAlso SaveResult Then PreviousMY = StoredPreviousMY(MD1, MD2)
             If PreviousMY <= 0 Then PreviousMY = curNAVMotorYield
             Dim CL As Double = MD2 - MD1, slideLen, rotLen, sumSin, sumCos As Double, prevMD As Double = MD1
             Dim course As New Dictionary(Of clsQuickSurvey, Double), Slides As New List(Of RTSlideStation), run As New List(Of clsQuickSurvey), profile As String = ""
@@ -196,6 +198,24 @@ Partial Public Class QuickSurveyCalculator
             LogException(ex, "", "")
             If DebugMode Then MessageBox.Show(ex.Message & vbNewLine & ex.StackTrace, "GetSurveyAnalysis")
             Return False
+        End Try
+    End Function
+
+    ''' <summary>The PreviousMY saved with the course MD1 to MD2 (its NavSurveysAnalysis row), 0 without one: a course analysed again keeps the yield it was drilled with.</summary>
+    Private Shared Function StoredPreviousMY(ByVal MD1 As Double, ByVal MD2 As Double) As Double
+        Try
+            Using connection As New SqlConnection(RTConnect), command As New SqlCommand("SELECT PreviousMY FROM NavSurveysAnalysis WHERE ID = @ID AND objID = @objID AND StartSurvey = @StartSurvey AND EndSurvey = @EndSurvey", connection)
+                command.Parameters.AddWithValue("@ID", If(LT_Viewer.curJob.pdtID, ""))
+                command.Parameters.AddWithValue("@objID", indexWorkCurve & "_" & LT_Viewer.curJob.timeloguid)
+                command.Parameters.AddWithValue("@StartSurvey", MD1)
+                command.Parameters.AddWithValue("@EndSurvey", MD2)
+                OpenSQL_Connection(connection)
+                Dim v As Object = command.ExecuteScalar()
+                Return If(v Is Nothing OrElse Convert.IsDBNull(v), 0, CDbl(v))
+            End Using
+        Catch ex As Exception
+            LogException(ex, "", "")
+            Return 0
         End Try
     End Function
 

@@ -128,7 +128,8 @@ Public Class NavLiveTests
     ''' virtual curve, tied on at the last survey, follows the hole depth, and the slide is found on it (the NAV slides of
     ''' the loop). A survey posted at 2050 ft is analysed by the loop: the motor-yield grid shows the course 2000-2050 with
     ''' its slide and a motor yield, from the data points the loop kept on the server.
-    ''' A yield another DD approves then reaches this DD's input at the DD's next poll.
+    ''' A yield another DD approves then reaches this DD's input at the DD's next poll. A restart's load analyses the
+    ''' stored course again and keeps its PreviousMY and motor yield.
     ''' </summary>
     <Fact>
     Public Sub LiveLoopBuildsTheVirtualCurveAndTheMotorYieldAnalysis()
@@ -160,6 +161,18 @@ Public Class NavLiveTests
                 UserID = "dd1"
                 Tick(j.Form.TimerDD)
                 Assert.Equal({"7", "7"}, {j.Form.txtMYInput.Text, CStr(curNAVMotorYield)})
+
+                Dim kept = {row.Cells("PreviousMY").Value, row.Cells("MotorYield").Value}
+                Reset()
+                j.Restart()
+                j.SignIn("dd1", "secret")
+                Assert.True(j.Load())
+                j.Form.ThreadObjWells.Join()
+                Start(j)
+                blnForm3DLoading = False
+                Tick(j.Form.Timer12)
+                row = j.Form.gridMY.DataRows.Cast(Of Xceed.Grid.DataRow).Single
+                Assert.Equal(kept, {row.Cells("PreviousMY").Value, row.Cells("MotorYield").Value})
             Finally
                 Reset()
             End Try
