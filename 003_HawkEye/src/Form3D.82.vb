@@ -272,9 +272,10 @@ Partial Public Class Form3D
             Dim cc As XSurv = CurXSurveys(indexWorkCurve)
 
 
-            ' This is the last survey station. An empty XSurvey gives -1, and the first index
-            ' fails inside the Try.
+            ' This is the last survey station. A curve without a station yet (a new real-time
+            ' curve) moves no marker.
             Dim tmpIndex As Integer = cc.XSurvey.Count - 1
+            If tmpIndex < 0 Then Exit Sub
 
             Dim flagSetBitAtTF As Boolean = False
             Dim ptX As D3DVECTOR = Bitmesh.GetPosition

@@ -209,10 +209,10 @@ Partial Module LT_Viewer
 
                     'Survey data
                     Dim incStar As Double = -9999.95
-                    ' These are fallbacks of -9999.95 when there is no work curve. Otherwise they
-                    ' hold the last station of the work curve.
+                    ' These are fallbacks of -9999.95 when there is no work curve or it has no
+                    ' station yet. Otherwise they hold the last station of the work curve.
                     Dim azmStar As Double = -9999.95
-                    If indexWorkCurve <> -1 AndAlso CurXSurveys.IsContain(indexWorkCurve) Then
+                    If indexWorkCurve <> -1 AndAlso CurXSurveys.IsContain(indexWorkCurve) AndAlso CurXSurveys(indexWorkCurve).XSurvey.Count > 0 Then
                         incStar = CurXSurveys(indexWorkCurve).XSurvey.Item(CurXSurveys(indexWorkCurve).XSurvey.Count - 1).Inc
                         azmStar = CurXSurveys(indexWorkCurve).XSurvey.Item(CurXSurveys(indexWorkCurve).XSurvey.Count - 1).Azm
                     End If

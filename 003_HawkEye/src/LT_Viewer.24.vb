@@ -40,7 +40,7 @@ Partial Module LT_Viewer
                     blnHasSurvey = curXSurveys.IsContain(indexTmp)
                     indexWorkCurve = indexTmp
                 End If
-                If blnHasSurvey AndAlso Not curXSurveys(CStr(indexWorkCurve)).xSurvey Is Nothing Then
+                If blnHasSurvey AndAlso Not curXSurveys(CStr(indexWorkCurve)).xSurvey Is Nothing AndAlso curXSurveys(CStr(indexWorkCurve)).xSurvey.Count > 0 Then
                     ' The last entry of the survey list is taken as the newest survey.
                     Dim TmpSur As Surveys.Survey = curXSurveys(CStr(indexWorkCurve)).xSurvey(curXSurveys(CStr(indexWorkCurve)).xSurvey.Count - 1)
                     Select Case ControlType.ToUpper

@@ -124,7 +124,8 @@ Public Class RTJobTests
     ''' <summary>
     ''' Job 57 in HawkEye NAV: the job's working trajectory is its SurCon server, whose settings the server keeps
     ''' (WriteToSurconServerSettings); the job loaded again reads them, the DD retrieves the real-time curve on the
-    ''' job's slot, and the new curve takes the SurCon stand-in's stations, none while the password is wrong.
+    ''' job's slot, and the new curve takes the SurCon stand-in's stations, none while the password is wrong; till its
+    ''' first, the loop's readouts go on, with no survey (-9999.95), and it logs no error.
     ''' </summary>
     <Fact>
     Public Sub NavJobTakesItsSurconServerFromTheServer()
@@ -136,6 +137,7 @@ Public Class RTJobTests
             Using j As New RTJobFixture(TypeUsage.NAV)
                 j.SignIn("dd1", "secret")
                 Assert.True(j.Load())
+                Rows(RTConnect, "UPDATE tblLogMaster SET strCurveInfos = '`TIME|`DEPT|`BDEP'")
                 LT_Viewer.WriteToSurconServerSettings("WB-7", "{""Url"":""http://127.0.0.1:" & port & "/wellbores"",""UN"":""dd"",""PD"":""secret"",""wellboreId"":""WB-7""}")
                 LT_Viewer.UpdateAzureJobData(LT_Viewer.curJob.wbuid, "-1", "", "", LT_Viewer.curJob.timeloguid, "", False, False)
                 NAVSurconWellbore = New NAV_SurconWellbore
@@ -162,6 +164,13 @@ Public Class RTJobTests
                 LT_Viewer.blnUpdateTrajectory = False
                 LT_Viewer.CheckTrajChanged()
                 Assert.False(LT_Viewer.blnUpdateTrajectory)
+                Dim log As String = Path.Combine(ApplicationPath, "HawkEye_Exceptions.log")
+                Dim logged As Integer = If(File.Exists(log), File.ReadAllText(log).Length, 0)
+                j.Form.CreateThreadForTimeLog()
+                j.Form.ThreadTime.Join()
+                NavLiveTests.Tick(j.Form.Timer12)
+                Assert.Equal({"-9999.95", "-9999.95"}, {j.Form.txtInc2.Text, j.Form.txtAzm2.Text})
+                Assert.DoesNotContain("out of range", If(File.Exists(log), File.ReadAllText(log).Substring(logged), ""))
                 NAVSurconWellbore.PD = "secret"
                 LT_Viewer.CheckTrajChanged()
                 j.Form.UpdateTrajectory()
