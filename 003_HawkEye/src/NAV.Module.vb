@@ -23,11 +23,10 @@ Partial Module NAV_Module
         Dim ShowTime As Boolean = False
         Try
 
-            ' Fewer than two history points means nothing is trimmed or saved.
-            If HistoryVirtSurveys Is Nothing OrElse HistoryVirtSurveys.Count < 2 Then Exit Sub
+            ' Fewer than two history points, or a work curve without a station yet, means nothing
+            ' is trimmed or saved.
+            If HistoryVirtSurveys Is Nothing OrElse HistoryVirtSurveys.Count < 2 OrElse CurXSurveys(indexWorkCurve).XSurvey.Count = 0 Then Exit Sub
 
-            ' An empty work curve makes this index -1 and throws; the catch below logs it and
-            ' nothing is saved.
             Dim curMD = CurXSurveys(indexWorkCurve).XSurvey(CurXSurveys(indexWorkCurve).XSurvey.Count - 1).MD
             If curMD <= 0 Then Exit Sub
 
