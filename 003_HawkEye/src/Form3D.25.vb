@@ -96,8 +96,8 @@ Partial Public Class Form3D
                     CurContextCurve = ix
                     curCheckBoxCurve = CType(e.Item, Xceed.SmartUI.Controls.OptionList.CheckBoxNode)
                     blnCurveFromTree = True
-                    ' The survey type is compared in upper case. Only SURVEY and PROPOSAL curves
-                    ' get a menu, and both refresh the grids for this curve.
+                    ' The survey type is compared in upper case. Only SURVEY, PROPOSAL and GCURVE (a
+                    ' target line, made by G Create) curves get a menu, and each refreshes the grids for this curve.
                     Select Case CurXSurveys(CStr(ix)).SurveyType.ToUpper
                         Case "SURVEY"
                             'set popup menu for Survey curve
@@ -106,7 +106,7 @@ Partial Public Class Form3D
                             ContextMenuForWorkCurve.Tag = ix
                             SmartTreeView1.ContextMenuStrip = ContextMenuForWorkCurve
                             FillGrids(ix)
-                        Case "PROPOSAL"
+                        Case "PROPOSAL", "GCURVE"
                             OriginalOrTargetLine(SmartTreeView1, True)
                             FillGrids(ix)
                         Case Else

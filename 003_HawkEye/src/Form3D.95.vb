@@ -277,6 +277,9 @@ Partial Public Class Form3D
                 If Not chkBoxTargets(XTARGETS.Item(IndexBT).Index) Is Nothing Then
                     chkBoxTargets(XTARGETS.Item(IndexBT).Index).Checked = True
                 End If
+                ' The plane is drawn on the charts now: the end cylinder made next takes the one target the next frame draws.
+                indexTargetNeedProcessed = XTARGETS.Item(IndexBT).Index
+                DrawAllTargetsOnCharts()
             End If
         Catch ex As Exception
             Call LogException(ex, "", "")

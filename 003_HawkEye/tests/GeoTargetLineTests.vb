@@ -21,9 +21,9 @@ Public Class GeoTargetLineTests
     ''' of the plan's slot, 400 ft north and 300 ft east of the project's origin, with its target plane and end cylinder
     ''' beside a target that names no curve, as a .svy or COMPASS import leaves it. The file's first curve was deleted and its
     ''' target renumbered (both changed while another file is open), so an ID is not a place among the loaded curves or targets.
-    ''' Update, at dip 25, turns the target line and moves its plane, making no other. G Delete of the target line, the
-    ''' current proposal, makes "GC-0 Original" the proposal, and of that last line (all lines of the plan) the plan; each
-    ''' stands in the tree in its colour.
+    ''' Update, at dip 25, turns the target line and moves its plane, making no other. Create draws the plane on the section
+    ''' with the end cylinder. Delete from the target line's tree menu, the current proposal, makes "GC-0 Original" the
+    ''' proposal, and G Delete of that last line (all lines of the plan) the plan; each stands in the tree in its colour.
     ''' </summary>
     <Fact>
     Public Sub TargetLineCreatedFromThePlanIsSavedToTheFile()
@@ -50,6 +50,8 @@ Public Class GeoTargetLineTests
             Assert.Equal("20.00", f.rbGDip.Text)
             Raise(f.rbGCreate, "OnClick")
             Assert.Equal("PBHL Target", f.XTARGETS(CStr(f.XTARGETS.FirstIndex)).TargetInfo.NAME)
+            Dim plane As XTarget = Enumerable.Range(1, f.XTARGETS.Count).Select(Function(i) f.XTARGETS(i)).Single(Function(x) CStr(x.TargetInfo("TARGETTYPE")) = "PLANE" AndAlso Val(x.TargetInfo("Field10") & "") = indexProposalCurve)
+            Assert.Contains(f.TChartVSP.Series.Cast(Of Steema.TeeChart.Styles.Series), Function(s) s.Title = plane.TargetInfo.NAME AndAlso s.Count > 0)
             f.OpenHawkEyeFile(file)
             Assert.Equal({"- Select Curve -", "GC-1 Target Line", "GC-0 Original", "Plan"}, f.rbGFromCurve.Items.Cast(Of String).ToArray)
             f.rbGCurve.SelectedIndex = 0
@@ -71,7 +73,13 @@ Public Class GeoTargetLineTests
             GetType(Form3D).GetMethod("GetGeneralSettings", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, Nothing)   ' as the start's Load reads them
             For Each proposal As String In {"GC-0 Original", "Plan"}
                 f.rbGCurve.SelectedIndex = 0
-                Raise(f.rbGDelete, "OnClick")
+                If proposal = "Plan" Then
+                    Raise(f.rbGDelete, "OnClick")
+                Else
+                    TargetPlanTests.RightClick(p, CurXSurveys(CStr(f.arrGCurveID(0))).CheckBoxCurve)
+                    Assert.Same(f.ContextMenuForTL, f.SmartTreeView1.ContextMenuStrip)
+                    f.mnuDeleteTL.PerformClick()
+                End If
                 Assert.Equal(proposal, CurXSurveys(indexProposalCurve).Curvename)
                 Assert.Equal(f.SmartTreeView1.ForeColor.ToArgb, CurXSurveys(indexProposalCurve).CheckBoxCurve.ForeColor.ToArgb)
             Next
