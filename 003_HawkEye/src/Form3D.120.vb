@@ -51,7 +51,8 @@ Partial Public Class Form3D
     Public curXPlans As New XSurvs, curXBHAs As New XSurvs, curXSlidings As New XSurvs
     Public NewSurveyListForm As AddNewWellPath
     Public arrGTemp As New List(Of GCurve)
-    Public VSPCasingAnno(,), VSPCriticalAnno(,) As Steema.TeeChart.Tools.Annotation
+    ' The section's critical-point labels: sized as the curve labels, so their placing on each redraw finds a slot.
+    Public VSPCasingAnno(,), VSPCriticalAnno(1000, 50) As Steema.TeeChart.Tools.Annotation
     Public TargetAnnoVSP(), TargetAnnoTopView() As Steema.TeeChart.Tools.Annotation
     Public PlansVSP(), PlansTopView() As Steema.TeeChart.Styles.FastLine
     Public ProximityMesh(2, 1000) As TVMesh
