@@ -344,6 +344,8 @@ Partial Public Class Form3D
                 Case "HARD LINE", "LEASE LINE"
                     XTARGETS(IndTarget).TarTextMesh.Enable(False)
             End Select
+            ' The next pass of the render loop shows the label and redraws the target's name on the charts (LoopTime 0).
+            ActivateRenderTV()
 
             If Not CloneTargetsTable Is Nothing Then
                 ' Rows.Find needs a primary key on CloneTargetsTable, and it returns Nothing for a

@@ -129,7 +129,7 @@ Partial Public Class Form3D
                 ' Stored as TARG_ID, so later lookups go through the CStr key and .Index to find
                 ' the list position.
                 XTARGETS.FirstIndex = XTARGETS(IndTarget).TargetInfo.TARG_ID
-
+                ChangeTarget1Or2(1, XTARGETS(IndTarget).TargetInfo.TARG_ID)
 
             Case "toolAlignSetAsTarget2", "toolSetAsTarget2"
 
@@ -149,6 +149,7 @@ Partial Public Class Form3D
                 End If
                 XTARGETS(IndTarget).SetAsTarget2(True)
                 XTARGETS.SecondIndex = XTARGETS(IndTarget).TargetInfo.TARG_ID
+                ChangeTarget1Or2(2, XTARGETS(IndTarget).TargetInfo.TARG_ID)
             Case "toolGoToTarget", "toolAlignGoToTarget"
                 GoToTarget()
 

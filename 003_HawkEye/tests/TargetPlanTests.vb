@@ -362,7 +362,8 @@ Partial Public Class TargetPlanTests
 
     ''' <summary>
     ''' Targets saved to the project file: a quick target at the work curve's last station (the work curve current and in
-    ''' the grid, Add Quick Target), named in the target panel, cloned and gone to; the clone deleted from its menu in the
+    ''' the grid, Add Quick Target), named in the target panel (the plan view names it at the render loop's next pass),
+    ''' made the first target there (the ribbon shows it), cloned and gone to; the clone deleted from its menu in the
     ''' tree; a target plane (Add Target Plane, its edit panel opened on it) moved to 2500 ft in the target list. Reopened,
     ''' the file holds them so.
     ''' </summary>
@@ -374,8 +375,14 @@ Partial Public Class TargetPlanTests
             p.Form.GoToMD(1, 3000)                                  ' the view moved to the work curve's last station
             p.Form.RenderTV(0, True)
             Click(p.Form.rbAddQuickTarget)
+            Dim tick As MethodInfo = GetType(Windows.Forms.Timer).GetMethod("OnTick", BindingFlags.NonPublic Or BindingFlags.Instance)
+            tick.Invoke(p.Form.Timer12, {EventArgs.Empty})                   ' the render loop's pass, the pointer off the 3-D view
             p.Form.tbtTargetName.Text = "Entry"
             Validated(p.Form.tbtTargetName)
+            tick.Invoke(p.Form.Timer12, {EventArgs.Empty})
+            Assert.Equal("Entry", p.Form.TargetAnnoTopView(p.Form.XTARGETS.Count).Text)   ' the plan view names it at once
+            Click(p.Form.toolSetAsTarget1)
+            Assert.Equal("Entry", p.Form.rbFirstTarget.Text)                ' the ribbon's first target follows the panel
             Click(p.Form.toolCloneTarget)
             Dim clone As XTarget = p.Form.XTARGETS(p.Form.XTARGETS.Count)
             Click(p.Form.toolGoToTarget)
