@@ -265,10 +265,12 @@ Partial Module NAV_Module
             If Not IsRSS Then
                 ' For a motor, a yield still at or below zero falls back to the motor's own
                 ' setting. It is then clamped to 0.5 through MaxMotorYield, so 0.2 becomes 0.5.
-                ' RSS values are not clamped.
+                ' RSS values are not clamped. The yield in force (approved, or the motor's) is the
+                ' last good one that an estimate from too little slide falls back to.
                 If curNAVMotorYield <= 0 Then curNAVMotorYield = frmmodDD.DDEnvelope.DDMotor.Motor_Yield
                 If curNAVMotorYield < 0.5 Then curNAVMotorYield = 0.5
                 If curNAVMotorYield > MaxMotorYield Then curNAVMotorYield = MaxMotorYield
+                PreviousGoodMY = curNAVMotorYield
             Else
             End If
             LT_Viewer.frm3D.chkRotarySteerable.Checked = IsRSS

@@ -128,8 +128,9 @@ Public Class NavLiveTests
     ''' virtual curve, tied on at the last survey, follows the hole depth, and the slide is found on it (the NAV slides of
     ''' the loop). A survey posted at 2050 ft is analysed by the loop: the motor-yield grid shows the course 2000-2050 with
     ''' its slide and a motor yield, from the data points the loop kept on the server.
-    ''' A yield another DD approves then reaches this DD's input at the DD's next poll. A restart's load analyses the
-    ''' stored course again and keeps its PreviousMY and motor yield.
+    ''' A yield another DD approves then reaches this DD's input at the DD's next poll, and stays the current yield
+    ''' after a course drilled without a slide (whose estimate is rejected). A restart's load analyses the stored course
+    ''' again and keeps its PreviousMY and motor yield.
     ''' </summary>
     <Fact>
     Public Sub LiveLoopBuildsTheVirtualCurveAndTheMotorYieldAnalysis()
@@ -163,6 +164,12 @@ Public Class NavLiveTests
                 Assert.Equal({"7", "7"}, {j.Form.txtMYInput.Text, CStr(curNAVMotorYield)})
 
                 Dim kept = {row.Cells("PreviousMY").Value, row.Cells("MotorYield").Value}
+                Drill(j, 101, 119, False)
+                PostSurvey(j, 2059, 11.6, 51)
+                Tick(j, True)
+                NAV_Module.ThreadDoSurveysAnalysis.Join()
+                Tick(j)
+                Assert.Equal({"7", "7.0"}, {CStr(curNAVMotorYield), j.Form.txtMYCur.Text})
                 Reset()
                 j.Restart()
                 j.SignIn("dd1", "secret")
@@ -171,8 +178,7 @@ Public Class NavLiveTests
                 Start(j)
                 blnForm3DLoading = False
                 Tick(j.Form.Timer12)
-                row = j.Form.gridMY.DataRows.Cast(Of Xceed.Grid.DataRow).Single
-                Assert.Equal(kept, {row.Cells("PreviousMY").Value, row.Cells("MotorYield").Value})
+                Assert.Equal(kept, {j.Form.gridMY.DataRows(0).Cells("PreviousMY").Value, j.Form.gridMY.DataRows(0).Cells("MotorYield").Value})
             Finally
                 Reset()
             End Try
