@@ -104,14 +104,15 @@ Partial Public Class Form3D
                     GeneralModule.NeedRefreshMotorYieldGrid = False
                     ReloadTableNAVSurveysAnalysis()
                     ' Scrolls to five rows past maxIndRowGridMY if those rows exist, otherwise to
-                    ' that row. When maxIndRowGridMY is not above 0, it scrolls to the last row.
+                    ' that row. When maxIndRowGridMY is not above 0, it scrolls to the last row, if the
+                    ' analysis gave any.
                     If maxIndRowGridMY > 0 Then
                         If maxIndRowGridMY + 5 <= gridMY.DataRows.Count - 1 Then
                             gridMY.DataRows(maxIndRowGridMY + 5).BringIntoView()
                         Else
                             gridMY.DataRows(maxIndRowGridMY).BringIntoView()
                         End If
-                    Else
+                    ElseIf gridMY.DataRows.Count > 0 Then
                         gridMY.DataRows(gridMY.DataRows.Count - 1).BringIntoView()
                     End If
                 End If

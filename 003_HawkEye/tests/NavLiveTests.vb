@@ -182,7 +182,8 @@ Public Class NavLiveTests
     ''' <summary>
     ''' Job 67 at the job's first start: the working trajectory is chosen with the wellbore, so the trajectory check ties
     ''' the virtual curve on at the last survey, and the bit's marker, placed at the bit depth as the loop places it,
-    ''' stands on it. Before the tie-in the markers are not moved, and placing them logs no exception.
+    ''' stands on it. Before the tie-in the markers are not moved, and placing them, or the empty motor-yield grid, logs no
+    ''' exception.
     ''' </summary>
     <Fact>
     Public Sub FirstStartPlacesTheBitOnTheVirtualCurve()
@@ -205,7 +206,9 @@ Public Class NavLiveTests
                 Assert.Equal(v.NS / 20, p.X, 3)
                 Assert.Equal((CurXSurveys(indexWorkCurve).RefTVDtosubsea - v.TVD) / 20, p.Y, 3)
                 Assert.Equal(-v.EW / 20, p.Z, 3)
-                Assert.DoesNotContain("LocateMarker", If(File.Exists(log), File.ReadAllText(log).Substring(logged), ""))
+                Dim added As String = If(File.Exists(log), File.ReadAllText(log).Substring(logged), "")
+                Assert.DoesNotContain("LocateMarker", added)
+                Assert.DoesNotContain("out of range", added)
             Finally
                 Reset()
             End Try
