@@ -245,7 +245,7 @@ Partial Public Class Form3D
 
     End Function
 
-    Private Sub AddNavSurveysAnalysisKeys(ByVal cmd As SqlClient.SqlCommand, ByVal objid As String, ByVal StartSurvey As Double, ByVal EndSurvey As Double)
+    Friend Sub AddNavSurveysAnalysisKeys(ByVal cmd As SqlClient.SqlCommand, ByVal objid As String, ByVal StartSurvey As Double, ByVal EndSurvey As Double)
         ' A job without a pdtID is keyed by the empty string rather than null, so its rows still
         ' match on ID = @ID.
         cmd.Parameters.AddWithValue("@ID", If(LT_Viewer.curJob.pdtID, ""))

@@ -32,10 +32,7 @@ Partial Public Class QuickSurveyCalculator
         Try
             OpenSQL_Connection(connection)
             Using command As New SqlCommand("SELECT * FROM NavSurveysAnalysis WHERE ID = @ID AND objID = @objID AND StartSurvey = @StartSurvey AND EndSurvey = @EndSurvey", connection)
-                command.Parameters.AddWithValue("@ID", If(LT_Viewer.curJob.pdtID, ""))
-                command.Parameters.AddWithValue("@objID", indexWorkCurve & "_" & LT_Viewer.curJob.timeloguid)
-                command.Parameters.AddWithValue("@StartSurvey", MD1)
-                command.Parameters.AddWithValue("@EndSurvey", MD2)
+                LT_Viewer.frm3D.AddNavSurveysAnalysisKeys(command, indexWorkCurve & "_" & LT_Viewer.curJob.timeloguid, MD1, MD2)
                 Using r As SqlDataReader = command.ExecuteReader()
                     If Not r.Read() OrElse Convert.IsDBNull(r("FastSerializedData")) Then Return False
                     Dim v = Function(c As String) If(Convert.IsDBNull(r(c)), -9999.95, CDbl(r(c)))
@@ -205,10 +202,7 @@ Partial Public Class QuickSurveyCalculator
     Private Shared Function StoredPreviousMY(ByVal MD1 As Double, ByVal MD2 As Double) As Double
         Try
             Using connection As New SqlConnection(RTConnect), command As New SqlCommand("SELECT PreviousMY FROM NavSurveysAnalysis WHERE ID = @ID AND objID = @objID AND StartSurvey = @StartSurvey AND EndSurvey = @EndSurvey", connection)
-                command.Parameters.AddWithValue("@ID", If(LT_Viewer.curJob.pdtID, ""))
-                command.Parameters.AddWithValue("@objID", indexWorkCurve & "_" & LT_Viewer.curJob.timeloguid)
-                command.Parameters.AddWithValue("@StartSurvey", MD1)
-                command.Parameters.AddWithValue("@EndSurvey", MD2)
+                LT_Viewer.frm3D.AddNavSurveysAnalysisKeys(command, indexWorkCurve & "_" & LT_Viewer.curJob.timeloguid, MD1, MD2)
                 OpenSQL_Connection(connection)
                 Dim v As Object = command.ExecuteScalar()
                 Return If(v Is Nothing OrElse Convert.IsDBNull(v), 0, CDbl(v))
