@@ -16,7 +16,7 @@ Partial Public Class Form3D
         Dim key As Double = TargetSortKey(Index)
         Dim pos As Integer = ParentNode.Items.Count
         For i As Integer = 0 To ParentNode.Items.Count - 1
-            Dim tg As String = CStr(ParentNode.Items(i).Tag & "")
+            Dim tg As String = TryCast(ParentNode.Items(i).Tag, String) & ""   ' the placeholder of a node not yet opened has no text tag
             If Not (tg.StartsWith("TAR`") OrElse tg.StartsWith("TAL`")) Then Continue For
             Dim other As Integer = CInt(tg.Substring(4))
             If other <> Index AndAlso other <= Math.Min(NumTargets, XTARGETS.Count) AndAlso TargetSortKey(other) > key Then pos = i : Exit For

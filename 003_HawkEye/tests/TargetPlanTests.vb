@@ -361,7 +361,8 @@ Partial Public Class TargetPlanTests
     End Sub
 
     ''' <summary>
-    ''' Targets saved to the project file: a quick target at the work curve's last station (the work curve current and in
+    ''' Targets saved to the project file, made after Create Curve From List (the grid's menu) has shown the slots' nodes
+    ''' anew, not yet opened: a quick target at the work curve's last station (the work curve current and in
     ''' the grid, Add Quick Target), named in the target panel (the plan view names it at the render loop's next pass),
     ''' made the first target there (the ribbon shows it), cloned and gone to; the clone deleted from its menu in the
     ''' tree; a target plane (Add Target Plane, its edit panel opened on it) moved to 2500 ft in the target list. Reopened,
@@ -371,6 +372,11 @@ Partial Public Class TargetPlanTests
     Public Sub TargetsEditedAreSavedToTheFile()
         Using p As New TestProject
             Dim file As String = OpenTwoWells(p)
+            ImportTests.WithDialogs(p, Function(f)
+                               If TypeOf f IsNot AddNewWellPath Then Return False
+                               CType(f, AddNewWellPath).btnOK.PerformClick()
+                               Return True
+                           End Function, Sub() p.Form.mnuCreateCurveFromList.PerformClick())
             p.Form.radProposalCurve.Checked = True : p.Form.radWorkCurve.Checked = True   ' the grid on the work curve
             p.Form.GoToMD(1, 3000)                                  ' the view moved to the work curve's last station
             p.Form.RenderTV(0, True)
