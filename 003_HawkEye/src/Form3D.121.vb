@@ -218,6 +218,7 @@ Partial Public Class Form3D
                     AddCasingStation(xc, src, top + part, 0, col)
                     sizes.Add(CStr(r("Size")))
                 Next
+                CalculateVS(xc)
                 xc.CasingSizes = String.Join("|", sizes)
                 If curXCasings.IsContain(id) Then
                     Dim old As XSurv = curXCasings(CStr(id))
@@ -234,13 +235,13 @@ Partial Public Class Form3D
         End Try
     End Sub
 
-    ''' <summary>Adds the well's point at MD as a casing station (1 bottom, 2 top) with its colour in DLS.</summary>
+    ''' <summary>Adds the well's point at MD as a casing station (1 bottom, 2 top) with its colour in DLS and its depth on the section.</summary>
     Private Sub AddCasingStation(ByVal xc As XSurv, ByVal src As XSurv, ByVal MD As Double, ByVal CasingType As Integer, ByVal NegColor As Double)
         Dim p As New InfoStation, ind As Integer
         CalculateCurrentNED(True, MD, ind, p, src.XSurvey, src, True)
         xc.AddRow(MD, p.Inc, p.Azm, 0, "", "", "")
         Dim st As Survey = xc.XSurvey(xc.XSurvey.Count - 1)
-        st.TVD = p.TVD : st.NS = p.NS : st.EW = p.EW
+        st.TVD = p.TVD : st.NS = p.NS : st.EW = p.EW : st.AbsoluteTVD = p.TVD - xc.Subsea
         st.Type = CasingType : st.DLS = NegColor
     End Sub
 

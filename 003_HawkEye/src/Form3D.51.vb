@@ -132,8 +132,9 @@ Partial Public Class Form3D
                     End If
                     CasingLinesVSP(indexWellWin3D).XValues.DataMember = "VS"
                     CasingLinesVSP(indexWellWin3D).YValues.DataMember = "AbsoluteTVD"
-                    ' The series already exists here, so its points are reloaded from the bound
-                    ' source rather than rebuilt.
+                    ' The series already exists here, so it is bound to the casing's new table and
+                    ' its points are reloaded rather than rebuilt.
+                    CasingLinesVSP(indexWellWin3D).DataSource = curXCasings(indexWellWin3D).tblData
                     CasingLinesVSP(indexWellWin3D).CheckDataSource()
                 End If
 

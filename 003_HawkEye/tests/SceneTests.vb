@@ -198,9 +198,9 @@ Public Class SceneTests
     End Sub
 
     ''' <summary>
-    ''' Job 26: two casings saved on the work curve (13 3/8 in from the surface to 1000 ft, 9 5/8 in to 2500 ft) are drawn
-    ''' when the file opens, a shoe and a top piece each, the deeper shoe deeper in the scene; Home > Show Casings hides and
-    ''' shows them.
+    ''' Job 26: two casings of the work curve (13 3/8 in from the surface to 1000 ft, saved in the file, and a layer below it
+    ''' added with Home > Casing, Add Layer, OK) are drawn, a shoe and a top piece each, the deeper shoe deeper in the scene,
+    ''' and the layer's label on the section stands on the curve at its top; Home > Show Casings hides and shows them.
     ''' </summary>
     <Fact>
     Public Sub CasingsOfTheFileAreShownAndHidden()
@@ -208,18 +208,25 @@ Public Class SceneTests
             Dim f As Form3D = p.Form
             Using con As New Data.SqlClient.SqlConnection(ConnectString)
                 con.Open()
-                For Each c In {New With {.Size = "13 3/8", .Depth = 1000}, New With {.Size = "9 5/8", .Depth = 2500}}
-                    Using cmd As New Data.SqlClient.SqlCommand("INSERT INTO tblWellPathCasing (Well_ID, Size, [Top Depth], [Set Depth]) VALUES (1, @s, 0, @d)", con)
-                        cmd.Parameters.AddWithValue("@s", c.Size) : cmd.Parameters.AddWithValue("@d", c.Depth)
-                        cmd.ExecuteNonQuery()
-                    End Using
-                Next
+                Call New Data.SqlClient.SqlCommand("INSERT INTO tblWellPathCasing (Well_ID, Size, [Top Depth], [Set Depth], Depth_Flag) VALUES (1, '13 3/8', 0, 1000, 0)", con).ExecuteNonQuery()
             End Using
             f.OpenHawkEyeFile(Path.Combine(p.Folder, "Scene.HawkEye.mdf"))
+            ImportTests.WithDialogs(p, Function(d)
+                                           If TypeOf d IsNot Casing Then Return False
+                                           CType(d, Casing).btnAddLayer.PerformClick() : CType(d, Casing).btnOK.PerformClick()
+                                           Return True
+                                       End Function, Sub() RTJobFixture.Click(f.rbCasing))
             Dim k As Integer = Enumerable.Range(1, curXCasings.Count).Single(Function(i) curXCasings(i).Well_ID = 1)
             Dim pieces() As TVMesh = {f.CasingMesh(0, k), f.CasingMesh(2, k), f.CasingMesh(4, k), f.CasingMesh(6, k)}
             Assert.DoesNotContain(Nothing, pieces)
             Assert.True(pieces(2).GetPosition.y < pieces(0).GetPosition.y)
+            f.TChartVSP.Dock = DockStyle.None : f.TChartVSP.Size = New Drawing.Size(600, 500)
+            Using bm As New Drawing.Bitmap(600, 500)
+                f.TChartVSP.DrawToBitmap(bm, New Drawing.Rectangle(0, 0, bm.Width, bm.Height))   ' drawn, the section places its labels
+            End Using
+            Dim layer As Steema.TeeChart.Tools.Annotation = f.VSPCasingAnno(6, k), well As Steema.TeeChart.Styles.FastLine = f.FastLinesVSP(CurXSurveys("1").IndexCurve)
+            Assert.EndsWith(" @ 1000.00", layer.Text)
+            Assert.Equal({well.CalcXPos(1), well.CalcYPos(1)}, {layer.Callout.XPosition, layer.Callout.YPosition})
             ' Turned each way once, from the state the settings left (other tests may have saved it off).
             For i As Integer = 1 To 2
                 f.rbShowCasings.Checked = Not f.rbShowCasings.Checked
