@@ -112,13 +112,24 @@ Public Class ProjectFileTests
         Return GetType(Form3D).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public).Invoke(f, Args)
     End Function
 
-    ''' <summary>New from the File menu: the template copied to the name the user gives (the extension added), and opened with its field and project.</summary>
+    ''' <summary>
+    ''' New from the File menu: the template copied to the name the user gives (the extension added), and opened with its
+    ''' field and project; the section keeps no label of the file open before (Alpha's casing).
+    ''' </summary>
     <Fact>
     Public Sub NewProjectFileFromTheTemplate()
         Using p As New TestProject, a As New Answers(p)
-            Open(p, "Alpha")
+            Dim alpha As String = Open(p, "Alpha")
+            Using con As New Data.SqlClient.SqlConnection(ConnectString), cmd As New Data.SqlClient.SqlCommand("INSERT INTO tblWellPathCasing (Well_ID, Size, [Top Depth], [Set Depth]) VALUES (1, @s, 0, @d)", con)
+                cmd.Parameters.AddWithValue("@s", "20") : cmd.Parameters.AddWithValue("@d", 600)
+                con.Open() : cmd.ExecuteNonQuery()
+            End Using
+            p.Form.OpenHawkEyeFile(alpha)
+            Dim casingLabels = Function() p.Form.TChartVSP.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Count(Function(t) t.Text.StartsWith("CSG."))
+            Assert.Equal(1, casingLabels())
             a.File(Path.Combine(p.Folder, "Beta"))
             p.Form.NewDatabase.PerformClick()
+            Assert.Equal(0, casingLabels())
             Dim beta As String = Path.Combine(p.Folder, "Beta.HawkEye.mdf")
             Assert.True(File.Exists(beta))
             Assert.Equal(beta, HawkEyeFilePath)
