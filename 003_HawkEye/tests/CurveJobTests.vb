@@ -39,7 +39,7 @@ Public Class CurveJobTests
     End Function
 
     ''' <summary>The user presses and releases a mouse button on a cell of the survey grid (Col -1: the row's selector), as the window's messages tell it.</summary>
-    Private Shared Sub Press(ByVal v As DataGridView, ByVal Button As MouseButtons, ByVal Col As Integer, ByVal Row As Integer)
+    Friend Shared Sub Press(ByVal v As DataGridView, ByVal Button As MouseButtons, ByVal Col As Integer, ByVal Row As Integer)
         Dim r As Drawing.Rectangle = v.GetCellDisplayRectangle(Col, Row, False), down As Integer = If(Button = MouseButtons.Right, &H204, &H201)
         For Each m As Integer In {down, down + 1}
             Dim msg As Message = Message.Create(v.Handle, m, New IntPtr(If(m = down, If(Button = MouseButtons.Right, 2, 1), 0)), New IntPtr((r.Y + 5) << 16 Or (r.X + 5)))

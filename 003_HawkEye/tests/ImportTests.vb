@@ -220,9 +220,9 @@ Public Class ImportTests
     End Function
 
     ''' <summary>
-    ''' A survey list copied from a spreadsheet of this machine (lines ending in a line feed alone; a header line, then MD, Inc, Azm) and pasted from the survey grid's menu:
-    ''' over the work curve (once the overwrite is agreed), as a new curve of the slot, and as a new curve in a new slot.
-    ''' Each curve's stations are then the list's, in the file.
+    ''' A survey list copied from a spreadsheet of this machine (lines ending in a line feed alone; a header line, then MD, Inc, Azm) and pasted from the survey grid's menu,
+    ''' brought by a right click on a clicked cell: over the work curve (once the overwrite is agreed), as a new curve of the slot, and as a new curve in a new slot.
+    ''' Each curve's stations are then the list's, in the file, and the work curve's in the program too.
     ''' </summary>
     <Fact>
     Public Sub SurveyListPastedOverACurveAsANewCurveAndInANewSlot()
@@ -248,8 +248,14 @@ Public Class ImportTests
                                Return True
                            End Function,
                         Sub()
+                            CurXSurveys(CStr(work)).AddRow(800, 0, 0, 0, "") : CurXSurveys(CStr(work)).AddRow(1600, 0, 0, 0, "")
+                            p.Form.FormatGrid(True, "")                ' the grid's cell handlers, as the start joins them
+                            Dim v As DataGridView = p.Form.GridWellData.Controls.OfType(Of DataGridView).First()
+                            v.Handle.ToString() : v.Dock = DockStyle.None : v.Size = New Drawing.Size(900, 400)   ' as the Surveys tab sizes it on the screen
                             p.Form.FillGrids(work)                     ' the work curve shown in the survey grid, as a click on it shows it
-                            p.Form.ProcessClipboardData(p.Form.ContextMenuGridFunctions)
+                            For Each b In {MouseButtons.Left, MouseButtons.Right}   ' its MD cell at 800 ft clicked, then right-clicked for the menu
+                                CurveJobTests.Press(v, b, v.Columns("MD").Index, 1)
+                            Next
                             p.Form.mnuPasteList.PerformClick()
                             name = "Pasted"
                             p.Form.mnuCreateCurveFromList.PerformClick()
@@ -258,6 +264,7 @@ Public Class ImportTests
                         End Sub)
             Assert.Equal({strProgramName}, p.Shown)
             Assert.Equal({0.0, 1000, 1500}, StationsOf(work))
+            Assert.Equal({0.0, 1000, 1500}, CurXSurveys(CStr(work)).XSurvey.Select(Function(s) s.MD))
             Dim curves = Rows("survinfo")
             Dim pasted As DataRow = curves.Single(Function(r) CStr(r("Wellpath_NAME")) = "Pasted")
             Assert.Equal(CurXSurveys(CStr(work)).SlotID, CInt(pasted("Slot_ID")))

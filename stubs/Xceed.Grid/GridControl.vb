@@ -476,15 +476,21 @@ Namespace Xceed.Grid
     ''' The DataGridView of the data rows. Mono's raises no cell mouse events for a row header: a press (0), click (1) or double
     ''' click (2) on one is told here, a press once the DataGridView has selected the row (or, with Ctrl, added or taken it from the selection).
     ''' A right press on a picked row keeps the rows picked with it (Mono's DataGridView would pick that row alone), as the row menu reads them.
+    ''' A right press on the current cell opens no editor (Mono's DataGridView opens it on a press of any button, .NET's on a left click only): it brings the menu.
     Friend Class RowsView
         Inherits DataGridView
         Friend Event RowHeaderMouse(kind As Integer, row As Integer, e As MouseEventArgs)
+        Private RightPress As Boolean
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
             Dim h = HitTest(e.X, e.Y)
             Dim picked = If(e.Button = MouseButtons.Right AndAlso h.Type = DataGridViewHitTestType.RowHeader AndAlso h.RowIndex >= 0 AndAlso Rows(h.RowIndex).Selected, SelectedRows.Cast(Of DataGridViewRow).ToList(), New List(Of DataGridViewRow))
-            MyBase.OnMouseDown(e)
+            RightPress = e.Button = MouseButtons.Right : MyBase.OnMouseDown(e) : RightPress = False
             picked.ForEach(Sub(r) r.Selected = True)
             OnRowHeader(0, e)
+        End Sub
+        Protected Overrides Sub OnCellBeginEdit(e As DataGridViewCellCancelEventArgs)
+            e.Cancel = RightPress
+            If Not e.Cancel Then MyBase.OnCellBeginEdit(e)
         End Sub
         Protected Overrides Sub OnMouseClick(e As MouseEventArgs)
             MyBase.OnMouseClick(e) : OnRowHeader(1, e)
