@@ -218,8 +218,11 @@ Partial Public Class Form3D
             For i As Integer = 1 To curves.Count
                 If curves(i) Is Nothing OrElse curves(i).XSurvey Is Nothing Then Continue For
                 curves(i).VSP = Angle
-                For Each st As Survey In curves(i).XSurvey
+                ' A casing's section line reads its stations' table (tbldata), which takes the new VS too.
+                For k As Integer = 0 To curves(i).XSurvey.Count - 1
+                    Dim st As Survey = curves(i).XSurvey(k)
                     st.VS = st.NS * Math.Cos(a) + st.EW * Math.Sin(a)
+                    If curves(i).tbldata IsNot Nothing Then curves(i).tbldata.Rows(k)("VS") = st.VS
                 Next
             Next
         Next

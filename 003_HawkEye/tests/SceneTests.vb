@@ -198,9 +198,10 @@ Public Class SceneTests
     End Sub
 
     ''' <summary>
-    ''' Job 26: two casings of the work curve (13 3/8 in from the surface to 1000 ft, saved in the file, and a layer below it
+    ''' Job 26: two casings of the work curve (13 3/8 in from the surface to 2000 ft, saved in the file, and a layer below it
     ''' added with Home > Casing, Add Layer, OK) are drawn, a shoe and a top piece each, the deeper shoe deeper in the scene,
-    ''' and the layer's label on the section stands on the curve at its top; Home > Show Casings hides and shows them.
+    ''' and the layer's label on the section stands on the curve at its top, also after the section is turned (Quick Plots'
+    ''' VSP); Home > Show Casings hides and shows them.
     ''' </summary>
     <Fact>
     Public Sub CasingsOfTheFileAreShownAndHidden()
@@ -208,7 +209,7 @@ Public Class SceneTests
             Dim f As Form3D = p.Form
             Using con As New Data.SqlClient.SqlConnection(ConnectString)
                 con.Open()
-                Call New Data.SqlClient.SqlCommand("INSERT INTO tblWellPathCasing (Well_ID, Size, [Top Depth], [Set Depth], Depth_Flag) VALUES (1, '13 3/8', 0, 1000, 0)", con).ExecuteNonQuery()
+                Call New Data.SqlClient.SqlCommand("INSERT INTO tblWellPathCasing (Well_ID, Size, [Top Depth], [Set Depth], Depth_Flag) VALUES (1, '13 3/8', 0, 2000, 0)", con).ExecuteNonQuery()
             End Using
             f.OpenHawkEyeFile(Path.Combine(p.Folder, "Scene.HawkEye.mdf"))
             ImportTests.WithDialogs(p, Function(d)
@@ -221,12 +222,17 @@ Public Class SceneTests
             Assert.DoesNotContain(Nothing, pieces)
             Assert.True(pieces(2).GetPosition.y < pieces(0).GetPosition.y)
             f.TChartVSP.Dock = DockStyle.None : f.TChartVSP.Size = New Drawing.Size(600, 500)
-            Using bm As New Drawing.Bitmap(600, 500)
-                f.TChartVSP.DrawToBitmap(bm, New Drawing.Rectangle(0, 0, bm.Width, bm.Height))   ' drawn, the section places its labels
-            End Using
             Dim layer As Steema.TeeChart.Tools.Annotation = f.VSPCasingAnno(6, k), well As Steema.TeeChart.Styles.FastLine = f.FastLinesVSP(CurXSurveys("1").IndexCurve)
-            Assert.EndsWith(" @ 1000.00", layer.Text)
-            Assert.Equal({well.CalcXPos(1), well.CalcYPos(1)}, {layer.Callout.XPosition, layer.Callout.YPosition})
+            Assert.EndsWith(" @ 2000.00", layer.Text)
+            Dim onTheCurve = Sub()
+                                 Using bm As New Drawing.Bitmap(600, 500)
+                                     f.TChartVSP.DrawToBitmap(bm, New Drawing.Rectangle(0, 0, bm.Width, bm.Height))   ' drawn, the section places its labels
+                                 End Using
+                                 Assert.Equal({well.CalcXPos(2), well.CalcYPos(2)}, {layer.Callout.XPosition, layer.Callout.YPosition})
+                             End Sub
+            onTheCurve()
+            f.ProcessVSPAngleChanged(180)   ' as Quick Plots' VSP box turns it
+            onTheCurve()
             ' Turned each way once, from the state the settings left (other tests may have saved it off).
             For i As Integer = 1 To 2
                 f.rbShowCasings.Checked = Not f.rbShowCasings.Checked
