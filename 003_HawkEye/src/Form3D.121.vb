@@ -152,9 +152,10 @@ Partial Public Class Form3D
         End Try
     End Sub
 
-    ''' <summary>The curve on the vertical section (VS against absolute TVD) and on the plan view (EW against NS), shown while it is plotted.</summary>
+    ''' <summary>The curve on the vertical section (VS against absolute TVD) and on the plan view (EW against NS), shown while it is plotted, and its casing labels with it.</summary>
     Public Sub ShowCurveOnCharts(ByVal xs As XSurv)
         Dim idx As Integer = xs.IndexCurve
+        If curXCasings.IsContain(xs.Well_ID) Then curXCasings(CStr(xs.Well_ID)).plotflag = xs.plotflag
         If FastLinesVSP Is Nothing OrElse FastLinesVSP.GetUpperBound(0) < idx Then
             ReDim Preserve FastLinesVSP(Math.Max(idx, MaxNoCurves))
             ReDim Preserve FastLinesTopView(Math.Max(idx, MaxNoCurves))

@@ -238,6 +238,13 @@ Public Class SceneTests
                 f.rbShowCasings.Checked = Not f.rbShowCasings.Checked
                 Assert.All(pieces, Sub(m) Assert.Equal(f.rbShowCasings.Checked, m.IsMeshEnabled))
             Next
+            ' Opened hidden, the curve shows its casing labels once ticked in the tree.
+            TreeNodeOf(CurXSurveys("1").CheckBoxCurve).Checked = False
+            f.OpenHawkEyeFile(Path.Combine(p.Folder, "Scene.HawkEye.mdf"))
+            TreeNodeOf(CurXSurveys("1").CheckBoxCurve).Checked = True
+            layer = f.VSPCasingAnno(6, k) : well = f.FastLinesVSP(CurXSurveys("1").IndexCurve)
+            onTheCurve()
+            Assert.True(layer.Active)
         End Using
     End Sub
 
