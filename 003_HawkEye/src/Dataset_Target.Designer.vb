@@ -1161,7 +1161,7 @@ Namespace Dataset_TargetTableAdapters
             MyBase.New("tblStructFormation")
         End Sub
         Public Function FillByStructID(ByVal dataTable As DataTable, ByVal Struct_ID As Object) As Integer
-            Return FillWhere(dataTable, "WHERE Struct_ID = @p0 ORDER BY Top", Struct_ID)
+            Return FillWhere(dataTable, "WHERE Struct_ID = @p0 ORDER BY [Top]", Struct_ID)
         End Function
     End Class
 
@@ -1195,7 +1195,7 @@ Namespace Dataset_TargetTableAdapters
             Return FillWhere(dataTable, "WHERE Struct_ID = @p0 ORDER BY FormID", WellID)
         End Function
         Public Function FillByWellID_Eu(ByVal dataTable As DataTable, ByVal WellID As Object) As Integer
-            Return FillWhere(dataTable, "WHERE Struct_ID = @p0 ORDER BY Top", WellID)
+            Return FillWhere(dataTable, "WHERE Struct_ID = @p0 ORDER BY [Top]", WellID)
         End Function
     End Class
 
