@@ -249,6 +249,46 @@ Public Class SceneTests
     End Sub
 
     ''' <summary>
+    ''' Job 26: Casing's Create Casings From Lithology on the proposal (Switch Curve) makes a casing from the surface to where
+    ''' the proposal crosses each formation that gives a casing size (TVD 1000 and 2000 ft), labelled at its top on the section.
+    ''' </summary>
+    <Fact>
+    Public Sub CasingsFromTheLithologiesOfTheProposal()
+        Using p As TestProject = OpenTwoWells()
+            Dim f As Form3D = p.Form
+            RTJobFixture.Click(f.rbSwitchCurve)
+            Clipboard.SetText("0 0 0|800 0 0|1600 40 270|2400 60 270".Replace(" ", vbTab).Replace("|", vbCrLf))
+            Mouse(f, "Down", MouseButtons.Right, 5, 5)
+            p.Answer = "Yes"
+            f.mnuPasteList.PerformClick()
+            Using con As New Data.SqlClient.SqlConnection(ConnectString)
+                con.Open()
+                For Each l In {New With {.Top = 1000, .Size = "9.625"}, New With {.Top = 2000, .Size = "7"}}
+                    Using cmd As New Data.SqlClient.SqlCommand("INSERT INTO tblWellpathFormation (Struct_ID, Name, [Top], Bottom, Dip_Angle, Dip_Direction, Lith_Type, CasingSize, CasingOffset) VALUES (@w, 'F', @t, @t + 500, 0, 0, 'Euclidian', @s, 0)", con)
+                        cmd.Parameters.AddWithValue("@w", indexProposalCurve) : cmd.Parameters.AddWithValue("@t", l.Top) : cmd.Parameters.AddWithValue("@s", l.Size)
+                        cmd.ExecuteNonQuery()
+                    End Using
+                Next
+            End Using
+            Dim asked As Boolean = False   ' its question (Yes) comes up over the editor, then OK
+            ImportTests.WithDialogs(p, Function(d)
+                                           If TypeOf d IsNot Casing Then Return False
+                                           Dim c As Casing = CType(d, Casing)
+                                           If Not asked Then
+                                               asked = True : c.BeginInvoke(Sub() c.btnCreateCasingsFromLith.PerformClick())
+                                           ElseIf p.Shown.Count > 0 AndAlso Not Application.OpenForms.Cast(Of Form).Any(Function(x) x.Modal AndAlso x.Visible AndAlso x IsNot c) Then
+                                               c.btnOK.PerformClick()
+                                           End If
+                                           Return True
+                                       End Function, Sub() RTJobFixture.Click(f.rbCasing))
+            Dim casings() As DataRow = ImportTests.Rows("tblWellPathCasing").OrderBy(Function(r) CDbl(r("Set Depth"))).ToArray
+            Assert.Equal({indexProposalCurve & "|9.625|0", indexProposalCurve & "|7|0"}, casings.Select(Function(r) r("Well_ID") & "|" & CStr(r("Size")) & "|" & CStr(r("Top Depth"))))
+            Assert.InRange(CDbl(casings(0)("Set Depth")), 1000, 1010)
+            Assert.Contains("CSG., 9.625 @ 0.00", f.TChartVSP.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Select(Function(a) a.Text))
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Display options of the 3-D Screen tab change the scene and are kept in the settings: the walls and the compass off,
     ''' the rig off (its pointer at the rig floor instead), a narrower field of view (zoom), which draws a station deep in
     ''' the other well further from the middle of the view and is read back as the charts are set up, and a target, 2-D axis and info font picked from their lists.
