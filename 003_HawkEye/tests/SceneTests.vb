@@ -198,9 +198,10 @@ Public Class SceneTests
     End Sub
 
     ''' <summary>
-    ''' Job 26: two casings of the work curve (13 3/8 in from the surface to 1000 ft, saved in the file, and a layer below it
+    ''' Job 26: two casings of the work curve (13 3/8 in from the surface to 2000 ft, saved in the file, and a layer below it
     ''' added with Home > Casing, Add Layer, OK) are drawn, a shoe and a top piece each, the deeper shoe deeper in the scene,
-    ''' and the layer's label on the section stands on the curve at its top; Home > Show Casings hides and shows them.
+    ''' and the layer's label on the section stands on the curve at its top, also after the section is turned (Quick Plots'
+    ''' VSP); Home > Show Casings hides and shows them.
     ''' </summary>
     <Fact>
     Public Sub CasingsOfTheFileAreShownAndHidden()
@@ -208,7 +209,7 @@ Public Class SceneTests
             Dim f As Form3D = p.Form
             Using con As New Data.SqlClient.SqlConnection(ConnectString)
                 con.Open()
-                Call New Data.SqlClient.SqlCommand("INSERT INTO tblWellPathCasing (Well_ID, Size, [Top Depth], [Set Depth], Depth_Flag) VALUES (1, '13 3/8', 0, 1000, 0)", con).ExecuteNonQuery()
+                Call New Data.SqlClient.SqlCommand("INSERT INTO tblWellPathCasing (Well_ID, Size, [Top Depth], [Set Depth], Depth_Flag) VALUES (1, '13 3/8', 0, 2000, 0)", con).ExecuteNonQuery()
             End Using
             f.OpenHawkEyeFile(Path.Combine(p.Folder, "Scene.HawkEye.mdf"))
             ImportTests.WithDialogs(p, Function(d)
@@ -221,17 +222,69 @@ Public Class SceneTests
             Assert.DoesNotContain(Nothing, pieces)
             Assert.True(pieces(2).GetPosition.y < pieces(0).GetPosition.y)
             f.TChartVSP.Dock = DockStyle.None : f.TChartVSP.Size = New Drawing.Size(600, 500)
-            Using bm As New Drawing.Bitmap(600, 500)
-                f.TChartVSP.DrawToBitmap(bm, New Drawing.Rectangle(0, 0, bm.Width, bm.Height))   ' drawn, the section places its labels
-            End Using
             Dim layer As Steema.TeeChart.Tools.Annotation = f.VSPCasingAnno(6, k), well As Steema.TeeChart.Styles.FastLine = f.FastLinesVSP(CurXSurveys("1").IndexCurve)
-            Assert.EndsWith(" @ 1000.00", layer.Text)
-            Assert.Equal({well.CalcXPos(1), well.CalcYPos(1)}, {layer.Callout.XPosition, layer.Callout.YPosition})
+            Assert.EndsWith(" @ 2000.00", layer.Text)
+            Dim onTheCurve = Sub()
+                                 Using bm As New Drawing.Bitmap(600, 500)
+                                     f.TChartVSP.DrawToBitmap(bm, New Drawing.Rectangle(0, 0, bm.Width, bm.Height))   ' drawn, the section places its labels
+                                 End Using
+                                 Assert.Equal({well.CalcXPos(2), well.CalcYPos(2)}, {layer.Callout.XPosition, layer.Callout.YPosition})
+                             End Sub
+            onTheCurve()
+            f.ProcessVSPAngleChanged(180)   ' as Quick Plots' VSP box turns it
+            onTheCurve()
             ' Turned each way once, from the state the settings left (other tests may have saved it off).
             For i As Integer = 1 To 2
                 f.rbShowCasings.Checked = Not f.rbShowCasings.Checked
                 Assert.All(pieces, Sub(m) Assert.Equal(f.rbShowCasings.Checked, m.IsMeshEnabled))
             Next
+            ' Opened hidden, the curve shows its casing labels once ticked in the tree.
+            TreeNodeOf(CurXSurveys("1").CheckBoxCurve).Checked = False
+            f.OpenHawkEyeFile(Path.Combine(p.Folder, "Scene.HawkEye.mdf"))
+            TreeNodeOf(CurXSurveys("1").CheckBoxCurve).Checked = True
+            layer = f.VSPCasingAnno(6, k) : well = f.FastLinesVSP(CurXSurveys("1").IndexCurve)
+            onTheCurve()
+            Assert.True(layer.Active)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 26: Casing's Create Casings From Lithology on the proposal (Switch Curve) makes a casing from the surface to where
+    ''' the proposal crosses each formation that gives a casing size (TVD 1000 and 2000 ft), labelled at its top on the section.
+    ''' </summary>
+    <Fact>
+    Public Sub CasingsFromTheLithologiesOfTheProposal()
+        Using p As TestProject = OpenTwoWells()
+            Dim f As Form3D = p.Form
+            RTJobFixture.Click(f.rbSwitchCurve)
+            Clipboard.SetText("0 0 0|800 0 0|1600 40 270|2400 60 270".Replace(" ", vbTab).Replace("|", vbCrLf))
+            Mouse(f, "Down", MouseButtons.Right, 5, 5)
+            p.Answer = "Yes"
+            f.mnuPasteList.PerformClick()
+            Using con As New Data.SqlClient.SqlConnection(ConnectString)
+                con.Open()
+                For Each l In {New With {.Top = 1000, .Size = "9.625"}, New With {.Top = 2000, .Size = "7"}}
+                    Using cmd As New Data.SqlClient.SqlCommand("INSERT INTO tblWellpathFormation (Struct_ID, Name, [Top], Bottom, Dip_Angle, Dip_Direction, Lith_Type, CasingSize, CasingOffset) VALUES (@w, 'F', @t, @t + 500, 0, 0, 'Euclidian', @s, 0)", con)
+                        cmd.Parameters.AddWithValue("@w", indexProposalCurve) : cmd.Parameters.AddWithValue("@t", l.Top) : cmd.Parameters.AddWithValue("@s", l.Size)
+                        cmd.ExecuteNonQuery()
+                    End Using
+                Next
+            End Using
+            Dim asked As Boolean = False   ' its question (Yes) comes up over the editor, then OK
+            ImportTests.WithDialogs(p, Function(d)
+                                           If TypeOf d IsNot Casing Then Return False
+                                           Dim c As Casing = CType(d, Casing)
+                                           If Not asked Then
+                                               asked = True : c.BeginInvoke(Sub() c.btnCreateCasingsFromLith.PerformClick())
+                                           ElseIf p.Shown.Count > 0 AndAlso Not Application.OpenForms.Cast(Of Form).Any(Function(x) x.Modal AndAlso x.Visible AndAlso x IsNot c) Then
+                                               c.btnOK.PerformClick()
+                                           End If
+                                           Return True
+                                       End Function, Sub() RTJobFixture.Click(f.rbCasing))
+            Dim casings() As DataRow = ImportTests.Rows("tblWellPathCasing").OrderBy(Function(r) CDbl(r("Set Depth"))).ToArray
+            Assert.Equal({indexProposalCurve & "|9.625|0", indexProposalCurve & "|7|0"}, casings.Select(Function(r) r("Well_ID") & "|" & CStr(r("Size")) & "|" & CStr(r("Top Depth"))))
+            Assert.InRange(CDbl(casings(0)("Set Depth")), 1000, 1010)
+            Assert.Contains("CSG., 9.625 @ 0.00", f.TChartVSP.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Select(Function(a) a.Text))
         End Using
     End Sub
 
