@@ -222,7 +222,7 @@ Partial Public Class Form3D
                 For k As Integer = 0 To curves(i).XSurvey.Count - 1
                     Dim st As Survey = curves(i).XSurvey(k)
                     st.VS = st.NS * Math.Cos(a) + st.EW * Math.Sin(a)
-                    If curves(i).tbldata IsNot Nothing Then curves(i).tbldata.Rows(k)("VS") = st.VS
+                    If curves Is curXCasings AndAlso curves(i).tbldata IsNot Nothing Then curves(i).tbldata.Rows(k)("VS") = st.VS
                 Next
             Next
         Next
