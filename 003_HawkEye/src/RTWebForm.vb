@@ -10,7 +10,7 @@
 Public Class RTWebForm
     Inherits Form
     Public intCode As Integer
-    Public WebBrowser1 As New WebBrowser With {.Dock = DockStyle.Fill}
+    Public WebBrowser1 As WebBrowser = New PageBrowser With {.Dock = DockStyle.Fill}
     Public Timer1 As New Timer
     Private PageAddress As String = GetSetting(strAppName, "RT", "SignInPage", "")
 
@@ -58,4 +58,15 @@ Public Class RTWebForm
         Timer1.Stop()
         Close()
     End Sub
+
+    ''' <summary>The page's browser. Mono's, where its engine has not loaded, has nothing to reload: its Refresh then fails as its Navigate may.</summary>
+    Private Class PageBrowser
+        Inherits WebBrowser
+        Public Overrides Sub Refresh()
+            Try
+                MyBase.Refresh()
+            Catch ex As NullReferenceException
+            End Try
+        End Sub
+    End Class
 End Class
