@@ -161,6 +161,13 @@ Partial Public Class Form3D
             ReDim Preserve FastLinesTopView(Math.Max(idx, MaxNoCurves))
         End If
         ShowOnCharts(xs, FastLinesVSP, FastLinesTopView, idx)
+        ' Each redraw shows and places only the labels of plotted curves, so a hidden curve's labels are put off here.
+        If Not xs.plotflag Then
+            SetAnnotationsPosition(TChartVSP, VSPAnnotations, FastLinesVSP, idx, False)
+            SetAnnotationsPosition(TChartVSP, VSPCriticalAnno, FastLinesVSP, idx, False)
+            SetAnnotationsPosition(TChartTopView, TopViewAnnotations, FastLinesTopView, idx, False)
+            If VSPCasingAnno IsNot Nothing Then SetAnnotationsPosition(TChartVSP, VSPCasingAnno, CasingLinesVSP, idx, False)
+        End If
     End Sub
 
     ''' <summary>Curve xs as series Index of the section lines VSP and the plan lines Plan (made when missing).</summary>

@@ -201,7 +201,7 @@ Public Class SceneTests
     ''' Job 26: two casings of the work curve (13 3/8 in from the surface to 2000 ft, saved in the file, and a layer below it
     ''' added with Home > Casing, Add Layer, OK) are drawn, a shoe and a top piece each, the deeper shoe deeper in the scene,
     ''' and the layer's label on the section stands on the curve at its top, also after the section is turned (Quick Plots'
-    ''' VSP); Home > Show Casings hides and shows them.
+    ''' VSP); Home > Show Casings hides and shows them; the labels go with the curve unticked in the tree and come back ticked.
     ''' </summary>
     <Fact>
     Public Sub CasingsOfTheFileAreShownAndHidden()
@@ -245,6 +245,8 @@ Public Class SceneTests
             layer = f.VSPCasingAnno(6, k) : well = f.FastLinesVSP(CurXSurveys("1").IndexCurve)
             onTheCurve()
             Assert.True(layer.Active)
+            TreeNodeOf(CurXSurveys("1").CheckBoxCurve).Checked = False   ' unticked, the curve's casing labels go
+            Assert.False(layer.Active)
         End Using
     End Sub
 
