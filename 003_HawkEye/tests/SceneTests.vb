@@ -31,10 +31,7 @@ Public Class SceneTests
         p.Form.Form3DLoaded = True : blnForm3DLoading = False
         For Each w In {New With {.List = "0 0 0|1000 0 0|2000 20 45|3000 40 45", .Item = p.Form.mnuPasteList, .Answer = "Yes"},
                        New With {.List = "0 0 0|1500 0 0|2500 30 225|3500 50 225", .Item = p.Form.mnuAddNewCurveInNewSlot, .Answer = "OK"}}
-            Clipboard.SetText(w.List.Replace(" ", vbTab).Replace("|", vbCrLf))
-            Mouse(p.Form, "Down", MouseButtons.Right, 5, 5)
-            p.Answer = w.Answer
-            w.Item.PerformClick()
+            PasteFromTheViewMenu(p, w.List, w.Item, w.Answer)
         Next
         p.Answer = "OK"
         p.Form.OpenHawkEyeFile(file)
@@ -49,6 +46,14 @@ Public Class SceneTests
         Next
         Return p
     End Function
+
+    ''' <summary>A survey list ("MD Inc Azm|...") on the clipboard, pasted through Item of the 3-D view's menu (a right click on empty space), the question answered Answer.</summary>
+    Private Shared Sub PasteFromTheViewMenu(ByVal p As TestProject, ByVal List As String, ByVal Item As ToolStripItem, ByVal Answer As String)
+        Clipboard.SetText(List.Replace(" ", vbTab).Replace("|", vbCrLf))
+        Mouse(p.Form, "Down", MouseButtons.Right, 5, 5)
+        p.Answer = Answer
+        Item.PerformClick()
+    End Sub
 
     Private Shared Function TreeNodeOf(ByVal Item As SmartItem) As TreeNode
         Return CType(GetType(SmartItem).GetField("TN", Flags).GetValue(Item), TreeNode)
@@ -259,10 +264,7 @@ Public Class SceneTests
         Using p As TestProject = OpenTwoWells()
             Dim f As Form3D = p.Form
             RTJobFixture.Click(f.rbSwitchCurve)
-            Clipboard.SetText("0 0 0|800 0 0|1600 40 270|2400 60 270".Replace(" ", vbTab).Replace("|", vbCrLf))
-            Mouse(f, "Down", MouseButtons.Right, 5, 5)
-            p.Answer = "Yes"
-            f.mnuPasteList.PerformClick()
+            PasteFromTheViewMenu(p, "0 0 0|800 0 0|1600 40 270|2400 60 270", f.mnuPasteList, "Yes")
             Using con As New Data.SqlClient.SqlConnection(ConnectString)
                 con.Open()
                 For Each l In {New With {.Top = 1000, .Size = "9.625"}, New With {.Top = 2000, .Size = "7"}}
