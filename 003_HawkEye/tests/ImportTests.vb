@@ -125,8 +125,8 @@ Public Class ImportTests
 
     ''' <summary>
     ''' A COMPASS transfer file of one project and site (WGS 84 / UTM 15N) with wells W1 and W2 50 ft apart, each with a
-    ''' definitive survey to 2000 ft, a scenario and datum; W1's scenario has a 9 5/8" casing set at 1500 ft and two
-    ''' formations, and W1 a target. Returns the file's text.
+    ''' definitive survey to 2000 ft, a scenario and datum; W1's scenario has 20", 13 3/8" and 9 5/8" casings set at 600, 1200
+    ''' and 1500 ft (listed out of depth order) and two formations, and W1 a target. Returns the file's text.
     ''' </summary>
     Private Shared Function TransferFile() As String
         Dim x As New XElement("EXPORT", New XAttribute("version", "5000"),
@@ -148,6 +148,8 @@ Public Class ImportTests
             Next
         Next
         x.Add(E("CD_ASSEMBLY", "assembly_id", "SCW1", "assembly_size", "9.625", "md_assembly_base", "1500"),
+              E("CD_ASSEMBLY", "assembly_id", "SCW1", "assembly_size", "20", "md_assembly_base", "600"),
+              E("CD_ASSEMBLY", "assembly_id", "SCW1", "assembly_size", "13.375", "md_assembly_base", "1200"),
               E("CD_CASE", "case_id", "C1"),
               E("CD_SCENARIO_FORMATION_LINK", "sce_record_id", "SCW1"),
               E("CD_WELLBORE_FORMATION", "wellbore_formation_id", "F1", "sce_record_id", "SCW1", "formation_name", "Frio", "prognosed_tvd", "800", "sequence_no", "1"),
@@ -162,7 +164,7 @@ Public Class ImportTests
     ''' <summary>
     ''' File > Open Compass DB: the transfer file picked in the file dialog, checked, filtered around well W1 (W2 within the
     ''' distance given), written as a field and project with the site's structure, a slot a well with its curve of three
-    ''' stations, W1's casing and formations; the project then opens with those curves.
+    ''' stations, W1's casings chained in depth order and its formations; the project then opens with those curves.
     ''' </summary>
     <Fact>
     Public Sub CompassTransferFileImportsWellsCasingsAndFormations()
@@ -201,8 +203,8 @@ Public Class ImportTests
             Assert.Equal({"Wellbore W1 - Plan 1", "Wellbore W2 - Plan 1"}, curves.Select(Function(r) CStr(r("Wellpath_NAME"))).OrderBy(Function(s) s))
             Dim w1 As Object = curves.Single(Function(r) CStr(r("Wellpath_NAME")).StartsWith("Wellbore W1"))("Well_ID")
             Assert.Equal({0.0, 1000, 2000}, Rows("SURVEYS").Where(Function(r) r("Well_ID").Equals(w1)).Select(Function(r) Math.Round(CDbl(r("MD")), 1)).OrderBy(Function(d) d))
-            Dim casing As DataRow = Rows("tblWellPathCasing").Single
-            Assert.Equal({CStr(w1), "9 5/8", "1500"}, {CStr(casing("Well_ID")), CStr(casing("Size")), CStr(Math.Round(CDbl(casing("Set Depth")), 1))})
+            Assert.Equal({w1 & "|20|0|600", w1 & "|13 3/8|600|1200", w1 & "|9 5/8|1200|1500"}, Rows("tblWellPathCasing").OrderBy(Function(r) CDbl(r("Set Depth"))).
+                         Select(Function(r) r("Well_ID") & "|" & r("Size") & "|" & Math.Round(CDbl(r("Top Depth")), 1) & "|" & Math.Round(CDbl(r("Set Depth")), 1)))
             Assert.Equal({"Frio|700|800|SANDSTONE", "Yegua|800|1800|SHALE"}, Rows("tblWellpathFormation").Where(Function(r) r("Struct_ID").Equals(w1)).
                          OrderBy(Function(r) CDbl(r("Bottom"))).Select(Function(r) r("Name") & "|" & Math.Round(CDbl(r("Top")), 1) & "|" & Math.Round(CDbl(r("Bottom")), 1) & "|" & r("Pattern")))
             Assert.Equal({"Wellbore W1 - Plan 1", "Wellbore W2 - Plan 1"}, Enumerable.Range(1, CurXSurveys.Count).Select(Function(k) CurXSurveys(k).Curvename).OrderBy(Function(s) s))

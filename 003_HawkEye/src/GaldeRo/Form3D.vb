@@ -90,7 +90,7 @@ Partial Public Class Form3D
                         Where(Function(a) a.rowPR("assembly_id").ToString().Equals(scenario_id))
 
                         'order by wellbore_assembly. Lower parent assemblies should have a higher number and be at the bottom
-                        Dim cutOffArchivebyBase = cutOffArchive.OrderBy(Function(a) a.rowPR("md_assembly_base")).Select(Function(a) a.rowPR) 'get back in datarow
+                        Dim cutOffArchivebyBase = cutOffArchive.OrderBy(Function(a) If(Convert.IsDBNull(a.rowPR("md_assembly_base")), 0, CDbl(a.rowPR("md_assembly_base")))).Select(Function(a) a.rowPR) 'get back in datarow
 
                         Dim assemb As String = ""
 
