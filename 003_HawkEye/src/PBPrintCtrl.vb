@@ -39,7 +39,11 @@ Public Class PBPrintCtrl
                 LT_Viewer.frm3D.TblWellPathCasingTableAdapter.Connection.ConnectionString = ConnectString
                 LT_Viewer.frm3D.TblWellPathCasingTableAdapter.FillByWellID(ds.tblWellPathCasing, indexWorkCurve)
                 src = ds.tblWellPathCasing : cols = {({"Size", "Size|"}), ({"Top Depth", "Top|MD|"}), ({"Set Depth", "Set|MD|"}), ({"Comment", "Comment|"})}
-            Case "LITHOLOGYLIST" : src = ds.tblWellpathFormation : cols = {({"Name", "Name|"}), ({"Top", "TVD Top|"}), ({"Bottom", "TVD Bottom|"})}
+            Case "LITHOLOGYLIST"
+                ' The list is of the work curve's formations, as the section draws them.
+                LT_Viewer.frm3D.TblWellpathFormationTableAdapter.Connection.ConnectionString = ConnectString
+                LT_Viewer.frm3D.TblWellpathFormationTableAdapter.FillByWellID_Eu(ds.tblWellpathFormation, indexWorkCurve)
+                src = ds.tblWellpathFormation : cols = {({"Name", "Name|"}), ({"Top", "TVD Top|"}), ({"Bottom", "TVD Bottom|"})}
             Case Else : Exit Sub
         End Select
         tblData = src.DefaultView.ToTable(False, cols.Select(Function(c) c(0)).ToArray())

@@ -290,6 +290,11 @@ Partial Public Class QP_frmPlot
             vmingrid.Checked = .VMinorGrid : vmajgrid.Checked = .VMajorGrid : vMAJORMINOR.Checked = .VMajorMinor
             MinGrid.Checked = .HMinorGrid : MajGrid.Checked = .HMajorGrid : MAJORMINOR.Checked = .MajorMinor
             chkGeoDetics.Checked = .ShowGeodetics : chkMagnetics.Checked = .ShowMagnetics : chk3D.Checked = .Show3DBox
+            ' The list boxes and the north arrow come back as they were kept (PBInfo_Labels), their ticks with them.
+            Dim boxTicks() As CheckBox = {chkTargetList, chkCasingList, chkLithologyList, Nothing, chkShowNorthArrow}
+            For Each l As ClsLabels In .PBInfo_Labels
+                If l.ArrayIndex <= boxTicks.GetUpperBound(0) AndAlso boxTicks(l.ArrayIndex) IsNot Nothing Then boxTicks(l.ArrayIndex).Checked = l.Visible
+            Next
             CheckBox1.Checked = .Landscape
             txtfromMD.Text = .TCStartMD.ToString : txtToMD.Text = .TCEndMD.ToString : txtMagtoHS.Text = .TCSwitchOverInc.ToString
             chkIncludeTRUE.Checked = .TCIncludeTRUE : chkShowNoGo.Checked = .TCShowNoGo
@@ -315,6 +320,11 @@ Partial Public Class QP_frmPlot
         If sender Is chkShowNorthArrow Then SetPBInformation(MyGraphs.PlotDisplayType, "NORTHARROW", 4, chkShowNorthArrow.Checked, New Size(40, 60), "")
         If sender Is chkCasingList Then SetPBInformation(MyGraphs.PlotDisplayType, "CASINGLIST", 1, chkCasingList.Checked, New Size(300, 120), "")
         If sender Is chkTargetList Then SetPBInformation(MyGraphs.PlotDisplayType, "TARGETLIST", 0, chkTargetList.Checked, New Size(300, 120), "")
+        ' The section's lithology draws the work curve's formations.
+        If sender Is chkLithology Then
+            LT_Viewer.frm3D.TblWellpathFormationTableAdapter.Connection.ConnectionString = ConnectString
+            LT_Viewer.frm3D.TblWellpathFormationTableAdapter.FillByWellID_Eu(LT_Viewer.frm3D.DataSet_Target.tblWellpathFormation, indexWorkCurve)
+        End If
         If MyGraphs.PlotDisplayType = PlotDisplay.Traveling_Cylinder Then UpdateTCPlot() Else UpdateXYPlot() : UpdateVertPlot()
     End Sub
 

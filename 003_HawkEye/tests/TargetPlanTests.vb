@@ -496,8 +496,10 @@ Partial Public Class TargetPlanTests
 
     ''' <summary>
     ''' The quick plot, once the work curve's MD projection is calculated: it opens on the work curve with its
-    ''' projection plotted; its vertical scale set one step finer and saved as the project's
-    ''' template. Reopened, the project's quick plot opens at that scale.
+    ''' projection plotted; the formations typed into its Lithology editor (right click), Sand 800-1400 and Shale
+    ''' 1400-2000 ft, are drawn on the section at Max TVD 1500 (Shale's top) and listed in the lithology list; its vertical
+    ''' scale set one step finer and saved as the project's template. Reopened, the project's quick plot opens at that
+    ''' scale, its lithology list shown and ticked.
     ''' </summary>
     <Fact>
     Public Sub QuickPlotKeepsItsScaleInTheProject()
@@ -505,18 +507,43 @@ Partial Public Class TargetPlanTests
             Dim file As String = OpenTwoWells(p)
             ProjectMD(p, 500)
             Dim finer() As Double = Nothing
-            QuickPlot(p, Function(f) False, Sub(qp)
-                                                Assert.Equal("Actual", Form3DTests.Part(qp, "LEASE_WELL"))
-                                                Assert.True(curXProjections(2).plotflag)
-                                                Dim was As Double = MyGraphs.VScale
-                                                qp.numericupdown1.Value -= 1
-                                                finer = {MyGraphs.VScale, qp.numericupdown1.Value}
-                                                Assert.True(finer(0) < was)
-                                                qp.btnSaveTemplate.PerformClick()
-                                            End Sub)
+            QuickPlot(p, Function(f)
+                             If TypeOf f IsNot Lithology Then Return False
+                             Dim t As DataTable = CType(f.Controls.OfType(Of DataGridView).Single.DataSource, DataTable)
+                             For Each l In {("Sand", 800, 1400), ("Shale", 1400, 2000)}
+                                 Dim r As DataRow = t.NewRow
+                                 r("Name") = l.Item1 : r("Top") = l.Item2 : r("Bottom") = l.Item3
+                                 t.Rows.Add(r)
+                             Next
+                             f.Controls.OfType(Of Button).Single.PerformClick()
+                             Return True
+                         End Function, Sub(qp)
+                                           Assert.Equal("Actual", Form3DTests.Part(qp, "LEASE_WELL"))
+                                           Assert.True(curXProjections(2).plotflag)
+                                           GetType(QP_frmPlot).GetMethod("chkCasing_MouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(qp, {qp.chkLithology, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})
+                                           qp.ActiveControl = qp.MaxTVD : qp.MaxTVD.Text = "1500" : qp.ActiveControl = qp.TXTVSP
+                                           qp.chkLithology.Checked = True
+                                           Dim vs As PictureBox = qp.VertsecPic, y As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y - 100 * MyGraphs.Vscaler)
+                                           Using bm As New Drawing.Bitmap(vs.Width, vs.Height)
+                                               vs.DrawToBitmap(bm, New Drawing.Rectangle(0, 0, vs.Width, vs.Height))
+                                               Dim brown As Integer = (From x In Enumerable.Range(0, vs.Width) From dy In Enumerable.Range(-2, 5) Let c = bm.GetPixel(x, y + dy)
+                                                                       Where Math.Abs(c.R - 139) + Math.Abs(c.G - 69) + Math.Abs(c.B - 19) < 60).Count
+                                               Assert.True(brown > vs.Width \ 4, brown & " points of Shale's top")
+                                           End Using
+                                           qp.chkLithologyList.Checked = True
+                                           Assert.Equal({"Sand", "Shale"}, QP_QuickPlotComponents.PBList(2).tblData.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Name"))))
+                                           Dim was As Double = MyGraphs.VScale
+                                           qp.numericupdown1.Value -= 1
+                                           finer = {MyGraphs.VScale, qp.numericupdown1.Value}
+                                           Assert.True(finer(0) < was)
+                                           qp.btnSaveTemplate.PerformClick()
+                                       End Sub)
             p.Form.OpenHawkEyeFile(file)
             MyGraphs.VScale = 0
-            QuickPlot(p, Function(f) False, Sub(qp) Assert.Equal(finer, {MyGraphs.VScale, qp.numericupdown1.Value}))
+            QuickPlot(p, Function(f) False, Sub(qp)
+                                                Assert.Equal(finer, {MyGraphs.VScale, qp.numericupdown1.Value})
+                                                Assert.True(qp.chkLithologyList.Checked AndAlso QP_QuickPlotComponents.PBList(2).Visible)
+                                            End Sub)
         End Using
     End Sub
 
