@@ -155,7 +155,7 @@ Partial Public Class Form3D
                                            Optional ByVal StartMD As Double = -1000, Optional ByVal StartInc As Double = 0, Optional ByVal StartAzm As Double = 0)
         Dim tie As Survey
         If StartMD = -1000 Then
-            tie = CurXSurveys(IndexCurve).XSurvey(CurXSurveys(IndexCurve).XSurvey.Count - 1).Clone
+            tie = CurXSurveys(CStr(IndexCurve)).XSurvey(CurXSurveys(CStr(IndexCurve)).XSurvey.Count - 1).Clone
         Else
             tie = New Survey(StartMD, StartInc, StartAzm)
         End If

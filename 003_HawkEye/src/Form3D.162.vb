@@ -9,7 +9,7 @@ Partial Public Class Form3D
         Dim key As String = CStr(IndexCurve), known As Boolean = curXPlans.IsContain(key)
         If known Then ClearXPlans(IndexCurve)
         Dim plan As XSurv = If(known, curXPlans(key), New XSurv)
-        CurXSurveys(IndexCurve).CopyProperties(plan, False)
+        CurXSurveys(CStr(IndexCurve)).CopyProperties(plan, False)
         plan.XSurvey = New SurveyCollection
         For Each row As DataRow In DataSet_Target.tblWellPlanning.Select()
             plan.AddRow(CDbl(row("MD")), CDbl(row("Inc")), CDbl(row("Azm")), 0, CStr(row("ProjectionType")), "", "")
@@ -70,7 +70,7 @@ Partial Public Class Form3D
             source = curXProjections(IndexProj)
         End If
         If source Is Nothing OrElse source.XSurvey.Count < 2 OrElse Not CurXSurveys.IsContain(IndexCurve) Then Exit Sub
-        Dim curve As XSurv = CurXSurveys(IndexCurve), tieMD As Double = source.XSurvey(0).MD
+        Dim curve As XSurv = CurXSurveys(CStr(IndexCurve)), tieMD As Double = source.XSurvey(0).MD
         If Not blnAppendOnly Then curve.XSurvey.RemoveAll(Function(x) IndexProj = 0 OrElse x.MD > tieMD + 0.001)
         Dim lastMD As Double = If(curve.XSurvey.Count = 0, Double.MinValue, curve.XSurvey(curve.XSurvey.Count - 1).MD)
         For Each s As Survey In source.XSurvey

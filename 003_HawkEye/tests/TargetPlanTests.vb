@@ -238,13 +238,25 @@ Partial Public Class TargetPlanTests
         End Using
     End Sub
 
-    ''' <summary>The MD projection saved from the work curve's menu in the tree: the new proposal holds its stations.</summary>
+    ''' <summary>
+    ''' The MD projection saved from the work curve's menu in the tree, in a file whose curve IDs are not their load
+    ''' positions (Alpha's plan, curve 2, deleted; Beta's curve 3, loaded second, set as the work curve): the new
+    ''' proposal holds the projection's stations.
+    ''' </summary>
     <Fact>
     Public Sub ProjectionSavedAsProposalFromTheTree()
         Using p As New TestProject
-            OpenTwoWells(p)
+            Dim file As String = OpenTwoWells(p)
+            RightClick(p, Find(p.Root, "CUR`2"))
+            p.Answer = "Yes"
+            p.Form.mnuDeleteProposalCurve.PerformClick()
+            p.Answer = Nothing
+            p.Form.OpenHawkEyeFile(file)
+            Expand(p, "SLO`2")
+            RightClick(p, Find(p.Root, "CUR`3"))
+            p.Form.mnuWorkSet.PerformClick()
             ProjectMD(p, 500)
-            RightClick(p, Find(p.Root, "CUR`1"))
+            RightClick(p, Find(p.Root, "CUR`3"))
             ImportTests.WithDialogs(p, Function(f)
                                If TypeOf f IsNot AddNewWellPath Then Return False
                                Dim w As AddNewWellPath = CType(f, AddNewWellPath)
@@ -253,7 +265,7 @@ Partial Public Class TargetPlanTests
                                Return True
                            End Function, Sub() p.Form.mnuWorkSaveProjection.PerformClick())
             Dim plan As Surveys.XSurv = Enumerable.Range(1, CurXSurveys.Count).Select(Function(i) CurXSurveys(i)).Single(Function(c) c.Curvename = "Tree plan")
-            Assert.Equal({3000.0, 3500}, plan.XSurvey.Select(Function(s) s.MD))
+            Assert.Equal({2500.0, 3000}, plan.XSurvey.Select(Function(s) s.MD))
         End Using
     End Sub
 
