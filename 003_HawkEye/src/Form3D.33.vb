@@ -578,7 +578,7 @@ Partial Public Class Form3D
                                         ' none is set.
                                         If (index >= 5 AndAlso index <= 7) OrElse (index >= 11 AndAlso index <= 14) Then
                                             'Slant projection // Smart BHA projection
-                                            Dim tempTieForPROJ As Integer
+                                            Dim tempTieForPROJ As String
                                             tempTieForPROJ = Nothing
 
                                             If ClassProjection.Target_1 = -2 OrElse ClassProjection.Target_2 = -2 Then
