@@ -421,7 +421,7 @@ Partial Public Class Form3D
         Me.splitProximity = New SplitContainer With {.Name = "splitProximity"}
         Me.PnlProximity = New Panel With {.Name = "PnlProximity"}
         Me.TabSetPoints = New TabPage With {.Name = "TabSetPoints"}
-        Me.updVSPAngle = New NumericUpDown With {.Name = "updVSPAngle"}
+        Me.updVSPAngle = New NumericUpDown With {.Name = "updVSPAngle", .Maximum = 360}
         Me.txtSuggestSurveyDD = New TextBox With {.Name = "txtSuggestSurveyDD"}
         Me.txtOffBotTFDriller = New TextBox With {.Name = "txtOffBotTFDriller"}
         Me.chkAutoApproveCur = New CheckBox With {.Name = "chkAutoApproveCur"}

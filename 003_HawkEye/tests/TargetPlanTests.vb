@@ -497,7 +497,7 @@ Partial Public Class TargetPlanTests
     ''' <summary>
     ''' The quick plot, once the work curve's MD projection is calculated: it opens on the work curve with its
     ''' projection plotted; its vertical scale set one step finer and saved as the project's
-    ''' template. Reopened, the project's quick plot opens at that scale.
+    ''' template; its VSP set to 210 turns the section and the targets. Reopened, the project's quick plot opens at that scale.
     ''' </summary>
     <Fact>
     Public Sub QuickPlotKeepsItsScaleInTheProject()
@@ -513,6 +513,11 @@ Partial Public Class TargetPlanTests
                                                 finer = {MyGraphs.VScale, qp.numericupdown1.Value}
                                                 Assert.True(finer(0) < was)
                                                 qp.btnSaveTemplate.PerformClick()
+                                                ' VSP 210 + Tab turns the section, and the targets with it.
+                                                qp.TXTVSP.Focus() : qp.TXTVSP.Text = "210" : qp.MaxTVD.Focus()
+                                                Dim t As XTarget = p.Form.XTARGETS(1), a As Double = 210 * Math.PI / 180
+                                                Assert.Equal(210D, p.Form.updVSPAngle.Value)
+                                                Assert.Equal(t.TargetInfo.NS * Math.Cos(a) + t.TargetInfo.EW * Math.Sin(a), t.TargetInfo.VS, 6)
                                             End Sub)
             p.Form.OpenHawkEyeFile(file)
             MyGraphs.VScale = 0
