@@ -510,8 +510,8 @@ Partial Public Class TargetPlanTests
     ''' The quick plot, once the work curve's MD projection is calculated: it opens on the work curve with its
     ''' projection plotted; the formations typed into its Lithology editor (right click), Sand 800-1400 and Shale
     ''' 1400-2000 ft, are drawn on the section at Max TVD 1500 (Shale's top) and listed in the lithology list; its vertical
-    ''' scale set one step finer and saved as the project's template. Reopened, the project's quick plot opens at that
-    ''' scale, its lithology list shown and ticked.
+    ''' scale set one step finer and saved as the project's template; its VSP set to 210 turns the section and the
+    ''' targets. Reopened, the project's quick plot opens at that scale, its lithology list shown and ticked.
     ''' </summary>
     <Fact>
     Public Sub QuickPlotKeepsItsScaleInTheProject()
@@ -549,6 +549,11 @@ Partial Public Class TargetPlanTests
                                            finer = {MyGraphs.VScale, qp.numericupdown1.Value}
                                            Assert.True(finer(0) < was)
                                            qp.btnSaveTemplate.PerformClick()
+                                           ' VSP 210 + Tab turns the section, and the targets with it.
+                                           qp.TXTVSP.Focus() : qp.TXTVSP.Text = "210" : qp.MaxTVD.Focus()
+                                           Dim t As XTarget = p.Form.XTARGETS(1), a As Double = 210 * Math.PI / 180
+                                           Assert.Equal(210D, p.Form.updVSPAngle.Value)
+                                           Assert.Equal(t.TargetInfo.NS * Math.Cos(a) + t.TargetInfo.EW * Math.Sin(a), t.TargetInfo.VS, 6)
                                        End Sub)
             p.Form.OpenHawkEyeFile(file)
             MyGraphs.VScale = 0
