@@ -31,24 +31,24 @@ Public Class PBPrintCtrl
     ''' <summary>Loads the table a list box shows (targets, casings or formations) with its column headers.</summary>
     Public Sub GetTblData()
         Dim ds = LT_Viewer.frm3D.DataSet_Target
-        Dim src As DataTable, cols()() As String
+        Dim src As DataTable, cols()() As String, u As String = IIf(LENUNIT, "(Ft)", "(m)")
         Select Case strObject
-            Case "TARGETLIST" : src = ds.TARGETS : cols = {({"NAME", "Name|"}), ({"TVD", "TVD|"}), ({"NS", "N/S|"}), ({"EW", "E/W|"})}
+            Case "TARGETLIST" : src = ds.TARGETS : cols = {({"NAME", "Name|", ""}), ({"TVD", "TVD|", u}), ({"NS", "N/S|", u}), ({"EW", "E/W|", u})}
             Case "CASINGLIST"
                 ' The list is of the work curve's casings, as the section draws them.
                 LT_Viewer.frm3D.TblWellPathCasingTableAdapter.Connection.ConnectionString = ConnectString
                 LT_Viewer.frm3D.TblWellPathCasingTableAdapter.FillByWellID(ds.tblWellPathCasing, indexWorkCurve)
-                src = ds.tblWellPathCasing : cols = {({"Size", "Size|"}), ({"Top Depth", "Top|MD|"}), ({"Set Depth", "Set|MD|"}), ({"Comment", "Comment|"})}
+                src = ds.tblWellPathCasing : cols = {({"Size", "Size|", "(in)"}), ({"Top Depth", "Top|MD|", u}), ({"Set Depth", "Set|MD|", u}), ({"Comment", "Comment|", ""})}
             Case "LITHOLOGYLIST"
                 ' The list is of the work curve's formations, as the section draws them.
                 LT_Viewer.frm3D.TblWellpathFormationTableAdapter.Connection.ConnectionString = ConnectString
                 LT_Viewer.frm3D.TblWellpathFormationTableAdapter.FillByWellID_Eu(ds.tblWellpathFormation, indexWorkCurve)
-                src = ds.tblWellpathFormation : cols = {({"Name", "Name|"}), ({"Top", "TVD Top|"}), ({"Bottom", "TVD Bottom|"})}
+                src = ds.tblWellpathFormation : cols = {({"Name", "Name|", ""}), ({"Top", "TVD Top|", u}), ({"Bottom", "TVD Bottom|", u})}
             Case Else : Exit Sub
         End Select
         tblData = src.DefaultView.ToTable(False, cols.Select(Function(c) c(0)).ToArray())
         HD11 = cols.Select(Function(c, i) New MylistItems With {.Itemstr = c(1), .Width = 1, .ItemIndex = i}).ToArray()
-        HD22 = HD11
+        HD22 = cols.Select(Function(c) New MylistItems With {.Itemstr = c(2)}).ToArray()
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)

@@ -125,6 +125,8 @@ Partial Public Class QP_frmPlot
 
                 Case "chkLithology".ToUpper
                     LT_Viewer.frm3D.ShowLithologyForm("CUR")
+                    ' The section's tops and the list show the formations as edited.
+                    PlotOption_CheckedChanged(chkLithology, e) : If chkLithologyList.Checked Then chkLithologyList_CheckedChanged(chkLithologyList, e)
 
                 Case "chkLogTrack".ToUpper
                     ' Field builds open the MD tracking dialog. Other builds open the track dialog

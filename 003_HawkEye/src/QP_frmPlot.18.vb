@@ -74,7 +74,7 @@ Partial Public Class QP_frmPlot
     End Sub
     Public Sub UpdateVertPlot()
         PaintVertFlag = True
-        VertsecPic.Invalidate()
+        VertBorder.Invalidate() : VertsecPic.Invalidate()   ' the border's caption shows the scale and the VSP
     End Sub
     Public Sub UpdateTCPlot()
         PaintTCFlag = True
@@ -283,7 +283,8 @@ Partial Public Class QP_frmPlot
         Dim was As Boolean = StartForm
         StartForm = True
         With MyGraphs
-            MaxTVD.Text = .MaxTVD.ToString : TXTVSP.Text = Format(.VSP, "0.00")
+            ' The VSP box shows the project's angle, at which the section is drawn (as Auto sets it).
+            .VSP = Val(CurProject.VSPAngle) : MaxTVD.Text = .MaxTVD.ToString : TXTVSP.Text = Format(.VSP, "0.00")
             lblVscale.Text = .VScale.ToString : lblHScale.Text = .HScale.ToString : lblScale.Text = .TCSCALE.ToString : lblStep.Text = .TCStep.ToString
             SetscaleIndex(numericupdown1, .VScale) : SetscaleIndex(NumericUpDown2, .HScale)
             SetTCscaleIndex(NumericUpDown_TCScale, .TCSCALE) : SetTCStepIndex(NumericUpDown_TCStep, .TCStep)
