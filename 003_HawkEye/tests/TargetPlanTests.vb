@@ -508,10 +508,11 @@ Partial Public Class TargetPlanTests
 
     ''' <summary>
     ''' The quick plot, once the work curve's MD projection is calculated: it opens on the work curve with its
-    ''' projection plotted; the formations typed into its Lithology editor (right click), Sand 800-1400 and Shale
-    ''' 1400-2000 ft, are drawn on the section at Max TVD 1500 (Shale's top) and listed in the lithology list; its vertical
-    ''' scale set one step finer and saved as the project's template; its VSP set to 210 turns the section and the
-    ''' targets. Reopened, the project's quick plot opens at that scale, its lithology list shown and ticked.
+    ''' projection plotted; Lithology ticked, the formations then typed into its Lithology editor (right click), Sand
+    ''' 800-1400 and Shale 1400-2000 ft, are drawn on the section at Max TVD 1500 (Shale's top) and listed in the
+    ''' lithology list; its vertical scale set one step finer; its VSP set to 210 turns the section and the targets; all
+    ''' saved as the project's template. Reopened, the project's quick plot opens at that scale, its lithology list
+    ''' shown and ticked, its VSP box at the angle the section is drawn at.
     ''' </summary>
     <Fact>
     Public Sub QuickPlotKeepsItsScaleInTheProject()
@@ -532,9 +533,9 @@ Partial Public Class TargetPlanTests
                          End Function, Sub(qp)
                                            Assert.Equal("Actual", Form3DTests.Part(qp, "LEASE_WELL"))
                                            Assert.True(curXProjections(2).plotflag)
+                                           qp.chkLithology.Checked = True
                                            GetType(QP_frmPlot).GetMethod("chkCasing_MouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(qp, {qp.chkLithology, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})
                                            qp.ActiveControl = qp.MaxTVD : qp.MaxTVD.Text = "1500" : qp.ActiveControl = qp.TXTVSP
-                                           qp.chkLithology.Checked = True
                                            Dim vs As PictureBox = qp.VertsecPic, y As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y - 100 * MyGraphs.Vscaler)
                                            Using bm As New Drawing.Bitmap(vs.Width, vs.Height)
                                                vs.DrawToBitmap(bm, New Drawing.Rectangle(0, 0, vs.Width, vs.Height))
@@ -548,18 +549,19 @@ Partial Public Class TargetPlanTests
                                            qp.numericupdown1.Value -= 1
                                            finer = {MyGraphs.VScale, qp.numericupdown1.Value}
                                            Assert.True(finer(0) < was)
-                                           qp.btnSaveTemplate.PerformClick()
                                            ' VSP 210 + Tab turns the section, and the targets with it.
                                            qp.TXTVSP.Focus() : qp.TXTVSP.Text = "210" : qp.MaxTVD.Focus()
                                            Dim t As XTarget = p.Form.XTARGETS(1), a As Double = 210 * Math.PI / 180
                                            Assert.Equal(210D, p.Form.updVSPAngle.Value)
                                            Assert.Equal(t.TargetInfo.NS * Math.Cos(a) + t.TargetInfo.EW * Math.Sin(a), t.TargetInfo.VS, 6)
+                                           qp.btnSaveTemplate.PerformClick()
                                        End Sub)
             p.Form.OpenHawkEyeFile(file)
             MyGraphs.VScale = 0
             QuickPlot(p, Function(f) False, Sub(qp)
                                                 Assert.Equal(finer, {MyGraphs.VScale, qp.numericupdown1.Value})
                                                 Assert.True(qp.chkLithologyList.Checked AndAlso QP_QuickPlotComponents.PBList(2).Visible)
+                                                Assert.Equal(p.Form.updVSPAngle.Value, CDec(qp.TXTVSP.Text))
                                             End Sub)
         End Using
     End Sub
