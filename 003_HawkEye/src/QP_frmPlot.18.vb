@@ -293,7 +293,7 @@ Partial Public Class QP_frmPlot
             chkGeoDetics.Checked = .ShowGeodetics : chkMagnetics.Checked = .ShowMagnetics : chk3D.Checked = .Show3DBox
             ' The list boxes and the north arrow come back as they were kept (PBInfo_Labels), their ticks with them.
             Dim boxTicks() As CheckBox = {chkTargetList, chkCasingList, chkLithologyList, Nothing, chkShowNorthArrow}
-            For Each l As ClsLabels In .PBInfo_Labels
+            For Each l As ClsLabels In If(.PBInfo_Labels, New ArrayList)
                 If l.ArrayIndex <= boxTicks.GetUpperBound(0) AndAlso boxTicks(l.ArrayIndex) IsNot Nothing Then boxTicks(l.ArrayIndex).Checked = l.Visible
             Next
             CheckBox1.Checked = .Landscape
