@@ -74,7 +74,7 @@ Partial Public Class QP_frmPlot
     End Sub
     Public Sub UpdateVertPlot()
         PaintVertFlag = True
-        VertsecPic.Invalidate()
+        VertBorder.Invalidate() : VertsecPic.Invalidate()   ' the border's caption shows the scale and the VSP
     End Sub
     Public Sub UpdateTCPlot()
         PaintTCFlag = True
@@ -283,7 +283,8 @@ Partial Public Class QP_frmPlot
         Dim was As Boolean = StartForm
         StartForm = True
         With MyGraphs
-            MaxTVD.Text = .MaxTVD.ToString : TXTVSP.Text = Format(.VSP, "0.00")
+            ' The VSP box shows the project's angle, at which the section is drawn (as Auto sets it).
+            .VSP = Val(CurProject.VSPAngle) : MaxTVD.Text = .MaxTVD.ToString : TXTVSP.Text = Format(.VSP, "0.00")
             lblVscale.Text = .VScale.ToString : lblHScale.Text = .HScale.ToString : lblScale.Text = .TCSCALE.ToString : lblStep.Text = .TCStep.ToString
             SetscaleIndex(numericupdown1, .VScale) : SetscaleIndex(NumericUpDown2, .HScale)
             SetTCscaleIndex(NumericUpDown_TCScale, .TCSCALE) : SetTCStepIndex(NumericUpDown_TCStep, .TCStep)
@@ -292,7 +293,7 @@ Partial Public Class QP_frmPlot
             chkGeoDetics.Checked = .ShowGeodetics : chkMagnetics.Checked = .ShowMagnetics : chk3D.Checked = .Show3DBox
             ' The list boxes and the north arrow come back as they were kept (PBInfo_Labels), their ticks with them.
             Dim boxTicks() As CheckBox = {chkTargetList, chkCasingList, chkLithologyList, Nothing, chkShowNorthArrow}
-            For Each l As ClsLabels In .PBInfo_Labels
+            For Each l As ClsLabels In If(.PBInfo_Labels, New ArrayList)
                 If l.ArrayIndex <= boxTicks.GetUpperBound(0) AndAlso boxTicks(l.ArrayIndex) IsNot Nothing Then boxTicks(l.ArrayIndex).Checked = l.Visible
             Next
             CheckBox1.Checked = .Landscape
