@@ -88,7 +88,7 @@ Partial Public Class Form3D
         DropProjectObjects()
     End Sub
 
-    ''' <summary>Drops the open project's curves (and their 3D meshes, chart lines and chart labels), its targets and their edit panel, and empties its node.</summary>
+    ''' <summary>Drops the open project's curves (and their 3D meshes, chart lines and chart labels), their projections' lines, its targets and their edit panel, and empties its node.</summary>
     Private Sub DropProjectObjects()
         For i As Integer = CurXSurveys.Count To 1 Step -1
             If CurXSurveys(i).IndexCurve >= 0 Then ClearCurveMeshes(CurXSurveys(i).IndexCurve, 0)
@@ -97,6 +97,7 @@ Partial Public Class Form3D
             If l IsNot Nothing Then l.Chart.Series.Remove(l)
         Next
         FastLinesVSP = Nothing : FastLinesTopView = Nothing
+        For i As Integer = 1 To ProjectionVSP.GetUpperBound(0) : CleanProjection(i) : Next
         ClearSeriesAnnotationsOnCharts()
         EDITTARGETGROUP.Visible = False
         CleanUpTargetsForHawkEye()

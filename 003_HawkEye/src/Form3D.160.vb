@@ -82,12 +82,15 @@ Partial Public Class Form3D
         Return False
     End Function
 
-    ''' <summary>Keeps only the tie-in station of projection Index.</summary>
+    ''' <summary>Keeps only the tie-in station of projection Index; its line leaves the charts and their legends until CreateProjectionPaths draws it again.</summary>
     Public Sub CleanProjection(ByVal Index As Integer)
         If Not curXProjections.IsContain(Index) Then Exit Sub
-        With curXProjections(Index).XSurvey
+        With curXProjections(CStr(Index)).XSurvey
             If .Count > 1 Then .RemoveRange(1, .Count - 1)
         End With
+        For Each l As Steema.TeeChart.Styles.FastLine In {ProjectionVSP(Index), ProjectionTopView(Index)}
+            If l IsNot Nothing Then l.Visible = False
+        Next
     End Sub
 
     Public Function ValidUpdownControl(ByVal sender As NumericUpDown, ByRef errorMessage As String) As Boolean

@@ -114,7 +114,8 @@ Public Class ProjectFileTests
 
     ''' <summary>
     ''' New from the File menu: the template copied to the name the user gives (the extension added), and opened with its
-    ''' field and project; the section keeps no label of the file open before (Alpha's casing).
+    ''' field and project; the section keeps no label or projection of the file open before (Alpha's casing, the MD
+    ''' projection of its work curve, gone from the legend).
     ''' </summary>
     <Fact>
     Public Sub NewProjectFileFromTheTemplate()
@@ -123,13 +124,18 @@ Public Class ProjectFileTests
             Using con As New Data.SqlClient.SqlConnection(ConnectString), cmd As New Data.SqlClient.SqlCommand("INSERT INTO tblWellPathCasing (Well_ID, Size, [Top Depth], [Set Depth]) VALUES (1, @s, 0, @d)", con)
                 cmd.Parameters.AddWithValue("@s", "20") : cmd.Parameters.AddWithValue("@d", 600)
                 con.Open() : cmd.ExecuteNonQuery()
+                cmd.CommandText = "INSERT INTO SURVEYS (Well_ID, MD, Inc, AZIMUTH) VALUES (1, 0, 0, 0), (1, @d, 0, 0)" : cmd.ExecuteNonQuery()
             End Using
             p.Form.OpenHawkEyeFile(alpha)
+            p.Form.chkMDAutoCalc2.Checked = True
+            Dim mdProjection = Function() p.Form.TChartVSP.Chart.Series.Cast(Of Steema.TeeChart.Styles.Series).Count(Function(s) s.Visible AndAlso s.Title = "MD Projection")
+            Assert.Equal(1, mdProjection())
             Dim casingLabels = Function() p.Form.TChartVSP.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Count(Function(t) t.Text.StartsWith("CSG."))
             Assert.Equal(1, casingLabels())
             a.File(Path.Combine(p.Folder, "Beta"))
             p.Form.NewDatabase.PerformClick()
             Assert.Equal(0, casingLabels())
+            Assert.Equal(0, mdProjection())
             Dim beta As String = Path.Combine(p.Folder, "Beta.HawkEye.mdf")
             Assert.True(File.Exists(beta))
             Assert.Equal(beta, HawkEyeFilePath)
