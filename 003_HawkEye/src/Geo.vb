@@ -66,7 +66,7 @@ Namespace Global.Geo_Hawk
         ''' longitude in degrees, minutes, seconds, 13 convergence, 14 latitude-or-grid flag,
         ''' 18 projection, 19 flattening (1/f), 20 semi-major axis, 21/22 standard parallels,
         ''' 23/24 origin latitude/longitude, 26 output conversion, 27 UTM latitude of origin,
-        ''' 28 central meridian, 29/30 false easting/northing, 31 scale factor, 32 user input flag,
+        ''' 28 central meridian, 29/30 false easting/northing (in the system's unit), 31 scale factor, 32 user input flag,
         ''' 33/34 map X/Y. CalculateTRS tells whether a township/range/section key is asked for. The user's
         ''' unit (InputUnitFromUser, the project's) is kept.
         ''' </summary>
@@ -88,8 +88,10 @@ Namespace Global.Geo_Hawk
                 Lon0 = If(p(28) = "" AndAlso zone >= 1 AndAlso zone <= 60, zone * 6 - 183, num(28, 0))
                 K0 = num(31, If(zone >= 1, 0.9996, 1))
             End If
-            FE = num(29, If(Not Lambert AndAlso num(3, 0) >= 1, 500000, 0))
-            FN = num(30, If(UCase(p(3)).EndsWith("S"), 10000000, 0))
+            ' A false easting/northing given is in the system's unit (4); the defaults are metres.
+            Dim u As Double = MetresPerUnit(p(4))
+            FE = If(IsNumeric(p(29)), num(29, 0) * u, If(Not Lambert AndAlso num(3, 0) >= 1, 500000, 0))
+            FN = If(IsNumeric(p(30)), num(30, 0) * u, If(UCase(p(3)).EndsWith("S"), 10000000, 0))
             ' The seconds may carry the hemisphere, as the template's "00N" and "0W": south and west are negative.
             Dim dms = Function(i As Integer)
                           Dim sec As String = Trim(p(i + 2)), h As String = UCase(Right(sec, 1))

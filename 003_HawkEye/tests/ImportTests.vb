@@ -99,7 +99,7 @@ Public Class ImportTests
             Assert.Equal(field("Field_ID"), project("FieldID"))
             Dim geo() As String = CStr(project("GEOMAGNETICS")).Split("|"c)
             Assert.Equal((100.3333333333 - 99) * Math.Sin(31 * Math.PI / 180), Val(geo(13)), 3)
-            Assert.InRange(Val(geo(5)), 2000000.0 * 3937 / 1200, 2200000.0 * 3937 / 1200)   ' east of the false easting, in US feet
+            Assert.InRange(Val(geo(5)), 2000000.0, 2600000.0)   ' east of the false easting, 2000000 US feet
             Dim job As DataRow = Rows("tblJOB").Single
             Assert.Equal({"JOB-7", "Acme Oil", "Rig 12"}, {job("Job ID"), job("Company"), job("Rig Name")})
             Dim struct As DataRow = Rows("Struct").Single(Function(r) CStr(r("Structure_Name")) = "Pad A")
