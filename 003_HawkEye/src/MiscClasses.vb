@@ -106,6 +106,8 @@ Public Class Lithology
         Dim btnSave As New Button With {.Text = "Save", .Dock = DockStyle.Bottom}
         AddHandler btnSave.Click, Sub()
                                       grid.EndEdit()
+                                      ' A row still being edited holds its values as proposed: they are ended, but for the new row's.
+                                      If grid.CurrentRow IsNot Nothing AndAlso Not grid.CurrentRow.IsNewRow Then CType(grid.CurrentRow.DataBoundItem, DataRowView).EndEdit()
                                       save()
                                       DialogResult = DialogResult.OK
                                   End Sub

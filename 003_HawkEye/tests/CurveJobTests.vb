@@ -357,7 +357,7 @@ Public Class CurveJobTests
     ''' <summary>
     ''' Job 26: Lithology on well A's tree menu (well A the work curve) opens its formations; a formation typed in from
     ''' 1200 to 1500 ft and saved is read back from the file with the well, and the lithology shown with the work curve
-    ''' spans it.
+    ''' spans it; its top typed over in the editor's grid and saved while the row is still being edited is saved too.
     ''' </summary>
     <Fact>
     Public Sub LithologyOfTheCurveIsSavedAndShown()
@@ -380,6 +380,17 @@ Public Class CurveJobTests
             Assert.Equal(1500, Lithology_Data.MaxD)
             f.OpenHawkEyeFile(file)
             Assert.Equal("Sand A", CStr(Rows("SELECT Name FROM tblWellpathFormation WHERE Struct_ID = 3").Single()(0)))
+            ' Its top typed over in the grid and saved at once, the row still being edited.
+            CurContextCurve = 3
+            Using New Answering(p).Answer(Of Lithology)(
+                      Sub(l)
+                          Dim g As DataGridView = l.Controls.OfType(Of DataGridView).Single
+                          g.CurrentCell = g.Rows(0).Cells("Top") : g.BeginEdit(True) : g.EditingControl.Text = "1250"
+                          l.Controls.OfType(Of Button).Single.PerformClick()
+                      End Sub)
+                f.mnuWorkLithology.PerformClick()
+            End Using
+            Assert.Equal(1250, CDbl(Rows("SELECT [Top] FROM tblWellpathFormation WHERE Struct_ID = 3").Single()(0)))
         End Using
     End Sub
     ''' <summary>
