@@ -433,7 +433,7 @@ Partial Public Class Form3D
         Try
             If Myfile = "" Then Exit Sub
             With My.Computer.FileSystem
-                If .FileExists(Myfile.ToUpper) Then
+                If .FileExists(Myfile) Then
                     objReader = .OpenTextFileReader(Myfile)
                 Else
                     Exit Sub

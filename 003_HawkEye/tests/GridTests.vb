@@ -4,13 +4,14 @@ Imports Surveys
 
 ''' <summary>The well-data grid of Form3D, set up as the start sets it, showing the curve chosen in the tree.</summary>
 Public Class GridTests
-    ''' <summary>Form3D with its engine and grid as Form3D_Load sets them up, in an open project, showing a vertical curve with stations every 1000 ft from 0 (three unless told).</summary>
+    ''' <summary>Form3D with its engine, grid and grid template as Form3D_Load sets them up, in an open project, showing a vertical curve with stations every 1000 ft from 0 (three unless told).</summary>
     Private Shared Function ShowCurve(ByRef v As DataGridView, Optional ByVal Stations As Integer = 3) As Form3D
         GeneralModule.LENUNIT = True
+        GeneralModule.ApplicationPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(IO.Path.DirectorySeparatorChar)
         intViewer = TypeUsage.Field
         CurXSurveys.Clear() : CurProject = New clsProject
         indexWorkCurve = -1 : indexProposalCurve = -1 : indexCurrentCurve = -1
-        Dim f As New Form3D, empty As New XSurv
+        Dim f As New Form3D With {.GridTemplateFile = ApplicationPath & "\Grid Template\GridDefault.grd"}, empty As New XSurv
         TVEngineSettings(f, f.Picture0) : f.CreateSceneObjects()
         empty.AddRow(0, 0, 0, 0, "", "", "")
         f.GridWellData.DataSource = empty.XSurvey
@@ -37,7 +38,7 @@ Public Class GridTests
         Return v.EndEdit()
     End Function
 
-    ''' <summary>An Inc typed at 1000 ft goes into the curve, which is recalculated from there to its end, in the grid too.</summary>
+    ''' <summary>An Inc typed at 1000 ft goes into the curve, which is recalculated from there to its end, in the grid too, shown as the grid template sets it.</summary>
     <Fact>
     Public Sub EditedIncRecalculatesTheCurve()
         Dim v As DataGridView = Nothing
@@ -48,6 +49,7 @@ Public Class GridTests
             Assert.Equal(994.93, c.XSurvey(1).TVD, 2)
             Assert.Equal(174.09, c.XSurvey(2).NS, 2)
             Assert.Equal(174.09, CDbl(f.GridWellData.DataRows(2).Cells("NS").Value), 2)
+            Assert.Equal({"NS" & vbLf & "(Ft)", "174.09"}, {v.Columns("NS").HeaderText, CStr(v.Rows(2).Cells("NS").FormattedValue)})
             Assert.True(c.IsModified)
         End Using
     End Sub

@@ -584,7 +584,8 @@ Namespace Xceed.Grid
         Friend IC As InsertionCell
         Private ReadOnly mField As String
         Private mTitle As String
-        Private mWidth, mIndex As Integer?
+        Private mWidth As Integer?
+        Friend mIndex As Integer?
         Private mVisible As Boolean = True, mFixed As Boolean, mRO As Boolean
         Private mFormat As String, mProvider As IFormatProvider
         Public Property CellEditorManager As Editors.CellEditorManager

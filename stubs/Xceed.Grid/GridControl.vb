@@ -224,7 +224,8 @@ Namespace Xceed.Grid
                 If Columns.Count > 0 Then ins.R = ins.V.Rows(ins.V.Rows.Add())
                 ins.V.RowHeadersWidth = V.RowHeadersWidth
             End If
-            For Each c In Columns
+            ' In the order of the visible indexes set, so that each column lands at its own.
+            For Each c In Columns.OrderBy(Function(x) x.mIndex.GetValueOrDefault(-1))
                 c.Apply()
                 CopyWidth(c.D, ins?.V)
                 c.T.Apply()
