@@ -680,9 +680,10 @@ Namespace Xceed.Grid
             For Each c In {D, I}
                 If c Is Nothing OrElse c.DataGridView Is Nothing Then Continue For
                 c.HeaderText = Title
+                ' Before the width, whose change the other grid's column copies, visibility too.
+                c.Visible = mVisible
                 If mWidth.HasValue Then c.Width = Math.Max(c.MinimumWidth, mWidth.Value)
                 If mIndex.HasValue Then c.DisplayIndex = Math.Max(0, Math.Min(mIndex.Value, c.DataGridView.Columns.Count - 1))
-                c.Visible = mVisible
                 If c.Visible Then c.Frozen = mFixed
                 If mFormat IsNot Nothing Then c.DefaultCellStyle.Format = mFormat
                 If mProvider IsNot Nothing Then c.DefaultCellStyle.FormatProvider = mProvider

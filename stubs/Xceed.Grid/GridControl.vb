@@ -224,11 +224,17 @@ Namespace Xceed.Grid
                 If Columns.Count > 0 Then ins.R = ins.V.Rows(ins.V.Rows.Add())
                 ins.V.RowHeadersWidth = V.RowHeadersWidth
             End If
-            ' In the order of the visible indexes set, so that each column lands at its own.
-            For Each c In Columns.OrderBy(Function(x) x.mIndex.GetValueOrDefault(-1))
+            For Each c In Columns
                 c.Apply()
                 CopyWidth(c.D, ins?.V)
                 c.T.Apply()
+            Next
+            ' Mono's grid puts a column given a taken display index after or before the one there by their indexes, so one by
+            ' one the visible indexes set land elsewhere: the columns that have one go to the end instead, in its order.
+            For Each c In Columns.Where(Function(x) x.mIndex.HasValue).OrderBy(Function(x) x.mIndex.Value)
+                For Each d In {c.D, c.I}
+                    If d?.DataGridView IsNot Nothing Then d.DisplayIndex = d.DataGridView.Columns.Count
+                Next
             Next
             ApplyHeaders()
             ApplyStyles()
