@@ -229,6 +229,13 @@ Namespace Xceed.Grid
                 CopyWidth(c.D, ins?.V)
                 c.T.Apply()
             Next
+            ' Mono's grid puts a column given a taken display index after or before the one there by their indexes, so one by
+            ' one the visible indexes set land elsewhere: the columns that have one go to the end instead, in its order.
+            For Each c In Columns.Where(Function(x) x.mIndex.HasValue).OrderBy(Function(x) x.mIndex.Value)
+                For Each d In {c.D, c.I}
+                    If d?.DataGridView IsNot Nothing Then d.DisplayIndex = d.DataGridView.Columns.Count
+                Next
+            Next
             ApplyHeaders()
             ApplyStyles()
             RaiseEvent DataRowsChanged(Me, EventArgs.Empty)
