@@ -102,12 +102,29 @@ Public Class Lithology
         End If
         ' Struct_ID holds the owner: the well's ID in tblWellpathFormation, the structure's in tblStructFormation.
         Table.Columns("Struct_ID").DefaultValue = owner
-        Dim grid As New DataGridView With {.Dock = DockStyle.Fill, .DataSource = Table}
+        ' The grid holds the formations unbound (Mono's DataGridView adds a bound table's new row twice and types into the
+        ' second one's key); Save writes its rows back: cells never typed into keep the column's default, removed rows are deleted.
+        Dim grid As New DataGridView With {.Dock = DockStyle.Fill}
+        For Each c As DataColumn In Table.Columns
+            grid.Columns.Add(New DataGridViewTextBoxColumn With {.Name = c.ColumnName, .ValueType = c.DataType, .ReadOnly = c.AutoIncrement})
+        Next
+        For Each r As DataRow In Table.Rows
+            grid.Rows(grid.Rows.Add(r.ItemArray)).Tag = r
+        Next
         Dim btnSave As New Button With {.Text = "Save", .Dock = DockStyle.Bottom}
         AddHandler btnSave.Click, Sub()
                                       grid.EndEdit()
-                                      ' A row still being edited holds its values as proposed: they are ended, but for the new row's.
-                                      If grid.CurrentRow IsNot Nothing AndAlso Not grid.CurrentRow.IsNewRow Then CType(grid.CurrentRow.DataBoundItem, DataRowView).EndEdit()
+                                      Dim kept = grid.Rows.Cast(Of DataGridViewRow).Where(Function(g) Not g.IsNewRow).ToList
+                                      For Each r As DataRow In Table.Rows.Cast(Of DataRow).Where(Function(t) Not kept.Any(Function(g) g.Tag Is t)).ToList
+                                          r.Delete()
+                                      Next
+                                      For Each g As DataGridViewRow In kept
+                                          Dim r As DataRow = If(g.Tag, Table.NewRow)
+                                          For Each c As DataColumn In Table.Columns
+                                              If Not c.AutoIncrement AndAlso g.Cells(c.ColumnName).Value IsNot Nothing Then r(c) = g.Cells(c.ColumnName).Value
+                                          Next
+                                          If r.RowState = DataRowState.Detached Then Table.Rows.Add(r)
+                                      Next
                                       save()
                                       DialogResult = DialogResult.OK
                                   End Sub

@@ -355,9 +355,10 @@ Public Class CurveJobTests
     End Sub
 
     ''' <summary>
-    ''' Job 26: Lithology on well A's tree menu (well A the work curve) opens its formations; a formation typed in from
-    ''' 1200 to 1500 ft and saved is read back from the file with the well, and the lithology shown with the work curve
-    ''' spans it; its top typed over in the editor's grid and saved while the row is still being edited is saved too.
+    ''' Job 26: Lithology on well A's tree menu (well A the work curve) opens its empty formations; two formations typed
+    ''' into the grid's new row one after the other (1200 to 1500 ft, 1500 to 1800 ft) and saved are read back from the file
+    ''' with the well, and the lithology shown with the work curve spans them; a top typed over in the editor's grid and
+    ''' saved while the row is still being edited is saved too.
     ''' </summary>
     <Fact>
     Public Sub LithologyOfTheCurveIsSavedAndShown()
@@ -368,18 +369,22 @@ Public Class CurveJobTests
             indexCurrentCurve = "3" : Lithology_Data.WellID = 3
             Using New Answering(p).Answer(Of Lithology)(
                       Sub(l)
-                          Dim t As DataTable = CType(l.Controls.OfType(Of DataGridView).Single.DataSource, DataTable)
-                          Dim r As DataRow = t.NewRow
-                          r("Name") = "Sand A" : r("Top") = 1200 : r("Bottom") = 1500
-                          t.Rows.Add(r)
+                          Dim g As DataGridView = l.Controls.OfType(Of DataGridView).Single
+                          For Each formation In {({"Sand A", "1200", "1500"}), ({"Shale B", "1500", "1800"})}
+                              Dim row As Integer = g.NewRowIndex
+                              For i As Integer = 0 To 2
+                                  g.CurrentCell = g.Rows(row).Cells({"Name", "Top", "Bottom"}(i)) : g.BeginEdit(True) : g.EditingControl.Text = formation(i)
+                              Next
+                          Next
                           l.Controls.OfType(Of Button).Single.PerformClick()
                       End Sub)
                 f.mnuWorkLithology.PerformClick()
             End Using
             Assert.Equal(1200, Lithology_Data.MinD)
-            Assert.Equal(1500, Lithology_Data.MaxD)
+            Assert.Equal(1800, Lithology_Data.MaxD)
             f.OpenHawkEyeFile(file)
-            Assert.Equal("Sand A", CStr(Rows("SELECT Name FROM tblWellpathFormation WHERE Struct_ID = 3").Single()(0)))
+            Assert.Equal({"Sand A|1200|1500", "Shale B|1500|1800"},
+                         Rows("SELECT Name, [Top], Bottom FROM tblWellpathFormation WHERE Struct_ID = 3 ORDER BY [Top]").Select(Function(r) r(0) & "|" & r(1) & "|" & r(2)))
             ' Its top typed over in the grid and saved at once, the row still being edited.
             CurContextCurve = 3
             Using New Answering(p).Answer(Of Lithology)(
@@ -390,7 +395,7 @@ Public Class CurveJobTests
                       End Sub)
                 f.mnuWorkLithology.PerformClick()
             End Using
-            Assert.Equal(1250, CDbl(Rows("SELECT [Top] FROM tblWellpathFormation WHERE Struct_ID = 3").Single()(0)))
+            Assert.Equal(1250, CDbl(Rows("SELECT [Top] FROM tblWellpathFormation WHERE Struct_ID = 3 AND Name = 'Sand A'").Single()(0)))
         End Using
     End Sub
     ''' <summary>
