@@ -22,7 +22,7 @@ Partial Public Class Form3D
     ''' <summary>The paths the load relies on before anything else runs.</summary>
     Private Sub LoadCriticalThings()
         RootFilePath = Path.Combine(ApplicationPath, "Database", "Standard.hawkeye.mdf")
-        DefaultGridPath = Path.Combine(ApplicationPath, "Grid Template", "GridDefault.grd")
+        DefaultGridPath = Path.Combine(ApplicationPath, "Default Templates", "GridDefault.grd")
         DefaultGridPlanPath = Path.Combine(ApplicationPath, "Grid Template", "GridPlanDefault.grd")
         strAccess97 = strSQLLocalDB
     End Sub

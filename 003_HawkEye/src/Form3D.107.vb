@@ -137,9 +137,10 @@ Partial Public Class Form3D
         End Try
     End Sub
 
-    ''' <summary>Reads the survey grid template (Filename, else GridTemplateFile): "`" lines are grid styles, the others column settings.</summary>
+    ''' <summary>Reads the survey grid template (Filename, else GridTemplateFile, else the shipped DefaultGridPath until Grid Manager keeps one): "`" lines are grid styles, the others column settings.</summary>
     Private Sub GridHeader(ByVal Filename As String)
         If Filename = "" Then Filename = GridTemplateFile
+        If Not File.Exists(Filename) Then Filename = DefaultGridPath
         If Not File.Exists(Filename) Then Exit Sub
         Dim lines() As String = File.ReadAllLines(Filename).Where(Function(l) l <> "").ToArray
         HeadCol = lines.Where(Function(l) Not l.StartsWith("`")).ToArray

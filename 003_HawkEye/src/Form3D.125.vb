@@ -14,6 +14,7 @@ Partial Public Class Form3D
             s.BHAno = If(IsDBNull(r("BHANo")), 0, r("BHANo"))
             Dim marks() As String = If(IsDBNull(r("ISCWSATYPE")), "", CStr(r("ISCWSATYPE"))).Split("|"c)
             If marks.Length = 4 Then s.XVSPMarks = Val(marks(0)) : s.YVSPMarks = Val(marks(1)) : s.XTopViewMarks = Val(marks(2)) : s.YTopViewMarks = Val(marks(3))
+            s.Count = Stations.Count + 1
             Stations.Add(s)
         Next
     End Sub

@@ -345,7 +345,7 @@ Partial Public Class Form3D
                     ' with the default grid before the grid is reformatted from it.
                     CurProject.GridSettings = ""
                     Dim strFileLabel As String = GetSetting(strAppName, "Templates", "Grid Template", GridTemplateFile)
-                    File.WriteAllBytes(strFileLabel, File.ReadAllBytes(DefaultGridPath))
+                    File.Copy(DefaultGridPath, strFileLabel, True)
                     FormatGrid(False, strFileLabel)
             End Select
         Catch ex As Exception

@@ -66,7 +66,7 @@ Public Class CurveJobTests
     ''' Job 43: in the survey grid of well A the user adds a survey at the end, inserts one above the fourth row,
     ''' deletes the second row and types a new Inc at 1300 ft, then deletes the last row from its selector's menu (reached after
     ''' the cell's click), adds it again and deletes the last two rows picked from the last one's menu; Save Data keeps them in the
-    ''' file, and the file opened again shows the curve so edited.
+    ''' file, and the file opened again shows the curve so edited, its stations numbered 1..n (the grid's No.).
     ''' </summary>
     <Fact>
     Public Sub SurveyGridEditsAreReadBackAfterReopening()
@@ -98,6 +98,7 @@ Public Class CurveJobTests
             f.OpenHawkEyeFile(file)
             Assert.Equal({0.0, 1000, 1150, 1300, 1600, 2000, 2500}, CurXSurveys("3").XSurvey.Select(Function(s) s.MD).ToArray)
             Assert.Equal(4.5, CurXSurveys("3").XSurvey(2).Inc, 6)
+            Assert.Equal(Enumerable.Range(1, 7), CurXSurveys("3").XSurvey.Select(Function(s) s.Count))
             Assert.Equal(10, CurXSurveys("3").XSurvey(3).Inc, 6)
             Assert.Equal(7, Rows("SELECT MD FROM SURVEYS WHERE Well_ID = 3").Length)
         End Using

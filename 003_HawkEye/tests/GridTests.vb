@@ -4,7 +4,7 @@ Imports Surveys
 
 ''' <summary>The well-data grid of Form3D, set up as the start sets it, showing the curve chosen in the tree.</summary>
 Public Class GridTests
-    ''' <summary>Form3D with its engine, grid and grid template as Form3D_Load sets them up, in an open project, showing a vertical curve with stations every 1000 ft from 0 (three unless told).</summary>
+    ''' <summary>Form3D with its engine, grid and grid template paths as Form3D_Load sets them up, in an open project, showing a vertical curve with stations every 1000 ft from 0 (three unless told).</summary>
     Private Shared Function ShowCurve(ByRef v As DataGridView, Optional ByVal Stations As Integer = 3) As Form3D
         GeneralModule.LENUNIT = True
         GeneralModule.ApplicationPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(IO.Path.DirectorySeparatorChar)
@@ -12,6 +12,7 @@ Public Class GridTests
         CurXSurveys.Clear() : CurProject = New clsProject
         indexWorkCurve = -1 : indexProposalCurve = -1 : indexCurrentCurve = -1
         Dim f As New Form3D With {.GridTemplateFile = ApplicationPath & "\Grid Template\GridDefault.grd"}, empty As New XSurv
+        GetType(Form3D).GetMethod("LoadCriticalThings", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, Nothing)
         TVEngineSettings(f, f.Picture0) : f.CreateSceneObjects()
         empty.AddRow(0, 0, 0, 0, "", "", "")
         f.GridWellData.DataSource = empty.XSurvey
@@ -67,6 +68,29 @@ Public Class GridTests
             Assert.Equal(1000, CurXSurveys("1").XSurvey(1).MD)
             Assert.Equal(0, CurXSurveys("1").XSurvey(1).Inc)
             Assert.False(CurXSurveys("1").IsModified)
+        End Using
+    End Sub
+
+    ''' <summary>Reset Columns after Grid Manager's OK with two columns unticked: the grid shows them again, as the shipped template does.</summary>
+    <Fact>
+    Public Sub ResetColumnsShowsTheColumnsThatGridManagerHid()
+        Dim v As DataGridView = Nothing
+        Using f As Form3D = ShowCurve(v)
+            Try
+                LT_Viewer.frm3D = f
+                Using m As New GridManager
+                    m.Show()
+                    For Each c As String In {"NS", "EW"}
+                        m.lstColumns.SetItemChecked(f.GridWellData.Columns.IndexOf(c), False)
+                    Next
+                    m.btnOK.PerformClick()
+                End Using
+                Assert.False(v.Columns("NS").Visible Or v.Columns("EW").Visible)
+                f.ResetColumns.PerformClick()
+                Assert.True(v.Columns("NS").Visible And v.Columns("EW").Visible)
+            Finally
+                IO.File.Delete(f.GridTemplateFile)
+            End Try
         End Using
     End Sub
 
