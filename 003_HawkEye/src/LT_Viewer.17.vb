@@ -417,6 +417,8 @@ Partial Module LT_Viewer
         Finally
             blnDeletingRows = False
         End Try
+        ' The survey grid showing this curve is bound to its station list, which does not tell it of the stations just loaded.
+        If CStr(frm3D.GridWellData.Tag) = CStr(CurveID) Then frm3D.FillGrids(CurveID)
 
     End Sub
 

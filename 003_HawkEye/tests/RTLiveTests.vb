@@ -64,7 +64,8 @@ Public Class RTLiveTests
 
     ''' <summary>
     ''' Job 56: while the viewer runs, the time log grows in the store and the trajectory gets a station; a read of the
-    ''' thread timer and a tick of the form's timer show the newest row's hole depth and add the station to the work curve.
+    ''' thread timer and a tick of the form's timer show the newest row's hole depth and add the station to the work curve
+    ''' and to the survey grid that shows it.
     ''' </summary>
     <Fact>
     Public Sub LiveLoopShowsWhatArrivesInTheStore()
@@ -81,6 +82,8 @@ Public Class RTLiveTests
             Assert.Equal("2151.00", j.Form.txtHoleDepth2.Text)
             Dim s As Survey = CurXSurveys(indexWorkCurve).XSurvey.Cast(Of Survey).Last
             Assert.Equal({2100.0, 12, 52}, {s.MD, s.Inc, s.Azm})
+            Dim v As Windows.Forms.DataGridView = j.Form.GridWellData.Controls.OfType(Of Windows.Forms.DataGridView).First(Function(g) g.DataSource Is CurXSurveys(indexWorkCurve).XSurvey)
+            Assert.Equal(2100.0, CDbl(v.Rows(v.Rows.Count - 1).Cells("MD").Value))
         End Using
     End Sub
 
