@@ -56,9 +56,12 @@ Partial Module LT_Viewer
                         ' istaReadConfig stays False and nothing is queued.
                         If CurXSurveys.IsContain(Index) Then
                             Dim last_Survey As Integer = CurXSurveys(CStr(Index)).XSurvey.Count - 1
-                            MD_RT = CurXSurveys(CStr(Index)).XSurvey(last_Survey).MD
-                            IncHaveChanged = CurXSurveys(CStr(Index)).XSurvey(last_Survey).Inc
-                            AzmHaveChanged = CurXSurveys(CStr(Index)).XSurvey(last_Survey).Azm
+                            ' A curve that has no station yet (as Retrieve Real Time Curve makes it) takes them all.
+                            If last_Survey >= 0 Then
+                                MD_RT = CurXSurveys(CStr(Index)).XSurvey(last_Survey).MD
+                                IncHaveChanged = CurXSurveys(CStr(Index)).XSurvey(last_Survey).Inc
+                                AzmHaveChanged = CurXSurveys(CStr(Index)).XSurvey(last_Survey).Azm
+                            End If
                             Dim index_measure_md As Integer = 0
                             Dim index_traj_MDIssued As Integer = -1
 

@@ -146,17 +146,7 @@ Public Class RTJobTests
                 Assert.True(j.Load())
                 Assert.Equal({"-1", "WB-7", "dd"}, {LT_Viewer.curJob.trajuid, LT_Viewer.curJob.wellboreIdOnSurcon, NAVSurconWellbore.UN})
 
-                Dim slot = All(j.Form.SmartTreeView1.Items).First(Function(n) Convert.ToString(n.Tag).StartsWith("SLO"))
-                GetType(Form3D).GetMethod("SmartTreeView1_ItemMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(j.Form,
-                    {j.Form.SmartTreeView1, New Xceed.SmartUI.SmartItemMouseEventArgs(slot, New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Right, 1, 0, 0, 0))})
-                Dim retrieve = j.Form.SmartTreeView1.ContextMenuStrip.Items("mnuRetrieveRealTimeCurve")
-                Assert.True(retrieve.Available)
-                j.Answer = "Yes"
-                Using ok As New Windows.Forms.Timer With {.Interval = 50}
-                    AddHandler ok.Tick, Sub() Windows.Forms.Application.OpenForms.OfType(Of AddNewWellPath).ToList.ForEach(Sub(d) d.btnOK.PerformClick())
-                    ok.Start()
-                    retrieve.PerformClick()
-                End Using
+                RetrieveRealTimeCurve(j)
                 Dim curve As XSurv = CurXSurveys(indexWorkCurve)
                 Assert.Equal({"-1", "0"}, {curve.TrajUid, CStr(curve.XSurvey.Count)})
 
@@ -190,6 +180,51 @@ Public Class RTJobTests
             surcon.Close()
             File.Delete(data)
         End Try
+    End Sub
+
+    ''' <summary>The slot's menu as a right click on the job's slot opens it: Retrieve Real Time Curve, answered Yes, its new curve's dialog confirmed.</summary>
+    Private Shared Sub RetrieveRealTimeCurve(ByVal j As RTJobFixture)
+        Dim slot = All(j.Form.SmartTreeView1.Items).First(Function(n) Convert.ToString(n.Tag).StartsWith("SLO"))
+        GetType(Form3D).GetMethod("SmartTreeView1_ItemMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(j.Form,
+            {j.Form.SmartTreeView1, New Xceed.SmartUI.SmartItemMouseEventArgs(slot, New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Right, 1, 0, 0, 0))})
+        Dim retrieve = j.Form.SmartTreeView1.ContextMenuStrip.Items("mnuRetrieveRealTimeCurve")
+        Assert.True(retrieve.Available)
+        j.Answer = "Yes"
+        Using ok As New Windows.Forms.Timer With {.Interval = 50}
+            AddHandler ok.Tick, Sub() Windows.Forms.Application.OpenForms.OfType(Of AddNewWellPath).ToList.ForEach(Sub(d) d.btnOK.PerformClick())
+            ok.Start()
+            retrieve.PerformClick()
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 6 in HawkEye RT on a job that follows the store's trajectory: Retrieve Real Time Curve on the job's slot adds a
+    ''' work curve on that trajectory; the live loop's next read (the thread timer's minute, then the form's timer) fills it
+    ''' with the trajectory's stations, and the read after takes a station the store gets, with no exception logged.
+    ''' </summary>
+    <Fact>
+    Public Sub RetrievedCurveTakesTheStoresTrajectory()
+        Using j As New RTJobFixture
+            j.SignIn("dd1", "secret")
+            Assert.True(j.Load())
+            RetrieveRealTimeCurve(j)
+            Dim curve As XSurv = CurXSurveys(indexWorkCurve)
+            Assert.Equal({"B-RT1", "T-RT1", "0"}, {curve.WellboreUid, curve.TrajUid, CStr(curve.XSurvey.Count)})
+            Dim log As String = Path.Combine(ApplicationPath, "HawkEye_Exceptions.log")
+            Dim logged As Integer = If(File.Exists(log), File.ReadAllText(log).Length, 0)
+            Dim read = Sub()
+                           LT_Viewer.intTimer1Thread = 59
+                           LT_Viewer.OnTimer1ThreadEvent(Nothing, Nothing)
+                           NavLiveTests.Tick(j.Form.Timer12)
+                       End Sub
+            read()
+            Assert.Equal({0, 0, 0, 1000, 2.5, 45, 2000, 10, 50}, curve.XSurvey.Cast(Of Survey).SelectMany(Function(s) {s.MD, s.Inc, s.Azm}))
+            Dim traj As String = Path.Combine(j.Folder, "witsml", "trajectory", "W-RT1", "B-RT1", "T-RT1.xml")
+            File.WriteAllText(traj, File.ReadAllText(traj).Replace("<commonData>", "<trajectoryStation uid=""S3""><md uom=""ft"">2100</md><incl uom=""dega"">12</incl><azi uom=""dega"">52</azi></trajectoryStation><commonData>"))
+            read()
+            Assert.Equal({2000, 2100}, curve.XSurvey.Cast(Of Survey).Skip(2).Select(Function(s) s.MD))
+            Assert.DoesNotContain("out of range", If(File.Exists(log), File.ReadAllText(log).Substring(logged), ""))
+        End Using
     End Sub
 
     Private Shared Iterator Function All(ByVal Items As Xceed.SmartUI.SmartItemCollection) As IEnumerable(Of Xceed.SmartUI.SmartItem)
