@@ -43,12 +43,12 @@ Partial Public Class Form3D
             txtRow1.TextBox.Font = fntBold
             Dim iSurveyNumber As Integer = -1
             If curWellID > 0 AndAlso CurXSurveys.IsContain(curWellID) Then
-                For SurveyIndex As Integer = 0 To CurXSurveys(curWellID).XSurvey.Count - 1
+                For SurveyIndex As Integer = 0 To CurXSurveys(CStr(curWellID)).XSurvey.Count - 1
                     ' This picks the first station whose MD is at or beyond the tagged MD. Both
                     ' sides are rounded to 4 places, so values that differ only by floating-point
                     ' noise still match. No match, or a curWellID of 0 or less, leaves -1 and the
                     ' "Point Data:" heading.
-                    If Math.Round(CurXSurveys(curWellID).XSurvey(SurveyIndex).MD, 4) >= Math.Round(CDbl(strTagArray(2)), 4) Then
+                    If Math.Round(CurXSurveys(CStr(curWellID)).XSurvey(SurveyIndex).MD, 4) >= Math.Round(CDbl(strTagArray(2)), 4) Then
                         iSurveyNumber = SurveyIndex
                         Exit For
                     End If

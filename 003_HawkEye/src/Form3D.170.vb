@@ -57,10 +57,10 @@ Partial Public Class Form3D
         Next
     End Sub
 
-    ''' <summary>Stores Argb as curve IndexCurve's line colour (-ARGB) and recolours its tube.</summary>
-    Public Sub ChangeSurveyColor(ByVal IndexCurve As Integer, ByVal Argb As Integer)
-        If IndexCurve < 1 OrElse IndexCurve > CurXSurveys.Count Then Exit Sub
-        Dim xs As XSurv = CurXSurveys(IndexCurve)
+    ''' <summary>Stores Argb as curve CurveID's line colour (-ARGB) and recolours its tube.</summary>
+    Public Sub ChangeSurveyColor(ByVal CurveID As Integer, ByVal Argb As Integer)
+        If Not CurXSurveys.IsContain(CurveID) Then Exit Sub
+        Dim xs As XSurv = CurXSurveys(CStr(CurveID))
         xs.LineColor = -Argb
         CreateWellPath("waterfall_color.bmp", 0, 0, 0, True, CInt(xs.SurveyID), False, False, True, 0, False)
     End Sub

@@ -17,13 +17,13 @@ Partial Public Class Form3D
         Next
     End Sub
 
-    ''' <summary>Indexes in CurXSurveys of the SSES curves (RootPlanID -1 TOT, -2 TCL, -3 BOT); 0 where none.</summary>
+    ''' <summary>IDs of the SSES curves (RootPlanID -1 TOT, -2 TCL, -3 BOT); 0 where none.</summary>
     Public Function Search_SSES_Curves() As Integer()
         Dim ids(2) As Integer
         If CurXSurveys IsNot Nothing Then
             For k As Integer = 1 To CurXSurveys.Count
                 Dim r As Integer = CurXSurveys(k).RootPlanID
-                If r <= -1 AndAlso r >= -3 AndAlso Not CurXSurveys(k).IsDeleted Then ids(-r - 1) = k
+                If r <= -1 AndAlso r >= -3 AndAlso Not CurXSurveys(k).IsDeleted Then ids(-r - 1) = CurXSurveys(k).Well_ID
             Next
         End If
         HaveSSESCurves = ids(0) > 0 OrElse ids(1) > 0 OrElse ids(2) > 0

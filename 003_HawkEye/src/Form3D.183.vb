@@ -13,7 +13,7 @@ Partial Public Class Form3D
     Public Function BOTProjection_SSES(ByVal intProj As Integer, ByVal IndexCurve As Integer, ByVal blnWorkCurve As Boolean, ByVal ExtAfter As Double,
                                        ByVal MinDLS1 As Double, ByVal MinDLS2 As Double, ByVal MinDist As String, ByVal DLS1 As String, ByVal DLS2 As String, ByVal Tangent As String) As Boolean
         If IndexCurve <= 0 OrElse curXProjections Is Nothing OrElse Not curXProjections.IsContain(CStr(intProj)) OrElse Not CurXSurveys.IsContain(IndexCurve) Then Return False
-        Dim p As XSurv = curXProjections(CStr(intProj)), t As XSurv = CurXSurveys(IndexCurve)
+        Dim p As XSurv = curXProjections(CStr(intProj)), t As XSurv = CurXSurveys(CStr(IndexCurve))
         If p.XSurvey.Count = 0 OrElse t.XSurvey Is Nothing OrElse t.XSurvey.Count < 2 Then Return False
         Dim idx As Integer = 0, st As InfoStation = Nothing
         CalculateCurrentNED(True, p.XSurvey(0).MD + Val(MinDist), idx, st, t.XSurvey, t, True)

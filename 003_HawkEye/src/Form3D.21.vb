@@ -100,7 +100,7 @@ Partial Public Class Form3D
 
                                         If arrCurve(intNumberOfTargets) <> Nothing Then
                                             If arrCurve(intNumberOfTargets) = CollisionCurve(9) Then
-                                                ThisBtn.BackColor = Color.FromArgb(-CurXSurveys(arrCurve(intNumberOfTargets)).LineColor)
+                                                ThisBtn.BackColor = Color.FromArgb(-CurXSurveys(CStr(arrCurve(intNumberOfTargets))).LineColor)
                                                 ThisBtn.ForeColor = Color.White
                                                 Exit For
                                             End If

@@ -92,7 +92,7 @@ Partial Public Class Form3D
                                                 If arrCurve(tempvalue) = CollisionCurve(9) Then
                                                     ' LineColor is negated to get the ARGB value passed
                                                     ' to Color.FromArgb.
-                                                    tmpBtn.BackColor = Color.FromArgb(-CurXSurveys(arrCurve(tempvalue)).LineColor)
+                                                    tmpBtn.BackColor = Color.FromArgb(-CurXSurveys(CStr(arrCurve(tempvalue))).LineColor)
                                                     tmpBtn.ForeColor = Color.White
                                                     Exit For
                                                 End If

@@ -228,7 +228,7 @@ Partial Public Class Form3D
                 rbAppendtoThisCurve.Enabled = False
                 Exit Sub
             End If
-            CopiedCurveType = CurXSurveys(CopiedCurveID).SurveyType
+            CopiedCurveType = CurXSurveys(CStr(CopiedCurveID)).SurveyType
             EnablerbPasteAndAppendToCurve()
             OnOffPasteForSlotAndNewCurve()
         Catch ex As Exception

@@ -127,7 +127,7 @@ Partial Public Class Form3D
 			' tie at TVD PotentialKOP with zero offsets.
 			If Me.radWellPath.Checked Then
 				Dim tmpXSurv As New XSurv
-				xLookforMD(0, CurXSurveys(iExtBef), PotentialKOP, tmpXSurv)
+				xLookforMD(0, CurXSurveys(CStr(iExtBef)), PotentialKOP, tmpXSurv)
 				With xScratchcurve.XSurvey.Item(xScratchcurve.XSurvey.Count - 1)
 					MDTemp = Math.Round(.MD, 2)
 					INCTemp = Math.Round(.Inc, 2)

@@ -433,11 +433,11 @@ Partial Public Class Form3D
                     Case 7
                         TextRow1.Text = curXProjections(indexCurve).Curvename + " to the curve : " + CurXSurveys(indexProposalCurve).Curvename
                     Case 11
-                        TextRow1.Text = curXProjections(indexCurve).Curvename + " to the curve : " + CurXSurveys(ID_SSES(0)).Curvename
+                        TextRow1.Text = curXProjections(indexCurve).Curvename + " to the curve : " + CurXSurveys(CStr(ID_SSES(0))).Curvename
                     Case 12
-                        TextRow1.Text = curXProjections(indexCurve).Curvename + " to the curve : " + CurXSurveys(ID_SSES(1)).Curvename
+                        TextRow1.Text = curXProjections(indexCurve).Curvename + " to the curve : " + CurXSurveys(CStr(ID_SSES(1))).Curvename
                     Case 13
-                        TextRow1.Text = curXProjections(indexCurve).Curvename + " to the curve : " + CurXSurveys(ID_SSES(2)).Curvename
+                        TextRow1.Text = curXProjections(indexCurve).Curvename + " to the curve : " + CurXSurveys(CStr(ID_SSES(2))).Curvename
                     Case Else
                         TextRow1.Text = curXProjections(indexCurve).Curvename + " of the curve : " + CurXSurveys(indexCurrentCurve).Curvename
                 End Select

@@ -494,23 +494,23 @@ Partial Public Class Form3D
     Private Sub UpdateCasingTable(ByVal WellID As Integer)
         ' Nothing is saved for a well with no casing entry or with unmodified casings.
         If Not curXCasings.IsContain(WellID) Then Exit Sub
-        If Not curXCasings(WellID).IsModified Then Exit Sub
+        If Not curXCasings(CStr(WellID)).IsModified Then Exit Sub
 
         TblWellPathCasingTableAdapter.Connection.ConnectionString = ConnectString
         TblWellPathCasingTableAdapter.ClearBeforeFill = True
         TblWellPathCasingTableAdapter.FillByWellID(DataSet_Target.tblWellPathCasing, CInt(WellID))
-        Dim nsurv As Integer = curXCasings(WellID).XSurvey.Count
+        Dim nsurv As Integer = curXCasings(CStr(WellID)).XSurvey.Count
         Dim I As Integer = -1
         ' Casing stations come in groups of four per casing. The fourth of each group (index 3, 7,
         ' 11, ...) holds the marks, which are written to the casing rows in order. Casings beyond
         ' the loaded rows are skipped.
-        If curXCasings(WellID).XSurvey IsNot Nothing AndAlso nsurv > 3 Then
+        If curXCasings(CStr(WellID)).XSurvey IsNot Nothing AndAlso nsurv > 3 Then
             For X As Integer = 3 To nsurv - 1 Step 4
                 I = I + 1
                 If I > DataSet_Target.tblWellPathCasing.Rows.Count - 1 Then Exit For
                 Dim DRcasing As System.Data.DataRow = DataSet_Target.tblWellPathCasing.Rows(I)
 
-                Dim sur As Surveys.Survey = curXCasings(WellID).XSurvey(X)
+                Dim sur As Surveys.Survey = curXCasings(CStr(WellID)).XSurvey(X)
                 ' Stored as "x|y`"; marks 12.5 and 300 give "12.5|300`".
                 DRcasing("extra_data") = CStr(sur.XVSPMarks) & "|" & sur.YVSPMarks & "`"
                 sur = Nothing

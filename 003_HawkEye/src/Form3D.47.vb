@@ -177,7 +177,7 @@ Partial Public Class Form3D
                         With DataSet_Target.AnnotationForCurves.Rows(curAnnoID)
                             .Item("Content") = CellValue
                             .Item("MD") = CurXSurveys(CStr(WellID)).XSurvey(curIndexRow).MD
-                            Dim curXsurvInfo As XSurv = CurXSurveys(.Item("WellID"))
+                            Dim curXsurvInfo As XSurv = CurXSurveys(CStr(.Item("WellID")))
                             Dim topMDAnno As Double = .Item("MD")
                             Dim TotalSurvey As Integer = 0
                             Dim stationInfo As InfoStation = Nothing
@@ -320,14 +320,14 @@ Partial Public Class Form3D
     Private Sub CheckFirstRow(CurveID As Integer,
                              ByVal CurrentValue As Double,
                              ByVal NewValue As Double)
-        Dim totalSurvey As Integer = CurXSurveys(CurveID).XSurvey.Count
+        Dim totalSurvey As Integer = CurXSurveys(CStr(CurveID)).XSurvey.Count
         Dim secondMD As Double = 0
         If totalSurvey > 1 Then
-            secondMD = CurXSurveys(CurveID).XSurvey(1).MD
+            secondMD = CurXSurveys(CStr(CurveID)).XSurvey(1).MD
             If NewValue >= secondMD Then
                 Dim Diff As Double = NewValue - CurrentValue
                 For i As Integer = totalSurvey - 1 To 1 Step -1
-                    CurXSurveys(CurveID).XSurvey(i).MD = CurXSurveys(CurveID).XSurvey(i).MD + Diff
+                    CurXSurveys(CStr(CurveID)).XSurvey(i).MD = CurXSurveys(CStr(CurveID)).XSurvey(i).MD + Diff
                 Next
             End If
         End If

@@ -300,7 +300,7 @@ Partial Public Class Form3D
             ' This works on curCheckBoxCurve and CurContextCurve, so both must point at the same
             ' curve before the call.
             curCheckBoxCurve.Checked = False
-            CurXSurveys(CurContextCurve).IsDeleted = True
+            CurXSurveys(CStr(CurContextCurve)).IsDeleted = True
             curCheckBoxCurve.Visible = False
             SurvinfoTableAdapter.Connection.ConnectionString = ConnectString
             SurvinfoTableAdapter.FillByWellID(Me.DataSet_Target.survinfo, CurContextCurve)
@@ -353,13 +353,13 @@ Partial Public Class Form3D
                 End If
             End If
 
-            If CurXSurveys(CurveID).CheckBoxCurve IsNot Nothing Then
-                CurXSurveys(CurveID).CheckBoxCurve.Checked = False
+            If CurXSurveys(CStr(CurveID)).CheckBoxCurve IsNot Nothing Then
+                CurXSurveys(CStr(CurveID)).CheckBoxCurve.Checked = False
             End If
-            CurXSurveys(CurveID).IsDeleted = True
+            CurXSurveys(CStr(CurveID)).IsDeleted = True
 
-            If CurXSurveys(CurveID).CheckBoxCurve IsNot Nothing Then
-                CurXSurveys(CurveID).CheckBoxCurve.Visible = False
+            If CurXSurveys(CStr(CurveID)).CheckBoxCurve IsNot Nothing Then
+                CurXSurveys(CStr(CurveID)).CheckBoxCurve.Visible = False
             End If
             SurvinfoTableAdapter.Connection.ConnectionString = ConnectString
             SurvinfoTableAdapter.FillByWellID(DataSet_Target.survinfo, CurveID)

@@ -65,14 +65,14 @@ Partial Public Class Form3D
                             Dim TieInSurveyID As Integer = CInt(strTieInfo(1))
                             ' The tie curve must hold at least one station; the last station's MD
                             ' is its end.
-                            Dim CurveEndMD As Double = CurXSurveys.Item(TieInSurveyID).XSurvey(CurXSurveys.Item(TieInSurveyID).XSurvey.Count - 1).MD
+                            Dim CurveEndMD As Double = CurXSurveys.Item(CStr(TieInSurveyID)).XSurvey(CurXSurveys.Item(CStr(TieInSurveyID)).XSurvey.Count - 1).MD
                             ' Clamps the edit to the curve's end, e.g. an entry of 2600 on a curve
                             ' ending at 2500 becomes 2500.
                             If SelectedMD > CurveEndMD Then SelectedMD = CurveEndMD
 
                             Dim TempXsurv As New Surveys.XSurv
                             Dim intlastShallowIndex As Integer = 0
-                            GeneralModule.xLookforMD(intlastShallowIndex, CurXSurveys.Item(TieInSurveyID), SelectedMD, TempXsurv)
+                            GeneralModule.xLookforMD(intlastShallowIndex, CurXSurveys.Item(CStr(TieInSurveyID)), SelectedMD, TempXsurv)
 
                             With xScratchcurve.XSurvey(xScratchcurve.XSurvey.Count - 1)
                                 ' MD, Inc, Azm, TVD, NS and EW are rounded to 2 decimals. Easting

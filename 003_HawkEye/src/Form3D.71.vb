@@ -506,8 +506,8 @@ Partial Public Class Form3D
                 startindex = 0
                 For i = 0 To .Rows.Count - 1
                     ' At least two survey stations are needed; otherwise no segment is tested.
-                    For survindex1 As Integer = 0 To CurXSurveys(CurveID).XSurvey.Count - 2
-                        With CurXSurveys(CurveID).XSurvey
+                    For survindex1 As Integer = 0 To CurXSurveys(CStr(CurveID)).XSurvey.Count - 2
+                        With CurXSurveys(CStr(CurveID)).XSurvey
                             NS1 = .Item(survindex1).NS
                             EW1 = -.Item(survindex1).EW
                             TVD1 = .Item(survindex1).SubSea
@@ -555,7 +555,7 @@ Partial Public Class Form3D
 
                     xScratchcurve = New XSurv
                     xScratchcurve.XSurvey.Clear()
-                    xLookForTVD(0, FirstEquivIndex, CurXSurveys(CurveID), arrTVD(intLatIndex), xScratchcurve)
+                    xLookForTVD(0, FirstEquivIndex, CurXSurveys(CStr(CurveID)), arrTVD(intLatIndex), xScratchcurve)
 
                     ' MD comes from the last station of the fresh scratch curve, rounded to 2
                     ' decimals.

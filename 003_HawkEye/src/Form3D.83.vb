@@ -323,16 +323,16 @@ Partial Public Class Form3D
 
                                 Dim survinfo As Dataset_Target.survinfoRow = tmpTable.survinfo.FindByWELL_ID(SurvWellId)
                                 If survinfo IsNot Nothing AndAlso Not Convert.IsDBNull(survinfo.Surveys) Then
-                                    Dim oldCount = CurXSurveys(SurvWellId).XSurvey.Count
+                                    Dim oldCount = CurXSurveys(CStr(SurvWellId)).XSurvey.Count
                                     ' The stored survey text is deserialized into the existing
                                     ' XSurvey list of that well.
-                                    Dim newSurveys As Boolean = DeserializeObject(survinfo.Surveys, CurXSurveys(SurvWellId).XSurvey)
-                                    Dim newCount = CurXSurveys(SurvWellId).XSurvey.Count
+                                    Dim newSurveys As Boolean = DeserializeObject(survinfo.Surveys, CurXSurveys(CStr(SurvWellId)).XSurvey)
+                                    Dim newCount = CurXSurveys(CStr(SurvWellId)).XSurvey.Count
 
-                                    CurXSurveys(SurvWellId).IsModified = True
+                                    CurXSurveys(CStr(SurvWellId)).IsModified = True
 
                                     'Reload surveys - we won't calculate VS
-                                    Xsurveycalculation(0, CurXSurveys(SurvWellId), CurXSurveys(SurvWellId).XSurvey.Count - 1, False, True)
+                                    Xsurveycalculation(0, CurXSurveys(CStr(SurvWellId)), CurXSurveys(CStr(SurvWellId)).XSurvey.Count - 1, False, True)
 
                                     frm3D.CreateWellPath("waterfall_color.bmp", 0, 0, 0, True, SurvWellId, False, False, False, 0, True)
 
@@ -384,8 +384,8 @@ Partial Public Class Form3D
         CurveChangeBySomeOne = False
         Try
             'Reload surveys - we won't calculate VS
-            CurXSurveys(CurveIDChanged).IsModified = True
-            Xsurveycalculation(0, CurXSurveys(CurveIDChanged), CurXSurveys(CurveIDChanged).XSurvey.Count - 1, False, True)
+            CurXSurveys(CStr(CurveIDChanged)).IsModified = True
+            Xsurveycalculation(0, CurXSurveys(CStr(CurveIDChanged)), CurXSurveys(CStr(CurveIDChanged)).XSurvey.Count - 1, False, True)
             CreateWellPath("waterfall_color.bmp", 0, 0, 0, True, CurveIDChanged, False, False, False, 0, True)
 
             ' Unlike ProcessOtherUserChangedData, this only clears the tie-in flag and does not

@@ -14,11 +14,11 @@ Partial Public Class Form3D
         Dim colMD As Integer = Array.FindIndex(head, Function(h) h = "MD" OrElse h.StartsWith("MD "))
         Dim cols() As Integer = names.Select(Function(n) Array.FindIndex(head, Function(h) h.StartsWith(n))).ToArray
         Dim ref As Integer = If(indexWorkCurve > 0, indexWorkCurve, indexProposalCurve)
-        If colMD < 0 OrElse cols.Max < 0 OrElse ref <= 0 OrElse Not CurXSurveys.IsContain(ref) OrElse CurXSurveys(ref).XSurvey.Count < 2 Then
+        If colMD < 0 OrElse cols.Max < 0 OrElse ref <= 0 OrElse Not CurXSurveys.IsContain(ref) OrElse CurXSurveys(CStr(ref)).XSurvey.Count < 2 Then
             If blnShowMessage Then MessageBox.Show("The file is not an SSES file (MD with TOT, TCL or BOT columns), or there is no curve to place it under.", "SSES")
             Return False
         End If
-        Dim refCurve As XSurv = CurXSurveys(ref), ids() As Integer = Search_SSES_Curves()
+        Dim refCurve As XSurv = CurXSurveys(CStr(ref)), ids() As Integer = Search_SSES_Curves()
         For k As Integer = 0 To 2
             If cols(k) < 0 Then Continue For
             ' The boundary's points (MD, NS, EW, TVD) under the reference curve.
@@ -40,7 +40,7 @@ Partial Public Class Form3D
                 sv.Add({sv(sv.Count - 1)(0) + md, inc, azm})
             Next
             If ids(k) > 0 Then
-                With CurXSurveys(ids(k))
+                With CurXSurveys(CStr(ids(k)))
                     .IsDeleted = True
                     If .CheckBoxCurve IsNot Nothing Then .CheckBoxCurve.Checked = False : .CheckBoxCurve.Visible = False
                 End With
@@ -52,7 +52,7 @@ Partial Public Class Form3D
             If id <= 0 Then Continue For
             GetInputFromWinsurv3D_UsingXSurv(CurProject.Project_ID, id, True, True, False, True, False)
             If Not CurXSurveys.IsContain(id) Then Continue For
-            With CurXSurveys(id)
+            With CurXSurveys(CStr(id))
                 For Each s() As Double In sv
                     .AddRow(s(0), s(1), s(2), 0, "", "", "")
                 Next

@@ -438,9 +438,9 @@ Partial Module LT_Viewer
                 count = Xtraj.trajectory(0).trajectoryStation.Count
 
                 'Test if it has trajectry
-                If RTWorkingCurveID > 0 AndAlso CurXSurveys.IsContain(RTWorkingCurveID) AndAlso CurXSurveys(RTWorkingCurveID).XSurvey IsNot Nothing Then
-                    Dim CountTraj As Integer = CurXSurveys(RTWorkingCurveID).XSurvey.Count
-                    Dim MaxDepth As Double = CurXSurveys(RTWorkingCurveID).XSurvey(CountTraj - 1).MD
+                If RTWorkingCurveID > 0 AndAlso CurXSurveys.IsContain(RTWorkingCurveID) AndAlso CurXSurveys(CStr(RTWorkingCurveID)).XSurvey IsNot Nothing Then
+                    Dim CountTraj As Integer = CurXSurveys(CStr(RTWorkingCurveID)).XSurvey.Count
+                    Dim MaxDepth As Double = CurXSurveys(CStr(RTWorkingCurveID)).XSurvey(CountTraj - 1).MD
                     With Xtraj.trajectory(0)
                         ' Stations may be listed shallow-to-deep or deep-to-shallow, so the deeper
                         ' end is taken as the second server's highest depth.

@@ -278,7 +278,7 @@ Partial Module LT_Viewer
     Function CheckSystemTrajectory(ByVal CurveID As Integer, ByVal ShowMessage As Boolean) As Boolean
         If intViewer <> TypeUsage.Field Then
             If LockSystemTrajectory Then
-                Dim xTraj As String = CurXSurveys(CurveID).TrajUid.ToUpper
+                Dim xTraj As String = CurXSurveys(CStr(CurveID)).TrajUid.ToUpper
                 If xTraj = " " Then Return False
                 If xTraj = "" Or xTraj = " " Then
                     Return False

@@ -516,7 +516,7 @@ Partial Module NAV_Module
             If GeneralModule.JustAddedSurvey Then
                 If Not GeneralModule.NAV_WellIDHasChange = -1 Then
                     ' The curve is marked modified before its settings are saved.
-                    CurXSurveys(GeneralModule.NAV_WellIDHasChange).IsModified = True
+                    CurXSurveys(CStr(GeneralModule.NAV_WellIDHasChange)).IsModified = True
 
                     frm3D.SaveSettingForEachCurve()
 
@@ -528,8 +528,8 @@ Partial Module NAV_Module
                     End Using
 
 
-                    RT_LogChange("SurvInfo", Now(), GeneralModule.NAV_WellIDHasChange, CurXSurveys(GeneralModule.NAV_WellIDHasChange).Curvename, 1, "Manually added new survey")
-                    RT_LogChange("Surveys", Now(), GeneralModule.NAV_WellIDHasChange, CurXSurveys(GeneralModule.NAV_WellIDHasChange).Curvename, 1, "Manually added new survey")
+                    RT_LogChange("SurvInfo", Now(), GeneralModule.NAV_WellIDHasChange, CurXSurveys(CStr(GeneralModule.NAV_WellIDHasChange)).Curvename, 1, "Manually added new survey")
+                    RT_LogChange("Surveys", Now(), GeneralModule.NAV_WellIDHasChange, CurXSurveys(CStr(GeneralModule.NAV_WellIDHasChange)).Curvename, 1, "Manually added new survey")
 
                     ' Only the working curve's projection is reshot. It starts from the
                     ' second-last virtual station when there are at least two, and otherwise from

@@ -96,7 +96,7 @@ Public Module Proximity
 
     ''' <summary>The least distance from a point (x east, y TVD, z north) to a loaded curve.</summary>
     Public Function PointoCurve(ByVal CurveIndex As Integer, ByVal Point As D3DVECTOR) As mindist
-        Dim m As mindist = NearestOnStations(CurXSurveys(CurveIndex).XSurvey, Point.z, Point.x, Point.y)
+        Dim m As mindist = NearestOnStations(CurXSurveys(CStr(CurveIndex)).XSurvey, Point.z, Point.x, Point.y)
         m.ToCurve = CurveIndex
         Return m
     End Function
@@ -222,8 +222,8 @@ Public Module Proximity
     ''' <summary>Up/down and left/right of each station of the work curve from the plan, kept in the stations (Upordown, LeftorRight).</summary>
     Public Sub CalculateUDLRForGrid(ByVal WorkCurve As Integer, ByVal PlanCurve As Integer)
         If Not CurXSurveys.IsContain(WorkCurve) OrElse Not CurXSurveys.IsContain(PlanCurve) Then Exit Sub
-        Dim plan As SurveyCollection = CurXSurveys(PlanCurve).XSurvey
-        For Each s As Survey In CurXSurveys(WorkCurve).XSurvey
+        Dim plan As SurveyCollection = CurXSurveys(CStr(PlanCurve)).XSurvey
+        For Each s As Survey In CurXSurveys(CStr(WorkCurve)).XSurvey
             Dim m As mindist = NearestOnStations(plan, s.NS, s.EW, s.TVD)
             s.Upordown = -m.ud
             s.LeftorRight = -m.lr

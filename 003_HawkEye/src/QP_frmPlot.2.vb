@@ -15,11 +15,11 @@ Partial Public Class QP_frmPlot
     Public Sub ShowJobForm(ByVal intWellID As Integer)
 
         Dim fm As New JobInformation
-        fm.CurveName = CurXSurveys.Item(intWellID).Curvename
-        fm.CurrentJobNo = CurXSurveys.Item(intWellID).Jobno
-        Dim strold As String = CurXSurveys.Item(intWellID).Jobno
+        fm.CurveName = CurXSurveys.Item(CStr(intWellID)).Curvename
+        fm.CurrentJobNo = CurXSurveys.Item(CStr(intWellID)).Jobno
+        Dim strold As String = CurXSurveys.Item(CStr(intWellID)).Jobno
         If fm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-            frm3D.ChangeJobNo(CurXSurveys.Item(intWellID).Jobno, fm.CurrentJobNo, fm.listBHANo, intWellID)
+            frm3D.ChangeJobNo(CurXSurveys.Item(CStr(intWellID)).Jobno, fm.CurrentJobNo, fm.listBHANo, intWellID)
 
 
         End If
@@ -27,7 +27,7 @@ Partial Public Class QP_frmPlot
         'Here what we want to do is to check whether the jobno has been changed by the frmJOb or not
         ' If it was changed, then change BHA No according to the new job that is selected by the user 
         frm3D.RenderTV(0, True)
-        Dim strnew As String = CurXSurveys.Item(intWellID).Jobno
+        Dim strnew As String = CurXSurveys.Item(CStr(intWellID)).Jobno
         If strnew <> strold Then
             Dim sngbha As String = GetListBHANo(strnew)
             Dim sngreqbha As Integer
@@ -38,13 +38,13 @@ Partial Public Class QP_frmPlot
             Else
                 sngreqbha = 0  'incase they are not using bhas
             End If
-            Dim intuppercount As Integer = CurXSurveys.Item(intWellID).XSurvey.Count - 1
-            Dim lngUBhaNo As Integer = CurXSurveys.Item(intWellID).XSurvey.Item(intuppercount).BHAno
+            Dim intuppercount As Integer = CurXSurveys.Item(CStr(intWellID)).XSurvey.Count - 1
+            Dim lngUBhaNo As Integer = CurXSurveys.Item(CStr(intWellID)).XSurvey.Item(intuppercount).BHAno
             If lngUBhaNo > sngreqbha Then
                 MessageBox.Show("Some stations have BHA value which is greater than the maximum BHA value of the selected job." & vbCrLf & "HawkEye automatically assigns the maximum BHA value for those stations.", "HawkEye", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 For J As Integer = 0 To intuppercount
-                    If CurXSurveys.Item(intWellID).XSurvey(J).BHAno > sngreqbha Then
-                        CurXSurveys.Item(intWellID).XSurvey(J).BHAno = CDbl(sngreqbha) 'found one that is greater than requested
+                    If CurXSurveys.Item(CStr(intWellID)).XSurvey(J).BHAno > sngreqbha Then
+                        CurXSurveys.Item(CStr(intWellID)).XSurvey(J).BHAno = CDbl(sngreqbha) 'found one that is greater than requested
                     End If
                 Next J
             End If

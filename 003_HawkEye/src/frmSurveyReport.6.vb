@@ -654,7 +654,7 @@ Partial Public Class frmSurveyReport
                 Else
                     ' The offset TVD is shifted by the subsea value of the offset
                     ' curve with that CurveID.
-                    TempTVD = ListRow("TVD2") + CurXSurveys(ListRow("CurveID")).Subsea
+                    TempTVD = ListRow("TVD2") + CurXSurveys(CStr(ListRow("CurveID"))).Subsea
                 End If
                 Ruticz = (Format(TempTVD, "0.00"))
             Case "Highside Toolface "

@@ -733,7 +733,7 @@ Partial Public Class frmSurveyReport
                         ' Surveys and proposals take the slot from their well's curve, while other
                         ' curves carry their own SlotID.
                         If Curve.SurveyType = "SURVEY" Or Curve.SurveyType = "PROPOSAL" Then
-                            SlotID = CurXSurveys.Item(Curve.Well_ID).SlotID
+                            SlotID = CurXSurveys.Item(CStr(Curve.Well_ID)).SlotID
                         Else
                             SlotID = Curve.SlotID
                         End If

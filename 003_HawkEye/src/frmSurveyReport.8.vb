@@ -118,7 +118,7 @@ Partial Public Class frmSurveyReport
 
             GR.DrawLine(Pens.Black, X1, Y0, X1, Y0 + 25)
 
-            CursorPT = DRAWTHETEXT("SUMMARY OF MINIMUMS for ES (Ellipse Separation), SF (Separation Factor) and CC (Center to Center) from: " + CurXSurveys(RefCurveID).Curvename, "BOLD", "ARIAL", 7, TBRUSH, "LEFT", X0, HeadingHeight + 3)
+            CursorPT = DRAWTHETEXT("SUMMARY OF MINIMUMS for ES (Ellipse Separation), SF (Separation Factor) and CC (Center to Center) from: " + CurXSurveys(CStr(RefCurveID)).Curvename, "BOLD", "ARIAL", 7, TBRUSH, "LEFT", X0, HeadingHeight + 3)
 
             HeadingHeight = CursorPT.Y + 3
 
@@ -198,8 +198,7 @@ Partial Public Class frmSurveyReport
                             InfoStation2.EW = .Item("EW2")
                             InfoStation2.NS = .Item("NS2")
                             InfoStation2.TVD = .Item("TVD2")
-                            ' CurveID is reused here as the index of the offset well in
-                            ' CurXSurveys.
+                            ' CurveID is reused here as the ID of the offset well.
                             CurveID = .Item("CurveID")
                             ' ProximitySeps supplies the -/+ N-Plane value (AH) for this row.
                             ProximitySeps = GetProximityInfo(InfoStation1, InfoStation2)
@@ -211,10 +210,10 @@ Partial Public Class frmSurveyReport
 
                                     Dim strProjectID As String = ""
 
-                                    strName = GeneralModule.CurXSurveys(CurveID).Curvename
+                                    strName = GeneralModule.CurXSurveys(CStr(CurveID)).Curvename
 
-                                    StrSlotID = CurXSurveys(CurveID).SlotID
-                                    StrStructID = CurXSurveys(CurveID).STRUCTID
+                                    StrSlotID = CurXSurveys(CStr(CurveID)).SlotID
+                                    StrStructID = CurXSurveys(CStr(CurveID)).STRUCTID
                                     ' With no Slots table or no matching slot, strProjectID stays
                                     ' empty and the row starts with " - ".
                                     If LT_Viewer.frm3D.DataSet_Target.Slots IsNot Nothing AndAlso LT_Viewer.frm3D.DataSet_Target.Slots.Rows.Count > 0 Then

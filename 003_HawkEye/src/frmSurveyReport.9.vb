@@ -194,9 +194,9 @@ Partial Public Class frmSurveyReport
         ' A reference well is named only when RefCurveID is above zero; otherwise the footer falls
         ' through to the projection or wellpath text.
         If radDistanceReport.Checked AndAlso RefCurveID > 0 Then
-            strModuleInfo = " < Reference Well: " & CurXSurveys(RefCurveID).Curvename & ">"
+            strModuleInfo = " < Reference Well: " & CurXSurveys(CStr(RefCurveID)).Curvename & ">"
         ElseIf radLeastDist.Checked AndAlso RefCurveID > 0 AndAlso curComparedID > 0 Then
-            strModuleInfo = " < Reference Well: " & CurXSurveys(RefCurveID).Curvename & " , Offset Well: " & CurXSurveys(curComparedID).Curvename & " >"
+            strModuleInfo = " < Reference Well: " & CurXSurveys(CStr(RefCurveID)).Curvename & " , Offset Well: " & CurXSurveys(CStr(curComparedID)).Curvename & " >"
         Else '--projection option
             If radProjectionOnly.Checked Then
                 Dim strProj As String = "<Wellpath: " & curXProjections(curTurnOnProjection).Curvename
@@ -216,11 +216,11 @@ Partial Public Class frmSurveyReport
                         strToCurve = strToCurve & CurXSurveys(indexProposalCurve).Curvename & """"
                     Case 11
                         ' Types 11 to 13 take their target from ID_SSES entries 0 to 2 in turn.
-                        strToCurve = strToCurve & CurXSurveys(ID_SSES(0)).Curvename & """"
+                        strToCurve = strToCurve & CurXSurveys(CStr(ID_SSES(0))).Curvename & """"
                     Case 12
-                        strToCurve = strToCurve & CurXSurveys(ID_SSES(1)).Curvename & """"
+                        strToCurve = strToCurve & CurXSurveys(CStr(ID_SSES(1))).Curvename & """"
                     Case 13
-                        strToCurve = strToCurve & CurXSurveys(ID_SSES(2)).Curvename & """"
+                        strToCurve = strToCurve & CurXSurveys(CStr(ID_SSES(2))).Curvename & """"
                     Case Else
                         strToCurve = ""
                 End Select

@@ -19,9 +19,10 @@ Public Class SceneTests
     ''' The project of these tests: a new file, on the main form with the 3-D scene and display settings as its Load leaves
     ''' them (its start then over). Two wells come from survey
     ''' lists on the clipboard through the 3-D view's menu (a right click on empty space): the first pasted over the work
-    ''' curve (current in a new file), the second as a new curve in a new slot; then the file is opened again and its slots opened in the tree.
+    ''' curve (current in a new file), the second as a new curve in a new slot; then (curve DeletedCurve gone from the file, where
+    ''' one is given) the file is opened again and its slots opened in the tree.
     ''' </summary>
-    Private Shared Function OpenTwoWells() As TestProject
+    Private Shared Function OpenTwoWells(Optional ByVal DeletedCurve As Integer = 0) As TestProject
         Dim p As New TestProject
         ' The 3-D view at the size the shown window gives it (the form is not shown here).
         p.Form.Picture0.Dock = DockStyle.None : p.Form.Picture0.Size = New Drawing.Size(800, 600)
@@ -33,6 +34,12 @@ Public Class SceneTests
                        New With {.List = "0 0 0|1500 0 0|2500 30 225|3500 50 225", .Item = p.Form.mnuAddNewCurveInNewSlot, .Answer = "OK"}}
             PasteFromTheViewMenu(p, w.List, w.Item, w.Answer)
         Next
+        If DeletedCurve > 0 Then
+            Using con As New Data.SqlClient.SqlConnection(ConnectString), cmd As New Data.SqlClient.SqlCommand("DELETE FROM survinfo WHERE WELL_ID = @w", con)
+                cmd.Parameters.AddWithValue("@w", DeletedCurve)
+                con.Open() : cmd.ExecuteNonQuery()
+            End Using
+        End If
         p.Answer = "OK"
         p.Form.OpenHawkEyeFile(file)
         For Each n As SmartItem In {p.Root, p.Root.Items(0), p.Root.Items(0).Items(0), p.Root.Items(0).Items(0).Items(0)}
@@ -257,11 +264,12 @@ Public Class SceneTests
 
     ''' <summary>
     ''' Job 26: Casing's Create Casings From Lithology on the proposal (Switch Curve) makes a casing from the surface to where
-    ''' the proposal crosses each formation that gives a casing size (TVD 1000 and 2000 ft), labelled at its top on the section.
+    ''' the proposal crosses each formation that gives a casing size (TVD 1000 and 2000 ft), labelled at its top on the section;
+    ''' in a file whose first curve was deleted, so that the proposal's ID is not its load position.
     ''' </summary>
     <Fact>
     Public Sub CasingsFromTheLithologiesOfTheProposal()
-        Using p As TestProject = OpenTwoWells()
+        Using p As TestProject = OpenTwoWells(DeletedCurve:=1)
             Dim f As Form3D = p.Form
             RTJobFixture.Click(f.rbSwitchCurve)
             PasteFromTheViewMenu(p, "0 0 0|800 0 0|1600 40 270|2400 60 270", f.mnuPasteList, "Yes")
@@ -288,6 +296,7 @@ Public Class SceneTests
             Dim casings() As DataRow = ImportTests.Rows("tblWellPathCasing").OrderBy(Function(r) CDbl(r("Set Depth"))).ToArray
             Assert.Equal({indexProposalCurve & "|9.625|0", indexProposalCurve & "|7|0"}, casings.Select(Function(r) r("Well_ID") & "|" & CStr(r("Size")) & "|" & CStr(r("Top Depth"))))
             Assert.InRange(CDbl(casings(0)("Set Depth")), 1000, 1010)
+            Assert.InRange(CDbl(casings(1)("Set Depth")), 2300, 2320)   ' on the proposal (the other slot's well reaches TVD 2000 at MD 2006)
             Assert.Contains("CSG., 9.625 @ 0.00", f.TChartVSP.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Select(Function(a) a.Text))
         End Using
     End Sub
