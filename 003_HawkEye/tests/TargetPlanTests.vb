@@ -522,11 +522,10 @@ Partial Public Class TargetPlanTests
             Dim finer() As Double = Nothing
             QuickPlot(p, Function(f)
                              If TypeOf f IsNot Lithology Then Return False
-                             Dim t As DataTable = CType(f.Controls.OfType(Of DataGridView).Single.DataSource, DataTable)
+                             Dim g As DataGridView = f.Controls.OfType(Of DataGridView).Single
                              For Each l In {("Sand", 800, 1400), ("Shale", 1400, 2000)}
-                                 Dim r As DataRow = t.NewRow
-                                 r("Name") = l.Item1 : r("Top") = l.Item2 : r("Bottom") = l.Item3
-                                 t.Rows.Add(r)
+                                 Dim r As DataGridViewRow = g.Rows(g.Rows.Add())
+                                 r.Cells("Name").Value = l.Item1 : r.Cells("Top").Value = l.Item2 : r.Cells("Bottom").Value = l.Item3
                              Next
                              f.Controls.OfType(Of Button).Single.PerformClick()
                              Return True
