@@ -347,14 +347,15 @@ Partial Public Class Form3D
     End Sub
 
     ''' <summary>
-    ''' Makes the work ("SURVEY") or the proposal ("PROPOSAL") curve current: the grid shows it, the
-    ''' camera takes its saved view when blnSetCamera and the look-at point its MD.
+    ''' Makes the work ("SURVEY") or the proposal ("PROPOSAL") curve current: the grid shows it, the projection
+    ''' totals build on it, the camera takes its saved view when blnSetCamera and the look-at point its MD.
     ''' </summary>
     Public Sub ChangeCurCurve(ByVal strCurve As String, Optional ByVal blnLoading As Boolean = False, Optional ByVal blnSetCamera As Boolean = True, Optional ByVal blnRender As Boolean = True)
         Dim id As Integer = If(strCurve = "PROPOSAL", indexProposalCurve, indexWorkCurve)
         If id = -1 OrElse Not CurXSurveys.IsContain(id) Then Exit Sub
         indexCurrentCurve = id
         curIndexCurveType = If(strCurve = "PROPOSAL", 2, 1)
+        ResetProjectionInputControls(-999.9999999, -999.9999999)
         Dim xs As XSurv = CurXSurveys(CStr(id))
         If blnSetCamera AndAlso xs.CamRadius > 0 Then
             sngRadius = xs.CamRadius : sngAngle = xs.CamAngle : sngVerAngle = xs.CamVerAngle

@@ -80,11 +80,7 @@ Partial Public Class Form3D
             UpdateCoordinatesForComments()
             Set3DTextVisibilityForComments(False)
 
-            ' A proposal already in the new slot is kept. The Finally block still syncs VSP.
-            If indexProposalCurve <> -1 AndAlso CurXSurveys(CStr(indexProposalCurve)).SlotID = intRefSlotID Then
-                Exit Sub
-            End If
-
+            ' A proposal already in the new slot is kept.
             ' Otherwise the slot's IsCurrent proposal, or the first one found, replaces it. With
             ' none, the old proposal's highlighting is reset and the index becomes -1.
             If indexProposalCurve = -1 OrElse (CurXSurveys.IsContain(CStr(indexProposalCurve)) AndAlso CurXSurveys(CStr(indexProposalCurve)).SlotID <> intRefSlotID) Then

@@ -298,8 +298,9 @@ Partial Public Class TargetPlanTests
     End Sub
 
     ''' <summary>
-    ''' Switching the work and proposal curve: the new file opens on Alpha's work curve, Switch Curve goes to the plan and
-    ''' back (the grid follows);
+    ''' Switching the work and proposal curve: the new file opens on Alpha's work curve; a list made a second survey curve
+    ''' in Alpha's slot (Create Curve From List) and set as work curve from its menu in the tree is the current curve (the
+    ''' MD projection's total on it), and Switch Curve goes to the slot's plan and back to it (the grid follows);
     ''' Beta's curve set as work curve from its menu in the tree makes Beta's slot the reference slot; reopened, the
     ''' file gives back Beta's curve as work and current curve on its slot.
     ''' </summary>
@@ -308,11 +309,23 @@ Partial Public Class TargetPlanTests
         Using p As New TestProject
             Dim file As String = OpenTwoWells(p)
             Assert.Equal(1, CInt(indexCurrentCurve))
+            ImportTests.WithDialogs(p, Function(f)
+                               If TypeOf f IsNot AddNewWellPath Then Return False
+                               Dim w As AddNewWellPath = CType(f, AddNewWellPath)
+                               w.txtName.Text = "A-List" : w.radSurvey.Checked = True : w.cmbSlot.SelectedValue = CurXSurveys("1").SlotID
+                               w.btnOK.PerformClick()
+                               Return True
+                           End Function, Sub() p.Form.mnuCreateCurveFromList.PerformClick())
+            Expand(p, "SLO`1")
+            RightClick(p, Find(p.Root, "CUR`4"))
+            p.Form.mnuWorkSet.PerformClick()
+            Assert.Equal({4, 4, 2}, {CInt(indexWorkCurve), CInt(indexCurrentCurve), CInt(indexProposalCurve)})
+            Assert.Equal("2500.00", p.Form.tbtTotalMD2.Text)                 ' the MD projection's total on its last station
             Click(p.Form.rbSwitchCurve)
-            Assert.Equal(indexProposalCurve, indexCurrentCurve)
+            Assert.Equal(2, CInt(indexCurrentCurve))
             Click(p.Form.rbSwitchCurve)
-            Assert.Equal(1, CInt(indexCurrentCurve))
-            Assert.Equal(1, CInt(p.Form.GridWellData.Tag))
+            Assert.Equal(4, CInt(indexCurrentCurve))
+            Assert.Equal(4, CInt(p.Form.GridWellData.Tag))
             Expand(p, "SLO`2")
             RightClick(p, Find(p.Root, "CUR`3"))
             p.Form.mnuWorkSet.PerformClick()
