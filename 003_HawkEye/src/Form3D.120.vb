@@ -24,7 +24,7 @@ Partial Public Class Form3D
     Public xMDLSCurv, CritPtsDrillCurve, PartCurve As XSurv
     Public PlansCurve As New SurveyCollection
     Public arrGCurve As New List(Of GCurve), arrGCurveID(100), arrGFromCurveID(100) As Integer
-    Public VSPProjAnno(1000), TopViewProjAnno(1000), SlotAnnoTopView(1000) As Steema.TeeChart.Tools.Annotation
+    Public VSPProjAnno(1000), TopViewProjAnno(1000) As Steema.TeeChart.Tools.Annotation
     Public VSPAnnotations(1000, 50), TopViewAnnotations(1000, 50) As Steema.TeeChart.Tools.Annotation
     Public clickedAnnotation As Steema.TeeChart.Tools.Annotation
     Public TargetSlots As Dataset_Target.SlotsDataTable

@@ -227,20 +227,31 @@ Partial Public Class Form3D
         Next
     End Sub
 
+    Private _slotAnnoTopView() As Tools.Annotation
+
+    ''' <summary>The plan view's slot labels, one a row of SlotTable: labelled again (ResetSlotAnnotations) once the slots read are others, more, fewer or renamed.</summary>
+    Public ReadOnly Property SlotAnnoTopView As Tools.Annotation()
+        Get
+            If SlotTable IsNot Nothing AndAlso (_slotAnnoTopView Is Nothing OrElse _slotAnnoTopView.Length <> SlotTable.Rows.Count + 1 OrElse
+                Enumerable.Range(0, SlotTable.Rows.Count).Any(Function(i) _slotAnnoTopView(i) IsNot Nothing AndAlso _slotAnnoTopView(i).Text <> CStr(SlotTable.Rows(i)("Slot_Name")))) Then ResetSlotAnnotations()
+            Return _slotAnnoTopView
+        End Get
+    End Property
+
     ''' <summary>Labels every slot of SlotTable on the plan view, at its saved offset.</summary>
     Public Sub ResetSlotAnnotations()
-        If SlotAnnoTopView IsNot Nothing Then
-            For Each a As Tools.Annotation In SlotAnnoTopView
+        If _slotAnnoTopView IsNot Nothing Then
+            For Each a As Tools.Annotation In _slotAnnoTopView
                 If a IsNot Nothing Then TChartTopView.Chart.Tools.Remove(a)
             Next
         End If
         If SlotTable Is Nothing Then Exit Sub
-        ReDim SlotAnnoTopView(SlotTable.Rows.Count)
+        ReDim _slotAnnoTopView(SlotTable.Rows.Count)
         For i As Integer = 0 To SlotTable.Rows.Count - 1
             Dim a As New Tools.Annotation(TChartTopView.Chart) With {.Text = CStr(SlotTable.Rows(i)("Slot_Name"))}
             AddHandler a.Click, AddressOf Anno_Click
             SetAnnoProperties(a, i, -3, Color.Black.ToArgb, Styles.PointerStyles.Rectangle)
-            SlotAnnoTopView(i) = a
+            _slotAnnoTopView(i) = a
             MoveAnnotation(TChartTopView, FastLinesTopView, a, i, i, blnShowSlotNames, False, True, False, False, 0)
         Next
     End Sub

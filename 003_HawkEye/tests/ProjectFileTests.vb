@@ -437,6 +437,19 @@ Public Class ProjectFileTests
             Assert.Empty(Column(alpha, "SELECT Slot_ID FROM Slots WHERE Slot_Name = 'Default Slot'"))
             Assert.Empty(Column(alpha, "SELECT Well_ID FROM SURVEYS WHERE Well_ID NOT IN (SELECT Well_ID FROM survinfo) UNION SELECT Well_ID FROM survinfo WHERE Wellpath_NAME = 'B-1 MWD Copy'"))
             Assert.False(Find(p, "Default Slot", "SLO").Visible)
+            ' Two slots added after the delete: the plan view, drawn, labels each slot with its name, with no error box.
+            p.Form.blnShowSlotNames = True
+            For Each name In {"B-2", "B-3"}
+                a.Fill("frmSlotEditor", "btnOK", "txtName", name)
+                Menu(p, Find(p, "Pad B", "STR"), "mnuAddNewSlot")
+            Next
+            p.Form.TChartTopView.Dock = DockStyle.None : p.Form.TChartTopView.Size = New Drawing.Size(600, 500)
+            Using bm As New Drawing.Bitmap(600, 500)
+                p.Form.TChartTopView.DrawToBitmap(bm, New Drawing.Rectangle(0, 0, 600, 500))
+            End Using
+            Dim labels = p.Form.TChartTopView.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Where(Function(l) l.Active AndAlso l.Callout.ZPosition = -3)
+            Assert.Equal(Column(alpha, "SELECT Slot_Name FROM Slots ORDER BY Slot_Name"), labels.Select(Function(l) l.Text).OrderBy(Function(t) t))
+            Assert.Single(p.Shown)
             Assert.True(a.AllUsed)
         End Using
     End Sub
