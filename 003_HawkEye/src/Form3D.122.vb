@@ -355,7 +355,6 @@ Partial Public Class Form3D
         MoveAnnotation(curChart, curFastLines, Anno, index, CInt(Anno.Callout.XPosition + dx), CInt(Anno.Callout.YPosition + dy), curve, IsCasingAnno, indProj)
         ChartIsDragging = dragging
         If blnIsCritical Then Anno.Shape.Font.Color = Color.Red
-        Anno.Callout.Arrow.Visible = blnShowLinks
     End Sub
 
 End Class

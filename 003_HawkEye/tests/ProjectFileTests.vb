@@ -437,8 +437,9 @@ Public Class ProjectFileTests
             Assert.Empty(Column(alpha, "SELECT Slot_ID FROM Slots WHERE Slot_Name = 'Default Slot'"))
             Assert.Empty(Column(alpha, "SELECT Well_ID FROM SURVEYS WHERE Well_ID NOT IN (SELECT Well_ID FROM survinfo) UNION SELECT Well_ID FROM survinfo WHERE Wellpath_NAME = 'B-1 MWD Copy'"))
             Assert.False(Find(p, "Default Slot", "SLO").Visible)
-            ' Two slots added after the delete: the plan view, drawn, labels each slot with its name, with no error box.
-            p.Form.blnShowSlotNames = True
+            ' Two slots added after the delete: the plan view, drawn, labels each slot with its name, with no error box,
+            ' and links only the labels it shows (inside the plot).
+            p.Form.blnShowSlotNames = True : p.Form.blnShowLinks = True
             For Each name In {"B-2", "B-3"}
                 a.Fill("frmSlotEditor", "btnOK", "txtName", name)
                 Menu(p, Find(p, "Pad B", "STR"), "mnuAddNewSlot")
@@ -449,6 +450,7 @@ Public Class ProjectFileTests
             End Using
             Dim labels = p.Form.TChartTopView.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Where(Function(l) l.Active AndAlso l.Callout.ZPosition = -3)
             Assert.Equal(Column(alpha, "SELECT Slot_Name FROM Slots ORDER BY Slot_Name"), labels.Select(Function(l) l.Text).OrderBy(Function(t) t))
+            Assert.All(labels, Sub(l) Assert.Equal(Not l.Shape.Transparent, l.Callout.Arrow.Visible))
             Assert.Single(p.Shown)
             Assert.True(a.AllUsed)
         End Using
