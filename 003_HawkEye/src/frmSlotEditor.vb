@@ -53,12 +53,4 @@ Public Class frmSlotEditor
         Me.DialogResult = DialogResult.OK
     End Sub
 
-    ' A new slot that is cancelled is taken out again.
-    Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-        If blnAddNewSlot AndAlso ds.Slots.Rows.Count > 0 Then
-            ds.Slots.Rows(0).Delete()
-            ta.Update(ds.Slots)
-        End If
-    End Sub
-
 End Class

@@ -444,6 +444,10 @@ Public Class ProjectFileTests
                 a.Fill("frmSlotEditor", "btnOK", "txtName", name)
                 Menu(p, Find(p, "Pad B", "STR"), "mnuAddNewSlot")
             Next
+            ' A third add cancelled takes out only the slot it made.
+            a.Fill("frmSlotEditor", "btnCancel")
+            Menu(p, Find(p, "Pad B", "STR"), "mnuAddNewSlot")
+            Assert.Equal({"Alpha", "B-1A", "B-2", "B-3"}, Column(alpha, "SELECT Slot_Name FROM Slots ORDER BY Slot_Name"))
             p.Form.TChartTopView.Dock = DockStyle.None : p.Form.TChartTopView.Size = New Drawing.Size(600, 500)
             Using bm As New Drawing.Bitmap(600, 500)
                 p.Form.TChartTopView.DrawToBitmap(bm, New Drawing.Rectangle(0, 0, 600, 500))
