@@ -437,6 +437,25 @@ Public Class ProjectFileTests
             Assert.Empty(Column(alpha, "SELECT Slot_ID FROM Slots WHERE Slot_Name = 'Default Slot'"))
             Assert.Empty(Column(alpha, "SELECT Well_ID FROM SURVEYS WHERE Well_ID NOT IN (SELECT Well_ID FROM survinfo) UNION SELECT Well_ID FROM survinfo WHERE Wellpath_NAME = 'B-1 MWD Copy'"))
             Assert.False(Find(p, "Default Slot", "SLO").Visible)
+            ' Two slots added after the delete: the plan view, drawn, labels each slot with its name, with no error box,
+            ' and links only the labels it shows (inside the plot).
+            p.Form.blnShowSlotNames = True : p.Form.blnShowLinks = True
+            For Each name In {"B-2", "B-3"}
+                a.Fill("frmSlotEditor", "btnOK", "txtName", name)
+                Menu(p, Find(p, "Pad B", "STR"), "mnuAddNewSlot")
+            Next
+            ' A third add cancelled takes out only the slot it made.
+            a.Fill("frmSlotEditor", "btnCancel")
+            Menu(p, Find(p, "Pad B", "STR"), "mnuAddNewSlot")
+            Assert.Equal({"Alpha", "B-1A", "B-2", "B-3"}, Column(alpha, "SELECT Slot_Name FROM Slots ORDER BY Slot_Name"))
+            p.Form.TChartTopView.Dock = DockStyle.None : p.Form.TChartTopView.Size = New Drawing.Size(600, 500)
+            Using bm As New Drawing.Bitmap(600, 500)
+                p.Form.TChartTopView.DrawToBitmap(bm, New Drawing.Rectangle(0, 0, 600, 500))
+            End Using
+            Dim labels = p.Form.TChartTopView.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Where(Function(l) l.Active AndAlso l.Callout.ZPosition = -3)
+            Assert.Equal(Column(alpha, "SELECT Slot_Name FROM Slots ORDER BY Slot_Name"), labels.Select(Function(l) l.Text).OrderBy(Function(t) t))
+            Assert.All(labels, Sub(l) Assert.Equal(Not l.Shape.Transparent, l.Callout.Arrow.Visible))
+            Assert.Single(p.Shown)
             Assert.True(a.AllUsed)
         End Using
     End Sub
