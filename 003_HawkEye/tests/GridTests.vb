@@ -71,6 +71,29 @@ Public Class GridTests
     End Sub
 
     ''' <summary>
+    ''' The grid shown on a window shows the template's visible columns alone, in its rows and its titles; scrolled sideways by its
+    ''' scroll bar, the titles stay over their values and the fixed columns No. to TVD at the left.
+    ''' </summary>
+    <Fact>
+    Public Sub ShownGridScrollsTitlesWithRowsAndKeepsFixedColumns()
+        Dim v As DataGridView = Nothing
+        Using f As Form3D = ShowCurve(v), host As New Form With {.Size = New Drawing.Size(900, 400)}
+            f.GridWellData.Dock = DockStyle.Fill
+            host.Controls.Add(f.GridWellData)
+            host.Show() : Application.DoEvents()
+            Dim titles = f.GridWellData.Controls.OfType(Of DataGridView).First(Function(g) g IsNot v)
+            Dim left = Function(g As DataGridView, Field As String) If(g.Columns(Field).Visible, g.GetColumnDisplayRectangle(g.Columns(Field).Index, False).X, -1)
+            Dim md As Integer = left(v, "MD"), tvdEnd As Integer = left(v, "TVD") + v.Columns("TVD").Width
+            Assert.Equal({-1, -1}, {left(titles, "Covar11"), left(v, "Covar11")})
+            f.GridWellData.Controls.OfType(Of HScrollBar).Concat(v.Controls.OfType(Of HScrollBar)).First(Function(b) b.Visible).Value = 3
+            Application.DoEvents()
+            For Each g In {titles, v}
+                Assert.Equal({md, tvdEnd, -1}, {left(g, "MD"), left(g, "DLS"), left(g, "NS")})
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Event GridWellData.MouseWheel: the pointer rests over the rows of a long curve, which the grid shows at its last rows, on a
     ''' window where the focus was elsewhere; the wheel turned away from the user, which goes to the focused control, scrolls the rows up.
     ''' </summary>

@@ -586,6 +586,8 @@ Namespace Xceed.Grid
         Private mTitle As String
         Private mWidth As Integer?
         Friend mIndex As Integer?
+        ''' Hidden as scrolled past (GridControl.ScrollColumns).
+        Friend Scrolled As Boolean
         Private mVisible As Boolean = True, mFixed As Boolean, mRO As Boolean
         Private mFormat As String, mProvider As IFormatProvider
         Public Property CellEditorManager As Editors.CellEditorManager
@@ -681,7 +683,7 @@ Namespace Xceed.Grid
                 If c Is Nothing OrElse c.DataGridView Is Nothing Then Continue For
                 c.HeaderText = Title
                 ' Before the width, whose change the other grid's column copies, visibility too.
-                c.Visible = mVisible
+                c.Visible = mVisible AndAlso Not Scrolled
                 If mWidth.HasValue Then c.Width = Math.Max(c.MinimumWidth, mWidth.Value)
                 If mIndex.HasValue Then c.DisplayIndex = Math.Max(0, Math.Min(mIndex.Value, c.DataGridView.Columns.Count - 1))
                 If c.Visible Then c.Frozen = mFixed

@@ -10,7 +10,12 @@ Namespace Xceed.Grid
         Implements ISupportInitialize
 
         Friend ReadOnly V As New RowsView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False, .AllowUserToDeleteRows = False,
-            .EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2, .BackgroundColor = SystemColors.Window}
+            .EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2, .BackgroundColor = SystemColors.Window, .ScrollBars = ScrollBars.Vertical}
+        ''' The sideways scroll bar: its value is the number of columns scrolled past (see ScrollColumns).
+        Private ReadOnly H As New HScrollBar With {.Dock = DockStyle.Bottom, .Visible = False, .SmallChange = 1, .LargeChange = 1}
+        Private Shift As Integer
+        ''' Mono's DataGridView's own first column shown (on .NET: none).
+        Private Shared ReadOnly FirstColumn As Reflection.FieldInfo = GetType(DataGridView).GetField("first_col_index", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         Private ReadOnly cache As New Dictionary(Of String, Column)(StringComparer.OrdinalIgnoreCase)
         Private mTemplate As DataRow
         Private mInit As Integer
@@ -32,8 +37,10 @@ Namespace Xceed.Grid
             DataRows = New DataRowList(Me)
             FixedHeaderRows = New RowList(Me)
             DataRowTemplateStyles = New StyleList(Me)
-            Controls.Add(V)
+            Controls.Add(V) : Controls.Add(H)
             Hook(V)
+            AddHandler H.ValueChanged, Sub() If H.Value <> Shift Then ScrollColumns(H.Value)
+            AddHandler V.SizeChanged, Sub() ScrollColumns(Shift)
             AddHandler V.DataBindingComplete, Sub() SyncColumns()
             AddHandler V.RowsAdded, Sub() If Not Binding Then RaiseEvent DataRowsChanged(Me, EventArgs.Empty)
             AddHandler V.RowsRemoved, Sub() If Not Binding Then RaiseEvent DataRowsChanged(Me, EventArgs.Empty)
@@ -238,13 +245,15 @@ Namespace Xceed.Grid
             Next
             ApplyHeaders()
             ApplyStyles()
+            ScrollColumns(Shift)
             RaiseEvent DataRowsChanged(Me, EventArgs.Empty)
         End Sub
 
         Private Sub CopyWidth(d As DataGridViewColumn, g As DataGridView)
             If g Is Nothing OrElse d.Index >= g.Columns.Count Then Return
             Dim c = g.Columns(d.Index)
-            c.Width = d.Width : c.DisplayIndex = Math.Min(d.DisplayIndex, g.Columns.Count - 1) : c.Visible = d.Visible
+            ' The width last: its change is copied back, with the visibility and place, to the column given.
+            c.Visible = d.Visible : c.DisplayIndex = Math.Min(d.DisplayIndex, g.Columns.Count - 1) : c.Width = d.Width
         End Sub
 
         ''' Lays out the fixed header rows above the data rows and styles the column headers.
@@ -286,7 +295,7 @@ Namespace Xceed.Grid
         Friend Sub Relayout()
             SuspendLayout()
             Controls.Clear()
-            Controls.Add(V)
+            Controls.Add(V) : Controls.Add(H)
             For Each r In FixedHeaderRows.Reverse()
                 If TypeOf r Is TextRow Then Controls.Add(CType(r, TextRow).L)
                 If TypeOf r Is InsertionRow Then Controls.Add(CType(r, InsertionRow).V)
@@ -298,15 +307,48 @@ Namespace Xceed.Grid
         Friend Sub AddInsertion(r As InsertionRow)
             Hook(r.V)
             AddHandler r.V.ColumnWidthChanged, Sub(s, e) CopyWidth(e.Column, V)
+            AddHandler r.V.Scroll, AddressOf V_Scroll
             AddHandler r.V.Leave, Sub() If r.Cells.Any(Function(c) c.Value IsNot Nothing AndAlso Not IsDBNull(c.Value)) Then r.EndEdit()
         End Sub
 
+        ''' The columns that scroll sideways (shown and not fixed), in their order.
+        Private Function Scrolling() As List(Of Column)
+            Return Columns.Where(Function(c) c.Visible AndAlso Not c.Fixed AndAlso c.D IsNot Nothing).OrderBy(Function(c) c.D.DisplayIndex).ToList()
+        End Function
+
+        ''' The first of the columns s up to s(last) that fit beside the row headers and the fixed columns, with them.
+        Private Function FirstFitting(s As List(Of Column), last As Integer) As Integer
+            Dim room = V.ClientSize.Width - If(V.RowHeadersVisible, V.RowHeadersWidth, 0) - SystemInformation.VerticalScrollBarWidth - Columns.Where(Function(c) c.Visible AndAlso c.Fixed).Sum(Function(c) c.Width)
+            Dim n = last + 1
+            Do While n > 0 AndAlso s.Skip(n - 1).Take(last - n + 2).Sum(Function(c) c.Width) <= room
+                n -= 1
+            Loop
+            Return Math.Max(0, Math.Min(n, last))
+        End Function
+
+        ''' Mono's DataGridView keeps no column fixed when it scrolls, nor the titles of the insertion row over the rows: the grid
+        ''' scrolls sideways by hiding its first n columns that are not fixed, in the rows and the titles alike, as far as the last ones fit.
+        Private Sub ScrollColumns(n As Integer)
+            Dim s = Scrolling(), last = FirstFitting(s, s.Count - 1)
+            Shift = Math.Max(0, Math.Min(n, last))
+            For Each c In Columns
+                Dim i = s.IndexOf(c)
+                c.Scrolled = i >= 0 AndAlso i < Shift
+                For Each d In {c.D, c.I}
+                    If d IsNot Nothing AndAlso d.Visible <> (c.Visible AndAlso Not c.Scrolled) Then d.Visible = c.Visible AndAlso Not c.Scrolled
+                Next
+            Next
+            H.Maximum = last : H.Value = Shift : H.Visible = last > 0
+        End Sub
+
+        ''' Mono scrolls a grid sideways by itself to show the current cell: its first column goes back, and the grid scrolls its own way to that cell.
         Private Sub V_Scroll(sender As Object, e As ScrollEventArgs)
-            If Insertion Is Nothing OrElse e.ScrollOrientation <> ScrollOrientation.HorizontalScroll Then Return
-            Try
-                Insertion.V.HorizontalScrollingOffset = V.HorizontalScrollingOffset
-            Catch ex As ArgumentOutOfRangeException
-            End Try
+            If e.ScrollOrientation <> ScrollOrientation.HorizontalScroll Then Return
+            Dim g = CType(sender, DataGridView)
+            FirstColumn?.SetValue(g, 0)
+            Dim s = Scrolling(), r = If(g.CurrentCell Is Nothing, -1, s.IndexOf(Columns(g.CurrentCell.ColumnIndex)))
+            If r >= 0 Then ScrollColumns(If(r < Shift, r, Math.Max(Shift, FirstFitting(s, r))))
+            g.Invalidate()
         End Sub
 
         Private Sub V_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs)
