@@ -431,7 +431,11 @@ Namespace Xceed.Grid
         ''' The rows follow the bound list, which a plain list changes without telling the grid.
         Private Sub Sync()
             Dim l = TryCast(G.V.DataSource, System.Collections.IList)
-            If l IsNot Nothing AndAlso l.Count <> G.V.Rows.Count Then CType(G.V.BindingContext(l, G.V.DataMember), CurrencyManager).Refresh()
+            If l Is Nothing OrElse l.Count = G.V.Rows.Count Then Return
+            Dim cm = CType(G.V.BindingContext(l, G.V.DataMember), CurrencyManager)
+            ' Mono's grid, reset while it shows no row, fails scrolling to a current row past the first.
+            If cm.Position > 0 AndAlso G.V.DisplayedRowCount(False) = 0 Then cm.Position = 0
+            cm.Refresh()
         End Sub
         Public Function IndexOf(row As DataRow) As Integer
             Return If(row Is Nothing OrElse row.R Is Nothing OrElse row.R.DataGridView IsNot G.V, -1, row.R.Index)
