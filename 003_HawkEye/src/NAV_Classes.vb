@@ -69,7 +69,7 @@ Public Module NAV_SurconServer
                 C(C.Count - 1).Inc = s.Inc
                 C(C.Count - 1).Azm = s.Azm
             ElseIf s.MD > lastMD Then
-                C.Add(New Surveys.Survey(s.MD, s.Inc, s.Azm))
+                C.Add(New Surveys.Survey(s.MD, s.Inc, s.Azm) With {.Count = C.Count + 1})
             Else
                 Continue For
             End If

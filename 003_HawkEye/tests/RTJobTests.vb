@@ -200,7 +200,7 @@ Public Class RTJobTests
     ''' <summary>
     ''' Job 6 in HawkEye RT on a job that follows the store's trajectory: Retrieve Real Time Curve on the job's slot adds a
     ''' work curve on that trajectory; the live loop's next read (the thread timer's minute, then the form's timer) fills it
-    ''' with the trajectory's stations, and the read after takes a station the store gets, with no exception logged.
+    ''' with the trajectory's stations, and the read after takes a station the store gets, numbered on, with no exception logged.
     ''' </summary>
     <Fact>
     Public Sub RetrievedCurveTakesTheStoresTrajectory()
@@ -223,6 +223,7 @@ Public Class RTJobTests
             File.WriteAllText(traj, File.ReadAllText(traj).Replace("<commonData>", "<trajectoryStation uid=""S3""><md uom=""ft"">2100</md><incl uom=""dega"">12</incl><azi uom=""dega"">52</azi></trajectoryStation><commonData>"))
             read()
             Assert.Equal({2000, 2100}, curve.XSurvey.Cast(Of Survey).Skip(2).Select(Function(s) s.MD))
+            Assert.Equal({1, 2, 3, 4}, curve.XSurvey.Cast(Of Survey).Select(Function(s) s.Count))
             Assert.DoesNotContain("out of range", If(File.Exists(log), File.ReadAllText(log).Substring(logged), ""))
         End Using
     End Sub

@@ -476,7 +476,7 @@ Namespace Xceed.Grid
             If l Is Nothing OrElse l.Count = G.V.Rows.Count Then Return
             Dim cm = CType(G.V.BindingContext(l, G.V.DataMember), CurrencyManager)
             ' Mono's grid, reset while it shows no row, fails scrolling to a current row past the first.
-            If cm.Position > 0 AndAlso G.V.DisplayedRowCount(False) = 0 Then cm.Position = 0
+            If cm.Position > 0 AndAlso cm.Position < l.Count AndAlso G.V.DisplayedRowCount(False) = 0 Then cm.Position = 0
             cm.Refresh()
         End Sub
         Public Function IndexOf(row As DataRow) As Integer
