@@ -100,8 +100,10 @@ Public Class Lithology
             Dim t As New Dataset_Target.tblStructFormationDataTable, a As New Dataset_TargetTableAdapters.tblStructFormationTableAdapter
             a.FillByStructID(t, owner) : Table = t : save = Sub() a.Update(t)
         End If
-        ' Struct_ID holds the owner: the well's ID in tblWellpathFormation, the structure's in tblStructFormation.
+        ' Struct_ID holds the owner: the well's ID in tblWellpathFormation, the structure's in tblStructFormation. A formation
+        ' typed in is a plane (Euclidian, as the survey report reads a blank type), level unless its dip is typed.
         Table.Columns("Struct_ID").DefaultValue = owner
+        Table.Columns("Lith_Type").DefaultValue = "Euclidian" : Table.Columns("Dip_Angle").DefaultValue = 0 : Table.Columns("Dip_Direction").DefaultValue = 0
         ' The grid holds the formations unbound (Mono's DataGridView adds a bound table's new row twice and types into the
         ' second one's key); Save writes its rows back: cells never typed into keep the column's default, removed rows are deleted.
         Dim grid As New DataGridView With {.Dock = DockStyle.Fill}

@@ -264,7 +264,7 @@ Public Class SceneTests
 
     ''' <summary>
     ''' Job 26: Casing's Create Casings From Lithology on the proposal (Switch Curve) makes a casing from the surface to where
-    ''' the proposal crosses each formation that gives a casing size (TVD 1000 and 2000 ft), labelled at its top on the section;
+    ''' the proposal crosses each formation typed into Lithology that gives a casing size (TVD 1000 and 2000 ft), labelled at its top on the section;
     ''' in a file whose first curve was deleted, so that the proposal's ID is not its load position.
     ''' </summary>
     <Fact>
@@ -273,15 +273,18 @@ Public Class SceneTests
             Dim f As Form3D = p.Form
             RTJobFixture.Click(f.rbSwitchCurve)
             PasteFromTheViewMenu(p, "0 0 0|800 0 0|1600 40 270|2400 60 270", f.mnuPasteList, "Yes")
-            Using con As New Data.SqlClient.SqlConnection(ConnectString)
-                con.Open()
-                For Each l In {New With {.Top = 1000, .Size = "9.625"}, New With {.Top = 2000, .Size = "7"}}
-                    Using cmd As New Data.SqlClient.SqlCommand("INSERT INTO tblWellpathFormation (Struct_ID, Name, [Top], Bottom, Dip_Angle, Dip_Direction, Lith_Type, CasingSize, CasingOffset) VALUES (@w, 'F', @t, @t + 500, 0, 0, 'Euclidian', @s, 0)", con)
-                        cmd.Parameters.AddWithValue("@w", indexProposalCurve) : cmd.Parameters.AddWithValue("@t", l.Top) : cmd.Parameters.AddWithValue("@s", l.Size)
-                        cmd.ExecuteNonQuery()
-                    End Using
-                Next
-            End Using
+            ImportTests.WithDialogs(p, Function(d)          ' the formations typed into the Lithology editor's grid, then saved
+                                           If TypeOf d IsNot Lithology Then Return False
+                                           Dim g As DataGridView = d.Controls.OfType(Of DataGridView).Single
+                                           For Each l In {({"F", "1000", "1500", "9.625"}), ({"F", "2000", "2500", "7"})}
+                                               Dim row As Integer = g.NewRowIndex
+                                               For i As Integer = 0 To 3
+                                                   g.CurrentCell = g.Rows(row).Cells({"Name", "Top", "Bottom", "CasingSize"}(i)) : g.BeginEdit(True) : g.EditingControl.Text = l(i)
+                                               Next
+                                           Next
+                                           d.Controls.OfType(Of Button).Single.PerformClick()
+                                           Return True
+                                       End Function, Sub() RTJobFixture.Click(f.rbLithology))
             Dim asked As Boolean = False   ' its question (Yes) comes up over the editor, then OK
             ImportTests.WithDialogs(p, Function(d)
                                            If TypeOf d IsNot Casing Then Return False
