@@ -141,6 +141,8 @@ Partial Public Class Form3D
                                         Next
                                         SURVEYSTableAdapter.Update(CompassDataset.SURVEYS)
                                     End If
+                                    ' Its casings and formations are written again from the file too.
+                                    ExecuteProjectSql("DELETE FROM tblWellPathCasing WHERE Well_ID = @f; DELETE FROM tblWellpathFormation WHERE Struct_ID = @f", surveyRow.Item("WELL_ID"))
 
                                 Else
                                     surveyRow = CompassDataset.survinfo.NewRow()

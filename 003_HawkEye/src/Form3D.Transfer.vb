@@ -60,8 +60,19 @@ Partial Public Class Form3D
             For Each p As DataRow In XMLDataset.Tables("CD_PROJECT").Rows
                 If Not ProjIDs.Contains(CStr(p("project_id"))) Then Continue For
                 n += 1
-                Dim pid As Integer
-                Dim fid As Integer = FillDefaultWinFieldAndProject(CStr(Col(p, "project_name", "COMPASS " & CStr(p("project_id")))), True, pid)
+                Dim pid As Integer, fid As Integer = 0
+                ' A project imported before is taken over with its field: the project holding a site's structure that
+                ' CompassStructXML finds again by its Comments key (site_id|project_id).
+                For Each site As DataRow In XMLDataset.Tables("CD_SITE").AsEnumerable.Where(Function(r) v >= 2 AndAlso CStr(r("project_id")) = CStr(p("project_id")))
+                    Using con As New SqlConnection(ConnectString), cmd As New SqlCommand("SELECT FieldID, ProjectID FROM tblprojectitems WHERE StructID IN (SELECT Struct_ID FROM Struct WHERE Comments = @c)", con)
+                        cmd.Parameters.AddWithValue("@c", site("site_id") & "|" & p("project_id"))
+                        con.Open()
+                        Using rd As SqlDataReader = cmd.ExecuteReader
+                            If rd.Read Then fid = rd(0) : pid = rd(1)
+                        End Using
+                    End Using
+                Next
+                If fid = 0 Then fid = FillDefaultWinFieldAndProject(CStr(Col(p, "project_name", "COMPASS " & CStr(p("project_id")))), True, pid)
                 If n = 0 Then FieldID = fid : ProjectID = pid
                 CompasstblProjects(0, n) = pid
                 CompasstblProjects(1, n) = CStr(p("project_id"))
@@ -93,11 +104,13 @@ Partial Public Class Form3D
                 If s = -1 Then Continue For
                 k += 1
                 Dim ew As Double = CDbl(Col(w, "slot_ew", 0)) * outCompassConv * convCompassLength, ns As Double = CDbl(Col(w, "slot_ns", 0)) * outCompassConv * convCompassLength
-                Dim r As DataRow = ds.Slots.NewRow
+                ' The well's slot in that structure, imported before, is taken over.
+                Call New Dataset_TargetTableAdapters.SlotsTableAdapter().FillByStruct_ID(ds.Slots, CompassStruct(0, s))
+                Dim r As DataRow = If(ds.Slots.AsEnumerable.FirstOrDefault(Function(x) x("welluid").Equals(CStr(w("well_id")))), ds.Slots.NewRow)
                 r("Struct_ID") = CompassStruct(0, s) : r("Slot_Name") = CStr(w("well_common_name")) : r("welluid") = CStr(w("well_id"))
                 r("Easting") = CompassStruct(4, s) + ew : r("Northing") = CompassStruct(5, s) + ns
                 r("East_Offset") = ew : r("North_Offset") = ns : r("ELEVATION") = 0 : r("GEOMAGNETICS") = " "
-                ds.Slots.Rows.Add(r)
+                If r.RowState = DataRowState.Detached Then ds.Slots.Rows.Add(r)
                 Call New Dataset_TargetTableAdapters.SlotsTableAdapter().Update(ds.Slots)
                 CompassSlots(0, k) = r("Slot_ID") : CompassSlots(2, k) = w("well_id") : CompassSlots(3, k) = w("site_id")
                 CompassSlots(5, k) = r("Easting") : CompassSlots(6, k) = r("Northing")

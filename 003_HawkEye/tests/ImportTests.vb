@@ -164,7 +164,8 @@ Public Class ImportTests
     ''' <summary>
     ''' File > Open Compass DB: the transfer file picked in the file dialog, checked, filtered around well W1 (W2 within the
     ''' distance given), written as a field and project with the site's structure, a slot a well with its curve of three
-    ''' stations, W1's casings chained in depth order and its formations; the project then opens with those curves.
+    ''' stations, W1's casings chained in depth order and its formations; the project then opens with those curves. The same
+    ''' file imported again takes that project, structure, slots and wells over and refills them.
     ''' </summary>
     <Fact>
     Public Sub CompassTransferFileImportsWellsCasingsAndFormations()
@@ -176,19 +177,21 @@ Public Class ImportTests
             Dim edm As String = Path.Combine(p.Folder, "Gulf.edm.xml")
             File.WriteAllText(edm, TransferFile)
             Try
-                WithDialogs(p, Function(f)
-                                   If TypeOf f Is frmFilterCompass Then
-                                       CType(f, frmFilterCompass).cmbMaxDist.Text = "1000" : CType(f, frmFilterCompass).txtSP.Text = "0"
-                                       CType(f, frmFilterCompass).btnOK.PerformClick()
-                                   ElseIf f.Text = "Select the referenced well" Then
-                                       Parts(f).OfType(Of ListBox).Single.SelectedIndex = 0
-                                       f.AcceptButton.PerformClick()
-                                   Else
-                                       Return FileDialog(f, "Import COMPASS Transfer File", edm)
-                                   End If
-                                   Return True
-                               End Function,
-                            Sub() p.Form.OpenCompassDB.PerformClick())
+                For Each Import As Integer In {1, 2}
+                    WithDialogs(p, Function(f)
+                                       If TypeOf f Is frmFilterCompass Then
+                                           CType(f, frmFilterCompass).cmbMaxDist.Text = "1000" : CType(f, frmFilterCompass).txtSP.Text = "0"
+                                           CType(f, frmFilterCompass).btnOK.PerformClick()
+                                       ElseIf f.Text = "Select the referenced well" Then
+                                           Parts(f).OfType(Of ListBox).Single.SelectedIndex = 0
+                                           f.AcceptButton.PerformClick()
+                                       Else
+                                           Return FileDialog(f, "Import COMPASS Transfer File", edm)
+                                       End If
+                                       Return True
+                                   End Function,
+                                Sub() p.Form.OpenCompassDB.PerformClick())
+                Next
             Finally
                 Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = utm
             End Try
