@@ -221,7 +221,7 @@ Partial Public Class Form3D
                 ' A casing's section line reads its stations' table (tbldata), which takes the new VS too.
                 For k As Integer = 0 To curves(i).XSurvey.Count - 1
                     Dim st As Survey = curves(i).XSurvey(k)
-                    st.VS = st.NS * Math.Cos(a) + st.EW * Math.Sin(a)
+                    st.VS = st.NS * Math.Cos(a) + st.EW * Math.Sin(a) + curves(i).VsRef
                     If curves Is curXCasings AndAlso curves(i).tbldata IsNot Nothing Then curves(i).tbldata.Rows(k)("VS") = st.VS
                 Next
             Next

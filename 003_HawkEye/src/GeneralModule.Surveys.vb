@@ -6,7 +6,7 @@ Partial Module GeneralModule
     ''' <summary>
     ''' Recomputes stations StartIndex (at least 1) to EndIndex of Curve from the station before each:
     ''' TVD, NS, EW, course length, DLS, build, turn and toolface; with blnFull also the vertical
-    ''' section (along Curve.VSP, from the slot), closure, subsea and absolute depth (from the project's datum) and grid easting/northing.
+    ''' section (along Curve.VSP, from the reference, as the charts and report take it), closure (from the slot), subsea and absolute depth (from the project's datum) and grid easting/northing.
     ''' Station 0 holds the tie-in and is kept. blnFlagModified marks the curve changed.
     ''' </summary>
     Public Sub Xsurveycalculation(ByVal StartIndex As Long, ByVal Curve As XSurv, ByVal EndIndex As Long,
@@ -39,7 +39,7 @@ Partial Module GeneralModule
             End If
             If blnFull Then
                 Dim ns As Double = b.NS - slotNS, ew As Double = b.EW - slotEW
-                b.VS = ns * Math.Cos(Curve.VSP * d2r) + ew * Math.Sin(Curve.VSP * d2r) + Curve.VsRef
+                b.VS = b.NS * Math.Cos(Curve.VSP * d2r) + b.EW * Math.Sin(Curve.VSP * d2r) + Curve.VsRef
                 DataModule.CalcVS(ew, ns, b.Closure, b.ClDir)
                 b.SubSea = b.TVD - Curve.RefTVDtosubsea
                 b.AbsoluteTVD = b.SubSea + If(CurProject Is Nothing, 0, CurProject.RefTVDToMSL)

@@ -8,7 +8,7 @@ Imports System.Windows.Forms
 ''' </summary>
 Public Class SurveyReportTests
     ''' <summary>Opens the survey report of well A from its tree menu, runs Act on it, closes it; file dialogs get the file in Target.</summary>
-    Private Shared Sub OnReport(ByVal p As TestProject, ByVal Target As Func(Of String), ByVal Act As Action(Of frmSurveyReport))
+    Friend Shared Sub OnReport(ByVal p As TestProject, ByVal Target As Func(Of String), ByVal Act As Action(Of frmSurveyReport))
         Dim started As Boolean, failed As Exception = Nothing
         ImportTests.WithDialogs(p, Function(d)
                                        If TypeOf d Is frmTextViewer Then d.Close() : Return True
@@ -38,7 +38,7 @@ Public Class SurveyReportTests
     End Sub
 
     ''' <summary>The CSV rows (after the headings) as numbers of their first Count columns.</summary>
-    Private Shared Function CsvRows(ByVal FilePath As String, ByVal Count As Integer) As Double()()
+    Friend Shared Function CsvRows(ByVal FilePath As String, ByVal Count As Integer) As Double()()
         Return File.ReadAllLines(FilePath).Skip(1).Select(Function(l) l.Split(","c).Take(Count).Select(Function(v) Math.Round(Double.Parse(v, Globalization.CultureInfo.InvariantCulture), 2)).ToArray).ToArray
     End Function
 

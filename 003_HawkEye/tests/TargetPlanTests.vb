@@ -165,6 +165,16 @@ Partial Public Class TargetPlanTests
             Assert.Equal({200.0, 0}, {plan.XValues(0), plan.YValues(0)})
             Assert.Equal(200 + s * (1 - Math.Cos(15 * Math.PI / 180)), plan.XValues(2), 2)
             Assert.True(section.Visible AndAlso plan.Visible)
+            ' Turned to 90° (as Quick Plots' VSP box turns it), the section measures from the reference, as the survey report's
+            ' VS does from each row's NS and EW: Beta's report exports VS = EW, and once it closes (its stations calculated
+            ' again) Beta's grid and section still start at its slot, 200 ft east.
+            p.Form.ProcessVSPAngleChanged(90) : p.Form.updVSPAngle.Value = 90
+            Dim csv As String = Path.Combine(p.Folder, "Beta.csv")
+            SurveyReportTests.OnReport(p, Function() csv, Sub(report) report.btnExport.PerformClick())
+            Assert.All(SurveyReportTests.CsvRows(csv, 7), Sub(row) Assert.Equal(row(5), row(6)))
+            Assert.Equal(beta.XSurvey.Select(Function(x) Math.Round(x.EW, 6)), beta.XSurvey.Select(Function(x) Math.Round(x.VS, 6)))
+            p.Form.FastLinesVSP(beta.IndexCurve).CheckDataSource()
+            Assert.Equal(200, p.Form.FastLinesVSP(beta.IndexCurve).XValues(0), 6)
             Expand(p, "SLO`2")
             Find(p.Root, "CUR`3").Checked = False
             Assert.False(plan.Visible)
