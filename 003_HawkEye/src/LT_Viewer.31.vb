@@ -264,7 +264,7 @@ Partial Module LT_Viewer
                     C(C.Count - 1).Inc = .incl.Value
                     C(C.Count - 1).Azm = .azi.Value
                 ElseIf .md.Value > lastMD Then
-                    C.Add(New Surveys.Survey(.md.Value, .incl.Value, .azi.Value) With {.Count = C.Count + 1})
+                    C.Add(New Surveys.Survey(.md.Value, .incl.Value, .azi.Value, "", DefaultSurveyTool) With {.Count = C.Count + 1})
                 Else
                     Continue For
                 End If

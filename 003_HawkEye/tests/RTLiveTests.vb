@@ -63,15 +63,18 @@ Public Class RTLiveTests
     End Sub
 
     ''' <summary>
-    ''' Job 56: while the viewer runs, the time log grows in the store and the trajectory gets a station; a read of the
-    ''' thread timer and a tick of the form's timer show the newest row's hole depth and add the station to the work curve
-    ''' and to the survey grid that shows it.
+    ''' Job 56: while the viewer runs, the time log grows in the store, then the trajectory gets a station; each read of
+    ''' the thread timer and tick of the form's timer show the newest row's hole depth, then add the station to the work
+    ''' curve and to the survey grid that shows it, every row keeping the tool the load gave.
     ''' </summary>
     <Fact>
     Public Sub LiveLoopShowsWhatArrivesInTheStore()
         Using j As New RTJobFixture
             LoadJob(j)
             Feed(j, False, "-20,2150,2150,20.5,80", "-10,2151,2151,21,90")
+            ThreadTick()
+            Tick(j)
+            Assert.Equal("2151.00", j.Form.txtHoleDepth2.Text)
             Dim traj As String = Path.Combine(j.Folder, "witsml", "trajectory", "W-RT1", "B-RT1", "T-RT1.xml")
             Dim t = XElement.Load(traj)
             t.Elements(Witsml + "trajectoryStation").Last.AddAfterSelf(New XElement(Witsml + "trajectoryStation", New XAttribute("uid", "S3"),
@@ -79,11 +82,11 @@ Public Class RTLiveTests
             t.Save(traj)
             ThreadTick()
             Tick(j)
-            Assert.Equal("2151.00", j.Form.txtHoleDepth2.Text)
             Dim s As Survey = CurXSurveys(indexWorkCurve).XSurvey.Cast(Of Survey).Last
             Assert.Equal({2100.0, 12, 52}, {s.MD, s.Inc, s.Azm})
             Dim v As Windows.Forms.DataGridView = j.Form.GridWellData.Controls.OfType(Of Windows.Forms.DataGridView).First(Function(g) g.DataSource Is CurXSurveys(indexWorkCurve).XSurvey)
             Assert.Equal(2100.0, CDbl(v.Rows(v.Rows.Count - 1).Cells("MD").Value))
+            Assert.All(v.Rows.Cast(Of Windows.Forms.DataGridViewRow), Sub(r) Assert.Equal(DefaultSurveyTool, r.Cells("Type").Value))
         End Using
     End Sub
 
