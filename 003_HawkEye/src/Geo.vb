@@ -260,9 +260,9 @@ Namespace Global.Geo_Hawk
         ''' <summary>Degrees as "32° 15' 30.00"" N" (blnLatitude) or with E/W.</summary>
         Public Function DecimaltoDMS(ByVal Value As Double, ByVal blnLatitude As Boolean) As String
             Dim hemi As String = If(blnLatitude, If(Value < 0, "S", "N"), If(Value < 0, "W", "E"))
-            Dim v As Double = Math.Round(Math.Abs(Value) * 360000) / 360000
-            Dim d As Integer = Math.Floor(v), m As Integer = Math.Floor((v - d) * 60)
-            Dim s As Double = (v - d - m / 60) * 3600
+            Dim c As Long = Math.Round(Math.Abs(Value) * 360000)   ' hundredths of a second
+            Dim d As Long = c \ 360000, m As Long = c \ 6000 Mod 60
+            Dim s As Double = (c Mod 6000) / 100
             Return d & Chr(176) & " " & m & "' " & Format(s, "0.00") & """ " & hemi
         End Function
 

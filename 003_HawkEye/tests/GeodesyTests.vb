@@ -58,6 +58,7 @@ Public Class GeodesyTests
         Assert.Equal(3937 / 1200, g.InternalConversion, 9)
         Assert.Equal("32" & Chr(176) & " 15' 30.00"" N", g.DecimaltoDMS(32.258333333, True))
         Assert.Equal("95" & Chr(176) & " 30' 0.00"" W", g.DecimaltoDMS(-95.5, False))
+        Assert.Equal("99" & Chr(176) & " 18' 0.00"" W", g.DecimaltoDMS(-99.3, False))   ' minutes of 17.99999...
     End Sub
 
     ''' <summary>The model file named as the setting's default names it, C:\HawkEye\WMM2015.MIF, a temporary folder standing for the drive.</summary>

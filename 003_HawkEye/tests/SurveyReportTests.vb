@@ -45,15 +45,16 @@ Public Class SurveyReportTests
     ''' <summary>
     ''' Job 46: the survey report of well A opens on the report template the program ships (default.fmt), previews its
     ''' eight stations on one page, and Export CSV and Excel write them: at 3000 ft, TVD 2820.96 and 534.48 ft north
-    ''' and east (30° toward 45° from 2000 ft). Its header gives the dip typed into well A's magnetics window, and the
-    ''' slot's grid in the project's US feet, as it names them, on a system in metres.
+    ''' and east (30° toward 45° from 2000 ft). Its header gives the dip typed into well A's magnetics window, the
+    ''' slot's grid in the project's US feet, as it names them, on a system in metres, and its longitude (99.3° W) in
+    ''' degrees, minutes and seconds.
     ''' </summary>
     <Fact>
     Public Sub SurveyReportPreviewCsvAndExcel()
         Using p As New TestProject
             Dim file As String = CurveJobTests.OpenWithTwoWells(p)
-            CurProject.GeoMagnetics = "0|UTM|UTM|15|METERS"   ' kept in the file as the project is closed
-            Using con As New Data.SqlClient.SqlConnection(ConnectString), cmd As New Data.SqlClient.SqlCommand("UPDATE Slots SET Easting = 1640416.67, Northing = 11615579.44", con)
+            CurProject.GeoMagnetics = "0|UTM|UTM|14|METERS"   ' kept in the file as the project is closed
+            Using con As New Data.SqlClient.SqlConnection(ConnectString), cmd As New Data.SqlClient.SqlCommand("UPDATE Slots SET Easting = 1547448.81, Northing = 11615708.41", con)
                 con.Open() : cmd.ExecuteNonQuery()
             End Using
             p.Form.OpenHawkEyeFile(file)
@@ -88,7 +89,9 @@ Public Class SurveyReportTests
                 Assert.Equal({"Measured Depth", "INC", "AZM", "TVD", "NS"}, Enumerable.Range(2, 5).Select(Function(j) ws.Cells(2, j).Text))
                 Assert.Equal({3000, 30, 45, 2820.96, 534.48}, Enumerable.Range(2, 5).Select(Function(j) Math.Round(CDbl(ws.Cells(last, j).Value), 2)))
                 Dim meta = x.Workbook.Worksheets("Meta Data")
-                Assert.Contains("Northing (US ft): 11615579.44   Easting (US ft): 1640416.67", Enumerable.Range(1, meta.Dimension.End.Row).Select(Function(i) meta.Cells(i, 1).Text))
+                Dim lines = Enumerable.Range(1, meta.Dimension.End.Row).Select(Function(i) meta.Cells(i, 1).Text)
+                Assert.Contains("Northing (US ft): 11615708.41   Easting (US ft): 1547448.81", lines)
+                Assert.Contains(lines, Function(l) l.StartsWith("Latitude: ") AndAlso l.EndsWith("   Longitude: 99" & Chr(176) & " 18' 0.00"" W"))
             End Using
         End Using
     End Sub
