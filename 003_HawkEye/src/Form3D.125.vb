@@ -19,11 +19,14 @@ Partial Public Class Form3D
         Next
     End Sub
 
-    ''' <summary>The scene vector (x NS, y -TVD, z -EW) of Length down the dip Dip (radians) toward azimuth Dir (radians).</summary>
+    ''' <summary>
+    ''' Length along an axis that leans Dip (radians) from the vertical toward azimuth Dir (radians), as a target's mesh
+    ''' stands: x NS and y -TVD as the scene has them, z EW (the callers take it from the scene's z, which is -EW).
+    ''' </summary>
     Public Sub GetAlongHole(ByVal Length As Double, ByVal Dir As Double, ByVal Dip As Double, ByRef X As Single, ByRef Y As Single, ByRef Z As Single)
-        X = CSng(Length * Math.Cos(Dip) * Math.Cos(Dir))
-        Y = CSng(-Length * Math.Sin(Dip))
-        Z = CSng(-Length * Math.Cos(Dip) * Math.Sin(Dir))
+        X = CSng(Length * Math.Sin(Dip) * Math.Cos(Dir))
+        Y = CSng(Length * Math.Cos(Dip))
+        Z = CSng(Length * Math.Sin(Dip) * Math.Sin(Dir))
     End Sub
 
     ''' <summary>The scene vector of Length along the strike, square to the dip direction Dir (radians); the dip does not tilt it.</summary>

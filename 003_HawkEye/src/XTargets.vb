@@ -63,7 +63,10 @@ Public Class XTarget
         BuildVertices()
     End Sub
 
-    ''' <summary>Top and bottom outline of the target in field units (x = NS, y = TVD, z = EW).</summary>
+    ''' <summary>
+    ''' Top and bottom outline of the target in field units (x = NS, y = TVD, z = EW): its centre moved by TVD_Offset
+    ''' along its axis, the faces half its thickness either side along that axis.
+    ''' </summary>
     Private Sub BuildVertices()
         Dim t As Dataset_Target.TARGETSRow = TargetInfo
         Dim pts As New List(Of PointF)
@@ -89,15 +92,24 @@ Public Class XTarget
                 If pts.Count = 0 Then pts.Add(New PointF(0, 0))
         End Select
         Dim rot As Double = t.Rotation * Math.PI / 180
+        Dim c As D3DVECTOR = AlongAxis(t.TVD_Offset), h As D3DVECTOR = AlongAxis(t.Thickness / 2)
         ReDim mvarXVertex(pts.Count - 1)
         ReDim mvarXBottomVertex(pts.Count - 1)
         For k As Integer = 0 To pts.Count - 1
             Dim ew As Double = t.EW + t.Xoffset + pts(k).X * Math.Cos(rot) + pts(k).Y * Math.Sin(rot)
             Dim ns As Double = t.NS + t.Yoffset - pts(k).X * Math.Sin(rot) + pts(k).Y * Math.Cos(rot)
-            mvarXVertex(k) = New D3DVECTOR With {.x = ns, .y = t.TVD - t.TVD_Offset, .z = ew}
-            mvarXBottomVertex(k) = New D3DVECTOR With {.x = ns, .y = t.TVD - t.TVD_Offset + t.Thickness, .z = ew}
+            mvarXVertex(k) = New D3DVECTOR With {.x = ns + c.x + h.x, .y = t.TVD - c.y - h.y, .z = ew + c.z + h.z}
+            mvarXBottomVertex(k) = New D3DVECTOR With {.x = ns + c.x - h.x, .y = t.TVD - c.y + h.y, .z = ew + c.z - h.z}
         Next
     End Sub
+
+    ''' <summary>Length along the target's axis, as the 3D form moves its mesh (GetAlongHole: x = NS, y up, z = EW).</summary>
+    Private Function AlongAxis(ByVal Length As Double) As D3DVECTOR
+        Dim v As D3DVECTOR, t As Dataset_Target.TARGETSRow = TargetInfo
+        Dim dir As Double = If(CurProject.NorthRef = -1, t.RKB_DIRECTION, t.RKB_DIRECTION - CurProject.Convergence)
+        LT_Viewer.frm3D.GetAlongHole(Length, dir * Math.PI / 180, t.RKB_DIP * Math.PI / 180, v.x, v.y, v.z)
+        Return v
+    End Function
 
     ''' <summary>Places, turns, colours and names the mesh after the row and its outline.</summary>
     Public Sub BuildTargetMesh(ByVal Mesh As TVMesh, ByVal Row As Dataset_Target.TARGETSRow, ByVal Points As DataTable)
@@ -118,8 +130,9 @@ Public Class XTarget
     ''' </summary>
     Public Sub SetTargetPosition(ByVal Mesh As TVMesh, ByVal SideB As Double, ByVal SideA As Double, ByVal Mode As Integer)
         If Mesh Is Nothing Then Exit Sub
+        Dim c As D3DVECTOR = AlongAxis(TargetInfo.TVD_Offset)
         With TargetInfo
-            Mesh.SetPosition(CSng((.NS + .Yoffset) * 0.05), CSng(-(.TVD - .TVD_Offset) * 0.05), CSng(-(.EW + .Xoffset) * 0.05))
+            Mesh.SetPosition(CSng((.NS + .Yoffset + c.x) * 0.05), CSng(-(.TVD - c.y) * 0.05), CSng(-(.EW + .Xoffset + c.z) * 0.05))
             Mesh.ScaleMesh(CSng(Math.Max(SideA, 1) * 0.05), 1, CSng(Math.Max(SideB, 1) * 0.05))
             If Mode = 1 Then
                 Mesh.SetRotation(0, CSng(.RKB_DIRECTION), CSng(-.RKB_DIP))

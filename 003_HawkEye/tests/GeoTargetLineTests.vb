@@ -22,8 +22,8 @@ Public Class GeoTargetLineTests
     ''' beside a target that names no curve, as a .svy or COMPASS import leaves it. The file's first curve was deleted and its
     ''' target renumbered (both changed while another file is open), so an ID is not a place among the loaded curves or targets.
     ''' Update, at dip 25, turns the target line and moves its plane, making no other. Create draws the plane on the section
-    ''' with the end cylinder. Delete from the target line's tree menu, the current proposal, makes "GC-0 Original" the
-    ''' proposal, and G Delete of that last line (all lines of the plan) the plan; each stands in the tree in its colour.
+    ''' with the end cylinder, which spans the line's last step as its mesh is placed. Delete from the target line's tree
+    ''' menu, the current proposal, makes "GC-0 Original" the proposal, and G Delete of that last line (all lines of the plan) the plan; each stands in the tree in its colour.
     ''' </summary>
     <Fact>
     Public Sub TargetLineCreatedFromThePlanIsSavedToTheFile()
@@ -49,7 +49,21 @@ Public Class GeoTargetLineTests
             Raise(f.rbGStartMD, "OnLostFocus")
             Assert.Equal("20.00", f.rbGDip.Text)
             Raise(f.rbGCreate, "OnClick")
-            Assert.Equal("PBHL Target", f.XTARGETS(CStr(f.XTARGETS.FirstIndex)).TargetInfo.NAME)
+            f.RenderTV(0, True)   ' the next frame draws the end cylinder
+            Dim pbhl As String = f.XTARGETS(CStr(f.XTARGETS.FirstIndex)).TargetInfo.NAME
+            Assert.Equal("PBHL Target", pbhl)
+            ' The end cylinder spans the target line's last step: its faces' centres on the section (VS, TVD) and the plan (EW, NS)
+            ' stand at the line's last station and the one before.
+            Dim line = CurXSurveys(indexProposalCurve).XSurvey, vsp As Double = f.updVSPAngle.Value * Math.PI / 180
+            Dim mid = Function(c As Steema.TeeChart.TChart) c.Series.Cast(Of Steema.TeeChart.Styles.Series).Where(Function(l) l.Title = pbhl).SelectMany(
+                          Function(l) {l.XValues, l.YValues}.Select(Function(v) (Enumerable.Range(0, v.Count).Max(Function(i) v(i)) + Enumerable.Range(0, v.Count).Min(Function(i) v(i))) / 2)).ToArray
+            Dim section() As Double = mid(f.TChartVSP), plan() As Double = mid(f.TChartTopView)
+            For k As Integer = 0 To 1
+                Dim st = line(line.Count - 1 - k), expected() As Double = {st.NS * Math.Cos(vsp) + st.EW * Math.Sin(vsp), st.TVD, st.EW, st.NS}
+                For j As Integer = 0 To 3
+                    Assert.Equal(expected(j), If(j < 2, section, plan)(2 * k + j Mod 2), 1)
+                Next
+            Next
             Dim plane As XTarget = Enumerable.Range(1, f.XTARGETS.Count).Select(Function(i) f.XTARGETS(i)).Single(Function(x) CStr(x.TargetInfo("TARGETTYPE")) = "PLANE" AndAlso Val(x.TargetInfo("Field10") & "") = indexProposalCurve)
             Assert.Contains(f.TChartVSP.Series.Cast(Of Steema.TeeChart.Styles.Series), Function(s) s.Title = plane.TargetInfo.NAME AndAlso s.Count > 0)
             f.OpenHawkEyeFile(file)
