@@ -165,7 +165,7 @@ Public Module clsLimits
     ''' </summary>
     Public Sub CheckAndShootNewProj_NAV(ByVal OnBottom As Boolean, ByVal MD As Double, ByVal Reshoot As Boolean, ByVal Live As Boolean)
         If Live AndAlso Not OnBottom AndAlso DrillCurve IsNot Nothing Then Exit Sub
-        Dim s As clsQuickSurvey = QuickSurveyCalculator.HistoryVirtSurveys.LastOrDefault(Function(x) x.MD <= MD + 0.01)
+        Dim s As clsQuickSurvey = QuickSurveyCalculator.VirtualSurveys.LastOrDefault(Function(x) x.MD <= MD + 0.01)
         If s IsNot Nothing Then
             ShootDrillCurve(s.MD, s.INC, s.AZM, s.TVD, s.NS, s.EW, Reshoot)
         ElseIf indexWorkCurve <> -1 AndAlso CurXSurveys.IsContain(indexWorkCurve) AndAlso CurXSurveys(indexWorkCurve).XSurvey.Count > 0 Then

@@ -134,8 +134,8 @@ Public Class NavToolTests
     ''' <summary>
     ''' Job 68: with a plan in the store (40° at 45° from 3000 ft) and the virtual curve drilled on 60 ft from the last
     ''' survey, Create shoots the active plan onto the plan, pressed again it shoots the same plan, Send keeps it on the
-    ''' server, a shot at another DLS is undone back to the plan sent, and the drill curve shot onto it ends on its target
-    ''' and is saved with the NAV curves.
+    ''' server, a shot at another DLS is undone back to the plan sent, and the drill curve shot onto it, also at the next
+    ''' start before a time-log row, starts on the virtual curve, ends on its target and is saved with the NAV curves.
     ''' </summary>
     <Fact>
     Public Sub ActivePlanShotSentAndUndone()
@@ -162,6 +162,13 @@ Public Class NavToolTests
                 RTJobFixture.ClickPlaced(f.btnAPUndo)
                 Assert.Equal({"6", tangent}, {f.txtActivePlanDLS.Text, f.txtNavTangent.Text})
                 EndsOnTarget(TargetCurve)
+                ' The next start, before a time-log row: the history holds the load's points (MD, TFO, DLS and mode only) and
+                ' the virtual curve is rebuilt on them; the drill curve starts on its survey at 2030 ft.
+                QuickSurveyCalculator.HistoryVirtSurveys = QuickSurveyCalculator.HistoryVirtSurveys.Select(Function(q) New clsQuickSurvey With {.MD = q.MD, .TFO = q.TFO, .DLS = q.DLS, .SurveyMode = q.SurveyMode}).ToList
+                RTJobFixture.ClickPlaced(f.btnRefreshVC)
+                RTJobFixture.ClickPlaced(f.btnAPCreate)
+                Dim v As Surveys.Survey = VirtualCurve.XSurvey(1), d As Surveys.Survey = DrillCurve.XSurvey(0)
+                Assert.Equal({2030.0, v.Inc, v.Azm, Math.Round(v.TVD, 1)}, {d.MD, d.Inc, d.Azm, Math.Round(d.TVD, 1)})
                 f.ShootDrillCurve()
                 EndsOnTarget(DrillCurve)
                 RTJobFixture.ClickPlaced(f.bntSaveVCBCDDCurves)
