@@ -748,6 +748,8 @@ Partial Public Class Form3D
         System.Windows.Forms.Application.DoEvents()
         '20110308
         RenderTV(_Borehole, False)
+        ' The open project's settings are kept before the import writes the file, as at any other project switch.
+        UpdateSettingsForProjectNode(False)
         Dim iError As Integer = GetCompassDataFromTransferFile(ListOfWell, intWellID, intProjID, maxdist, sp, XMLFilePath)
         Dim strMsg2 As String = ""
         ' Any code not listed leaves the message empty.

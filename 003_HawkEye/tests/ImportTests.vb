@@ -162,36 +162,44 @@ Public Class ImportTests
     End Function
 
     ''' <summary>
+    ''' File > Open Compass DB on the open file: the transfer file picked in the file dialog, filtered around well W1 (W2 within
+    ''' the distance given), W1 the referenced well.
+    ''' </summary>
+    Friend Shared Sub ImportTransferFile(ByVal p As TestProject)
+        Dim utm As String = Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
+        Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = Path.Combine(p.Folder, "UTM_HAWKEYE.mdf")
+        File.Copy(Path.Combine(GeneralModule.ApplicationPath, "InstallFiles", "UTM_HAWKEYE.mdf"), Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath)
+        Dim edm As String = Path.Combine(p.Folder, "Gulf.edm.xml")
+        File.WriteAllText(edm, TransferFile)
+        Try
+            WithDialogs(p, Function(f)
+                               If TypeOf f Is frmFilterCompass Then
+                                   CType(f, frmFilterCompass).cmbMaxDist.Text = "1000" : CType(f, frmFilterCompass).txtSP.Text = "0"
+                                   CType(f, frmFilterCompass).btnOK.PerformClick()
+                               ElseIf f.Text = "Select the referenced well" Then
+                                   Parts(f).OfType(Of ListBox).Single.SelectedIndex = 0
+                                   f.AcceptButton.PerformClick()
+                               Else
+                                   Return FileDialog(f, "Import COMPASS Transfer File", edm)
+                               End If
+                               Return True
+                           End Function,
+                        Sub() p.Form.OpenCompassDB.PerformClick())
+        Finally
+            Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = utm
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' File > Open Compass DB: the transfer file picked in the file dialog, checked, filtered around well W1 (W2 within the
     ''' distance given), written as a field and project with the site's structure, a slot a well with its curve of three
     ''' stations, W1's casings chained in depth order and its formations; the project then opens with those curves.
     ''' </summary>
     <Fact>
     Public Sub CompassTransferFileImportsWellsCasingsAndFormations()
-        Dim utm As String = Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
         Using p As New TestProject
             p.Open("Alpha")
-            Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = Path.Combine(p.Folder, "UTM_HAWKEYE.mdf")
-            File.Copy(Path.Combine(GeneralModule.ApplicationPath, "InstallFiles", "UTM_HAWKEYE.mdf"), Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath)
-            Dim edm As String = Path.Combine(p.Folder, "Gulf.edm.xml")
-            File.WriteAllText(edm, TransferFile)
-            Try
-                WithDialogs(p, Function(f)
-                                   If TypeOf f Is frmFilterCompass Then
-                                       CType(f, frmFilterCompass).cmbMaxDist.Text = "1000" : CType(f, frmFilterCompass).txtSP.Text = "0"
-                                       CType(f, frmFilterCompass).btnOK.PerformClick()
-                                   ElseIf f.Text = "Select the referenced well" Then
-                                       Parts(f).OfType(Of ListBox).Single.SelectedIndex = 0
-                                       f.AcceptButton.PerformClick()
-                                   Else
-                                       Return FileDialog(f, "Import COMPASS Transfer File", edm)
-                                   End If
-                                   Return True
-                               End Function,
-                            Sub() p.Form.OpenCompassDB.PerformClick())
-            Finally
-                Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = utm
-            End Try
+            ImportTransferFile(p)
             Assert.True(p.Shown.Count = 0, String.Join(vbLf, p.Shown))
             Dim project As DataRow = Rows("tblProjects").Single(Function(r) CStr(r("Project_Name")) = "Gulf Field")
             Assert.StartsWith("|UTM-WGS84|WGS84-UTM-15N|", CStr(project("GEOMAGNETICS")))

@@ -301,8 +301,9 @@ Partial Public Class TargetPlanTests
     ''' Switching the work and proposal curve: the new file opens on Alpha's work curve; a list made a second survey curve
     ''' in Alpha's slot (Create Curve From List) and set as work curve from its menu in the tree is the current curve (the
     ''' MD projection's total on it), and Switch Curve goes to the slot's plan and back to it (the grid follows);
-    ''' Beta's curve set as work curve from its menu in the tree makes Beta's slot the reference slot; reopened, the
-    ''' file gives back Beta's curve as work and current curve on its slot.
+    ''' Beta's curve set as work curve from its menu in the tree makes Beta's slot the reference slot; after Save Data, a
+    ''' COMPASS import (which opens its own project) and a reopen, Alpha opened again in the tree gives back Beta's curve
+    ''' as work and current curve on its slot, in the grid and as its slot's current (bold) curve.
     ''' </summary>
     <Fact>
     Public Sub WorkCurveSwitchedAndSetIsKept()
@@ -330,9 +331,13 @@ Partial Public Class TargetPlanTests
             RightClick(p, Find(p.Root, "CUR`3"))
             p.Form.mnuWorkSet.PerformClick()
             Assert.Equal({3, 3, 2}, {CInt(indexWorkCurve), CInt(indexCurrentCurve), CurProject.CurSlotReference})
+            Click(p.Form.mnuSaveData)
+            ImportTests.ImportTransferFile(p)
             p.Form.OpenHawkEyeFile(file)
+            Expand(p, "FIE`1") : Expand(p, "PRO`1")
             Assert.Equal({3, 3, 2}, {CInt(indexWorkCurve), CInt(indexCurrentCurve), CurProject.CurSlotReference})
-            Assert.Equal("Beta Actual", CurXSurveys(CStr(indexWorkCurve)).Curvename)
+            Assert.Equal({"Beta Actual", "3"}, {CurXSurveys(CStr(indexWorkCurve)).Curvename, CStr(p.Form.GridWellData.Tag)})
+            Assert.True(CurXSurveys("3").IsCurrent)                           ' bold in the tree
         End Using
     End Sub
 
