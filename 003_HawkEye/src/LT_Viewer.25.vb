@@ -597,12 +597,18 @@ Partial Module LT_Viewer
                     Dim logDateWrite As Date = calDate.AddHours(DeltaLocalTime2)
                     If WriteDataToFile AndAlso TimeLog <> "" Then
                         WriteResultToFile(foldertg & "\" & logDateWrite.Year & "_" & Format(logDateWrite.Month, "00") & "_" & Format(logDateWrite.Day, "00") & ".xml", TimeLog)
-                        If frmGetTimeLog.Visible Then
-                            LogList &= logDateWrite.Month & "-" & logDateWrite.Day & "-" & logDateWrite.Year & vbCrLf
-                            frmGetTimeLog.txtLogList.Text = LogList
-                            frmGetTimeLog.txtLogContent.Text = TimeLog
-                            Application.DoEvents()
-                        End If
+                        ' frmGetTimeLog is the one of frm3D's thread (My.Forms keeps a form for each thread), read
+                        ' and filled there: a form made on this thread would lock Mono's X connection with frm3D's.
+                        Dim DayLog As String = TimeLog
+                        Dim ShowDay As MethodInvoker = Sub()
+                                                           If frmGetTimeLog.Visible Then
+                                                               LogList &= logDateWrite.Month & "-" & logDateWrite.Day & "-" & logDateWrite.Year & vbCrLf
+                                                               frmGetTimeLog.txtLogList.Text = LogList
+                                                               frmGetTimeLog.txtLogContent.Text = DayLog
+                                                               Application.DoEvents()
+                                                           End If
+                                                       End Sub
+                        If frm3D.InvokeRequired Then frm3D.BeginInvoke(ShowDay) Else ShowDay()
                     End If
 
                     If DoWDebug And str <> "" Then WriteResultToFile(foldertg & "\Debug" & logDateWrite.Month & "_" & logDateWrite.Day & ".txt", str)

@@ -373,7 +373,7 @@ ContinueCheckDate:
             If StartSurveyID + 1 > MaxSurveyIndex Then Exit Sub
             If StartSurveyID = -1 Then Exit Sub
 
-            Using PI1 As New ProgressInfo
+            Using PI1 As ProgressInfo = NewFormProgress()
                 SetupFormProgress(PI1, FormStartPosition.Manual, frm3D.Left + frm3D.Width - PI1.Width - 50, frm3D.Top + frm3D.Height - PI1.Height - 40, "HawkEye NAV is analysing survey data.")
 
                 Dim tmpCnt As Integer = EndSurveyID - StartSurveyID

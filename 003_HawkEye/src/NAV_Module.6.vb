@@ -11,13 +11,27 @@ Partial Module NAV_Module
 
 #Region "Navigation"
     ''' <summary>
+    ''' A new progress form, made on frm3D's thread when called from another: Mono drives every window through one
+    ''' X connection, and a form made on a second thread locks it with frm3D's.
+    ''' </summary>
+    Public Function NewFormProgress() As ProgressInfo
+        If LT_Viewer.frm3D.InvokeRequired Then Return LT_Viewer.frm3D.Invoke(New Func(Of ProgressInfo)(AddressOf NewFormProgress))
+        Return New ProgressInfo
+    End Function
+
+    ''' <summary>
     ''' Shows the progress form with an empty bar and the first message. Left and Top are
     ''' applied only for FormStartPosition.Manual. Any other style except CenterScreen falls
-    ''' back to CenterParent.
+    ''' back to CenterParent. From another thread the form is set up and shown on frm3D's thread.
     ''' </summary>
     Public Sub SetupFormProgress(ByRef frmProgress As ProgressInfo, startPositionStyle As FormStartPosition, intLeft As Integer,
                            intTop As Integer, strFirstMessage As String)
         Try
+            If LT_Viewer.frm3D.InvokeRequired Then
+                Dim frm As ProgressInfo = frmProgress
+                LT_Viewer.frm3D.Invoke(New MethodInvoker(Sub() SetupFormProgress(frm, startPositionStyle, intLeft, intTop, strFirstMessage)))
+                Return
+            End If
             SetControlText(frmProgress.lblMessage, strFirstMessage)
 
             If startPositionStyle = FormStartPosition.Manual Then
@@ -48,7 +62,7 @@ Partial Module NAV_Module
     ''' <summary>
     ''' Refreshes the progress form and pumps the message loop. An empty first message leaves
     ''' the current label text as it is, but the second label is always overwritten, so passing
-    ''' "" clears it.
+    ''' "" clears it. From another thread the changes are passed to the form's thread, which paints them.
     ''' </summary>
     Public Sub UpdateContentFromProgress(ByRef frmProgress As ProgressInfo, strFirstMessage As String,
                                     strSecondMessage As String, percent As Integer)
@@ -57,7 +71,7 @@ Partial Module NAV_Module
             SetControlText(frmProgress.lblSecondContent, strSecondMessage)
             SetControlIntegerValue(frmProgress.ProgressBar1, percent)
 
-            Application.DoEvents()
+            If Not frmProgress.InvokeRequired Then Application.DoEvents()
         Catch ex As Exception
             LogException(ex, "", "")
             If DebugMode Then MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "UpdateContentFromProgress")

@@ -8,7 +8,7 @@ Partial Module NAV_Module
 
     Public Sub CreateJobFile(Optional GetAllDays As Boolean = True)
         Try
-            Using ProgressInfo As New ProgressInfo
+            Using ProgressInfo As ProgressInfo = NewFormProgress()
                 ' The progress form is placed near the bottom-right corner of frm3D, 50 and 40
                 ' pixels in from the edges.
                 SetupFormProgress(ProgressInfo, FormStartPosition.Manual, LT_Viewer.frm3D.Left + LT_Viewer.frm3D.Width - ProgressInfo.Width - 50, LT_Viewer.frm3D.Top + LT_Viewer.frm3D.Height - ProgressInfo.Height - 40, "HawkEye NAV is processing data.")
@@ -105,8 +105,6 @@ Partial Module NAV_Module
                 ThreadGenerateKPIData = New Thread(Sub() CreateJobFile(True))
                 ' The ToShortDateString text in the progress messages follows this culture.
                 ThreadGenerateKPIData.CurrentCulture = New CultureInfo("en-US", True)
-                ' The thread shows the progress form, and Windows Forms needs a single-threaded
-                ' apartment.
                 ThreadGenerateKPIData.SetApartmentState(ApartmentState.STA)
                 ThreadGenerateKPIData.IsBackground = True
             End If

@@ -6,4 +6,13 @@ Public Class ProgressInfo
         Me.Hide()
     End Sub
 
+    ' Disposed by the thread whose work it shows, the form is closed on the thread that made it.
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso InvokeRequired Then
+            Invoke(New Action(Of Boolean)(AddressOf Dispose), disposing)
+        Else
+            MyBase.Dispose(disposing)
+        End If
+    End Sub
+
 End Class

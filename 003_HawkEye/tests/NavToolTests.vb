@@ -241,7 +241,7 @@ Public Class NavToolTests
     ''' <summary>
     ''' Job 71: the KPI sheets that NAV's start collects: from the day's time log (as the time-log thread keeps it, its
     ''' channels those of the job's configuration) the day's KPI sheet and the whole job's, with the channel names, the
-    ''' units, the local log time and the time between rows.
+    ''' units, the local log time and the time between rows. The progress form it shows is made on the window's thread.
     ''' </summary>
     <Fact>
     Public Sub KpiSheetsOfTheJobsDays()
@@ -256,8 +256,16 @@ Public Class NavToolTests
             LT_Viewer.curMinDate = New Date(2024, 5, 1, 10, 0, 0, DateTimeKind.Utc) : LT_Viewer.curMaxDate = LT_Viewer.curMinDate
             Dim kpi As String = Path.Combine(ApplicationPath, "KPIData", "Rtload 1H")
             Try
+                ' The start's window is up and goes on with its messages while the thread works; the thread's progress
+                ' form is made and shown on the window's thread.
+                j.Form.Handle.ToString()
                 CreateThread_CollectKPIData()
-                ThreadGenerateKPIData.Join()
+                Dim madeOnTheThread As Boolean = False
+                Do While ThreadGenerateKPIData.IsAlive
+                    Application.DoEvents()
+                    madeOnTheThread = madeOnTheThread OrElse Application.OpenForms.OfType(Of ProgressInfo).Any(Function(p) p.InvokeRequired)
+                Loop
+                Assert.False(madeOnTheThread, "A progress form made on the KPI thread")
                 Dim lines() As String = File.ReadAllLines(Path.Combine(kpi, "2024_05_01.csv"))
                 Assert.StartsWith("Log Time,Hole Depth,Bit Depth,WOB,Delta,Survey_Inc,", lines(0))
                 Assert.StartsWith("s,ft,ft,klbf,s,deg,", lines(1))

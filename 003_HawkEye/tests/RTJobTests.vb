@@ -286,7 +286,7 @@ Public Class RTJobTests
 
     ''' <summary>
     ''' Job 55 at a NAV reopen: the start's time-log thread rewrites the day's log file while the loop's reader holds it open;
-    ''' the file stays whole, with the day's rows.
+    ''' the file stays whole, with the day's rows. The time-log viewer open on the window lists the day the thread wrote.
     ''' </summary>
     <Fact>
     Public Sub ReopenRewritesTheDaysTimeLogWhileItIsRead()
@@ -305,8 +305,18 @@ Public Class RTJobTests
                 cmd.ExecuteNonQuery()
             End Using
             Assert.True(j.Load())
+            ' The window is up with the time-log viewer open (the "." key), and goes on with its messages while the thread
+            ' works: the thread lists the day it writes in that viewer.
+            Dim viewer As frmGetTimeLog = HawkEye.My.MyProject.Forms.frmGetTimeLog
+            j.Form.Handle.ToString()
+            viewer.Show()
             j.Form.CreateThreadForTimeLog()
-            j.Form.ThreadTime.Join()
+            Do While j.Form.ThreadTime.IsAlive
+                Windows.Forms.Application.DoEvents()
+            Loop
+            Windows.Forms.Application.DoEvents()
+            Assert.Equal(first.Month & "-" & first.Day & "-" & first.Year & vbCrLf, viewer.txtLogList.Text)
+            viewer.Close()
             j.Restart()
             j.SignIn("dd1", "secret")
             Assert.True(j.Load())
