@@ -130,12 +130,16 @@ Public Class GridTests
             host.Show() : Application.DoEvents() : elsewhere.Focus()
             Dim flags = BindingFlags.NonPublic Or BindingFlags.Instance, before As Integer = v.VerticalScrollingOffset
             GetType(Control).GetMethod("OnMouseHover", flags).Invoke(v, {EventArgs.Empty})
-            Dim focused As Control = host
-            Do While focused.Controls.Cast(Of Control).Any(Function(c) c.ContainsFocus)
-                focused = focused.Controls.Cast(Of Control).First(Function(c) c.ContainsFocus)
-            Loop
-            GetType(Control).GetMethod("OnMouseWheel", flags).Invoke(focused, {New MouseEventArgs(MouseButtons.None, 0, 50, 100, 120)})
+            GetType(Control).GetMethod("OnMouseWheel", flags).Invoke(Focused(host), {New MouseEventArgs(MouseButtons.None, 0, 50, 100, 120)})
             Assert.True(v.VerticalScrollingOffset < before)
         End Using
     End Sub
+
+    ''' <summary>The control of the window that holds the focus, which the keys and the wheel go to (the window when none does).</summary>
+    Friend Shared Function Focused(ByVal Window As Control) As Control
+        Focused = Window
+        Do While Focused.Controls.Cast(Of Control).Any(Function(c) c.ContainsFocus)
+            Focused = Focused.Controls.Cast(Of Control).First(Function(c) c.ContainsFocus)
+        Loop
+    End Function
 End Class

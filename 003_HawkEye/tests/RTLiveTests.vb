@@ -65,7 +65,8 @@ Public Class RTLiveTests
     ''' <summary>
     ''' Job 56: while the viewer runs, the time log grows in the store and the trajectory gets a station; a read of the
     ''' thread timer and a tick of the form's timer show the newest row's hole depth and add the station to the work curve
-    ''' and to the survey grid that shows it.
+    ''' and to the survey grid that shows it. On a window, after a progress form shown over it has closed (NAV's survey
+    ''' analysis shows one after each reload), a press on the new station's Inc and the keys 3, Enter edit it into the curve.
     ''' </summary>
     <Fact>
     Public Sub LiveLoopShowsWhatArrivesInTheStore()
@@ -84,7 +85,31 @@ Public Class RTLiveTests
             Assert.Equal({2100.0, 12, 52}, {s.MD, s.Inc, s.Azm})
             Dim v As Windows.Forms.DataGridView = j.Form.GridWellData.Controls.OfType(Of Windows.Forms.DataGridView).First(Function(g) g.DataSource Is CurXSurveys(indexWorkCurve).XSurvey)
             Assert.Equal(2100.0, CDbl(v.Rows(v.Rows.Count - 1).Cells("MD").Value))
+            Using host As New Windows.Forms.Form With {.Size = New Size(900, 400)}
+                host.Controls.Add(j.Form.GridWellData)
+                host.Show() : Windows.Forms.Application.DoEvents()
+                Using p As New ProgressInfo
+                    SetupFormProgress(p, Windows.Forms.FormStartPosition.Manual, 0, 0, "HawkEye NAV is analysing survey data.")
+                End Using
+                CurveJobTests.Press(v, Windows.Forms.MouseButtons.Left, v.Columns("Inc").Index, v.Rows.Count - 1)
+                Windows.Forms.Application.DoEvents()
+                Key(host, Windows.Forms.Keys.D3)
+                Key(host, Windows.Forms.Keys.Enter)
+            End Using
+            Assert.Equal(3.0, s.Inc)
         End Using
+    End Sub
+
+    ''' <summary>The user types a key (a digit or Enter) on the window: its key-down and character go to the control that holds the focus, if one does.</summary>
+    Private Shared Sub Key(ByVal Window As Windows.Forms.Form, ByVal k As Windows.Forms.Keys)
+        For Each m As Integer In {&H100, &H102}
+            Dim focused As Windows.Forms.Control = GridTests.Focused(Window)
+            If Not focused.ContainsFocus Then Return
+            Dim msg As Windows.Forms.Message = Windows.Forms.Message.Create(focused.Handle, m, New IntPtr(k), IntPtr.Zero)
+            If m = &H100 AndAlso focused.PreProcessMessage(msg) Then Return
+            GetType(Windows.Forms.Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(focused, {msg})
+            Windows.Forms.Application.DoEvents()
+        Next
     End Sub
 
     ''' <summary>

@@ -358,7 +358,10 @@ Namespace Xceed.Grid
         End Sub
 
         ''' Turns the user's actions on a DataGridView into the events of the grid's cells and rows.
+        ''' A press gives it the keys, as a click on a window does on Windows (Mono, with no window manager, leaves them lost
+        ''' after a window shown over the grid, such as a progress form, has taken them and closed).
         Private Sub Hook(g As DataGridView)
+            AddHandler g.MouseDown, Sub() If Not g.ContainsFocus Then g.Focus()
             AddHandler g.CellClick, AddressOf OnCellClick
             AddHandler g.CellMouseDown, AddressOf OnCellMouseDown
             AddHandler g.CellBeginEdit, AddressOf OnCellBeginEdit
