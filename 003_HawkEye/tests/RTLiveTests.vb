@@ -65,12 +65,13 @@ Public Class RTLiveTests
     ''' <summary>
     ''' Job 56: while the viewer runs, the time log grows in the store and the trajectory gets a station; a read of the
     ''' thread timer and a tick of the form's timer show the newest row's hole depth and add the station to the work curve
-    ''' and to the survey grid that shows it. On a window, after a progress form shown over it has closed (NAV's survey
-    ''' analysis shows one after each reload), a press on the new station's Inc and the keys 3, Enter edit it into the curve.
+    ''' and to the survey grid that shows it on a window, where the user was typing a station into the insertion row. After a
+    ''' progress form shown over the window has closed (NAV's survey analysis shows one after each reload), a press on the new
+    ''' station's Inc and the keys 3, Enter edit it into the curve.
     ''' </summary>
     <Fact>
     Public Sub LiveLoopShowsWhatArrivesInTheStore()
-        Using j As New RTJobFixture
+        Using j As New RTJobFixture, host As New Windows.Forms.Form With {.Size = New Size(900, 400)}
             LoadJob(j)
             Feed(j, False, "-20,2150,2150,20.5,80", "-10,2151,2151,21,90")
             Dim traj As String = Path.Combine(j.Folder, "witsml", "trajectory", "W-RT1", "B-RT1", "T-RT1.xml")
@@ -78,6 +79,11 @@ Public Class RTLiveTests
             t.Elements(Witsml + "trajectoryStation").Last.AddAfterSelf(New XElement(Witsml + "trajectoryStation", New XAttribute("uid", "S3"),
                 New XElement(Witsml + "md", New XAttribute("uom", "ft"), 2100), New XElement(Witsml + "incl", New XAttribute("uom", "dega"), 12), New XElement(Witsml + "azi", New XAttribute("uom", "dega"), 52)))
             t.Save(traj)
+            host.Controls.Add(j.Form.GridWellData)
+            host.Show() : Windows.Forms.Application.DoEvents()
+            Dim ins As Windows.Forms.DataGridView = j.Form.GridWellData.Controls.OfType(Of Windows.Forms.DataGridView).First(Function(g) g.DataSource Is Nothing)
+            CurveJobTests.Press(ins, Windows.Forms.MouseButtons.Left, ins.Columns("MD").Index, 0)
+            Key(host, Windows.Forms.Keys.D2)
             ThreadTick()
             Tick(j)
             Assert.Equal("2151.00", j.Form.txtHoleDepth2.Text)
@@ -85,17 +91,12 @@ Public Class RTLiveTests
             Assert.Equal({2100.0, 12, 52}, {s.MD, s.Inc, s.Azm})
             Dim v As Windows.Forms.DataGridView = j.Form.GridWellData.Controls.OfType(Of Windows.Forms.DataGridView).First(Function(g) g.DataSource Is CurXSurveys(indexWorkCurve).XSurvey)
             Assert.Equal(2100.0, CDbl(v.Rows(v.Rows.Count - 1).Cells("MD").Value))
-            Using host As New Windows.Forms.Form With {.Size = New Size(900, 400)}
-                host.Controls.Add(j.Form.GridWellData)
-                host.Show() : Windows.Forms.Application.DoEvents()
-                Using p As New ProgressInfo
-                    SetupFormProgress(p, Windows.Forms.FormStartPosition.Manual, 0, 0, "HawkEye NAV is analysing survey data.")
-                End Using
-                CurveJobTests.Press(v, Windows.Forms.MouseButtons.Left, v.Columns("Inc").Index, v.Rows.Count - 1)
-                Windows.Forms.Application.DoEvents()
-                Key(host, Windows.Forms.Keys.D3)
-                Key(host, Windows.Forms.Keys.Enter)
+            Using p As New ProgressInfo
+                SetupFormProgress(p, Windows.Forms.FormStartPosition.Manual, 0, 0, "HawkEye NAV is analysing survey data.")
             End Using
+            CurveJobTests.Press(v, Windows.Forms.MouseButtons.Left, v.Columns("Inc").Index, v.Rows.Count - 1)
+            Key(host, Windows.Forms.Keys.D3)
+            Key(host, Windows.Forms.Keys.Enter)
             Assert.Equal(3.0, s.Inc)
         End Using
     End Sub
@@ -103,12 +104,12 @@ Public Class RTLiveTests
     ''' <summary>The user types a key (a digit or Enter) on the window: its key-down and character go to the control that holds the focus, if one does.</summary>
     Private Shared Sub Key(ByVal Window As Windows.Forms.Form, ByVal k As Windows.Forms.Keys)
         For Each m As Integer In {&H100, &H102}
+            Windows.Forms.Application.DoEvents()
             Dim focused As Windows.Forms.Control = GridTests.Focused(Window)
             If Not focused.ContainsFocus Then Return
             Dim msg As Windows.Forms.Message = Windows.Forms.Message.Create(focused.Handle, m, New IntPtr(k), IntPtr.Zero)
             If m = &H100 AndAlso focused.PreProcessMessage(msg) Then Return
             GetType(Windows.Forms.Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(focused, {msg})
-            Windows.Forms.Application.DoEvents()
         Next
     End Sub
 

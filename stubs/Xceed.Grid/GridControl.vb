@@ -220,6 +220,8 @@ Namespace Xceed.Grid
             Next
             Dim ins = Insertion
             If ins IsNot Nothing Then
+                ' Mono's grid, its columns cleared under a current cell, fails leaving that cell (a reload while the row is typed in).
+                ins.V.CurrentCell = Nothing
                 ins.V.Columns.Clear()
                 ins.Cells.Clear()
                 For Each c In Columns
