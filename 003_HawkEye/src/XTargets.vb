@@ -64,8 +64,8 @@ Public Class XTarget
     End Sub
 
     ''' <summary>
-    ''' Top and bottom outline of the target in field units (x = NS, y = TVD, z = EW): its centre moved by TVD_Offset
-    ''' along its axis, the faces half its thickness either side along that axis.
+    ''' Top and bottom outline of the target in field units (x = NS, y = TVD, z = EW): square to its axis, its centre moved
+    ''' by TVD_Offset along that axis, the faces half its thickness either side along it.
     ''' </summary>
     Private Sub BuildVertices()
         Dim t As Dataset_Target.TARGETSRow = TargetInfo
@@ -92,14 +92,18 @@ Public Class XTarget
                 If pts.Count = 0 Then pts.Add(New PointF(0, 0))
         End Select
         Dim rot As Double = t.Rotation * Math.PI / 180
-        Dim c As D3DVECTOR = AlongAxis(t.TVD_Offset), h As D3DVECTOR = AlongAxis(t.Thickness / 2)
+        Dim c As D3DVECTOR = AlongAxis(t.TVD_Offset), h As D3DVECTOR = AlongAxis(t.Thickness / 2), u As D3DVECTOR = AlongAxis(1)
         ReDim mvarXVertex(pts.Count - 1)
         ReDim mvarXBottomVertex(pts.Count - 1)
         For k As Integer = 0 To pts.Count - 1
-            Dim ew As Double = t.EW + t.Xoffset + pts(k).X * Math.Cos(rot) + pts(k).Y * Math.Sin(rot)
-            Dim ns As Double = t.NS + t.Yoffset - pts(k).X * Math.Sin(rot) + pts(k).Y * Math.Cos(rot)
-            mvarXVertex(k) = New D3DVECTOR With {.x = ns + c.x + h.x, .y = t.TVD - c.y - h.y, .z = ew + c.z + h.z}
-            mvarXBottomVertex(k) = New D3DVECTOR With {.x = ns + c.x - h.x, .y = t.TVD - c.y + h.y, .z = ew + c.z - h.z}
+            Dim dew As Double = pts(k).X * Math.Cos(rot) + pts(k).Y * Math.Sin(rot)
+            Dim dns As Double = -pts(k).X * Math.Sin(rot) + pts(k).Y * Math.Cos(rot)
+            ' Dipped as the mesh is: s deeper toward the dip direction, drawn in by the dip's cosine.
+            Dim s As Double = dns * u.x + dew * u.z
+            Dim ew As Double = t.EW + t.Xoffset + dew - s * u.z / (1 + u.y)
+            Dim ns As Double = t.NS + t.Yoffset + dns - s * u.x / (1 + u.y)
+            mvarXVertex(k) = New D3DVECTOR With {.x = ns + c.x + h.x, .y = t.TVD + s - c.y - h.y, .z = ew + c.z + h.z}
+            mvarXBottomVertex(k) = New D3DVECTOR With {.x = ns + c.x - h.x, .y = t.TVD + s - c.y + h.y, .z = ew + c.z - h.z}
         Next
     End Sub
 

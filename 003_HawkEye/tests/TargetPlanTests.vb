@@ -405,8 +405,9 @@ Partial Public Class TargetPlanTests
     ''' anew, not yet opened: a quick target at the work curve's last station (the work curve current and in
     ''' the grid, Add Quick Target), named in the target panel (the plan view names it at the render loop's next pass),
     ''' made the first target there (the ribbon shows it), cloned and gone to; the clone deleted from its menu in the
-    ''' tree; a target plane (Add Target Plane, its edit panel opened on it) moved to 2500 ft in the target list. Reopened,
-    ''' the file holds them so.
+    ''' tree; a target plane (Add Target Plane, its edit panel opened on it) dipped 30° east there and moved to 2500 ft in
+    ''' the target list. Reopened, the file holds them so, and the plan view draws the plane tilted as the scene does, its
+    ''' 1000 ft square 866 ft wide east-west.
     ''' </summary>
     <Fact>
     Public Sub TargetsEditedAreSavedToTheFile()
@@ -438,6 +439,7 @@ Partial Public Class TargetPlanTests
             p.Form.mnuTarDelete.PerformClick()
             Click(p.Form.rbAddTargetPlane)
             Assert.Equal("Target Plane 4", p.Form.tbtTargetName.Text)              ' the edit panel on the new plane
+            p.Form.DipUpDown.Value = 30 : p.Form.DirDiPUpDown.Value = 90
             ImportTests.WithDialogs(p, Function(f)
                                If TypeOf f IsNot frmTargetsList Then Return False
                                Dim g As DataGridView = CType(f, frmTargetsList).gridAuthor
@@ -451,6 +453,10 @@ Partial Public Class TargetPlanTests
             Dim last As Surveys.Survey = CurXSurveys("1").XSurvey(3)
             Assert.Equal({"Alpha Target|CYLINDER|5000|1000", "Entry|CYLINDER|" & Math.Round(last.TVD, 2) & "|" & Math.Round(last.NS, 2), "Target Plane 4|LITH|2500|" & Math.Round(last.NS, 2)}, saved)
             Assert.Equal({"Alpha Target", "Entry", "Target Plane 4"}, Enumerable.Range(1, p.Form.XTARGETS.Count).Select(Function(i) p.Form.XTARGETS(i).TargetInfo.NAME))
+            p.Form.RenderTV(0, True)
+            Dim plan As Steema.TeeChart.Styles.FastLine = p.Form.TargetTopFaceTopView(3)
+            Dim span = Function(v As Steema.TeeChart.Styles.ValueList) Enumerable.Range(0, v.Count).Max(Function(i) v(i)) - Enumerable.Range(0, v.Count).Min(Function(i) v(i))
+            Assert.Equal({866.0, 1000.0}, {span(plan.XValues), span(plan.YValues)}, New RoundedTo(0))
         End Using
     End Sub
 
