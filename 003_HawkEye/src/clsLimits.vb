@@ -5,7 +5,8 @@ Option Strict Off
 ''' the proposal offset up/down and left/right, or the saved backbone target. It holds PreHold, curves at DLS1
 ''' towards the target, holds (BackboneTangent: the Tangent given, else the hold that reaches the target) and,
 ''' aligned, curves at DLS2 onto the target direction. The drill curve (DrillCurve) runs from a station of the
-''' virtual or work curve straight to the bit and then at the motor yield onto the active plan; a bit outside the
+''' virtual or work curve straight to the bit and then at the motor yield onto the active plan (where that yield can't
+''' end on it, at most half a turn toward its end, onto it or to where it comes nearest); a bit outside the
 ''' DD boundary window around the active plan is reported in BackboneandDrillCurveMessage.
 ''' </summary>
 Public Module clsLimits
@@ -45,28 +46,36 @@ Public Module clsLimits
     End Function
 
     ''' <summary>
-    ''' A curve of radius R from P along T, then a hold to Q. Returns the dogleg (radians) of the curve and the
-    ''' direction U and length Hold of the hold; a Q inside the turning circle is held straight for.
+    ''' A curve of radius R from P along T, then a hold to Q. Returns the dogleg (radians) of the curve, the plane N it
+    ''' turns to, the direction U and length Hold of the hold, and whether Q is Reached within half a turn. Unreached, a Q
+    ''' inside the turning circle is held straight for, and with Nearest the curve turns toward Q, at most half a turn,
+    ''' to where it comes nearest Q, with no hold.
     ''' </summary>
-    Private Function BuildHold(ByVal P() As Double, ByVal T() As Double, ByVal Q() As Double, ByVal R As Double, ByRef U() As Double, ByRef Hold As Double) As Double
+    Private Function BuildHold(ByVal P() As Double, ByVal T() As Double, ByVal Q() As Double, ByVal R As Double, ByRef U() As Double, ByRef Hold As Double,
+                               ByRef N() As Double, ByRef Reached As Boolean, Optional ByVal Nearest As Boolean = False) As Double
         Dim d() As Double = Comb(Q, -1, P)
         Dim a As Double = Dot(d, T)
         Dim w() As Double = Comb(d, -a, T)
         Dim pp As Double = Math.Sqrt(Dot(w, w))
         Dim K As Double = Math.Sqrt(a * a + (R - pp) ^ 2)
-        If pp < 0.000001 OrElse K <= R Then
+        Reached = pp < 0.000001 AndAlso a >= 0
+        If pp < 0.000001 OrElse (K <= R AndAlso Not Nearest) Then
             U = T : Hold = Math.Max(a, 0) : Return 0
         End If
-        Dim n() As Double = Comb({0, 0, 0}, 1 / pp, w)
-        Dim s As Double = Math.Asin(R / K), phi As Double = Math.Atan2(R - pp, a)
-        For Each b As Double In {s - phi, Math.PI - s - phi}
-            b = (b + 4 * Math.PI) Mod (2 * Math.PI)
-            U = Comb({0, 0, 0}, Math.Cos(b), T, Math.Sin(b), n)
-            Dim E() As Double = Comb(Comb(P, R * Math.Sin(b), T), R * (1 - Math.Cos(b)), n)
-            Hold = Dot(Comb(Q, -1, E), U)
-            If Hold >= 0 Then Return b
-        Next
-        Return 0
+        N = Comb({0, 0, 0}, 1 / pp, w)
+        Dim b As Double
+        If K > R Then
+            b = (Math.Asin(R / K) - Math.Atan2(R - pp, a) + 4 * Math.PI) Mod (2 * Math.PI)
+            Reached = b <= Math.PI
+        End If
+        If Nearest AndAlso Not Reached Then
+            b = Math.Atan2(a, R - pp)
+            b = If(b < -Math.PI / 2, Math.PI, Math.Max(b, 0))
+        End If
+        U = Comb({0, 0, 0}, Math.Cos(b), T, Math.Sin(b), N)
+        Dim E() As Double = Comb(Comb(P, R * Math.Sin(b), T), R * (1 - Math.Cos(b)), N)
+        Hold = If(Reached, Dot(Comb(Q, -1, E), U), 0)
+        Return b
     End Function
 
     ''' <summary>The first station of Curve at or below MD (the last one past its end).</summary>
@@ -79,27 +88,36 @@ Public Module clsLimits
 
     ''' <summary>
     ''' Stations (MD, Inc, Azm) from a start at P along T: a curve of radius R1 and a hold onto Q (Tangent long where
-    ''' one is given), then with Align a curve of radius R2 that ends at Q on direction TQ.
+    ''' one is given), then with Align a curve of radius R2 that ends at Q on direction TQ. Where R1 and R2 can't end
+    ''' there, the curve only turns toward Q and holds onto it, or ends where it comes nearest Q.
     ''' </summary>
     Private Function PlanToPoint(ByVal MD As Double, ByVal P() As Double, ByVal T() As Double, ByVal Q() As Double, ByVal TQ() As Double,
                                  ByVal R1 As Double, ByVal R2 As Double, ByVal Align As Boolean, ByVal Tangent As Double, ByRef Hold As Double) As List(Of Double())
-        Dim Aim() As Double = Q, U() As Double = T, b1 As Double, g As Double, L2 As Double
+        Dim Aim() As Double = Q, U() As Double = T, N() As Double = T, b1 As Double, g As Double, L2 As Double, Reached As Boolean, Moved() As Double = {0, 0, 0}
         ' With Align the aim point moves back from Q by the second curve, which depends on the hold's
         ' direction: repeated, half a step at a time, until the aim settles.
         For k As Integer = 1 To If(Align, 60, 1)
-            b1 = BuildHold(P, T, Aim, R1, U, Hold)
+            b1 = BuildHold(P, T, Aim, R1, U, Hold, N, Reached)
             If Not Align Then Exit For
             g = Math.Acos(Math.Max(-1, Math.Min(1, Dot(U, TQ))))
             L2 = R2 * g
             Dim rf As Double = If(g < 0.0000001, 1, 2 / g * Math.Tan(g / 2))
             Dim NewAim() As Double = Comb(Q, -L2 / 2 * rf, U, -L2 / 2 * rf, TQ)
-            Dim Moved() As Double = Comb(NewAim, -1, Aim)
+            Moved = Comb(NewAim, -1, Aim)
             Aim = Comb(Aim, 0.5, Moved)
             If Dot(Moved, Moved) < 0.0001 Then Exit For
         Next
+        ' The aligned curves end Moved away from Q: where the aim is not reached, or they end a foot or more off Q,
+        ' the curve only turns toward Q.
+        If Not Reached OrElse Dot(Moved, Moved) >= 1 Then
+            b1 = BuildHold(P, T, Q, R1, U, Hold, N, Reached, True) : L2 = 0
+        End If
         If Tangent > 0 Then Hold = Tangent
         Dim Out As New List(Of Double())
         Dim i, a As Double
+        If b1 > Math.PI / 2 Then
+            IncAzm(Comb({0, 0, 0}, Math.Cos(b1 / 2), T, Math.Sin(b1 / 2), N), i, a) : Out.Add({MD + R1 * b1 / 2, i, a})
+        End If
         IncAzm(U, i, a)
         MD += R1 * b1 : Out.Add({MD, i, a})
         MD += Hold : Out.Add({MD, i, a})
@@ -160,7 +178,8 @@ Public Module clsLimits
 
     ''' <summary>
     ''' Shoots the drill curve from the virtual survey at MD (the work curve's last survey when there is
-    ''' none): straight to the bit, then at the motor yield onto the active plan. Unless Reshoot, the curve is
+    ''' none): straight to the bit, then at the motor yield onto the active plan, or toward its end where that yield
+    ''' can't end on it (see PlanToPoint). Unless Reshoot, the curve is
     ''' kept while the start has not moved; from the real-time loop (Live) it is also kept while off bottom.
     ''' </summary>
     Public Sub CheckAndShootNewProj_NAV(ByVal OnBottom As Boolean, ByVal MD As Double, ByVal Reshoot As Boolean, ByVal Live As Boolean)

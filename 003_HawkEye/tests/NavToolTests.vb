@@ -135,7 +135,8 @@ Public Class NavToolTests
     ''' Job 68: with a plan in the store (40° at 45° from 3000 ft) and the virtual curve drilled on 60 ft from the last
     ''' survey, Create shoots the active plan onto the plan, pressed again it shoots the same plan, Send keeps it on the
     ''' server, a shot at another DLS is undone back to the plan sent, and the drill curve shot onto it, also at the next
-    ''' start before a time-log row, starts on the virtual curve, ends on its target and is saved with the NAV curves.
+    ''' start before a time-log row, starts on the virtual curve, ends on its target and is saved with the NAV curves; at a
+    ''' yield too small to end there, it turns toward the target to where it comes nearest it.
     ''' </summary>
     <Fact>
     Public Sub ActivePlanShotSentAndUndone()
@@ -173,6 +174,16 @@ Public Class NavToolTests
                 EndsOnTarget(DrillCurve)
                 RTJobFixture.ClickPlaced(f.bntSaveVCBCDDCurves)
                 Assert.Equal(DrillCurve.XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD), ReadNAVDrillCurve().XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD))
+                ' With no yield approved, the yield in force is the motor's least, 0.5°/100 ft, which can't end on the target: Create's
+                ' drill curve turns toward it, within half a turn, to where it comes nearest it (square to the curve, nearer than its start).
+                curNAVMotorYield = 0 : frmmodDD.DDEnvelope.DDMotor.Motor_Yield = 0
+                CheckAndGetMotorYield()
+                RTJobFixture.ClickPlaced(f.btnAPCreate)
+                Dim start As Surveys.Survey = DrillCurve.XSurvey(0), last As Surveys.Survey = DrillCurve.XSurvey(DrillCurve.XSurvey.Count - 1), u(2) As Double
+                GetUnitVector(last.Inc, last.Azm, u(0), u(1), u(2))
+                Dim off() As Double = {target(1) - last.NS, target(2) - last.EW, target(0) - last.TVD}
+                Assert.InRange(off(0) * u(0) + off(1) * u(1) + off(2) * u(2), -1, 1)
+                Assert.True(off.Sum(Function(x) x * x) < (target(1) - start.NS) ^ 2 + (target(2) - start.EW) ^ 2 + (target(0) - start.TVD) ^ 2)
             Finally
                 NavLiveTests.Reset()
             End Try
