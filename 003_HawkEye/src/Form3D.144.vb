@@ -41,7 +41,8 @@ Partial Public Class Form3D
         p(5) = Str(Easting).Trim : p(6) = Str(Northing).Trim : p(13) = Str(Convergence).Trim
         For k As Integer = 0 To 1
             Dim v As Double = If(k = 0, Latitude, Longitude), a As Double = Math.Abs(v)
-            Dim d As Double = Math.Floor(a), m As Double = Math.Floor((a - d) * 60), s As Double = Math.Round(((a - d) * 60 - m) * 60, 6)
+            Dim c As Long = Math.Round(a * 3600000000.0)   ' millionths of a second
+            Dim d As Double = c \ 3600000000L, m As Double = c \ 60000000 Mod 60, s As Double = (c Mod 60000000) / 1000000
             p(7 + 3 * k) = Str(If(v < 0 AndAlso d > 0, -d, d)).Trim
             p(8 + 3 * k) = Str(m).Trim
             p(9 + 3 * k) = Str(If(v < 0 AndAlso d = 0, -s, s)).Trim

@@ -38,9 +38,9 @@ Partial Public Class Form3D
         If VSPCasingAnno Is Nothing Then ReDim VSPCasingAnno(CasingMesh.GetUpperBound(0), MaxNoCurves)
         Dim xc As XSurv = curXCasings(IndexCurve)
         Dim sizes() As String = xc.CasingSizes.Split("|"c), k As Integer = 0
-        For i As Integer = 0 To Math.Min(xc.XSurvey.Count - 1, VSPCasingAnno.GetUpperBound(0))
+        For i As Integer = 0 To VSPCasingAnno.GetUpperBound(0)
             If VSPCasingAnno(i, IndexCurve) IsNot Nothing Then TChartVSP.Chart.Tools.Remove(VSPCasingAnno(i, IndexCurve)) : VSPCasingAnno(i, IndexCurve) = Nothing
-            If xc.XSurvey(i).Type <> "2" Then Continue For
+            If i >= xc.XSurvey.Count OrElse xc.XSurvey(i).Type <> "2" Then Continue For
             Dim a As New Tools.Annotation(TChartVSP.Chart) With {.Text = "CSG., " & If(k <= sizes.GetUpperBound(0), sizes(k), "") & " @ " & Format(xc.XSurvey(i).MD, "0.00")}
             k += 1
             AddHandler a.Click, AddressOf Anno_Click

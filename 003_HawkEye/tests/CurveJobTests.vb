@@ -331,7 +331,8 @@ Public Class CurveJobTests
 
     ''' <summary>
     ''' Job 48: Casing on well A's tree menu opens the casing editor; Add Layer twice and OK keep two casings of well A in
-    ''' the file (20 in from the top, then a second from where the first is set), which the file opened again still holds.
+    ''' the file (20 in from the top, then a second from where the first is set), which the file opened again still holds;
+    ''' the second deleted, the section keeps the first one's label alone.
     ''' </summary>
     <Fact>
     Public Sub CasingsAreSavedWithTheWell()
@@ -352,6 +353,17 @@ Public Class CurveJobTests
             Assert.Equal(2, cs.Length)
             Assert.Equal(20.0, CDbl(cs(0)("Size")))
             Assert.Equal(CDbl(cs(0)("Set Depth")), CDbl(cs(1)("Top Depth")))
+            ' The second casing deleted from its row's menu: its label leaves the section with it.
+            indexCurrentCurve = "3"
+            Using New Answering(p).Answer(Of Casing)(
+                      Sub(c)
+                          RightClickRow(c.GridWellData.Controls.OfType(Of DataGridView).Single, 1)
+                          c.DeleteCasing.PerformClick()
+                          c.btnOK.PerformClick()
+                      End Sub)
+                f.mnuWorkCasing.PerformClick()
+            End Using
+            Assert.Equal({"CSG., 20 @ " & Format(CDbl(cs(0)("Top Depth")), "0.00")}, f.TChartVSP.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Select(Function(a) a.Text).Where(Function(t) t.StartsWith("CSG.")))
         End Using
     End Sub
 

@@ -131,7 +131,7 @@ Public Class ImportTests
     Private Shared Function TransferFile() As String
         Dim x As New XElement("EXPORT", New XAttribute("version", "5000"),
             E("CD_PROJECT", "project_id", "P1", "project_name", "Gulf Field", "geo_system_id", "WGS84-UTM-15N", "elevation", "0"),
-            E("CD_SITE", "site_id", "S1", "project_id", "P1", "site_name", "Pad 1", "geo_latitude", "29.5", "geo_longitude", "-93.2"))
+            E("CD_SITE", "site_id", "S1", "project_id", "P1", "site_name", "Pad 1", "geo_latitude", "29.5", "geo_longitude", "-93.6"))
         For Each w In {({"W1", "0"}), ({"W2", "50"})}
             Dim id As String = w(0)
             x.Add(E("CD_WELL", "well_id", id, "site_id", "S1", "well_common_name", "Well " & id, "slot_ew", w(1), "slot_ns", "0"),
@@ -156,7 +156,7 @@ Public Class ImportTests
               E("CD_WELLBORE_FORMATION", "wellbore_formation_id", "F2", "sce_record_id", "SCW1", "formation_name", "Yegua", "prognosed_tvd", "1800", "sequence_no", "2"),
               E("DP_PROJECT_TARGET", "project_id", "P1", "project_target_id", "T1", "target_name", "Frio Top", "target_geometry", "1", "tolerance_forward", "50", "tolerance_right", "50",
                 "tolerance_up", "10", "tolerance_down", "10", "tolerance_left", "0", "tolerance_back", "0", "geo_map_easting", "0", "geo_map_northing", "0", "geo_latitude", "29.5",
-                "geo_longitude", "-93.2", "target_tvd", "800", "target_inclination", "0", "target_azimuth", "0", "dip_angle", "0"),
+                "geo_longitude", "-93.6", "target_tvd", "800", "target_inclination", "0", "target_azimuth", "0", "dip_angle", "0"),
               E("CD_PROJ_TARG_WELL_LINK", "project_target_id", "T1", "well_id", "W1"))
         Return x.ToString
     End Function
@@ -205,6 +205,7 @@ Public Class ImportTests
             Assert.True(p.Shown.Count = 0, String.Join(vbLf, p.Shown))
             Dim project As DataRow = Rows("tblProjects").Single(Function(r) CStr(r("Project_Name")) = "Gulf Field")
             Assert.StartsWith("|UTM-WGS84|WGS84-UTM-15N|", CStr(project("GEOMAGNETICS")))
+            Assert.Equal({"29", "30", "0", "-93", "36", "0"}, CStr(project("GEOMAGNETICS")).Split("|"c).Skip(7).Take(6))   ' the site's latitude and longitude: 93.6 W is 93° 36' 0", not 35' 60"
             Dim struct As DataRow = Rows("Struct").Single(Function(r) CStr(r("Structure_Name")) = "Pad 1")
             Dim slots = Rows("Slots").Where(Function(r) r("Struct_ID").Equals(struct("Struct_ID"))).OrderBy(Function(r) CStr(r("Slot_Name"))).ToArray
             Assert.Equal({"Well W1", "Well W2"}, slots.Select(Function(r) CStr(r("Slot_Name"))))
