@@ -347,8 +347,9 @@ Partial Public Class Form3D
     End Sub
 
     ''' <summary>
-    ''' Makes the work ("SURVEY") or the proposal ("PROPOSAL") curve current: the grid shows it, the projection
-    ''' totals build on it, the camera takes its saved view when blnSetCamera and the look-at point its MD.
+    ''' Makes the work ("SURVEY") or the proposal ("PROPOSAL") curve current: the grid shows it (while blnLoading, filled
+    ''' only when it shows other stations), the projection totals build on it, the camera takes its saved view when
+    ''' blnSetCamera and the look-at point its MD.
     ''' </summary>
     Public Sub ChangeCurCurve(ByVal strCurve As String, Optional ByVal blnLoading As Boolean = False, Optional ByVal blnSetCamera As Boolean = True, Optional ByVal blnRender As Boolean = True)
         Dim id As Integer = If(strCurve = "PROPOSAL", indexProposalCurve, indexWorkCurve)
@@ -361,7 +362,7 @@ Partial Public Class Form3D
             sngRadius = xs.CamRadius : sngAngle = xs.CamAngle : sngVerAngle = xs.CamVerAngle
         End If
         currentMD = If(xs.LookAtMD > 0 OrElse xs.XSurvey.Count = 0, xs.LookAtMD, xs.XSurvey(xs.XSurvey.Count - 1).MD)
-        If Not blnLoading Then FillGrids(id)
+        If Not blnLoading OrElse GridWellData.DataSource IsNot xs.XSurvey Then FillGrids(id)
         EnablerbPasteAndAppendToCurve()
         LoopTime = 0
         If blnRender Then ActivateRenderTV()

@@ -201,6 +201,8 @@ Public Class ImportTests
         Using p As New TestProject
             p.Open("Alpha")
             ImportTransferFile(p)
+            ' The new project's work curve, made current, is the grid's, in place of the former project's curve.
+            Assert.Same(CurXSurveys(CStr(indexWorkCurve)).XSurvey, p.Form.GridWellData.DataSource)
             ImportTransferFile(p)
             Assert.True(p.Shown.Count = 0, String.Join(vbLf, p.Shown))
             Dim project As DataRow = Rows("tblProjects").Single(Function(r) CStr(r("Project_Name")) = "Gulf Field")
