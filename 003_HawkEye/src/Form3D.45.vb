@@ -44,6 +44,10 @@ Partial Public Class Form3D
             Dim GridView1 As DataGridView = Nothing
             Dim IndexCellSel, IndexCellEnd, MaxRowSelDel, MinRowSelDel As Integer
             Dim TieN, TieE, TieT As Double
+            Dim changeTie As Boolean = False
+            ' The slot's place in the curve's frame, as Xsurveycalculation takes it; a new tie-in is measured from it.
+            Dim SlotN As Double = CurXSurveys(indexcurve).XSurvey(0).NS - CurXSurveys(indexcurve).TieNS
+            Dim SlotE As Double = CurXSurveys(indexcurve).XSurvey(0).EW - CurXSurveys(indexcurve).TieEW
             If TypeGrid = 0 Then
                 GridView1 = CType(Grid, DataGridView)
             ElseIf TypeGrid = 1 Then
@@ -97,7 +101,6 @@ Partial Public Class Form3D
                     End If
 
                     Dim iSur As Integer = 0
-                    Dim changeTie As Boolean = False
                     If TypeGrid = 0 Then
                         If GridView1.SelectedRows.Count = 0 Then Exit Sub
 
@@ -226,45 +229,6 @@ Partial Public Class Form3D
                             CType(GridView.DataRows(i), CellRow).Cells("Count").Value = i + 1
                         Next
                     End If
-
-                    ' The tie-in is stored in survinfo in true north. It is then converted back
-                    ' with the negated convergence to give offsets that are added to the well's
-                    ' Easting and Northing for the first survey's position. Recalculation restarts
-                    ' at row 0 because every station depends on the tie-in.
-                    If changeTie Then
-                        SelectRowIndex = 0
-                        SurvinfoTableAdapter.Connection.ConnectionString = ConnectString
-                        SurvinfoTableAdapter.ClearBeforeFill = True
-                        ' CurXSurveys is indexed by the same value that is used here as the well
-                        ' ID.
-                        SurvinfoTableAdapter.FillByWellID(DataSet_Target.survinfo, indexcurve)
-                        If DataSet_Target.survinfo.Rows.Count > 0 Then
-                            Dim row As System.Data.DataRow = DataSet_Target.survinfo.Rows(0)
-
-                            Dim nx As Double = 0D
-                            Dim ny As Double = 0D
-                            ConvertLocalTieInToTrueNorth(CurProject.NorthRef, 0, 0, TieE, TieN, CurProject.Convergence, 0, 0, nx, ny)
-
-                            row("TIE_IN_NS") = ny
-                            row("TIE_IN_EW") = nx
-                            row("TIE_IN_TVD") = TieT
-                            SurvinfoTableAdapter.Update(DataSet_Target.survinfo)
-
-                            Dim tempE As Double
-                            Dim tempN As Double
-                            NorthRefXY(True, -1, 0, 0, nx, ny, -CurProject.Convergence, 0, 0, tempE, tempN)
-
-                            Dim xs As XSurv = CurXSurveys(indexcurve)
-                            xs.TieNS = ny
-                            xs.TieEW = nx
-                            xs.TieTVD = TieT
-                            xs.FirstSurveyEasting = tempE + xs.Easting
-                            xs.FirstSurveyNorthing = tempN + xs.Northing
-                            xs = Nothing
-
-                            row = Nothing
-                        End If
-                    End If
                 Case 2 'INSERTMODE after a row selected
                     Dim indexRow As Integer
                     If TypeGrid = 0 Then
@@ -278,8 +242,8 @@ Partial Public Class Form3D
                     Dim type As String = previousSur.Type
                     Dim InsMD, InsInc, InsAzm As Double
                     ' Inserting above the first row adds a surface station at MD 0 with zero Inc
-                    ' and Azm and resets the tie-in to zero, which is why a first row already at
-                    ' MD 0 is refused.
+                    ' and Azm at the slot and resets the tie-in to zero, which is why a first row
+                    ' already at MD 0 is refused.
                     If indexRow = 0 Then
                         If previousSur.MD <= 0 Then
 
@@ -289,10 +253,7 @@ Partial Public Class Form3D
                         InsMD = 0
                         InsInc = 0
                         InsAzm = 0
-
-                        GeneralModule.CurXSurveys(indexcurve).TieNS = 0
-                        GeneralModule.CurXSurveys(indexcurve).TieEW = 0
-                        GeneralModule.CurXSurveys(indexcurve).TieTVD = 0
+                        TieN = SlotN : TieE = SlotE : changeTie = True
                     Else
                         ' The new station is the midpoint of the selected row and the one above,
                         ' and it is inserted at the selected row's index, so it lands between
@@ -324,6 +285,47 @@ Partial Public Class Form3D
                     SelectRowIndex = 0
                     CurrentRowIndex = GeneralModule.CurXSurveys(indexcurve).XSurvey.Count - 1
             End Select
+
+            ' The tie-in is stored in survinfo from the slot, in true north. It is then converted back
+            ' with the negated convergence to give offsets that are added to the well's
+            ' Easting and Northing for the first survey's position. Recalculation restarts
+            ' at row 0 because every station depends on the tie-in.
+            If changeTie Then
+                SelectRowIndex = 0
+                SurvinfoTableAdapter.Connection.ConnectionString = ConnectString
+                SurvinfoTableAdapter.ClearBeforeFill = True
+                ' CurXSurveys is indexed by the same value that is used here as the well
+                ' ID.
+                SurvinfoTableAdapter.FillByWellID(DataSet_Target.survinfo, indexcurve)
+                If DataSet_Target.survinfo.Rows.Count > 0 Then
+                    Dim row As System.Data.DataRow = DataSet_Target.survinfo.Rows(0)
+
+                    Dim nx As Double = 0D
+                    Dim ny As Double = 0D
+                    ConvertLocalTieInToTrueNorth(CurProject.NorthRef, SlotE, SlotN, TieE, TieN, CurProject.Convergence, 0, 0, nx, ny)
+
+                    row("TIE_IN_NS") = ny
+                    row("TIE_IN_EW") = nx
+                    row("TIE_IN_TVD") = TieT
+                    SurvinfoTableAdapter.Update(DataSet_Target.survinfo)
+
+                    Dim tempE As Double
+                    Dim tempN As Double
+                    NorthRefXY(True, -1, 0, 0, nx, ny, -CurProject.Convergence, 0, 0, tempE, tempN)
+
+                    Dim xs As XSurv = CurXSurveys(indexcurve)
+                    xs.TieNS = TieN - SlotN
+                    xs.TieEW = TieE - SlotE
+                    xs.TieTVD = TieT
+                    xs.FirstSurveyEasting = tempE + xs.Easting
+                    xs.FirstSurveyNorthing = tempN + xs.Northing
+                    ' The first station stands at the tie-in, as the curve's load places it.
+                    xs.XSurvey(0).NS = TieN : xs.XSurvey(0).EW = TieE : xs.XSurvey(0).Easting = xs.FirstSurveyEasting : xs.XSurvey(0).Northing = xs.FirstSurveyNorthing
+                    xs = Nothing
+
+                    row = Nothing
+                End If
+            End If
 
             ' Negative indexes come from deleting from the top or inserting at row 0.
             If SelectRowIndex < 0 Then SelectRowIndex = 0

@@ -65,14 +65,19 @@ Public Class CurveJobTests
     ''' <summary>
     ''' Job 43: in the survey grid of well A the user adds a survey at the end, inserts one above the fourth row,
     ''' deletes the second row and types a new Inc at 1300 ft, then deletes the last row from its selector's menu (reached after
-    ''' the cell's click), adds it again and deletes the last two rows picked from the last one's menu; Save Data keeps them in the
-    ''' file, and the file opened again shows the curve so edited, its stations numbered 1..n (the grid's No.).
+    ''' the cell's click), adds it again and deletes the last two rows picked from the last one's menu, then deletes the first row
+    ''' and inserts a station above the new first one; Save Data keeps them in the file, and the file opened again shows the curve
+    ''' so edited, its stations numbered 1..n (the grid's No.), the inserted one at the surface of the well's slot (as before).
     ''' </summary>
     <Fact>
     Public Sub SurveyGridEditsAreReadBackAfterReopening()
         Using p As New TestProject
             Dim file As String = OpenWithTwoWells(p)
             Dim f As Form3D = p.Form
+            Using con As New Data.SqlClient.SqlConnection(ConnectString), cmd As New Data.SqlClient.SqlCommand("UPDATE Slots SET Easting = 300, Northing = 400; UPDATE tblProjects SET OriginEasting = 0, OriginNorthing = 0", con)
+                con.Open() : cmd.ExecuteNonQuery()   ' the slot 400 ft north and 300 ft east of the project's origin
+            End Using
+            f.OpenHawkEyeFile(file)
             f.FormatGrid(True, "")   ' the grid's cell and row selector handlers, as the start joins them
             CurContextCurve = 3 : f.mnuWorkSet.PerformClick()
             f.radProposalCurve.Checked = True : f.radWorkCurve.Checked = True
@@ -94,9 +99,14 @@ Public Class CurveJobTests
             v.ClearSelection() : v.Rows(7).Selected = True : v.Rows(8).Selected = True   ' the last two rows picked, then the last one's menu
             RightClickRow(v, 8)
             f.DeleteSurvey.PerformClick()
+            RightClickRow(v, 0) : f.DeleteSurvey.PerformClick()   ' the tie-in at 1000 ft, then a station inserted above it at MD 0
+            RightClickRow(v, 0) : f.InsertSurvey.PerformClick()
+            Dim firstTwo = Function() CurXSurveys("3").XSurvey.Take(2).SelectMany(Function(s) {s.TVD, s.NS, s.EW}).Select(Function(x) Math.Round(x, 2)).ToArray
+            Assert.Equal({0.0, 400, 300, 1000, 400, 300}, firstTwo())
             Click(f.mnuSaveData)
             f.OpenHawkEyeFile(file)
             Assert.Equal({0.0, 1000, 1150, 1300, 1600, 2000, 2500}, CurXSurveys("3").XSurvey.Select(Function(s) s.MD).ToArray)
+            Assert.Equal({0.0, 400, 300, 1000, 400, 300}, firstTwo())
             Assert.Equal(4.5, CurXSurveys("3").XSurvey(2).Inc, 6)
             Assert.Equal(Enumerable.Range(1, 7), CurXSurveys("3").XSurvey.Select(Function(s) s.Count))
             Assert.Equal(10, CurXSurveys("3").XSurvey(3).Inc, 6)
