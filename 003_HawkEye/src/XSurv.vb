@@ -127,6 +127,12 @@ Public Class XSurv
         Dim s As New Survey(MD, Inc, Azm, Comment, Type)
         s.BHAno = If(BHAno, 0)
         s.SurvTie = SurvTie
+        ' A curve's first station is its tie-in: it stands at the curve's slot and tie offsets from the origin, as the load places it.
+        Dim Project As HawkEye.clsProject = HawkEye.GeneralModule.CurProject
+        If XSurvey.Count = 0 AndAlso Project IsNot Nothing Then
+            HawkEye.GeneralModule.NorthRefXY(False, Project.NorthRef, ReferenceEasting, ReferenceNorthing, FirstSurveyEasting, FirstSurveyNorthing, Project.Convergence, 0, 0, s.EW, s.NS)
+            s.Easting = FirstSurveyEasting : s.Northing = FirstSurveyNorthing
+        End If
         XSurvey.Insert(Index, s)
         For i As Integer = Index To XSurvey.Count - 1
             XSurvey(i).Count = i + 1

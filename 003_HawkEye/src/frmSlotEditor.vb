@@ -48,6 +48,10 @@ Public Class frmSlotEditor
             .Item("ELEVATION") = CDbl(txtElevation.Text)
             .Item("dbl1") = CDbl(txtElevation.Text)
             .Item("bln1") = True
+            ' The slot's offsets from the project origin, where the plan view labels it (as the load reckons them).
+            Dim East, North As Double
+            NorthRefXY(False, CurProject.NorthRef, CurProject.OriginEasting, CurProject.OriginNorthing, .Item("Easting"), .Item("Northing"), CurProject.Convergence, 0.0#, 0.0#, East, North)
+            .Item("East_Offset") = East : .Item("North_Offset") = North
         End With
         ta.Update(ds.Slots)
         Me.DialogResult = DialogResult.OK

@@ -396,9 +396,9 @@ Public Class ProjectFileTests
     End Function
 
     ''' <summary>
-    ''' A slot's menu: edit the slot, add a survey and a plan to it, make it the reference slot, paste a copied curve into
-    ''' it (and append it to a plan from the plan's menu), delete another slot with its curves: each change is in the file
-    ''' and in the tree.
+    ''' A slot's menu: edit the slot, add a survey and a plan to it, make it the reference slot (stations added to its new
+    ''' work curve start at the slot), paste a copied curve into it (and append it to a plan from the plan's menu), delete
+    ''' another slot with its curves: each change is in the file and in the tree; the plan view labels each slot at its place.
     ''' </summary>
     <Fact>
     Public Sub SlotMenu()
@@ -418,6 +418,14 @@ Public Class ProjectFileTests
             Menu(p, Find(p, "B-1A", "SLO"), "mnuSetReferenceSlot")
             Assert.Equal(3, CurProject.CurSlotReference)
             Assert.Equal(CurveID(p, "B-1 Survey"), indexWorkCurve)
+            ' Stations added from the ribbon to the slot's new survey, made the work curve from its menu, start at the slot, 1030/2020
+            ' from the origin.
+            Menu(p, Find(p, "B-1A ST", "CUR"), "mnuWorkSet")
+            For Each st In {({"0", "0", "0"}), ({"800", "5", "270"})}
+                a.Fill("AddSurvey", "btnOK", "txtMD", st(0), "txtInc", st(1), "txtAzm", st(2))
+                Run(p.Form, "rbAddSurvey_Click", p.Form.rbAddSurvey, EventArgs.Empty)
+            Next
+            Assert.Equal({1030, 995.12, 2020, 2020}, CurXSurveys(CStr(indexWorkCurve)).XSurvey.Select(Function(s) Math.Round(s.EW, 2)).Concat(CurXSurveys(CStr(indexWorkCurve)).XSurvey.Select(Function(s) Math.Round(s.NS, 2))))
             Dim say As String = Path.Combine(p.Folder, "b1.say")
             File.WriteAllLines(say, {"B-1 MWD", "1 0 0 0", "2 500 3.5 45", "3 1000 12.25 47.5"})
             SaveSetting(strAppName, "Form3DSettings", "SVYFolder", say)
@@ -455,6 +463,8 @@ Public Class ProjectFileTests
             Dim labels = p.Form.TChartTopView.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Where(Function(l) l.Active AndAlso l.Callout.ZPosition = -3)
             Assert.Equal(Column(alpha, "SELECT Slot_Name FROM Slots ORDER BY Slot_Name"), labels.Select(Function(l) l.Text).OrderBy(Function(t) t))
             Assert.All(labels, Sub(l) Assert.Equal(Not l.Shape.Transparent, l.Callout.Arrow.Visible))
+            Dim ax = p.Form.TChartTopView.Axes, slots = p.Form.SlotTable.Rows.Cast(Of Data.DataRow)
+            Assert.All(labels, Sub(l) Assert.Equal(slots.Where(Function(r) CStr(r("Slot_Name")) = l.Text).Select(Function(r) {ax.Bottom.CalcXPosValue(r("Easting") - CurProject.OriginEasting), ax.Left.CalcYPosValue(r("Northing") - CurProject.OriginNorthing)}).Single, {l.Callout.XPosition, l.Callout.YPosition}))
             Assert.Single(p.Shown)
             Assert.True(a.AllUsed)
         End Using
