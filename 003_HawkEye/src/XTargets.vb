@@ -109,10 +109,14 @@ Public Class XTarget
 
     ''' <summary>Length along the target's axis, as the 3D form moves its mesh (GetAlongHole: x = NS, y up, z = EW).</summary>
     Private Function AlongAxis(ByVal Length As Double) As D3DVECTOR
-        Dim v As D3DVECTOR, t As Dataset_Target.TARGETSRow = TargetInfo
-        Dim dir As Double = If(CurProject.NorthRef = -1, t.RKB_DIRECTION, t.RKB_DIRECTION - CurProject.Convergence)
-        LT_Viewer.frm3D.GetAlongHole(Length, dir * Math.PI / 180, t.RKB_DIP * Math.PI / 180, v.x, v.y, v.z)
+        Dim v As D3DVECTOR
+        LT_Viewer.frm3D.GetAlongHole(Length, AxisDirection() * Math.PI / 180, TargetInfo.RKB_DIP * Math.PI / 180, v.x, v.y, v.z)
         Return v
+    End Function
+
+    ''' <summary>The direction (degrees) the target's axis leans toward, as the 3D form's target panel enters it.</summary>
+    Private Function AxisDirection() As Double
+        Return If(CurProject.NorthRef = -1, TargetInfo.RKB_DIRECTION, TargetInfo.RKB_DIRECTION - CurProject.Convergence)
     End Function
 
     ''' <summary>Places, turns, colours and names the mesh after the row and its outline.</summary>
@@ -129,8 +133,8 @@ Public Class XTarget
     End Sub
 
     ''' <summary>
-    ''' Moves the mesh to the target's position. Mode 1 (target planes) sets the plane's strike and
-    ''' dip; otherwise the mesh keeps its direction and only the dip of the row is applied.
+    ''' Moves the mesh to the target's position, turned toward its axis direction and tilted by its dip as the 3D form's
+    ''' target panel turns it, target planes (Mode 1) and other targets alike.
     ''' </summary>
     Public Sub SetTargetPosition(ByVal Mesh As TVMesh, ByVal SideB As Double, ByVal SideA As Double, ByVal Mode As Integer)
         If Mesh Is Nothing Then Exit Sub
@@ -138,11 +142,7 @@ Public Class XTarget
         With TargetInfo
             Mesh.SetPosition(CSng((.NS + .Yoffset + c.x) * 0.05), CSng(-(.TVD - c.y) * 0.05), CSng(-(.EW + .Xoffset + c.z) * 0.05))
             Mesh.ScaleMesh(CSng(Math.Max(SideA, 1) * 0.05), 1, CSng(Math.Max(SideB, 1) * 0.05))
-            If Mode = 1 Then
-                Mesh.SetRotation(0, CSng(.RKB_DIRECTION), CSng(-.RKB_DIP))
-            Else
-                Mesh.SetRotation(0, CSng(.Rotation), CSng(-.RKB_DIP))
-            End If
+            Mesh.SetRotation(0, CSng(AxisDirection()), CSng(-.RKB_DIP))
         End With
     End Sub
 

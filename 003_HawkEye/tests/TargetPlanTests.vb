@@ -407,7 +407,8 @@ Partial Public Class TargetPlanTests
     ''' made the first target there (the ribbon shows it), cloned and gone to; the clone deleted from its menu in the
     ''' tree; a target plane (Add Target Plane, its edit panel opened on it) dipped 30° east there and moved to 2500 ft in
     ''' the target list. Reopened, the file holds them so, and the plan view draws the plane tilted as the scene does, its
-    ''' 1000 ft square 866 ft wide east-west.
+    ''' 1000 ft square 866 ft wide east-west; the scene turns the plane and the quick target, tilted 20° south in the panel,
+    ''' toward their directions as the panel did.
     ''' </summary>
     <Fact>
     Public Sub TargetsEditedAreSavedToTheFile()
@@ -426,6 +427,7 @@ Partial Public Class TargetPlanTests
             tick.Invoke(p.Form.Timer12, {EventArgs.Empty})                   ' the render loop's pass, the pointer off the 3-D view
             p.Form.tbtTargetName.Text = "Entry"
             Validated(p.Form.tbtTargetName)
+            p.Form.DipUpDown.Value = 20 : p.Form.DirDiPUpDown.Value = 180
             tick.Invoke(p.Form.Timer12, {EventArgs.Empty})
             Assert.Equal("Entry", p.Form.TargetAnnoTopView(p.Form.XTARGETS.Count).Text)   ' the plan view names it at once
             Click(p.Form.toolSetAsTarget1)
@@ -457,6 +459,7 @@ Partial Public Class TargetPlanTests
             Dim plan As Steema.TeeChart.Styles.FastLine = p.Form.TargetTopFaceTopView(3)
             Dim span = Function(v As Steema.TeeChart.Styles.ValueList) Enumerable.Range(0, v.Count).Max(Function(i) v(i)) - Enumerable.Range(0, v.Count).Min(Function(i) v(i))
             Assert.Equal({866.0, 1000.0}, {span(plan.XValues), span(plan.YValues)}, New RoundedTo(0))
+            Assert.Equal({180.0, 90.0}, {2, 3}.Select(Function(i) CDbl(p.Form.XTARGETS(i).TargetMesh.GetRotation.y)), New RoundedTo(2))
         End Using
     End Sub
 
