@@ -513,33 +513,31 @@ Partial Public Class TargetPlanTests
 
     ''' <summary>
     ''' Quick Plots on the ribbon, the main window being the program's main form; Job acts on the open quick plot, which
-    ''' is then closed with its Close button. Dialogs that come up meanwhile go to Answer.
+    ''' is then closed with its Close button. Both wait, as a user does, for the plot to be shown: it is visible to the
+    ''' program through its Load, whose drawing lets timers run. Dialogs that come up meanwhile go to Answer.
     ''' </summary>
     Private Shared Sub QuickPlot(ByVal p As TestProject, ByVal Answer As Func(Of Form, Boolean), ByVal Job As Action(Of QP_frmPlot))
         Dim forms As Object = GetType(Form3D).Assembly.GetType("HawkEye.My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static).GetValue(Nothing)
         Dim main As FieldInfo = forms.GetType.GetField("m_Form3D", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance), before As Object = main.GetValue(forms)
         main.SetValue(forms, p.Form)
-        Dim seen As QP_frmPlot = Nothing, failed As Exception = Nothing
-        ImportTests.WithDialogs(p, Function(f)
-                           If TypeOf f IsNot QP_frmPlot Then Return Answer(f)
-                           If seen Is Nothing Then
-                               seen = CType(f, QP_frmPlot)
-                               Dim t As New Timer With {.Interval = 50}
-                               AddHandler t.Tick, Sub()
-                                                      t.Dispose()
-                                                      Try
-                                                          Job(seen)
-                                                      Catch ex As Exception
-                                                          failed = ex
-                                                      End Try
-                                                      seen.Button2.PerformClick()
-                                                  End Sub
-                               t.Start()
-                           End If
-                           Return True
-                       End Function, Sub() Click(p.Form.QuickPlots))
+        Dim seen As QP_frmPlot = CType(forms.GetType.GetProperty("QP_frmPlot").GetValue(forms), QP_frmPlot), shown As Boolean, failed As Exception = Nothing
+        AddHandler seen.Shown, Sub()
+                                   shown = True
+                                   Dim t As New Timer With {.Interval = 50}
+                                   AddHandler t.Tick, Sub()
+                                                          t.Dispose()
+                                                          Try
+                                                              Job(seen)
+                                                          Catch ex As Exception
+                                                              failed = ex
+                                                          End Try
+                                                          seen.Button2.PerformClick()
+                                                      End Sub
+                                   t.Start()
+                               End Sub
+        ImportTests.WithDialogs(p, Function(f) TypeOf f Is QP_frmPlot OrElse Answer(f), Sub() Click(p.Form.QuickPlots))
         main.SetValue(forms, before)
-        Assert.NotNull(seen)
+        Assert.True(shown)
         If failed IsNot Nothing Then Throw New Exception("In the quick plot", failed)
     End Sub
 
