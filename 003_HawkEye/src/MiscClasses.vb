@@ -105,7 +105,8 @@ Public Class Lithology
         Table.Columns("Struct_ID").DefaultValue = owner
         Table.Columns("Lith_Type").DefaultValue = "Euclidian" : Table.Columns("Dip_Angle").DefaultValue = 0 : Table.Columns("Dip_Direction").DefaultValue = 0
         ' The grid holds the formations unbound (Mono's DataGridView adds a bound table's new row twice and types into the
-        ' second one's key); Save writes back the cells changed: those never typed into keep the column's default, removed rows are deleted.
+        ' second one's key); Save writes back the cells changed: those never typed into, and numbers emptied again in a new row
+        ' (the grid gives them as ""), keep the column's default; removed rows are deleted.
         Dim grid As New DataGridView With {.Dock = DockStyle.Fill}
         For Each c As DataColumn In Table.Columns
             grid.Columns.Add(New DataGridViewTextBoxColumn With {.Name = c.ColumnName, .ValueType = c.DataType, .ReadOnly = c.AutoIncrement})
@@ -123,7 +124,7 @@ Public Class Lithology
                                       For Each g As DataGridViewRow In kept
                                           Dim r As DataRow = If(g.Tag, Table.NewRow)
                                           For Each c As DataColumn In Table.Columns
-                                              If Not c.AutoIncrement AndAlso g.Cells(c.ColumnName).Value IsNot Nothing AndAlso Not Equals(r(c), g.Cells(c.ColumnName).Value) Then r(c) = g.Cells(c.ColumnName).Value
+                                              If Not c.AutoIncrement AndAlso g.Cells(c.ColumnName).Value IsNot Nothing AndAlso (c.DataType Is GetType(String) OrElse Not Equals(g.Cells(c.ColumnName).Value, "")) AndAlso Not Equals(r(c), g.Cells(c.ColumnName).Value) Then r(c) = g.Cells(c.ColumnName).Value
                                           Next
                                           If r.RowState = DataRowState.Detached Then Table.Rows.Add(r)
                                       Next

@@ -379,8 +379,8 @@ Public Class CurveJobTests
 
     ''' <summary>
     ''' Job 26: Lithology on well A's tree menu (well A the work curve) opens its empty formations; two formations typed
-    ''' into the grid's new row one after the other (1200 to 1500 ft, 1500 to 1800 ft) and saved are read back from the file
-    ''' with the well, and the lithology shown with the work curve spans them; a top typed over in the editor's grid and
+    ''' into the grid's new row one after the other (1200 to 1500 ft, 1500 to 1800 ft, the dip emptied: level) and saved
+    ''' are read back from the file with the well, and the lithology shown with the work curve spans them; a top typed over in the editor's grid and
     ''' saved while the row is still being edited is saved too.
     ''' </summary>
     <Fact>
@@ -393,10 +393,10 @@ Public Class CurveJobTests
             Using New Answering(p).Answer(Of Lithology)(
                       Sub(l)
                           Dim g As DataGridView = l.Controls.OfType(Of DataGridView).Single
-                          For Each formation In {({"Sand A", "1200", "1500"}), ({"Shale B", "1500", "1800"})}
+                          For Each formation In {({"Sand A", "1200", "1500", ""}), ({"Shale B", "1500", "1800", ""})}
                               Dim row As Integer = g.NewRowIndex
-                              For i As Integer = 0 To 2
-                                  g.CurrentCell = g.Rows(row).Cells({"Name", "Top", "Bottom"}(i)) : g.BeginEdit(True) : g.EditingControl.Text = formation(i)
+                              For i As Integer = 0 To 3
+                                  g.CurrentCell = g.Rows(row).Cells({"Name", "Top", "Bottom", "Dip_Angle"}(i)) : g.BeginEdit(True) : g.EditingControl.Text = formation(i)
                               Next
                           Next
                           l.Controls.OfType(Of Button).Single.PerformClick()
@@ -406,8 +406,8 @@ Public Class CurveJobTests
             Assert.Equal(1200, Lithology_Data.MinD)
             Assert.Equal(1800, Lithology_Data.MaxD)
             f.OpenHawkEyeFile(file)
-            Assert.Equal({"Sand A|1200|1500", "Shale B|1500|1800"},
-                         Rows("SELECT Name, [Top], Bottom FROM tblWellpathFormation WHERE Struct_ID = 3 ORDER BY [Top]").Select(Function(r) r(0) & "|" & r(1) & "|" & r(2)))
+            Assert.Equal({"Sand A|1200|1500|0", "Shale B|1500|1800|0"},
+                         Rows("SELECT Name, [Top], Bottom, Dip_Angle FROM tblWellpathFormation WHERE Struct_ID = 3 ORDER BY [Top]").Select(Function(r) r(0) & "|" & r(1) & "|" & r(2) & "|" & r(3)))
             ' Its top typed over in the grid and saved at once, the row still being edited.
             CurContextCurve = 3
             Using New Answering(p).Answer(Of Lithology)(
