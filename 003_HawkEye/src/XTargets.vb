@@ -65,11 +65,13 @@ Public Class XTarget
 
     ''' <summary>
     ''' Top and bottom outline of the target in field units (x = NS, y = TVD, z = EW): square to its axis, its centre moved
-    ''' by TVD_Offset along that axis, the faces half its thickness either side along it.
+    ''' by TVD_Offset along that axis, the faces half its thickness either side along it. A shape is turned as its mesh is,
+    ''' Side B toward the axis direction and Side A across it; the points of a polygon lie as they are given.
     ''' </summary>
     Private Sub BuildVertices()
         Dim t As Dataset_Target.TARGETSRow = TargetInfo
         Dim pts As New List(Of PointF)
+        Dim rot As Double = AxisDirection() * Math.PI / 180
         Select Case t.SHAPE.ToUpper
             Case "CIRCLE", "ELLIPSE", "CYLINDER", "POINT"
                 ' A cylinder or point is as wide as its diameter, a circle as Side_A.
@@ -90,8 +92,8 @@ Public Class XTarget
                     pts.Add(New PointF(CSng(r("X Point")), CSng(r("Y Point"))))
                 Next
                 If pts.Count = 0 Then pts.Add(New PointF(0, 0))
+                rot = 0
         End Select
-        Dim rot As Double = t.Rotation * Math.PI / 180
         Dim c As D3DVECTOR = AlongAxis(t.TVD_Offset), h As D3DVECTOR = AlongAxis(t.Thickness / 2), u As D3DVECTOR = AlongAxis(1)
         ReDim mvarXVertex(pts.Count - 1)
         ReDim mvarXBottomVertex(pts.Count - 1)
@@ -141,7 +143,7 @@ Public Class XTarget
         Dim c As D3DVECTOR = AlongAxis(TargetInfo.TVD_Offset)
         With TargetInfo
             Mesh.SetPosition(CSng((.NS + .Yoffset + c.x) * 0.05), CSng(-(.TVD - c.y) * 0.05), CSng(-(.EW + .Xoffset + c.z) * 0.05))
-            Mesh.ScaleMesh(CSng(Math.Max(SideA, 1) * 0.05), 1, CSng(Math.Max(SideB, 1) * 0.05))
+            Mesh.ScaleMesh(CSng(Math.Max(SideB, 1) * 0.05), 1, CSng(Math.Max(SideA, 1) * 0.05))
             Mesh.SetRotation(0, CSng(AxisDirection()), CSng(-.RKB_DIP))
         End With
     End Sub

@@ -405,10 +405,10 @@ Partial Public Class TargetPlanTests
     ''' anew, not yet opened: a quick target at the work curve's last station (the work curve current and in
     ''' the grid, Add Quick Target), named in the target panel (the plan view names it at the render loop's next pass),
     ''' made the first target there (the ribbon shows it), cloned and gone to; the clone deleted from its menu in the
-    ''' tree; a target plane (Add Target Plane, its edit panel opened on it) dipped 30° east there and moved to 2500 ft in
-    ''' the target list. Reopened, the file holds them so, and the plan view draws the plane tilted as the scene does, its
-    ''' 1000 ft square 866 ft wide east-west; the scene turns the plane and the quick target, tilted 20° south in the panel,
-    ''' toward their directions as the panel did.
+    ''' tree; a target plane (Add Target Plane, its edit panel opened on it) made 600 ft across (Side A) and dipped 30°
+    ''' toward 225° there and moved to 2500 ft in the target list. Reopened, the file holds them so, and the plan view draws
+    ''' the plane turned and tilted as the scene does, 1037 ft both ways; the scene turns the plane and the quick target,
+    ''' tilted 20° south in the panel, toward their directions and sizes the plane's sides as the panel did.
     ''' </summary>
     <Fact>
     Public Sub TargetsEditedAreSavedToTheFile()
@@ -441,7 +441,7 @@ Partial Public Class TargetPlanTests
             p.Form.mnuTarDelete.PerformClick()
             Click(p.Form.rbAddTargetPlane)
             Assert.Equal("Target Plane 4", p.Form.tbtTargetName.Text)              ' the edit panel on the new plane
-            p.Form.DipUpDown.Value = 30 : p.Form.DirDiPUpDown.Value = 90
+            p.Form.SideAUpDown.Value = 600 : p.Form.DipUpDown.Value = 30 : p.Form.DirDiPUpDown.Value = 225
             ImportTests.WithDialogs(p, Function(f)
                                If TypeOf f IsNot frmTargetsList Then Return False
                                Dim g As DataGridView = CType(f, frmTargetsList).gridAuthor
@@ -458,8 +458,10 @@ Partial Public Class TargetPlanTests
             p.Form.RenderTV(0, True)
             Dim plan As Steema.TeeChart.Styles.FastLine = p.Form.TargetTopFaceTopView(3)
             Dim span = Function(v As Steema.TeeChart.Styles.ValueList) Enumerable.Range(0, v.Count).Max(Function(i) v(i)) - Enumerable.Range(0, v.Count).Min(Function(i) v(i))
-            Assert.Equal({866.0, 1000.0}, {span(plan.XValues), span(plan.YValues)}, New RoundedTo(0))
-            Assert.Equal({180.0, 90.0}, {2, 3}.Select(Function(i) CDbl(p.Form.XTARGETS(i).TargetMesh.GetRotation.y)), New RoundedTo(2))
+            Assert.Equal({1037.0, 1037.0}, {span(plan.XValues), span(plan.YValues)}, New RoundedTo(0))
+            Assert.Equal({180.0, 225.0}, {2, 3}.Select(Function(i) CDbl(p.Form.XTARGETS(i).TargetMesh.GetRotation.y)), New RoundedTo(2))
+            Dim size As DxVBLibA.D3DVECTOR = p.Form.XTARGETS(3).TargetMesh.GetMeshScale
+            Assert.Equal({50.0, 30.0}, {CDbl(size.x), CDbl(size.z)}, New RoundedTo(2))
         End Using
     End Sub
 
