@@ -96,6 +96,7 @@ Partial Public Class Form3D
             ReDim CompassSlots(13, Wells.Count - 1)
             Dim k As Integer = -1
             Dim ds As New Dataset_Target
+            Dim Conv As New Dictionary(Of String, Double)   ' each well's convergence, its structure's
             For Each w As DataRow In Wells
                 Dim s As Integer = -1
                 For i As Integer = 0 To maxStruct
@@ -103,6 +104,7 @@ Partial Public Class Form3D
                 Next
                 If s = -1 Then Continue For
                 k += 1
+                Conv(CStr(w("well_id"))) = CompassStruct(6, s)
                 Dim ew As Double = CDbl(Col(w, "slot_ew", 0)) * outCompassConv * convCompassLength, ns As Double = CDbl(Col(w, "slot_ns", 0)) * outCompassConv * convCompassLength
                 ' The well's slot in that structure, imported before, is taken over.
                 Call New Dataset_TargetTableAdapters.SlotsTableAdapter().FillByStruct_ID(ds.Slots, CompassStruct(0, s))
@@ -126,7 +128,8 @@ Partial Public Class Form3D
 
             Dim a As Integer = CompassDefinitiveSurvInfoXML(k, OutArr)
             If a < 0 Then Return -1
-            ' The stations of each kept header go to the well path its survey program made, tied on at its first station.
+            ' The stations of each kept header go to the well path its survey program made, tied on at its first station,
+            ' whose offsets from the slot, on the imported project's north, are kept on true north as the database keeps tie-ins.
             Using con As New SqlConnection(ConnectString)
                 con.Open()
                 For Each h As Integer In Headers
@@ -144,8 +147,10 @@ Partial Public Class Form3D
                             cmd.ExecuteNonQuery()
                         End Using
                     Next
+                    Dim TrueEW As Double, TrueNS As Double
+                    ConvertLocalTieInToTrueNorth(CompassNorthReference, 0, 0, TieEW(h), TieNS(h), Conv(key(0)), 0, 0, TrueEW, TrueNS)
                     Using cmd As New SqlCommand("UPDATE survinfo SET TIE_IN_NS = @ns, TIE_IN_EW = @ew, TIE_IN_TVD = @tvd WHERE Well_ID = @w", con)
-                        cmd.Parameters.AddWithValue("@ns", TieNS(h)) : cmd.Parameters.AddWithValue("@ew", TieEW(h))
+                        cmd.Parameters.AddWithValue("@ns", TrueNS) : cmd.Parameters.AddWithValue("@ew", TrueEW)
                         cmd.Parameters.AddWithValue("@tvd", TieTVD(h)) : cmd.Parameters.AddWithValue("@w", CompassSurvinfo(0, i))
                         cmd.ExecuteNonQuery()
                     End Using

@@ -125,8 +125,9 @@ Public Class ImportTests
 
     ''' <summary>
     ''' A COMPASS transfer file of one project and site (WGS 84 / UTM 15N) with wells W1 and W2 50 ft apart, each with a
-    ''' definitive survey to 2000 ft, a scenario and datum; W1's scenario has 20", 13 3/8" and 9 5/8" casings set at 600, 1200
-    ''' and 1500 ft (listed out of depth order) and two formations, and W1 a target. Returns the file's text.
+    ''' definitive survey to 2000 ft starting 300 ft north of its slot, a scenario and datum; W1's scenario has 20", 13 3/8"
+    ''' and 9 5/8" casings set at 600, 1200 and 1500 ft (listed out of depth order) and two formations, and W1 a target.
+    ''' Returns the file's text.
     ''' </summary>
     Private Shared Function TransferFile() As String
         Dim x As New XElement("EXPORT", New XAttribute("version", "5000"),
@@ -143,7 +144,7 @@ Public Class ImportTests
             For Each s In {({0, 0, 0}), ({1000, 0, 0}), ({2000, 10, 90})}
                 Dim r As Double = s(1) * Math.PI / 180, md As Double = s(0)
                 x.Add(E("CD_DEFINITIVE_SURVEY_STATION", "well_id", id, "wellbore_id", "B" & id, "def_survey_header_id", "H" & id, "sequence_no", md / 1000, "md", md, "inclination", s(1), "azimuth", s(2),
-                        "offset_east", If(md > 1000, 1000 / r * (1 - Math.Cos(r)), 0), "offset_north", 0, "tvd", If(md > 1000, 1000 + 1000 / r * Math.Sin(r), md),
+                        "offset_east", If(md > 1000, 1000 / r * (1 - Math.Cos(r)), 0), "offset_north", 300, "tvd", If(md > 1000, 1000 + 1000 / r * Math.Sin(r), md),
                         "covariance_xx", 1, "covariance_yy", 1, "covariance_zz", 1, "covariance_xy", 0, "covariance_xz", 0, "covariance_yz", 0))
             Next
         Next
@@ -193,8 +194,9 @@ Public Class ImportTests
     ''' <summary>
     ''' File > Open Compass DB: the transfer file picked in the file dialog, checked, filtered around well W1 (W2 within the
     ''' distance given), written as a field and project with the site's structure, a slot a well with its curve of three
-    ''' stations, W1's casings chained in depth order and its formations; the project then opens with those curves. The same
-    ''' file imported again takes that project, structure, slots and wells over and refills them.
+    ''' stations, W1's casings chained in depth order and its formations; the project then opens with those curves, each tied
+    ''' on at the file's offsets from its slot on the project's grid north. The same file imported again takes that project,
+    ''' structure, slots and wells over and refills them.
     ''' </summary>
     <Fact>
     Public Sub CompassTransferFileImportsWellsCasingsAndFormations()
@@ -222,6 +224,8 @@ Public Class ImportTests
                          OrderBy(Function(r) CDbl(r("Bottom"))).Select(Function(r) r("Name") & "|" & Math.Round(CDbl(r("Top")), 1) & "|" & Math.Round(CDbl(r("Bottom")), 1) & "|" & r("Pattern")))
             Assert.Equal({"Wellbore W1 - Plan 1", "Wellbore W2 - Plan 1"}, Enumerable.Range(1, CurXSurveys.Count).Select(Function(k) CurXSurveys(k).Curvename).OrderBy(Function(s) s))
             Assert.Equal(2000, CurXSurveys(CStr(w1)).XSurvey.Last.MD, 1)
+            ' Its first station stands at the file's offsets from its slot, on the grid north of the project (the site 0.6° west of its zone's meridian).
+            Assert.Equal({0.0, 300.0}, {Math.Round(CurXSurveys(CStr(w1)).TieEW, 2), Math.Round(CurXSurveys(CStr(w1)).TieNS, 2)})
             ' W1's target, whose row the import leaves without its inner flag, opens in the target panel from its menu.
             TargetPlanTests.RightClick(p, p.Form.chkBoxTargets(Enumerable.Range(1, p.Form.XTARGETS.Count).Single(Function(i) p.Form.XTARGETS(i).TargetInfo.NAME = "Frio Top")))
             p.Form.mnuAdjustTarget.PerformClick()
