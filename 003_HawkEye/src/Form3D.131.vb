@@ -157,10 +157,10 @@ Partial Public Class Form3D
         CreateXProjections(8, False, -1000, 0, 0, 0, 0, 0, False, True)
     End Sub
 
-    ''' <summary>Subsea TVD of a dipping plane target at a local NS/EW point.</summary>
+    ''' <summary>Subsea TVD of a dipping plane target at a local NS/EW point, its surface through its centre as placed.</summary>
     Private Function PlaneTVDAt(ByVal row As Dataset_Target.TARGETSRow, ByVal NS As Double, ByVal EW As Double) As Double
-        Dim d As Double = row.RKB_DIRECTION * Math.PI / 180
-        Return row.TVD + ((NS - row.NS - row.Yoffset) * Math.Cos(d) + (EW - row.EW - row.Xoffset) * Math.Sin(d)) * Math.Tan(row.RKB_DIP * Math.PI / 180)
+        Dim x As XTarget = XTARGETS(CStr(row.TARG_ID)), c As D3DVECTOR = x.Centre(), d As Double = x.AxisDirection() * Math.PI / 180
+        Return c.y + ((NS - c.x) * Math.Cos(d) + (EW - c.z) * Math.Sin(d)) * Math.Tan(row.RKB_DIP * Math.PI / 180)
     End Function
 
     ''' <summary>Rebuilds the projections that aim at target TargID after it moved.</summary>

@@ -44,7 +44,8 @@ Partial Public Class Form3D
                 g.DrawLine(Pens.Gray, p, 0, p, px) : g.DrawLine(Pens.Gray, 0, p, px, p)
             Next
             If StartNS <> -99999999.99 AndAlso EndNS <> -99999999.99 AndAlso SideB > 0 Then
-                Dim toPx = Function(ns As Double, ew As Double) New PointF(CSng((ew - row.EW - row.Xoffset) / SideB * px + px / 2), CSng(px / 2 - (ns - row.NS - row.Yoffset) / SideB * px))
+                Dim c As D3DVECTOR = x.Centre()
+                Dim toPx = Function(ns As Double, ew As Double) New PointF(CSng((ew - c.z) / SideB * px + px / 2), CSng(px / 2 - (ns - c.x) / SideB * px))
                 Using pen As New Pen(Color.Red, 3)
                     g.DrawLine(pen, toPx(StartNS, StartEW), toPx(EndNS, EndEW))
                 End Using

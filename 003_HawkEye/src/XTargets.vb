@@ -64,8 +64,8 @@ Public Class XTarget
     End Sub
 
     ''' <summary>
-    ''' Top and bottom outline of the target in field units (x = NS, y = TVD, z = EW): square to its axis, its centre moved
-    ''' by TVD_Offset along that axis, the faces half its thickness either side along it. A shape is turned as its mesh is,
+    ''' Top and bottom outline of the target in field units (x = NS, y = TVD, z = EW): square to its axis, about its centre
+    ''' (Centre), the faces half its thickness either side along the axis. A shape is turned as its mesh is,
     ''' Side B toward the axis direction and Side A across it; the points of a polygon lie as they are given.
     ''' </summary>
     Private Sub BuildVertices()
@@ -94,7 +94,7 @@ Public Class XTarget
                 If pts.Count = 0 Then pts.Add(New PointF(0, 0))
                 rot = 0
         End Select
-        Dim c As D3DVECTOR = AlongAxis(t.TVD_Offset), h As D3DVECTOR = AlongAxis(t.Thickness / 2), u As D3DVECTOR = AlongAxis(1)
+        Dim c As D3DVECTOR = Centre(), h As D3DVECTOR = AlongAxis(t.Thickness / 2), u As D3DVECTOR = AlongAxis(1)
         ReDim mvarXVertex(pts.Count - 1)
         ReDim mvarXBottomVertex(pts.Count - 1)
         For k As Integer = 0 To pts.Count - 1
@@ -102,10 +102,10 @@ Public Class XTarget
             Dim dns As Double = -pts(k).X * Math.Sin(rot) + pts(k).Y * Math.Cos(rot)
             ' Dipped as the mesh is: s deeper toward the dip direction, drawn in by the dip's cosine.
             Dim s As Double = dns * u.x + dew * u.z
-            Dim ew As Double = t.EW + t.Xoffset + dew - s * u.z / (1 + u.y)
-            Dim ns As Double = t.NS + t.Yoffset + dns - s * u.x / (1 + u.y)
-            mvarXVertex(k) = New D3DVECTOR With {.x = ns + c.x + h.x, .y = t.TVD + s - c.y - h.y, .z = ew + c.z + h.z}
-            mvarXBottomVertex(k) = New D3DVECTOR With {.x = ns + c.x - h.x, .y = t.TVD + s - c.y + h.y, .z = ew + c.z - h.z}
+            Dim ew As Double = c.z + dew - s * u.z / (1 + u.y)
+            Dim ns As Double = c.x + dns - s * u.x / (1 + u.y)
+            mvarXVertex(k) = New D3DVECTOR With {.x = ns + h.x, .y = c.y + s - h.y, .z = ew + h.z}
+            mvarXBottomVertex(k) = New D3DVECTOR With {.x = ns - h.x, .y = c.y + s + h.y, .z = ew - h.z}
         Next
     End Sub
 
@@ -116,8 +116,20 @@ Public Class XTarget
         Return v
     End Function
 
+    ''' <summary>
+    ''' Centre of the target in field units (x = NS, y = TVD, z = EW), as the 3D form's target panel places its mesh: moved
+    ''' by TVD_Offset along the axis, Xoffset across the dip direction (GetLateral) and Yoffset down the dip within the plane.
+    ''' </summary>
+    Public Function Centre() As D3DVECTOR
+        Dim a As D3DVECTOR = AlongAxis(TargetInfo.TVD_Offset), x, y As D3DVECTOR
+        Dim dir As Double = AxisDirection() * Math.PI / 180, dip As Double = TargetInfo.RKB_DIP * Math.PI / 180
+        LT_Viewer.frm3D.GetLateral(TargetInfo.Xoffset, dir, dip, x.x, x.y, x.z)
+        LT_Viewer.frm3D.GetAlongHole(TargetInfo.Yoffset, dir, dip + Math.PI / 2, y.x, y.y, y.z)
+        Return New D3DVECTOR With {.x = TargetInfo.NS + a.x + x.x + y.x, .y = TargetInfo.TVD - a.y - x.y - y.y, .z = TargetInfo.EW + a.z + x.z + y.z}
+    End Function
+
     ''' <summary>The direction (degrees) the target's axis leans toward, as the 3D form's target panel enters it.</summary>
-    Private Function AxisDirection() As Double
+    Public Function AxisDirection() As Double
         Return If(CurProject.NorthRef = -1, TargetInfo.RKB_DIRECTION, TargetInfo.RKB_DIRECTION - CurProject.Convergence)
     End Function
 
@@ -140,9 +152,9 @@ Public Class XTarget
     ''' </summary>
     Public Sub SetTargetPosition(ByVal Mesh As TVMesh, ByVal SideB As Double, ByVal SideA As Double, ByVal Mode As Integer)
         If Mesh Is Nothing Then Exit Sub
-        Dim c As D3DVECTOR = AlongAxis(TargetInfo.TVD_Offset)
+        Dim c As D3DVECTOR = Centre()
         With TargetInfo
-            Mesh.SetPosition(CSng((.NS + .Yoffset + c.x) * 0.05), CSng(-(.TVD - c.y) * 0.05), CSng(-(.EW + .Xoffset + c.z) * 0.05))
+            Mesh.SetPosition(CSng(c.x * 0.05), CSng(-c.y * 0.05), CSng(-c.z * 0.05))
             Mesh.ScaleMesh(CSng(Math.Max(SideB, 1) * 0.05), 1, CSng(Math.Max(SideA, 1) * 0.05))
             Mesh.SetRotation(0, CSng(AxisDirection()), CSng(-.RKB_DIP))
         End With
@@ -153,8 +165,9 @@ Public Class XTarget
         If TarTextMesh IsNot Nothing Then TarTextMesh.Destroy()
         Dim m As TVMesh = Scene.CreateMeshBuilder("TargetText" & Index)
         m.Tag = TargetInfo.NAME
+        Dim c As D3DVECTOR = Centre()
         With TargetInfo
-            m.SetPosition(CSng((.NS + .Yoffset) * 0.05), CSng(-(.TVD - .TVD_Offset - .Thickness) * 0.05), CSng(-(.EW + .Xoffset) * 0.05))
+            m.SetPosition(CSng(c.x * 0.05), CSng(-(c.y - .Thickness) * 0.05), CSng(-c.z * 0.05))
             m.Enable(.Visible AndAlso Not IsDeleted)
         End With
         Return m
