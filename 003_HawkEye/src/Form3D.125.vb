@@ -33,7 +33,7 @@ Partial Public Class Form3D
     Public Sub GetLateral(ByVal Length As Double, ByVal Dir As Double, ByVal Dip As Double, ByRef X As Single, ByRef Y As Single, ByRef Z As Single)
         X = CSng(Length * Math.Cos(Dir + Math.PI / 2))
         Y = 0
-        Z = CSng(-Length * Math.Sin(Dir + Math.PI / 2))
+        Z = CSng(Length * Math.Sin(Dir + Math.PI / 2))
     End Sub
 
     ''' <summary>The apparent dip (degrees) of a plane dipping Dip toward DipDir, seen along azimuth Azm (degrees).</summary>

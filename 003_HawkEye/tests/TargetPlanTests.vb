@@ -441,7 +441,7 @@ Partial Public Class TargetPlanTests
             p.Form.mnuTarDelete.PerformClick()
             Click(p.Form.rbAddTargetPlane)
             Assert.Equal("Target Plane 4", p.Form.tbtTargetName.Text)              ' the edit panel on the new plane
-            p.Form.SideAUpDown.Value = 600 : p.Form.DipUpDown.Value = 30 : p.Form.DirDiPUpDown.Value = 225 : p.Form.SideBUpDown.Value = 1200
+            p.Form.SideAUpDown.Value = 600 : p.Form.DipUpDown.Value = 30 : p.Form.DirDiPUpDown.Value = 225 : p.Form.SideBUpDown.Value = 1200 : p.Form.XoffUpDown.Value = 100
             ImportTests.WithDialogs(p, Function(f)
                                If TypeOf f IsNot frmTargetsList Then Return False
                                Dim g As DataGridView = CType(f, frmTargetsList).gridAuthor
@@ -459,11 +459,11 @@ Partial Public Class TargetPlanTests
             Dim plan As Steema.TeeChart.Styles.FastLine = p.Form.TargetTopFaceTopView(3)
             Dim span = Function(v As Steema.TeeChart.Styles.ValueList) Enumerable.Range(0, v.Count).Max(Function(i) v(i)) - Enumerable.Range(0, v.Count).Min(Function(i) v(i))
             Assert.Equal({1159.0, 1159.0}, {span(plan.XValues), span(plan.YValues)}, New RoundedTo(0))
-            ' Side B's change moved the plane half of it down the dip, as the panel places it: 600 ft within the plane toward 225
-            ' (the top face drawn on the plan view half the thickness up the axis).
+            ' Side B's change moved the plane half of it down the dip, as the panel places it: 600 ft within the plane toward 225,
+            ' and the X offset 100 ft across it toward 315 (the top face drawn on the plan view half the thickness up the axis).
             Dim mid = Function(v As Steema.TeeChart.Styles.ValueList) (Enumerable.Range(0, v.Count).Max(Function(i) v(i)) + Enumerable.Range(0, v.Count).Min(Function(i) v(i))) / 2
             Dim at As DxVBLibA.D3DVECTOR = p.Form.XTARGETS(3).TargetMesh.GetPosition
-            Assert.Equal({-368.0, -368.0, -367.0, 2800.0}, {mid(plan.XValues) - last.EW, mid(plan.YValues) - last.NS, at.x / 0.05 - last.NS, -at.y / 0.05}, New RoundedTo(0))
+            Assert.Equal({-439.0, -298.0, -297.0, 2800.0}, {mid(plan.XValues) - last.EW, mid(plan.YValues) - last.NS, at.x / 0.05 - last.NS, -at.y / 0.05}, New RoundedTo(0))
             Assert.Equal({180.0, 225.0}, {2, 3}.Select(Function(i) CDbl(p.Form.XTARGETS(i).TargetMesh.GetRotation.y)), New RoundedTo(2))
             Dim size As DxVBLibA.D3DVECTOR = p.Form.XTARGETS(3).TargetMesh.GetMeshScale
             Assert.Equal({60.0, 30.0}, {CDbl(size.x), CDbl(size.z)}, New RoundedTo(2))
