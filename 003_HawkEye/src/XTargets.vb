@@ -133,7 +133,10 @@ Public Class XTarget
         Return If(CurProject.NorthRef = -1, TargetInfo.RKB_DIRECTION, TargetInfo.RKB_DIRECTION - CurProject.Convergence)
     End Function
 
-    ''' <summary>Places, turns, colours and names the mesh after the row and its outline.</summary>
+    ''' <summary>
+    ''' Places, turns, colours and names the mesh after the row and its outline, sized as the target panel sizes it: a cylinder
+    ''' or point by its diameter, a circle or square by Side A, other shapes by Side B along the axis direction and Side A across.
+    ''' </summary>
     Public Sub BuildTargetMesh(ByVal Mesh As TVMesh, ByVal Row As Dataset_Target.TARGETSRow, ByVal Points As DataTable)
         If Mesh Is Nothing Then Exit Sub
         TargetInfo = Row
@@ -142,7 +145,8 @@ Public Class XTarget
         Mesh.SetMeshName("Target" & Index)
         Mesh.Tag = CStr(Row.TARG_ID)
         Mesh.SetColor(Row.Color)
-        SetTargetPosition(Mesh, Row.Side_B, Row.Side_A, 0)
+        Dim s As String = Row.SHAPE.ToUpper, a As Double = If(s = "CYLINDER" OrElse s = "POINT", Row.Circle_Diameter, Row.Side_A)
+        SetTargetPosition(Mesh, If(s = "CYLINDER" OrElse s = "POINT" OrElse s = "CIRCLE" OrElse s = "SQUARE", a, Row.Side_B), a, 0)
         Mesh.Enable(Row.Visible AndAlso Not IsDeleted)
     End Sub
 

@@ -408,7 +408,7 @@ Partial Public Class TargetPlanTests
     ''' tree; a target plane (Add Target Plane, its edit panel opened on it) made 600 ft across (Side A) and dipped 30°
     ''' toward 225° there and moved to 2500 ft in the target list. Reopened, the file holds them so, and the plan view draws
     ''' the plane turned and tilted as the scene does, 1037 ft both ways; the scene turns the plane and the quick target,
-    ''' tilted 20° south in the panel, toward their directions and sizes the plane's sides as the panel did.
+    ''' tilted 20° south and made 300 ft wide in the panel, toward their directions and sizes them as the panel did.
     ''' </summary>
     <Fact>
     Public Sub TargetsEditedAreSavedToTheFile()
@@ -427,7 +427,7 @@ Partial Public Class TargetPlanTests
             tick.Invoke(p.Form.Timer12, {EventArgs.Empty})                   ' the render loop's pass, the pointer off the 3-D view
             p.Form.tbtTargetName.Text = "Entry"
             Validated(p.Form.tbtTargetName)
-            p.Form.DipUpDown.Value = 20 : p.Form.DirDiPUpDown.Value = 180
+            p.Form.DipUpDown.Value = 20 : p.Form.DirDiPUpDown.Value = 180 : p.Form.DiameterUpDown.Value = 300
             tick.Invoke(p.Form.Timer12, {EventArgs.Empty})
             Assert.Equal("Entry", p.Form.TargetAnnoTopView(p.Form.XTARGETS.Count).Text)   ' the plan view names it at once
             Click(p.Form.toolSetAsTarget1)
@@ -465,8 +465,7 @@ Partial Public Class TargetPlanTests
             Dim at As DxVBLibA.D3DVECTOR = p.Form.XTARGETS(3).TargetMesh.GetPosition
             Assert.Equal({-439.0, -298.0, -297.0, 2800.0}, {mid(plan.XValues) - last.EW, mid(plan.YValues) - last.NS, at.x / 0.05 - last.NS, -at.y / 0.05}, New RoundedTo(0))
             Assert.Equal({180.0, 225.0}, {2, 3}.Select(Function(i) CDbl(p.Form.XTARGETS(i).TargetMesh.GetRotation.y)), New RoundedTo(2))
-            Dim size As DxVBLibA.D3DVECTOR = p.Form.XTARGETS(3).TargetMesh.GetMeshScale
-            Assert.Equal({60.0, 30.0}, {CDbl(size.x), CDbl(size.z)}, New RoundedTo(2))
+            Assert.Equal({15.0, 15.0, 60.0, 30.0}, {2, 3}.SelectMany(Function(i) {CDbl(p.Form.XTARGETS(i).TargetMesh.GetMeshScale.x), CDbl(p.Form.XTARGETS(i).TargetMesh.GetMeshScale.z)}), New RoundedTo(2))
         End Using
     End Sub
 
