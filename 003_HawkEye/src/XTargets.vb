@@ -73,7 +73,7 @@ Public Class XTarget
         Dim pts As New List(Of PointF)
         Dim rot As Double = AxisDirection() * Math.PI / 180
         Select Case t.SHAPE.ToUpper
-            Case "CIRCLE", "ELLIPSE", "CYLINDER", "POINT"
+            Case "CIRCLE", "ELLIPSE", "ELLIPSOID", "CYLINDER", "POINT"
                 ' A cylinder or point is as wide as its diameter, a circle as Side_A.
                 Dim round As Boolean = t.SHAPE.ToUpper = "CYLINDER" OrElse t.SHAPE.ToUpper = "POINT"
                 Dim a As Double = If(round, t.Circle_Diameter, t.Side_A) / 2
