@@ -56,7 +56,7 @@ Partial Public Class Form3D
         Try
             If frm3D.pic2DGauges.InvokeRequired Then
                 Dim d As New Thisiswhatitdoes(AddressOf positionpic2dGauges)
-                Me.Invoke(d)
+                frm3D.pic2DGauges.Invoke(d)
             Else
                 With Me.pic2DGauges
                     Dim iSize As System.Drawing.Size = .Parent.Size

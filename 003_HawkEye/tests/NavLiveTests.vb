@@ -189,7 +189,7 @@ Public Class NavLiveTests
     ''' Job 67 at the job's first start: the working trajectory is chosen with the wellbore, so the trajectory check ties
     ''' the virtual curve on at the last survey, and the bit's marker, placed at the bit depth as the loop places it,
     ''' stands on it. Before the tie-in the markers are not moved, and placing them, or the empty motor-yield grid, logs no
-    ''' exception.
+    ''' exception. The read that ties it on comes from the thread timer while the window is still being made, and places the gauges.
     ''' </summary>
     <Fact>
     Public Sub FirstStartPlacesTheBitOnTheVirtualCurve()
@@ -204,7 +204,20 @@ Public Class NavLiveTests
                 Dim before = Bitmesh.GetPosition
                 j.Form.Locate3DBHAItems(2029.5, CurXSurveys(indexWorkCurve))
                 Assert.Equal({before.X, before.Y, before.Z}, {Bitmesh.GetPosition.X, Bitmesh.GetPosition.Y, Bitmesh.GetPosition.Z})
-                Tick(j)
+                ' The thread timer's read from its own thread while the window's handle is being made, where Form3D_Load runs
+                ' (the gauges' picture made on the window's thread already): the gauges are placed on the window's thread.
+                AddHandler j.Form.HandleCreated, Sub()
+                                                     Assert.NotEqual(IntPtr.Zero, j.Form.pic2DGauges.Handle)
+                                                     LT_Viewer.intTimer1Thread = 4
+                                                     Dim read = Threading.Tasks.Task.Run(Sub() LT_Viewer.OnTimer1ThreadEvent(Nothing, Nothing))
+                                                     Do Until read.IsCompleted
+                                                         Windows.Forms.Application.DoEvents()
+                                                     Loop
+                                                 End Sub
+                Assert.NotEqual(IntPtr.Zero, j.Form.Handle)
+                Tick(j.Form.Timer12)
+                Dim side As Integer = Math.Min(j.Form.tabGauges.Width, j.Form.tabGauges.Height)
+                Assert.Equal({side, side}, {j.Form.pic2DGauges.Width, j.Form.pic2DGauges.Height})
                 Dim v As Surveys.Survey = VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last
                 Assert.Equal(2029.5, v.MD, 1)
                 j.Form.Locate3DBHAItems(2029.5, CurXSurveys(indexWorkCurve))
@@ -215,6 +228,7 @@ Public Class NavLiveTests
                 Dim added As String = If(File.Exists(log), File.ReadAllText(log).Substring(logged), "")
                 Assert.DoesNotContain("LocateMarker", added)
                 Assert.DoesNotContain("out of range", added)
+                Assert.DoesNotContain("target of an invocation", added)
             Finally
                 Reset()
             End Try
