@@ -1210,7 +1210,7 @@ Partial Public Class Form3D
         Me.picSight = New PictureBox With {.Name = "picSight"}
         Me.grpExtension = New GroupBox With {.Name = "grpExtension"}
         Me.pnlBitProjection = New Panel With {.Name = "pnlBitProjection"}
-        Me.pic2DGauges = New PictureBox With {.Name = "pic2DGauges"}
+        Me.pic2DGauges = New PictureBox With {.Name = "pic2DGauges", .SizeMode = PictureBoxSizeMode.Zoom}
         Me.txtHoleDepth2 = New Label With {.Name = "txtHoleDepth2"}
         Me.txtBitDepth2 = New Label With {.Name = "txtBitDepth2"}
         Me.txtDeltaPess2 = New Label With {.Name = "txtDeltaPess2"}
