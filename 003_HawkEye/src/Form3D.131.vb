@@ -145,7 +145,7 @@ Partial Public Class Form3D
             If indexWorkCurve <> -1 AndAlso CurXSurveys.IsContain(indexWorkCurve) AndAlso CurXSurveys(indexWorkCurve).XSurvey.Count > 0 Then
                 With CurXSurveys(indexWorkCurve).XSurvey(CurXSurveys(indexWorkCurve).XSurvey.Count - 1) : ns = .NS : ew = .EW : End With
             End If
-            TVD = PlaneTVDAt(row, ns, ew)
+            TVD = PlaneTVDAt(XTARGETS(Index), ns, ew)
         End If
         With ClassProjection
             .HorzRKBTVDProj = TVD
@@ -158,9 +158,9 @@ Partial Public Class Form3D
     End Sub
 
     ''' <summary>Subsea TVD of a dipping plane target at a local NS/EW point, its surface through its centre as placed.</summary>
-    Private Function PlaneTVDAt(ByVal row As Dataset_Target.TARGETSRow, ByVal NS As Double, ByVal EW As Double) As Double
-        Dim x As XTarget = XTARGETS(CStr(row.TARG_ID)), c As D3DVECTOR = x.Centre(), d As Double = x.AxisDirection() * Math.PI / 180
-        Return c.y + ((NS - c.x) * Math.Cos(d) + (EW - c.z) * Math.Sin(d)) * Math.Tan(row.RKB_DIP * Math.PI / 180)
+    Private Function PlaneTVDAt(ByVal x As XTarget, ByVal NS As Double, ByVal EW As Double) As Double
+        Dim c As D3DVECTOR = x.Centre(), d As Double = x.AxisDirection() * Math.PI / 180
+        Return c.y + ((NS - c.x) * Math.Cos(d) + (EW - c.z) * Math.Sin(d)) * Math.Tan(x.TargetInfo.RKB_DIP * Math.PI / 180)
     End Function
 
     ''' <summary>Rebuilds the projections that aim at target TargID after it moved.</summary>

@@ -162,7 +162,7 @@ Partial Public Class Form3D
         Dim first As XTarget = If(XTARGETS IsNot Nothing AndAlso XTARGETS.FirstIndex > 0, XTARGETS(CStr(XTARGETS.FirstIndex)), Nothing)
         If first IsNot Nothing AndAlso first.TargetInfo.TARGETTYPE = "PLANE" Then
             Dim ns As Double = Cl * Math.Cos(ClDir * Math.PI / 180), ew As Double = Cl * Math.Sin(ClDir * Math.PI / 180)
-            PlaneTVD = PlaneTVDAt(first.TargetInfo, ns, ew)
+            PlaneTVD = PlaneTVDAt(first, ns, ew)
             Sight = Math.Atan(Math.Tan(first.TargetInfo.RKB_DIP * Math.PI / 180) * Math.Cos((Azm - first.TargetInfo.RKB_DIRECTION) * Math.PI / 180)) * 180 / Math.PI
         Else
             PlaneTVD = TVD

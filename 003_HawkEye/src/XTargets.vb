@@ -71,20 +71,16 @@ Public Class XTarget
     Private Sub BuildVertices()
         Dim t As Dataset_Target.TARGETSRow = TargetInfo
         Dim pts As New List(Of PointF)
-        Dim rot As Double = AxisDirection() * Math.PI / 180
+        Dim rot As Double = AxisDirection() * Math.PI / 180, across, along As Double
+        GetSides(across, along)
         Select Case t.SHAPE.ToUpper
             Case "CIRCLE", "ELLIPSE", "ELLIPSOID", "CYLINDER", "POINT"
-                ' A cylinder or point is as wide as its diameter, a circle as Side_A.
-                Dim round As Boolean = t.SHAPE.ToUpper = "CYLINDER" OrElse t.SHAPE.ToUpper = "POINT"
-                Dim a As Double = If(round, t.Circle_Diameter, t.Side_A) / 2
-                Dim b As Double = If(round, t.Circle_Diameter, If(t.SHAPE.ToUpper = "CIRCLE", t.Side_A, t.Side_B)) / 2
                 For k As Integer = 0 To 35
-                    pts.Add(New PointF(a * Math.Sin(k * Math.PI / 18), b * Math.Cos(k * Math.PI / 18)))
+                    pts.Add(New PointF(across / 2 * Math.Sin(k * Math.PI / 18), along / 2 * Math.Cos(k * Math.PI / 18)))
                 Next
             Case "RECTANGLE", "CUBE", "SQUARE", "LITH"
-                Dim b As Double = If(t.SHAPE.ToUpper = "SQUARE", t.Side_A, t.Side_B)
                 For Each s As Integer() In {New Integer() {-1, -1}, New Integer() {1, -1}, New Integer() {1, 1}, New Integer() {-1, 1}}
-                    pts.Add(New PointF(s(0) * t.Side_A / 2, s(1) * b / 2))
+                    pts.Add(New PointF(s(0) * across / 2, s(1) * along / 2))
                 Next
             Case Else
                 If PointsTable.Rows.Count = 0 Then LT_Viewer.frm3D.TARGPOLYTableAdapter.FillByTargIDAsc(PointsTable, t.TARG_ID)
@@ -134,9 +130,16 @@ Public Class XTarget
     End Function
 
     ''' <summary>
-    ''' Places, turns, colours and names the mesh after the row and its outline, sized as the target panel sizes it: a cylinder
-    ''' or point by its diameter, a circle or square by Side A, other shapes by Side B along the axis direction and Side A across.
+    ''' The target's width across its axis direction and along it, as the target panel sizes its mesh: a cylinder or point by
+    ''' its diameter, a circle or square by Side A, other shapes by Side A across and Side B along.
     ''' </summary>
+    Private Sub GetSides(ByRef Across As Double, ByRef Along As Double)
+        Dim s As String = TargetInfo.SHAPE.ToUpper
+        Across = If(s = "CYLINDER" OrElse s = "POINT", TargetInfo.Circle_Diameter, TargetInfo.Side_A)
+        Along = If(s = "CYLINDER" OrElse s = "POINT" OrElse s = "CIRCLE" OrElse s = "SQUARE", Across, TargetInfo.Side_B)
+    End Sub
+
+    ''' <summary>Places, turns, colours and names the mesh after the row and its outline, sized as the target panel sizes it (GetSides).</summary>
     Public Sub BuildTargetMesh(ByVal Mesh As TVMesh, ByVal Row As Dataset_Target.TARGETSRow, ByVal Points As DataTable)
         If Mesh Is Nothing Then Exit Sub
         TargetInfo = Row
@@ -145,8 +148,9 @@ Public Class XTarget
         Mesh.SetMeshName("Target" & Index)
         Mesh.Tag = CStr(Row.TARG_ID)
         Mesh.SetColor(Row.Color)
-        Dim s As String = Row.SHAPE.ToUpper, a As Double = If(s = "CYLINDER" OrElse s = "POINT", Row.Circle_Diameter, Row.Side_A)
-        SetTargetPosition(Mesh, If(s = "CYLINDER" OrElse s = "POINT" OrElse s = "CIRCLE" OrElse s = "SQUARE", a, Row.Side_B), a, 0)
+        Dim across, along As Double
+        GetSides(across, along)
+        SetTargetPosition(Mesh, along, across, 0)
         Mesh.Enable(Row.Visible AndAlso Not IsDeleted)
     End Sub
 
