@@ -557,9 +557,9 @@ Partial Public Class Form3D
                                 If sc = 1 Then .IsModified = True
                             End With
                         End If
-                        ' With two or more stations the whole path is recalculated. The north
-                        ' reference is captured beforehand so that a change during calculation
-                        ' marks the curve for saving.
+                        ' With two or more stations the whole path is recalculated on the project's
+                        ' north reference, which the update after the loop writes for these wells. The
+                        ' stored one is captured beforehand so that a change marks the curve for saving.
                         If sc > 1 Then
                             WellId = CurXSurveys(indexCurve).Well_ID
                             ' Only wells with at least two stations go into this list, so only
@@ -567,6 +567,7 @@ Partial Public Class Form3D
                             strWellIDs &= WellId & ","
 
                             Dim blnAzm As Boolean = CurXSurveys(indexCurve).NORTHREFERENCE
+                            CurXSurveys(indexCurve).NORTHREFERENCE = CurProject.NorthRef
                             Xsurveycalculation(0, CurXSurveys(indexCurve), sc - 1, False, True)
                             CurXSurveys(indexCurve).GetDataFortbldata()
                             If CurXSurveys(indexCurve).NORTHREFERENCE <> blnAzm Then

@@ -226,6 +226,10 @@ Public Class ImportTests
             Assert.Equal(2000, CurXSurveys(CStr(w1)).XSurvey.Last.MD, 1)
             ' Its first station stands at the file's offsets from its slot, on the grid north of the project (the site 0.6° west of its zone's meridian).
             Assert.Equal({0.0, 300.0}, {Math.Round(CurXSurveys(CStr(w1)).TieEW, 2), Math.Round(CurXSurveys(CStr(w1)).TieNS, 2)})
+            ' Its stations' grid Easting and Northing stand on that grid north too, as a reopen gives them: the last, 87 ft east of the first and no farther north.
+            With CurXSurveys(CStr(w1)).XSurvey
+                Assert.Equal({Math.Round(.First.Easting + .Last.EW - .First.EW, 2), Math.Round(.First.Northing, 2)}, {Math.Round(.Last.Easting, 2), Math.Round(.Last.Northing, 2)})
+            End With
             ' W1's target, whose row the import leaves without its inner flag, opens in the target panel from its menu.
             TargetPlanTests.RightClick(p, p.Form.chkBoxTargets(Enumerable.Range(1, p.Form.XTARGETS.Count).Single(Function(i) p.Form.XTARGETS(i).TargetInfo.NAME = "Frio Top")))
             p.Form.mnuAdjustTarget.PerformClick()
