@@ -42,7 +42,7 @@ Partial Public Class Form3D
             Dim n As Integer = 0
             For Each r As DataRow In Lithology_Data.DataSet.tblWellpathFormation.Rows
                 If r.RowState = DataRowState.Deleted Then Continue For
-                Dim y1 As Integer = CInt((r("Top") - Lithology_Data.MinD) / span * h), y2 As Integer = CInt((r("Bottom") - Lithology_Data.MinD) / span * h)
+                Dim y1 As Integer = CInt((r("Top") - Lithology_Data.MinD) / span * h), y2 As Integer = CInt((If(IsDBNull(r("Bottom")), r("Top"), r("Bottom")) - Lithology_Data.MinD) / span * h)
                 Dim img As String = If(IsDBNull(r("Pattern")), "", LithFolderPath & CStr(r("Pattern")))
                 If img <> "" AndAlso Not img.EndsWith(".bmp") Then img &= ".bmp"
                 If img <> "" AndAlso IO.File.Exists(img) Then
@@ -54,7 +54,7 @@ Partial Public Class Form3D
                         g.FillRectangle(b, 0, y1, 64, y2 - y1)
                     End Using
                 End If
-                If blnShowLithText Then g.DrawString(CStr(r("Name")), f, Brushes.Black, 1, y1 + 1)
+                If blnShowLithText Then g.DrawString(r("Name") & "", f, Brushes.Black, 1, y1 + 1)
                 n += 1
             Next
             bmp.Save(file, Imaging.ImageFormat.Bmp)

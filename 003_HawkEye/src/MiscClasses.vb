@@ -316,16 +316,16 @@ Public Class clsLithology
     Private Sub SetRange()
         Dim rows = DataSet.tblWellpathFormation.Rows.Cast(Of DataRow).Where(Function(r) r.RowState <> DataRowState.Deleted).ToList
         MinD = If(rows.Count = 0, 0, rows.Min(Function(r) CDbl(r("Top"))))
-        MaxD = If(rows.Count = 0, 0, rows.Max(Function(r) CDbl(r("Bottom"))))
+        MaxD = If(rows.Count = 0, 0, rows.Max(Function(r) CDbl(If(IsDBNull(r("Bottom")), r("Top"), r("Bottom")))))
     End Sub
 
     ''' <summary>The name of the formation holding Subsea (Index is its row), or "N/A".</summary>
     Public Function GetFormation(ByVal Subsea As Double, ByVal Azm As Double, ByRef Index As Integer) As String
         With DataSet.tblWellpathFormation
             For i As Integer = 0 To .Rows.Count - 1
-                If .Rows(i).RowState <> DataRowState.Deleted AndAlso Subsea >= CDbl(.Rows(i)("Top")) AndAlso Subsea < CDbl(.Rows(i)("Bottom")) Then
+                If .Rows(i).RowState <> DataRowState.Deleted AndAlso Not IsDBNull(.Rows(i)("Bottom")) AndAlso Subsea >= CDbl(.Rows(i)("Top")) AndAlso Subsea < CDbl(.Rows(i)("Bottom")) Then
                     Index = i
-                    Return CStr(.Rows(i)("Name"))
+                    Return .Rows(i)("Name") & ""
                 End If
             Next
         End With

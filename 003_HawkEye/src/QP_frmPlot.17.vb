@@ -257,9 +257,9 @@ Partial Public Class QP_frmPlot
         If Not chkLithology.Checked Then Exit Sub
         For Each r As DataRow In LT_Viewer.frm3D.DataSet_Target.tblWellpathFormation.Rows
             If IsDBNull(r("Top")) Then Continue For
-            Dim y As Single = ToScreen(b, c, off, Scaler, 0, CDbl(r("Top")), YSign, XOrigin, YOrigin).Y
+            Dim y As Single = ToScreen(b, c, off, Scaler, 0, CDbl(r("Top")) + CurProject.RefTVDToMSL, YSign, XOrigin, YOrigin).Y
             GR.DrawLine(New Pen(Color.SaddleBrown, PixelRatio) With {.DashStyle = Drawing2D.DashStyle.DashDot}, off.X, y, off.X + Pic.Width, y)
-            GR.DrawString(CStr(r("Name")), Fnt, Brushes.SaddleBrown, off.X + 2, y - Fnt.Height)
+            GR.DrawString(r("Name") & "", Fnt, Brushes.SaddleBrown, off.X + 2, y - Fnt.Height)
         Next
     End Sub
 

@@ -379,23 +379,27 @@ Public Class CurveJobTests
 
     ''' <summary>
     ''' Job 26: Lithology on well A's tree menu (well A the work curve) opens its empty formations; two formations typed
-    ''' into the grid's new row one after the other (1200 to 1500 ft, 1500 to 1800 ft, the dip emptied: level) and saved
-    ''' are read back from the file with the well, and the lithology shown with the work curve spans them; a top typed over in the editor's grid and
-    ''' saved while the row is still being edited is saved too.
+    ''' into the grid's new row one after the other (1200 to 1500 ft, 1500 to 1800 ft, the dip emptied: level), and a third
+    ''' at 1800 ft with no name nor bottom, and saved are read back from the file with the well, and the lithology shown with
+    ''' the work curve spans them; a top typed over in the editor's grid and saved while the row is still being edited is
+    ''' saved too; the lithologies shown in the view below the third, nothing fails on its empty cells.
     ''' </summary>
     <Fact>
     Public Sub LithologyOfTheCurveIsSavedAndShown()
         Using p As New TestProject
             Dim file As String = OpenWithTwoWells(p)
             Dim f As Form3D = p.Form
+            Dim log As String = Path.Combine(ApplicationPath, "HawkEye_Exceptions.log")
+            Dim logged As Integer = If(IO.File.Exists(log), IO.File.ReadAllText(log).Length, 0)
             CurContextCurve = 3 : f.mnuWorkSet.PerformClick()
-            indexCurrentCurve = "3" : Lithology_Data.WellID = 3
+            indexCurrentCurve = "3" : Lithology_Data.WellID = 3 : f.blnShowLithText = True      ' the start's setting
             Using New Answering(p).Answer(Of Lithology)(
                       Sub(l)
                           Dim g As DataGridView = l.Controls.OfType(Of DataGridView).Single
-                          For Each formation In {({"Sand A", "1200", "1500", ""}), ({"Shale B", "1500", "1800", ""})}
+                          For Each formation In {({"Sand A", "1200", "1500", ""}), ({"Shale B", "1500", "1800", ""}), ({Nothing, "1800", "", ""})}
                               Dim row As Integer = g.NewRowIndex
                               For i As Integer = 0 To 3
+                                  If formation(i) Is Nothing Then Continue For
                                   g.CurrentCell = g.Rows(row).Cells({"Name", "Top", "Bottom", "Dip_Angle"}(i)) : g.BeginEdit(True) : g.EditingControl.Text = formation(i)
                               Next
                           Next
@@ -406,7 +410,7 @@ Public Class CurveJobTests
             Assert.Equal(1200, Lithology_Data.MinD)
             Assert.Equal(1800, Lithology_Data.MaxD)
             f.OpenHawkEyeFile(file)
-            Assert.Equal({"Sand A|1200|1500|0", "Shale B|1500|1800|0"},
+            Assert.Equal({"Sand A|1200|1500|0", "Shale B|1500|1800|0", "|1800||0"},
                          Rows("SELECT Name, [Top], Bottom, Dip_Angle FROM tblWellpathFormation WHERE Struct_ID = 3 ORDER BY [Top]").Select(Function(r) r(0) & "|" & r(1) & "|" & r(2) & "|" & r(3)))
             ' Its top typed over in the grid and saved at once, the row still being edited.
             CurContextCurve = 3
@@ -419,6 +423,9 @@ Public Class CurveJobTests
                 f.mnuWorkLithology.PerformClick()
             End Using
             Assert.Equal(1250, CDbl(Rows("SELECT [Top] FROM tblWellpathFormation WHERE Struct_ID = 3 AND Name = 'Sand A'").Single()(0)))
+            ' Lithologies shown, the view below the formation with no name nor bottom: nothing fails on its NULLs.
+            f.rbShowLithologies.Checked = True : f.GoToMD(1, 2000) : f.RenderTV(0, True) : f.rbShowLithologies.Checked = False
+            Assert.DoesNotContain("DBNull", If(IO.File.Exists(log), IO.File.ReadAllText(log).Substring(logged), ""))
         End Using
     End Sub
     ''' <summary>

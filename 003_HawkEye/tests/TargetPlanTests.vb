@@ -550,8 +550,8 @@ Partial Public Class TargetPlanTests
     ''' <summary>
     ''' The quick plot, once the work curve's MD projection is calculated: it opens on the work curve with its
     ''' projection plotted; Lithology ticked, the formations then typed into its Lithology editor (right click), Sand
-    ''' 800-1400 and Shale 1400-2000 ft, are drawn on the section at Max TVD 1500 (Shale's top) and listed in the
-    ''' lithology list; its vertical scale set one step finer; its VSP set to 210 turns the section and the targets; all
+    ''' 800-1400 and Shale 1400-2000 ft below sea level, are drawn on the section at Max TVD 1500 (Shale's top at TVD 1450 with
+    ''' the structure 50 ft above sea level, as the lithology list gives it) and listed in the lithology list; its vertical scale set one step finer; its VSP set to 210 turns the section and the targets; all
     ''' saved as the project's template. Reopened, the project's quick plot opens at that scale, its lithology list
     ''' shown and ticked, its VSP box at the angle the section is drawn at.
     ''' </summary>
@@ -559,6 +559,10 @@ Partial Public Class TargetPlanTests
     Public Sub QuickPlotKeepsItsScaleInTheProject()
         Using p As New TestProject
             Dim file As String = OpenTwoWells(p)
+            Using con As New Data.SqlClient.SqlConnection(ConnectString), cmd As New Data.SqlClient.SqlCommand("UPDATE Struct SET Elevation = 50", con)
+                con.Open() : cmd.ExecuteNonQuery()
+            End Using
+            p.Form.OpenHawkEyeFile(file)
             ProjectMD(p, 500)
             Dim finer() As Double = Nothing
             QuickPlot(p, Function(f)
@@ -576,7 +580,7 @@ Partial Public Class TargetPlanTests
                                            qp.chkLithology.Checked = True
                                            GetType(QP_frmPlot).GetMethod("chkCasing_MouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(qp, {qp.chkLithology, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})
                                            qp.ActiveControl = qp.MaxTVD : qp.MaxTVD.Text = "1500" : qp.ActiveControl = qp.TXTVSP
-                                           Dim vs As PictureBox = qp.VertsecPic, y As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y - 100 * MyGraphs.Vscaler)
+                                           Dim vs As PictureBox = qp.VertsecPic, y As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y - 50 * MyGraphs.Vscaler)
                                            Using bm As New Drawing.Bitmap(vs.Width, vs.Height)
                                                vs.DrawToBitmap(bm, New Drawing.Rectangle(0, 0, vs.Width, vs.Height))
                                                Dim brown As Integer = (From x In Enumerable.Range(0, vs.Width) From dy In Enumerable.Range(-2, 5) Let c = bm.GetPixel(x, y + dy)
