@@ -56,7 +56,7 @@ Partial Public Class Form3D
         FillNode_WinSURV3D(Node)
     End Sub
 
-    ''' <summary>The project's targets, as the scene holds them, in the target list; the scene's targets are rebuilt from it afterwards.</summary>
+    ''' <summary>The project's targets, as the scene holds them, in the target list; the scene's targets, the tree, the lists and the charts are rebuilt from it afterwards.</summary>
     Public Sub ShowTargetsList(ByVal SlotID As Integer, ByVal strFrom As String, ByVal CurveID As Integer, ByVal blnForCurve As Boolean)
         Try
             SetLogViewerTopMost(False)
@@ -65,10 +65,8 @@ Partial Public Class Form3D
                 If blnForCurve AndAlso CurXSurveys.IsContain(CurveID) Then f.Text &= " - " & CurXSurveys(CStr(CurveID)).Curvename
                 f.ShowDialog(Me)
             End Using
-            BuildXTargets(CurProject.Project_ID)
-            CreateCheckBoxTargets()
-            DrawAllTargetsOnCharts(True)
-            ActivateRenderTV()
+            CleanUpTargetsForHawkEye()
+            RebuiltTargetsForProject()
         Catch ex As Exception
             LogException(ex, "", "")
             If DebugMode Then MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "ShowTargetsList")

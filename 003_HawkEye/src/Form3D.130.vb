@@ -53,10 +53,10 @@ Partial Public Class Form3D
         mnuSetasHorzTarget.Visible = row.TARGETTYPE = "PLANE"
         mnuAdjustTarget.Visible = isField OrElse If(isLine, User.ModifyHardLeaseLine, User.ModifyTarget)
         mnuTarClone.Visible = Not isLine AndAlso (isField OrElse User.AddTarget)
-        mnuTarDelete.Visible = mnuAdjustTarget.Visible
+        mnuTarDelete.Visible = mnuAdjustTarget.Available
         mnuEditHardLeaseLine.Visible = isLine AndAlso (isField OrElse User.ModifyHardLeaseLine)
         mnuAddHardLine.Visible = isField OrElse User.AddHardLeaseLine
-        mnuAddLeaseLine.Visible = mnuAddHardLine.Visible
+        mnuAddLeaseLine.Visible = mnuAddHardLine.Available
     End Sub
 
     ''' <summary>Turns every target of structure StructID (0: all structures) on or off.</summary>

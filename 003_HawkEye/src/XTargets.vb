@@ -155,15 +155,15 @@ Public Class XTarget
     End Sub
 
     ''' <summary>
-    ''' Moves the mesh to the target's position, turned toward its axis direction and tilted by its dip as the 3D form's
-    ''' target panel turns it, target planes (Mode 1) and other targets alike.
+    ''' Moves the mesh to the target's position, as long as its thickness along its axis, turned toward its axis direction and
+    ''' tilted by its dip as the 3D form's target panel turns it, target planes (Mode 1) and other targets alike.
     ''' </summary>
     Public Sub SetTargetPosition(ByVal Mesh As TVMesh, ByVal SideB As Double, ByVal SideA As Double, ByVal Mode As Integer)
         If Mesh Is Nothing Then Exit Sub
         Dim c As D3DVECTOR = Centre()
         With TargetInfo
             Mesh.SetPosition(CSng(c.x * 0.05), CSng(-c.y * 0.05), CSng(-c.z * 0.05))
-            Mesh.ScaleMesh(CSng(Math.Max(SideB, 1) * 0.05), 1, CSng(Math.Max(SideA, 1) * 0.05))
+            Mesh.ScaleMesh(CSng(Math.Max(SideB, 1) * 0.05), CSng(Math.Max(.Thickness, 1) * 0.05), CSng(Math.Max(SideA, 1) * 0.05))
             Mesh.SetRotation(0, CSng(AxisDirection()), CSng(-.RKB_DIP))
         End With
     End Sub

@@ -253,7 +253,7 @@ Public Class ProjectFileTests
     End Sub
 
     ''' <summary>Node and every node under it.</summary>
-    Private Shared Iterator Function All(ByVal Node As SmartItem) As IEnumerable(Of SmartItem)
+    Friend Shared Iterator Function All(ByVal Node As SmartItem) As IEnumerable(Of SmartItem)
         Yield Node
         For Each c As SmartItem In Node.Items
             For Each d In All(c)

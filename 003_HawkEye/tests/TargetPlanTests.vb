@@ -405,10 +405,12 @@ Partial Public Class TargetPlanTests
     ''' anew, not yet opened: a quick target at the work curve's last station (the work curve current and in
     ''' the grid, Add Quick Target), named in the target panel (the plan view names it at the render loop's next pass),
     ''' made the first target there (the ribbon shows it), cloned and gone to; the clone deleted from its menu in the
-    ''' tree; a target plane (Add Target Plane, its edit panel opened on it) made 600 ft across (Side A) and dipped 30°
-    ''' toward 225° there and moved to 2500 ft in the target list. Reopened, the file holds them so, and the plan view draws
-    ''' the plane turned and tilted as the scene does, 1037 ft both ways; the scene turns the plane and the quick target,
-    ''' tilted 20° south and made 300 ft wide in the panel, toward their directions and sizes them as the panel did.
+    ''' tree (which offers Tar Delete and Add Lease Line); a target plane (Add Target Plane, its edit panel opened on it)
+    ''' made 600 ft across (Side A) and dipped 30° toward 225° there and moved to 2500 ft in the target list, where the
+    ''' file's own target is deleted: the tree, its boxes (one unticked hides its target), the legend and the labels then
+    ''' show what a reopen shows. Reopened, the file holds them so, and the plan view draws the plane turned and tilted as
+    ''' the scene does, 1037 ft both ways; the scene turns the plane and the quick target, tilted 20° south and made
+    ''' 300 ft wide and 500 ft long in the panel, toward their directions and sizes them as the panel did.
     ''' </summary>
     <Fact>
     Public Sub TargetsEditedAreSavedToTheFile()
@@ -427,7 +429,7 @@ Partial Public Class TargetPlanTests
             tick.Invoke(p.Form.Timer12, {EventArgs.Empty})                   ' the render loop's pass, the pointer off the 3-D view
             p.Form.tbtTargetName.Text = "Entry"
             Validated(p.Form.tbtTargetName)
-            p.Form.DipUpDown.Value = 20 : p.Form.DirDiPUpDown.Value = 180 : p.Form.DiameterUpDown.Value = 300
+            p.Form.DipUpDown.Value = 20 : p.Form.DirDiPUpDown.Value = 180 : p.Form.DiameterUpDown.Value = 300 : p.Form.ThicknessUpDown.Value = 500
             tick.Invoke(p.Form.Timer12, {EventArgs.Empty})
             Assert.Equal("Entry", p.Form.TargetAnnoTopView(p.Form.XTARGETS.Count).Text)   ' the plan view names it at once
             Click(p.Form.toolSetAsTarget1)
@@ -437,6 +439,7 @@ Partial Public Class TargetPlanTests
             Click(p.Form.toolGoToTarget)
             Assert.Equal(CSng(-clone.TargetInfo.TVD), p.Form.CurTarCoor.y)
             RightClick(p, p.Form.chkBoxTargets(clone.Index))
+            Assert.Equal({True, True}, {p.Form.mnuTarDelete.Available, p.Form.mnuAddLeaseLine.Available})   ' the menu shows them
             p.Answer = "Yes"
             p.Form.mnuTarDelete.PerformClick()
             Click(p.Form.rbAddTargetPlane)
@@ -446,26 +449,38 @@ Partial Public Class TargetPlanTests
                                If TypeOf f IsNot frmTargetsList Then Return False
                                Dim g As DataGridView = CType(f, frmTargetsList).gridAuthor
                                g.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells("NAME").Value).StartsWith("Target Plane")).Cells("TVD").Value = 2500
+                               CType(g.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells("NAME").Value) = "Alpha Target").DataBoundItem, DataRowView).Delete()   ' its row deleted
                                CType(f, frmTargetsList).btnOK.PerformClick()
                                f.Close()
                                Return True
                            End Function, Sub() Click(p.Form.rbTargetList_2))
+            ' The tree, its boxes, the legend and the labels hold the list's targets, as a reopen shows them.
+            Dim shown = Function() String.Join("|", ProjectFileTests.All(p.Root).Where(Function(n) Convert.ToString(n.Tag) Like "TA[RL]`*").Select(Function(n) n.Text)) & "|" &
+                            String.Join("|", p.Form.TChartTopView.Series.Cast(Of Steema.TeeChart.Styles.Series).Select(Function(s) s.Title)) & "|" &
+                            String.Join("|", p.Form.TChartTopView.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Select(Function(a) a.Text))
+            p.Form.RenderTV(0, True)
+            Dim listed As String = shown()
+            Dim entryBox = ProjectFileTests.All(p.Root).OfType(Of Xceed.SmartUI.Controls.CheckedListBox.CheckedListBoxItem).Single(Function(n) n.Text.StartsWith("Entry"))
+            entryBox.Checked = False
+            Assert.False(p.Form.XTARGETS.SearchByName("Entry").TargetMesh.IsMeshEnabled)
+            entryBox.Checked = True
             p.Form.OpenHawkEyeFile(file)
             Dim saved = ImportTests.Rows("TARGETS").Select(Function(r) CStr(r("NAME")) & "|" & CStr(r("SHAPE")) & "|" & Math.Round(CDbl(r("TVD")), 2) & "|" & Math.Round(CDbl(r("Northing")), 2)).ToArray
             Dim last As Surveys.Survey = CurXSurveys("1").XSurvey(3)
-            Assert.Equal({"Alpha Target|CYLINDER|5000|1000", "Entry|CYLINDER|" & Math.Round(last.TVD, 2) & "|" & Math.Round(last.NS, 2), "Target Plane 4|LITH|2500|" & Math.Round(last.NS, 2)}, saved)
-            Assert.Equal({"Alpha Target", "Entry", "Target Plane 4"}, Enumerable.Range(1, p.Form.XTARGETS.Count).Select(Function(i) p.Form.XTARGETS(i).TargetInfo.NAME))
+            Assert.Equal({"Entry|CYLINDER|" & Math.Round(last.TVD, 2) & "|" & Math.Round(last.NS, 2), "Target Plane 4|LITH|2500|" & Math.Round(last.NS, 2)}, saved)
+            Assert.Equal({"Entry", "Target Plane 4"}, Enumerable.Range(1, p.Form.XTARGETS.Count).Select(Function(i) p.Form.XTARGETS(i).TargetInfo.NAME))
             p.Form.RenderTV(0, True)
-            Dim plan As Steema.TeeChart.Styles.FastLine = p.Form.TargetTopFaceTopView(3)
+            Assert.Equal(listed, shown())
+            Dim plan As Steema.TeeChart.Styles.FastLine = p.Form.TargetTopFaceTopView(2)
             Dim span = Function(v As Steema.TeeChart.Styles.ValueList) Enumerable.Range(0, v.Count).Max(Function(i) v(i)) - Enumerable.Range(0, v.Count).Min(Function(i) v(i))
             Assert.Equal({1159.0, 1159.0}, {span(plan.XValues), span(plan.YValues)}, New RoundedTo(0))
             ' Side B's change moved the plane half of it down the dip, as the panel places it: 600 ft within the plane toward 225,
             ' and the X offset 100 ft across it toward 315 (the top face drawn on the plan view half the thickness up the axis).
             Dim mid = Function(v As Steema.TeeChart.Styles.ValueList) (Enumerable.Range(0, v.Count).Max(Function(i) v(i)) + Enumerable.Range(0, v.Count).Min(Function(i) v(i))) / 2
-            Dim at As DxVBLibA.D3DVECTOR = p.Form.XTARGETS(3).TargetMesh.GetPosition
+            Dim at As DxVBLibA.D3DVECTOR = p.Form.XTARGETS(2).TargetMesh.GetPosition
             Assert.Equal({-439.0, -298.0, -297.0, 2800.0}, {mid(plan.XValues) - last.EW, mid(plan.YValues) - last.NS, at.x / 0.05 - last.NS, -at.y / 0.05}, New RoundedTo(0))
-            Assert.Equal({180.0, 225.0}, {2, 3}.Select(Function(i) CDbl(p.Form.XTARGETS(i).TargetMesh.GetRotation.y)), New RoundedTo(2))
-            Assert.Equal({15.0, 15.0, 60.0, 30.0}, {2, 3}.SelectMany(Function(i) {CDbl(p.Form.XTARGETS(i).TargetMesh.GetMeshScale.x), CDbl(p.Form.XTARGETS(i).TargetMesh.GetMeshScale.z)}), New RoundedTo(2))
+            Assert.Equal({180.0, 225.0}, {1, 2}.Select(Function(i) CDbl(p.Form.XTARGETS(i).TargetMesh.GetRotation.y)), New RoundedTo(2))
+            Assert.Equal({15.0, 25.0, 15.0, 60.0, 0.25, 30.0}, {1, 2}.SelectMany(Function(i) {CDbl(p.Form.XTARGETS(i).TargetMesh.GetMeshScale.x), CDbl(p.Form.XTARGETS(i).TargetMesh.GetMeshScale.y), CDbl(p.Form.XTARGETS(i).TargetMesh.GetMeshScale.z)}), New RoundedTo(2))
         End Using
     End Sub
 
