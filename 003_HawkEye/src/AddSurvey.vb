@@ -12,6 +12,8 @@ Public Class AddSurvey
         End If
         If Not CurXSurveys.IsContain(CStr(CurContextCurve)) Then Exit Sub
         CurXSurveys(CStr(CurContextCurve)).InsertRowWithoutIndex(CDbl(txtMD.Text), CDbl(txtInc.Text), CDbl(txtAzm.Text), 0, cmbType.Text)
+        ' On the curve in view, the new station becomes the current one.
+        If CurContextCurve = indexCurrentCurve Then currentMD = CDbl(txtMD.Text)
         LT_Viewer.frm3D.ReloadSpecificCurve(CurContextCurve, 0, -1, "MD", True, True)
         LT_Viewer.frm3D.FillGrids(CurContextCurve)
         Me.DialogResult = DialogResult.OK

@@ -198,10 +198,10 @@ Partial Public Class Form3D
                         End Select
 
                         If curIndexCurveType <> 0 Then
-                            ' Interpolation needs at least two stations. With fewer, survey and
+                            ' A curve of one station gives that station. With none, survey and
                             ' proposal types reset curPoint, while other types keep the previous
                             ' point.
-                            If tmpCol IsNot Nothing AndAlso tmpCol.Count > 1 Then
+                            If tmpCol IsNot Nothing AndAlso tmpCol.Count > 0 Then
                                 CalculateCurrentNED(True, currentMD, indexCurrentStation, curPoint, tmpCol, curPoint.Surv, True)
                                 ' SSES interpolation runs only for curves whose RootPlanID is
                                 ' negative.

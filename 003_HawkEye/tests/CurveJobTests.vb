@@ -254,7 +254,9 @@ Public Class CurveJobTests
     ''' <summary>
     ''' Job 24: with both wells ticked in the tree, well A the work curve, the view at 2500 ft on it and the 10000 ft scale, Calculate Proximity lists
     ''' well B (the second well) in the proximity table: 845.71 ft away at its 2139.34 ft, with no left or right
-    ''' offset (the wells lie in one vertical plane, azimuths 45 and 225).
+    ''' offset (the wells lie in one vertical plane, azimuths 45 and 225). A new well of the slot, made the work curve while
+    ''' empty, gets its first station from Add Survey (at 1000 ft, standing at its tie-in in the slot): Calculate Proximity then
+    ''' lists the distances from that station, wells A and B 0 ft away at their surface.
     ''' </summary>
     <Fact>
     Public Sub ProximityPanelListsTheOtherWell()
@@ -269,12 +271,26 @@ Public Class CurveJobTests
                 f.rad10000.Checked = True
                 Click(f.rbCalcProximity)
                 f.UpdateProximity()
+                ' The field viewer opens the file without its structure, so its placeholder "Default" curve is listed too.
+                Dim row As DataRow = f.tblProximity.Rows.Cast(Of DataRow).Single(Function(r) CStr(r(4)) = CurXSurveys("4").Curvename)
+                Assert.Equal({845.71, "True", 543.61, 0.0, CurXSurveys("4").Curvename, 2139.34}, row.ItemArray.Take(6).ToArray)
+                Using New Answering(p).Answer(Of AddNewWellPath)(Sub(d) d.btnOK.PerformClick())
+                    f.mnuAddNewWell.PerformClick()
+                End Using
+                CurContextCurve = CInt(CurXSurveys(CurXSurveys.Count).Well_ID) : f.mnuWorkSet.PerformClick()
+                Using New Answering(p).Answer(Of AddSurvey)(Sub(d)
+                                                                d.txtMD.Text = "1000" : d.txtInc.Text = "0" : d.txtAzm.Text = "0"
+                                                                d.btnOK.PerformClick()
+                                                            End Sub)
+                    Click(f.rbAddSurvey)
+                End Using
+                Click(f.rbCalcProximity)
+                f.UpdateProximity()
             Finally
                 blnForm3DLoading = True
             End Try
-            ' The field viewer opens the file without its structure, so its placeholder "Default" curve is listed too.
-            Dim row As DataRow = f.tblProximity.Rows.Cast(Of DataRow).Single(Function(r) CStr(r(4)) = CurXSurveys("4").Curvename)
-            Assert.Equal({845.71, "True", 543.61, 0.0, CurXSurveys("4").Curvename, 2139.34}, row.ItemArray.Take(6).ToArray)
+            Dim names = {CurXSurveys("3").Curvename, CurXSurveys("4").Curvename}
+            Assert.Equal(names.Select(Function(n) n & " 0 at 0"), f.tblProximity.Rows.Cast(Of DataRow).Where(Function(r) names.Contains(CStr(r(4)))).Select(Function(r) CStr(r(4)) & " " & CStr(r(0)) & " at " & CStr(r(5))))
         End Using
     End Sub
 
