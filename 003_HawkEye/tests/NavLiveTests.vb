@@ -216,7 +216,7 @@ Public Class NavLiveTests
                                                  End Sub
                 Assert.NotEqual(IntPtr.Zero, j.Form.Handle)
                 Tick(j.Form.Timer12)
-                Dim side As Integer = Math.Min(j.Form.tabGauges.Width, j.Form.tabGauges.Height)
+                Dim side As Integer = Math.Min(j.Form.pic2DGauges.Parent.Width, j.Form.pic2DGauges.Parent.Height)
                 Assert.Equal({side, side}, {j.Form.pic2DGauges.Width, j.Form.pic2DGauges.Height})
                 Dim v As Surveys.Survey = VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last
                 Assert.Equal(2029.5, v.MD, 1)

@@ -278,14 +278,20 @@ Public Class RTLiveTests
 
     ''' <summary>
     ''' Job 65: with the gauges started as the start starts them, the time log's newest toolface (GTF 90) turns the
-    ''' gauge's current-toolface needle to the right.
+    ''' gauge's current-toolface needle to the right. On the Gauges tab the readouts show whole beside the dial, a square
+    ''' centred in the room left to it, also after the window is resized.
     ''' </summary>
     <Fact>
     Public Sub GaugeShowsTheLogsToolface()
-        Using j As New RTJobFixture
+        Using j As New RTJobFixture, host As New Windows.Forms.Form With {.Size = New Size(700, 600)}
             Feed(j, False, "-10,2151,2151,21,90")
             LoadJob(j)
+            j.Form.SetupInterfacesForHawkEyeRT()
             j.Form.CallShineItDll()
+            j.Form.RightTab.Dock = Windows.Forms.DockStyle.Fill
+            host.Controls.Add(j.Form.RightTab)
+            host.Show()
+            j.Form.RightTab.SelectedTab = j.Form.tabGauges
             ThreadTick()
             Using g As New Bitmap(j.Form.pic2DGauges.Image)
                 Dim r As Integer = g.Width \ 2
@@ -293,6 +299,30 @@ Public Class RTLiveTests
                 Assert.True(green(g.GetPixel(r + r * 6 \ 10, r)))
                 Assert.False(green(g.GetPixel(r, r - r * 6 \ 10)))
             End Using
+            Dim onTab = Function(c As Windows.Forms.Control) j.Form.tabGauges.RectangleToClient(c.RectangleToScreen(c.ClientRectangle))
+            Dim whole = Function(c As Windows.Forms.Control) As Boolean
+                            Dim r As Rectangle = c.RectangleToScreen(c.ClientRectangle), p As Windows.Forms.Control = c.Parent
+                            Do Until p Is j.Form.RightTab
+                                If Not p.ClientRectangle.Contains(p.RectangleToClient(r)) Then Return False
+                                p = p.Parent
+                            Loop
+                            Return True
+                        End Function
+            For Each size As Size In {New Size(700, 600), New Size(900, 450)}
+                host.Size = size
+                Windows.Forms.Application.DoEvents()
+                ThreadTick()
+                Dim dial As Rectangle = onTab(j.Form.pic2DGauges), room As Rectangle = onTab(j.Form.pic2DGauges.Parent)
+                For Each c As Windows.Forms.Control In {j.Form.txtHoleDepth2, j.Form.txtBitDepth2, j.Form.txtPipePress2, j.Form.txtWOB2, j.Form.txtRPM2, j.Form.txtROP2, j.Form.txtTorque2,
+                        j.Form.txtHookLoad2, j.Form.txtGamma2, j.Form.lblHoleDepthUnit, j.Form.lblPipePressUnit, j.Form.lblWOBUnit, j.Form.lblRPMUnit, j.Form.lblROPUnit, j.Form.lblGammaUnit}
+                    Assert.True(whole(c) AndAlso Not onTab(c).IntersectsWith(room), c.Name & " at " & onTab(c).ToString & ", the dial in " & room.ToString)
+                Next
+                Dim side As Integer = Math.Min(room.Width, room.Height)
+                Assert.Equal({side, side}, {dial.Width, dial.Height})
+                Assert.InRange(2 * dial.Left + side - 2 * room.Left - room.Width, -1, 1)
+                Assert.InRange(2 * dial.Top + side - 2 * room.Top - room.Height, -1, 1)
+                Assert.True(j.Form.tabGauges.ClientRectangle.Contains(room) AndAlso side > 200)
+            Next
         End Using
     End Sub
 End Class
