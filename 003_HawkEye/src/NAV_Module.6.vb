@@ -12,10 +12,11 @@ Partial Module NAV_Module
 #Region "Navigation"
     ''' <summary>
     ''' A new progress form, made on frm3D's thread when called from another: Mono drives every window through one
-    ''' X connection, and a form made on a second thread locks it with frm3D's.
+    ''' X connection, and a form made on a second thread locks it with frm3D's. The thread is asked of frm3D's right pane,
+    ''' whose handle is made before frm3D's Load: while Load runs, frm3D itself answers InvokeRequired False on every thread.
     ''' </summary>
     Public Function NewFormProgress() As ProgressInfo
-        If LT_Viewer.frm3D.InvokeRequired Then Return LT_Viewer.frm3D.Invoke(New Func(Of ProgressInfo)(AddressOf NewFormProgress))
+        If LT_Viewer.frm3D.RightTab.InvokeRequired Then Return LT_Viewer.frm3D.RightTab.Invoke(New Func(Of ProgressInfo)(AddressOf NewFormProgress))
         Return New ProgressInfo
     End Function
 
@@ -27,9 +28,9 @@ Partial Module NAV_Module
     Public Sub SetupFormProgress(ByRef frmProgress As ProgressInfo, startPositionStyle As FormStartPosition, intLeft As Integer,
                            intTop As Integer, strFirstMessage As String)
         Try
-            If LT_Viewer.frm3D.InvokeRequired Then
+            If LT_Viewer.frm3D.RightTab.InvokeRequired Then
                 Dim frm As ProgressInfo = frmProgress
-                LT_Viewer.frm3D.Invoke(New MethodInvoker(Sub() SetupFormProgress(frm, startPositionStyle, intLeft, intTop, strFirstMessage)))
+                LT_Viewer.frm3D.RightTab.Invoke(New MethodInvoker(Sub() SetupFormProgress(frm, startPositionStyle, intLeft, intTop, strFirstMessage)))
                 Return
             End If
             SetControlText(frmProgress.lblMessage, strFirstMessage)

@@ -189,7 +189,8 @@ Public Class NavLiveTests
     ''' Job 67 at the job's first start: the working trajectory is chosen with the wellbore, so the trajectory check ties
     ''' the virtual curve on at the last survey, and the bit's marker, placed at the bit depth as the loop places it,
     ''' stands on it. Before the tie-in the markers are not moved, and placing them, or the empty motor-yield grid, logs no
-    ''' exception. The read that ties it on comes from the thread timer while the window is still being made, and places the gauges.
+    ''' exception. The read that ties it on comes from the thread timer while the window is still being made, and places the gauges;
+    ''' the KPI thread started then shows its progress on the window's thread.
     ''' </summary>
     <Fact>
     Public Sub FirstStartPlacesTheBitOnTheVirtualCurve()
@@ -204,17 +205,27 @@ Public Class NavLiveTests
                 Dim before = Bitmesh.GetPosition
                 j.Form.Locate3DBHAItems(2029.5, CurXSurveys(indexWorkCurve))
                 Assert.Equal({before.X, before.Y, before.Z}, {Bitmesh.GetPosition.X, Bitmesh.GetPosition.Y, Bitmesh.GetPosition.Z})
+                Dim madeOnTheThread As Boolean = False
                 ' The thread timer's read from its own thread while the window's handle is being made, where Form3D_Load runs
-                ' (the gauges' picture made on the window's thread already): the gauges are placed on the window's thread.
+                ' (the right pane made before it, as Mono makes the window's shown controls, and the gauges' picture made on the
+                ' window's thread already): the gauges are placed on the window's thread.
                 AddHandler j.Form.HandleCreated, Sub()
+                                                     Assert.NotEqual(IntPtr.Zero, j.Form.RightTab.Handle)
                                                      Assert.NotEqual(IntPtr.Zero, j.Form.pic2DGauges.Handle)
                                                      LT_Viewer.intTimer1Thread = 4
                                                      Dim read = Threading.Tasks.Task.Run(Sub() LT_Viewer.OnTimer1ThreadEvent(Nothing, Nothing))
                                                      Do Until read.IsCompleted
                                                          Windows.Forms.Application.DoEvents()
                                                      Loop
+                                                     ' The KPI thread that Form3D_Load starts then: its progress form is made and shown on the window's thread.
+                                                     CreateThread_CollectKPIData()
+                                                     Do While ThreadGenerateKPIData.IsAlive
+                                                         Windows.Forms.Application.DoEvents()
+                                                         madeOnTheThread = madeOnTheThread OrElse Windows.Forms.Application.OpenForms.OfType(Of ProgressInfo).Any(Function(f) f.InvokeRequired)
+                                                     Loop
                                                  End Sub
                 Assert.NotEqual(IntPtr.Zero, j.Form.Handle)
+                Assert.False(madeOnTheThread, "A progress form made on the KPI thread")
                 Tick(j.Form.Timer12)
                 Dim side As Integer = Math.Min(j.Form.tabGauges.Width, j.Form.tabGauges.Height)
                 Assert.Equal({side, side}, {j.Form.pic2DGauges.Width, j.Form.pic2DGauges.Height})
@@ -231,6 +242,7 @@ Public Class NavLiveTests
                 Assert.DoesNotContain("target of an invocation", added)
             Finally
                 Reset()
+                If Directory.Exists(Path.Combine(ApplicationPath, "KPIData")) Then Directory.Delete(Path.Combine(ApplicationPath, "KPIData"), True)
             End Try
         End Using
     End Sub

@@ -274,9 +274,9 @@ Public Class NavToolTests
             LT_Viewer.curMinDate = New Date(2024, 5, 1, 10, 0, 0, DateTimeKind.Utc) : LT_Viewer.curMaxDate = LT_Viewer.curMinDate
             Dim kpi As String = Path.Combine(ApplicationPath, "KPIData", "Rtload 1H")
             Try
-                ' The start's window is up and goes on with its messages while the thread works; the thread's progress
-                ' form is made and shown on the window's thread.
-                j.Form.Handle.ToString()
+                ' The start's window is up (its shown controls made, as its right pane) and goes on with its messages while
+                ' the thread works; the thread's progress form is made and shown on the window's thread.
+                j.Form.Handle.ToString() : j.Form.RightTab.Handle.ToString()
                 CreateThread_CollectKPIData()
                 Dim madeOnTheThread As Boolean = False
                 Do While ThreadGenerateKPIData.IsAlive
