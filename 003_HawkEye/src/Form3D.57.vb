@@ -244,6 +244,7 @@ Partial Public Class Form3D
             ' destroyed.
             If IndTarget <= XTARGETS.Count Then
                 XTARGETS(IndTarget).IsDeleted = True
+                If XTARGETS.FirstIndex = XTARGETS(IndTarget).TargetInfo.TARG_ID Then XTARGETS.FirstIndex = 0
                 If blnSetAction AndAlso Not intViewer = TypeUsage.Field Then
                     XTARGETS(IndTarget).Action = UpsertAction.Delete
                     ' The uid goes into strDeletedTargetUids wrapped in backticks, with a backtick
@@ -280,9 +281,9 @@ Partial Public Class Form3D
                     If File.Exists(filename) Then File.Delete(filename)
                 End If
             End If
-            FillTargetsComboboxes()
             ' With blnSearchIndex True this picks a new first target only when FirstIndex is 0.
             ResetTarget1(0, True)
+            FillTargetsComboboxes()
             SetTargetList()
             If EDITTARGETGROUP.Visible = True Then EDITTARGETGROUP.Visible = False
 

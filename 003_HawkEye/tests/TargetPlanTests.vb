@@ -404,8 +404,9 @@ Partial Public Class TargetPlanTests
     ''' Targets saved to the project file, made after Create Curve From List (the grid's menu) has shown the slots' nodes
     ''' anew, not yet opened: a quick target at the work curve's last station (the work curve current and in
     ''' the grid, Add Quick Target), named in the target panel (the plan view names it at the render loop's next pass),
-    ''' made the first target there (the ribbon shows it), cloned and gone to; the clone deleted from its menu in the
-    ''' tree (which offers Tar Delete and Add Lease Line); a target plane (Add Target Plane, its edit panel opened on it)
+    ''' made the first target there (the ribbon shows it), cloned and gone to; the clone made the first target and deleted
+    ''' from its menu in the tree (which offers Tar Delete and Add Lease Line), the file's own target then the first, as a
+    ''' reopen picks it; a target plane (Add Target Plane, its edit panel opened on it)
     ''' made 600 ft across (Side A) and dipped 30° toward 225° there and moved to 2500 ft in the target list, where the
     ''' file's own target is deleted: the tree, its boxes (one unticked hides its target), the legend and the labels then
     ''' show what a reopen shows. Reopened, the file holds them so, and the plan view draws the plane turned and tilted as
@@ -438,10 +439,12 @@ Partial Public Class TargetPlanTests
             Dim clone As XTarget = p.Form.XTARGETS(p.Form.XTARGETS.Count)
             Click(p.Form.toolGoToTarget)
             Assert.Equal(CSng(-clone.TargetInfo.TVD), p.Form.CurTarCoor.y)
+            Click(p.Form.toolSetAsTarget1)
             RightClick(p, p.Form.chkBoxTargets(clone.Index))
             Assert.Equal({True, True}, {p.Form.mnuTarDelete.Available, p.Form.mnuAddLeaseLine.Available})   ' the menu shows them
             p.Answer = "Yes"
             p.Form.mnuTarDelete.PerformClick()
+            Assert.Equal({"Alpha Target", CStr(p.Form.XTARGETS(1).TargetInfo.TARG_ID)}, {p.Form.rbFirstTarget.Text, CStr(ClassProjection.Target_1)})
             Click(p.Form.rbAddTargetPlane)
             Assert.Equal("Target Plane 4", p.Form.tbtTargetName.Text)              ' the edit panel on the new plane
             p.Form.SideAUpDown.Value = 600 : p.Form.DipUpDown.Value = 30 : p.Form.DirDiPUpDown.Value = 225 : p.Form.SideBUpDown.Value = 1200 : p.Form.XoffUpDown.Value = 100
