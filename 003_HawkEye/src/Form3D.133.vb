@@ -64,7 +64,7 @@ Partial Public Class Form3D
         ReDim chkBoxTargets(0)
     End Sub
 
-    ''' <summary>Loads the project's targets again and puts them in the scene, the tree, the lists and the charts.</summary>
+    ''' <summary>Loads the project's targets again and puts them in the scene, the tree, the lists and the charts; the first target is picked as an open picks it.</summary>
     Public Sub RebuiltTargetsForProject()
         BuildXTargets(CurProject.Project_ID)
         CreateCheckBoxTargets()
@@ -81,6 +81,7 @@ Partial Public Class Form3D
                 SortTargetNodes(node, XTARGETS.Count, i, row.Struct_ID)
             End If
         Next
+        ResetTarget1(0, True)
         FillTargetsComboboxes()
         indexTargetNeedProcessed = 0
         DrawAllTargetsOnCharts(False)

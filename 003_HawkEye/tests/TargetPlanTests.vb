@@ -408,7 +408,7 @@ Partial Public Class TargetPlanTests
     ''' from its menu in the tree (which offers Tar Delete and Add Lease Line), the file's own target then the first, as a
     ''' reopen picks it; a target plane (Add Target Plane, its edit panel opened on it)
     ''' made 600 ft across (Side A) and dipped 30° toward 225° there and moved to 2500 ft in the target list, where the
-    ''' file's own target is deleted: the tree, its boxes (one unticked hides its target), the legend and the labels then
+    ''' file's own target is deleted: the tree, its boxes (one unticked hides its target), the legend, the labels and the first target then
     ''' show what a reopen shows. Reopened, the file holds them so, and the plan view draws the plane turned and tilted as
     ''' the scene does, 1037 ft both ways; the scene turns the plane and the quick target, tilted 20° south and made
     ''' 300 ft wide and 500 ft long in the panel, toward their directions and sizes them as the panel did.
@@ -457,10 +457,10 @@ Partial Public Class TargetPlanTests
                                f.Close()
                                Return True
                            End Function, Sub() Click(p.Form.rbTargetList_2))
-            ' The tree, its boxes, the legend and the labels hold the list's targets, as a reopen shows them.
+            ' The tree, its boxes, the legend, the labels and the ribbon's first target hold the list's targets, as a reopen shows them.
             Dim shown = Function() String.Join("|", ProjectFileTests.All(p.Root).Where(Function(n) Convert.ToString(n.Tag) Like "TA[RL]`*").Select(Function(n) n.Text)) & "|" &
                             String.Join("|", p.Form.TChartTopView.Series.Cast(Of Steema.TeeChart.Styles.Series).Select(Function(s) s.Title)) & "|" &
-                            String.Join("|", p.Form.TChartTopView.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Select(Function(a) a.Text))
+                            String.Join("|", p.Form.TChartTopView.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Select(Function(a) a.Text)) & "|" & p.Form.rbFirstTarget.Text
             p.Form.RenderTV(0, True)
             Dim listed As String = shown()
             Dim entryBox = ProjectFileTests.All(p.Root).OfType(Of Xceed.SmartUI.Controls.CheckedListBox.CheckedListBoxItem).Single(Function(n) n.Text.StartsWith("Entry"))
