@@ -558,16 +558,16 @@ Partial Public Class Form3D
                             End With
                         End If
                         ' With two or more stations the whole path is recalculated on the project's
-                        ' north reference, which the update after the loop writes for these wells. The
-                        ' stored one is captured beforehand so that a change marks the curve for saving.
+                        ' north reference, which the update after the loop writes for these wells. It is
+                        ' captured beforehand so that a change during calculation marks the curve for saving.
                         If sc > 1 Then
                             WellId = CurXSurveys(indexCurve).Well_ID
                             ' Only wells with at least two stations go into this list, so only
                             ' they get the north reference update after the loop.
                             strWellIDs &= WellId & ","
 
-                            Dim blnAzm As Boolean = CurXSurveys(indexCurve).NORTHREFERENCE
                             CurXSurveys(indexCurve).NORTHREFERENCE = CurProject.NorthRef
+                            Dim blnAzm As Boolean = CurXSurveys(indexCurve).NORTHREFERENCE
                             Xsurveycalculation(0, CurXSurveys(indexCurve), sc - 1, False, True)
                             CurXSurveys(indexCurve).GetDataFortbldata()
                             If CurXSurveys(indexCurve).NORTHREFERENCE <> blnAzm Then
