@@ -111,12 +111,20 @@ Public Class Lithology
         For Each c As DataColumn In Table.Columns
             grid.Columns.Add(New DataGridViewTextBoxColumn With {.Name = c.ColumnName, .ValueType = c.DataType, .ReadOnly = c.AutoIncrement})
         Next
+        ' A text that is not of its column's type (a letter in a number) is refused, as Mono's grid takes it: the editor stays open.
+        AddHandler grid.CellValidating, Sub(s, e)
+                                            Try
+                                                If Not Equals(e.FormattedValue, "") Then Convert.ChangeType(e.FormattedValue, grid.Columns(e.ColumnIndex).ValueType)
+                                            Catch ex As Exception
+                                                e.Cancel = True
+                                            End Try
+                                        End Sub
         For Each r As DataRow In Table.Rows
             grid.Rows(grid.Rows.Add(r.ItemArray)).Tag = r
         Next
         Dim btnSave As New Button With {.Text = "Save", .Dock = DockStyle.Bottom}
         AddHandler btnSave.Click, Sub()
-                                      grid.EndEdit()
+                                      If Not grid.EndEdit() Then Exit Sub
                                       Dim kept = grid.Rows.Cast(Of DataGridViewRow).Where(Function(g) Not g.IsNewRow).ToList
                                       For Each r As DataRow In Table.Rows.Cast(Of DataRow).Where(Function(t) Not kept.Any(Function(g) g.Tag Is t)).ToList
                                           r.Delete()

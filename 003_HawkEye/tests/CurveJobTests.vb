@@ -397,7 +397,8 @@ Public Class CurveJobTests
     ''' Job 26: Lithology on well A's tree menu (well A the work curve) opens its empty formations; two formations typed
     ''' into the grid's new row one after the other (1200 to 1500 ft, 1500 to 1800 ft, the dip emptied: level), and a third
     ''' at 1800 ft with no name nor bottom, and saved are read back from the file with the well, and the lithology shown with
-    ''' the work curve spans them; a top typed over in the editor's grid and saved while the row is still being edited is
+    ''' the work curve spans them (a letter typed into the third's top first is refused by Save, the cell still edited);
+    ''' a top typed over in the editor's grid and saved while the row is still being edited is
     ''' saved too; the lithologies shown in the view below the third, nothing fails on its empty cells.
     ''' </summary>
     <Fact>
@@ -419,6 +420,10 @@ Public Class CurveJobTests
                                   g.CurrentCell = g.Rows(row).Cells({"Name", "Top", "Bottom", "Dip_Angle"}(i)) : g.BeginEdit(True) : g.EditingControl.Text = formation(i)
                               Next
                           Next
+                          g.CurrentCell = g.Rows(2).Cells("Top") : g.BeginEdit(True) : g.EditingControl.Text = "abc"
+                          l.Controls.OfType(Of Button).Single.PerformClick()
+                          Assert.True(g.IsCurrentCellInEditMode AndAlso l.DialogResult = DialogResult.None)     ' refused, not saved
+                          g.EditingControl.Text = "1800"
                           l.Controls.OfType(Of Button).Single.PerformClick()
                       End Sub)
                 f.mnuWorkLithology.PerformClick()
