@@ -82,7 +82,8 @@ Partial Public Class Form3D
 
             ' A proposal already in the new slot is kept.
             ' Otherwise the slot's IsCurrent proposal, or the first one found, replaces it. With
-            ' none, the old proposal's highlighting is reset and the index becomes -1.
+            ' none, the old proposal's highlighting is reset and the index becomes -1. The G-curve
+            ' lists are then refilled for the new proposal, or emptied.
             If indexProposalCurve = -1 OrElse (CurXSurveys.IsContain(CStr(indexProposalCurve)) AndAlso CurXSurveys(CStr(indexProposalCurve)).SlotID <> intRefSlotID) Then
                 Dim intNewcurPropCurve As Integer
 
@@ -98,6 +99,7 @@ Partial Public Class Form3D
                 Else
                     SetAsCurrentProposalCurve(intNewcurPropCurve, strProposalFoundIDs)
                 End If
+                FillFromCurveForGCurve()
             End If
 
             If blnFieldMode Then

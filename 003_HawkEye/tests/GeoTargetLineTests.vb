@@ -14,7 +14,9 @@ Public Class GeoTargetLineTests
     End Sub
 
     ''' <summary>
-    ''' The geological target lines: the plan gets its stations pasted from its tree menu; the From Curve list offers it,
+    ''' The geological target lines: Work Set on a well made from the list in a new slot, with no proposal, empties the From
+    ''' Curve list; Work Set on one made under the plan's slot makes the plan the proposal again, listed as Proposal Set lists it.
+    ''' The plan gets its stations pasted from its tree menu; the From Curve list offers it,
     ''' Start MD 2000 is typed, Create copies the plan as "GC-0 Original" and branches "GC-1 Target Line" from it at
     ''' 2000 with the plan's Inc and Azm there, its end cylinder the first target. Reopened, the file holds both and the list
     ''' offers them from the start, picking the target line picks its parent, the target line starting at the branch point
@@ -39,6 +41,32 @@ Public Class GeoTargetLineTests
             Dim f As Form3D = p.Form
             Assert.Equal({"- Select Curve -", "Plan"}, f.rbGFromCurve.Items.Cast(Of String).ToArray)
             Clipboard.SetText(String.Join(vbCr, "0" & vbTab & "0" & vbTab & "0", "1000" & vbTab & "0" & vbTab & "0", "2000" & vbTab & "20" & vbTab & "45", "3000" & vbTab & "40" & vbTab & "45"))
+            For Each well As String In {"Alpha Actual", "Beta Actual"}
+                TargetPlanTests.RightClick(p, CurXSurveys("2").CheckBoxCurve)
+                ImportTests.WithDialogs(p, Function(d)
+                                               If TypeOf d Is frmSlotEditor Then
+                                                   Dim s As frmSlotEditor = CType(d, frmSlotEditor)
+                                                   s.txtName.Text = "Beta" : s.txtEasting.Text = "200"
+                                                   s.btnOK.PerformClick()
+                                               ElseIf TypeOf d Is AddNewWellPath Then
+                                                   Dim w As AddNewWellPath = CType(d, AddNewWellPath)
+                                                   w.txtName.Text = well : w.radSurvey.Checked = True
+                                                   If well = "Alpha Actual" Then w.cmbSlot.SelectedValue = CurXSurveys("2").SlotID
+                                                   w.btnOK.PerformClick()
+                                               Else
+                                                   Return False
+                                               End If
+                                               Return True
+                                           End Function, Sub() If well = "Beta Actual" Then f.mnuAddNewCurveInNewSlot.PerformClick() Else f.mnuCreateCurveFromList.PerformClick())
+            Next
+            TargetPlanTests.Expand(p, "SLO`" & CurXSurveys("2").SlotID)
+            For Each well As String In {"Beta Actual", "Alpha Actual"}
+                Dim curve As Surveys.XSurv = Enumerable.Range(1, CurXSurveys.Count).Select(Function(i) CurXSurveys(i)).Single(Function(c) c.Curvename = well)
+                TargetPlanTests.Expand(p, "SLO`" & curve.SlotID)
+                TargetPlanTests.RightClick(p, TargetPlanTests.Find(p.Root, "CUR`" & curve.Well_ID))
+                f.mnuWorkSet.PerformClick()
+                Assert.Equal(If(well = "Beta Actual", {}, {"- Select Curve -", "Plan"}), f.rbGFromCurve.Items.Cast(Of String).ToArray)
+            Next
             GetType(Form3D).GetMethod("SmartTreeView1_ItemMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f,
                 {f.SmartTreeView1, New Xceed.SmartUI.SmartItemMouseEventArgs(CurXSurveys("2").CheckBoxCurve, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))})
             p.Answer = "Yes"

@@ -25,7 +25,7 @@ Partial Public Class TargetPlanTests
             {p.Form.SmartTreeView1, New Xceed.SmartUI.SmartItemMouseEventArgs(Item, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))})
     End Sub
 
-    Private Shared Function Find(ByVal n As Xceed.SmartUI.SmartItem, ByVal Tag As String) As Xceed.SmartUI.SmartItem
+    Friend Shared Function Find(ByVal n As Xceed.SmartUI.SmartItem, ByVal Tag As String) As Xceed.SmartUI.SmartItem
         If n.Tag IsNot Nothing AndAlso n.Tag.ToString = Tag Then Return n
         For Each c As Xceed.SmartUI.SmartItem In n.Items
             Dim f = Find(c, Tag)
@@ -133,7 +133,7 @@ Partial Public Class TargetPlanTests
     End Sub
 
     ''' <summary>The user opens the tree node whose tag starts with Tag (its +), as the tree raises it.</summary>
-    Private Shared Sub Expand(ByVal p As TestProject, ByVal Tag As String)
+    Friend Shared Sub Expand(ByVal p As TestProject, ByVal Tag As String)
         Dim stack As New Stack(Of TreeNode)(p.Form.SmartTreeView1.Nodes.Cast(Of TreeNode))
         While stack.Count > 0
             Dim n As TreeNode = stack.Pop
