@@ -271,6 +271,12 @@ Partial Module LT_Viewer
         If blnUpdateTimeLog = False Then Return
         If LoadingChannels Then Return
         Try
+            ' An open screen made before the time log's columns were mapped (a job's first rows) makes its readouts for them.
+            If LoggerScreen.Visible AndAlso LoggerScreen.TimeIndex IsNot arrTimeIndex Then
+                LoadingChannels = True
+                LoggerScreen.LoadChannels()
+                LoadingChannels = False
+            End If
             ' A Return inside this Try still runs Finally, so proximity is updated. The three
             ' guards above skip it.
             If Not (TS.HoleDepth <= arrTimeLog.GetUpperBound(0)) Then Return

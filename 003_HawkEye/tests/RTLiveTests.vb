@@ -192,23 +192,29 @@ Public Class RTLiveTests
     End Sub
 
     ''' <summary>
-    ''' Job 60 on a job whose rows all precede today: RT Log shows today's empty day, and a row that reaches the store is
-    ''' appended to it by the live loop, as it is on a new day of a running job; the header shows the scale its track takes from it.
+    ''' Job 60 on a job whose time log has no rows yet: RT Log shows today's empty day, and a row that reaches the store is
+    ''' appended to it by the live loop, as it is on a new day of a running job; the header shows the scale its track takes from it,
+    ''' and the open viewer's readouts, made before the row mapped the log's columns, show it.
     ''' </summary>
     <Fact>
     Public Sub RTLogAppendsTheFirstRowOfTheDay()
         Using j As New RTJobFixture
+            Feed(j, True)
             LoadJob(j)
             j.Form.SetupInterfacesForHawkEyeRT()
             RTJobFixture.ClickPlaced(j.Form.rbRTLog)
             Using LoggerScreen
                 Windows.Forms.Application.DoEvents()
                 Feed(j, False, "-1,2156,2156,21,92")
+                ' The first read maps the log's columns; the next minute's fills the day with the row.
+                ThreadTick()
                 ThreadTick()
                 Windows.Forms.Application.DoEvents()
                 Assert.Equal({2156.0}, HawkeyeLog.CurrentDataFile.CurveData(1).LASCurveData.Select(Function(p) CDbl(p.Value)))
                 Dim dept As cntrl_HeaderItem = HawkeyeLog.SC.Panel1.Controls.OfType(Of cntrl_HeaderItem).First(Function(h) h.lblmnem.Text = "DEPT")
                 Assert.Equal("2156|2157", dept.lblLeft.Text & "|" & dept.lblRT.Text)
+                Tick(j)
+                Assert.Equal("2156.0", LoggerScreen.pnlChannels.Controls.OfType(Of LT_cntrl_ParmDisplay).First(Function(c) CStr(c.Tag) = "1|Hole Depth").txtParmValue.Text)
             End Using
         End Using
     End Sub
