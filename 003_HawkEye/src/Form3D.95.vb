@@ -193,7 +193,7 @@ Partial Public Class Form3D
 
                 End If
                 ' GStartPoint is recalculated at newStartMD on the parent and becomes the line's
-                ' tie-in, with TVD shifted by the up/down box.
+                ' tie-in, taken from the slot as G Create takes it, with TVD shifted by the up/down box.
                 Dim startSID As Integer = 0
                 Call ResetInfoStation(GStartPoint)
                 Call CalculateCurrentNED(True, newStartMD, startSID, GStartPoint, CurXSurveys(ParentWellID).XSurvey, CurXSurveys(ParentWellID), True)
@@ -214,8 +214,10 @@ Partial Public Class Form3D
                 CurXSurveys(CurveID).IsModified = True
 
 
-                CurXSurveys(CurveID).TieNS = GStartPoint.NS
-                CurXSurveys(CurveID).TieEW = GStartPoint.EW
+                With CurXSurveys(ParentWellID)
+                    CurXSurveys(CurveID).TieNS = GStartPoint.NS - (.XSurvey(0).NS - .TieNS)
+                    CurXSurveys(CurveID).TieEW = GStartPoint.EW - (.XSurvey(0).EW - .TieEW)
+                End With
                 CurXSurveys(CurveID).TieTVD = GStartPoint.TVD + CDbl(Me.rbGUpDown.Text)
 
                 Dim NewNorth As Double = 0
@@ -228,7 +230,7 @@ Partial Public Class Form3D
                 SurvinfoTableAdapter.FillByWellID(DataSet_Target.survinfo, CurveID)
                 If DataSet_Target.survinfo.Rows.Count > 0 Then
                     With DataSet_Target.survinfo.Rows(0)
-                        ConvertLocalTieInToTrueNorth(CurProject.NorthRef, 0, 0, GStartPoint.EW, GStartPoint.NS, CurProject.Convergence, 0, 0, NewEast, NewNorth)
+                        ConvertLocalTieInToTrueNorth(CurProject.NorthRef, 0, 0, CurXSurveys(CurveID).TieEW, CurXSurveys(CurveID).TieNS, CurProject.Convergence, 0, 0, NewEast, NewNorth)
                         .Item("TIE_IN_NS") = NewNorth
                         .Item("TIE_IN_EW") = NewEast
                         .Item("TIE_IN_TVD") = GStartPoint.TVD + CDbl(Me.rbGUpDown.Text)

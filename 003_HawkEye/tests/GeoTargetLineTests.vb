@@ -23,7 +23,7 @@ Public Class GeoTargetLineTests
     ''' of the plan's slot, 400 ft north and 300 ft east of the project's origin, with its target plane and end cylinder
     ''' beside a target that names no curve, as a .svy or COMPASS import leaves it. The file's first curve was deleted and its
     ''' target renumbered (both changed while another file is open), so an ID is not a place among the loaded curves or targets.
-    ''' Update, at dip 25, turns the target line and moves its plane, making no other. Create draws the plane on the section
+    ''' Update, at dip 25, turns the target line on its branch point and moves its plane and end cylinder to its new end, making no other. Create draws the plane on the section
     ''' with the end cylinder, which spans the line's last step as its mesh is placed. Delete from the target line's tree
     ''' menu, the current proposal, makes "GC-0 Original" the proposal, and G Delete of that last line (all lines of the plan) the plan; each stands in the tree in its colour.
     ''' </summary>
@@ -110,8 +110,18 @@ Public Class GeoTargetLineTests
             Assert.Contains(ImportTests.Rows("TARGETS"), Function(r) CStr(r("NAME")) = "PBHL Target" AndAlso CStr(r("SHAPE")) = "CYLINDER")
             f.rbGDip.Text = "25"
             Raise(f.rbGUpdate, "OnClick")
-            Assert.Equal(25.0, CurXSurveys(CStr(f.arrGCurveID(0))).XSurvey(0).Inc, 2)
             Assert.Single(ImportTests.Rows("TARGETS").Where(Function(r) CStr(r("TARGETTYPE")) = "PLANE" AndAlso Val(r("Field10") & "") = f.arrGCurveID(0)))
+            ' It stays on the branch point of the plan's slot, off the project's origin, its plane and end cylinder at its end 1000 ft on at 25° toward 45°.
+            Dim reach As Double = 1000 * Math.Sin(25 * Math.PI / 180) * Math.Cos(Math.PI / 4)
+            With CurXSurveys(CStr(f.arrGCurveID(0))).XSurvey(0)
+                Assert.Equal(25.0, .Inc, 2)
+                Assert.Equal(400 + across, .NS, 0.1)
+                Assert.Equal(300 + across, .EW, 0.1)
+            End With
+            For Each t In ImportTests.Rows("TARGETS").Where(Function(r) Val(r("Field10") & "") = f.arrGCurveID(0) OrElse CStr(r("NAME")) = "PBHL Target")
+                Assert.Equal(400 + across + reach, CDbl(t("Northing")), 0.1)
+                Assert.Equal(300 + across + reach, CDbl(t("Easting")), 0.1)
+            Next
             GetType(Form3D).GetMethod("GetGeneralSettings", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, Nothing)   ' as the start's Load reads them
             For Each proposal As String In {"GC-0 Original", "Plan"}
                 f.rbGCurve.SelectedIndex = 0
