@@ -659,33 +659,7 @@ Partial Public Class Form3D
                     FillFromCurveForGCurve()
 
                     Set3DTextVisibilityForComments(False)
-                    If Lithology_Data Is Nothing = True Then
-                        Lithology_Data = New clsLithology
-                    End If
-
-                    ' Lithology follows the work curve, then the proposal curve. With neither,
-                    ' WellID is 0 and nothing is loaded.
-                    If indexWorkCurve > -1 Then
-                        Lithology_Data.WellID = indexWorkCurve
-                    ElseIf indexProposalCurve > -1 Then
-                        Lithology_Data.WellID = indexProposalCurve
-                    ElseIf indexWorkCurve = -1 And indexProposalCurve = -1 Then
-                        Lithology_Data.WellID = 0
-                    End If
-
-
-                    Lithology_Data.TblLithologyTableAdapter = TblLithologyTableAdapter
-                    Lithology_Data.TblStructFormationTableAdapter = TblStructFormationTableAdapter
-                    Lithology_Data.TblWellpathFormationTableAdapter = TblWellpathFormationTableAdapter
-                    ' A lithology failure is logged and does not stop the project from opening.
-                    Try
-                        If Lithology_Data.WellID > 0 Then
-                            Lithology_Data.LoadUpLithology()
-                            UpdateLithologyDynamic()
-                        End If
-                    Catch ex As Exception
-                        LogException(ex, "", "")
-                    End Try
+                    LoadLithologyOfWorkOrProposalCurve()
 
 
                     IsLoadingProjectNode = True
@@ -852,5 +826,36 @@ Partial Public Class Form3D
         End Try
     End Sub
 
+
+    ''' <summary>The lithology of the work curve, else of the proposal curve, loaded and drawn (at the open and after Work Set).</summary>
+    Public Sub LoadLithologyOfWorkOrProposalCurve()
+        If Lithology_Data Is Nothing = True Then
+            Lithology_Data = New clsLithology
+        End If
+
+        ' Lithology follows the work curve, then the proposal curve. With neither,
+        ' WellID is 0 and nothing is loaded.
+        If indexWorkCurve > -1 Then
+            Lithology_Data.WellID = indexWorkCurve
+        ElseIf indexProposalCurve > -1 Then
+            Lithology_Data.WellID = indexProposalCurve
+        ElseIf indexWorkCurve = -1 And indexProposalCurve = -1 Then
+            Lithology_Data.WellID = 0
+        End If
+
+
+        Lithology_Data.TblLithologyTableAdapter = TblLithologyTableAdapter
+        Lithology_Data.TblStructFormationTableAdapter = TblStructFormationTableAdapter
+        Lithology_Data.TblWellpathFormationTableAdapter = TblWellpathFormationTableAdapter
+        ' A lithology failure is logged and does not stop the open or the Work Set.
+        Try
+            If Lithology_Data.WellID > 0 Then
+                Lithology_Data.LoadUpLithology()
+                UpdateLithologyDynamic()
+            End If
+        Catch ex As Exception
+            LogException(ex, "", "")
+        End Try
+    End Sub
 
 End Class

@@ -101,6 +101,8 @@ Partial Public Class Form3D
                 End If
                 FillFromCurveForGCurve()
             End If
+            ' The 3-D lithology and the Formation readout follow the new work curve, as at the open.
+            LoadLithologyOfWorkOrProposalCurve()
 
             If blnFieldMode Then
                 ChangeCurCurve("SURVEY", False, True, True)

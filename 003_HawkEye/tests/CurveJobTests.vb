@@ -394,12 +394,13 @@ Public Class CurveJobTests
     End Sub
 
     ''' <summary>
-    ''' Job 26: Lithology on well A's tree menu (well A the work curve) opens its empty formations; two formations typed
+    ''' Job 26: Lithology on well A's tree menu (well A made the work curve by Work Set) opens its empty formations; two formations typed
     ''' into the grid's new row one after the other (1200 to 1500 ft, 1500 to 1800 ft, the dip emptied: level), and a third
     ''' at 1800 ft with no name nor bottom, and saved are read back from the file with the well, and the lithology shown with
     ''' the work curve spans them (a letter typed into the third's top first is refused by Save, the cell still edited);
     ''' a top typed over in the editor's grid and saved while the row is still being edited is
-    ''' saved too; the lithologies shown in the view below the third, nothing fails on its empty cells.
+    ''' saved too; the lithologies shown in the view below the third, nothing fails on its empty cells; the Formation
+    ''' readout reads well A's formation, and none after Work Set on well B, which has none.
     ''' </summary>
     <Fact>
     Public Sub LithologyOfTheCurveIsSavedAndShown()
@@ -409,7 +410,7 @@ Public Class CurveJobTests
             Dim log As String = Path.Combine(ApplicationPath, "HawkEye_Exceptions.log")
             Dim logged As Integer = If(IO.File.Exists(log), IO.File.ReadAllText(log).Length, 0)
             CurContextCurve = 3 : f.mnuWorkSet.PerformClick()
-            indexCurrentCurve = "3" : Lithology_Data.WellID = 3 : f.blnShowLithText = True      ' the start's setting
+            indexCurrentCurve = "3" : f.blnShowLithText = True      ' the start's setting
             Using New Answering(p).Answer(Of Lithology)(
                       Sub(l)
                           Dim g As DataGridView = l.Controls.OfType(Of DataGridView).Single
@@ -445,7 +446,12 @@ Public Class CurveJobTests
             End Using
             Assert.Equal(1250, CDbl(Rows("SELECT [Top] FROM tblWellpathFormation WHERE Struct_ID = 3 AND Name = 'Sand A'").Single()(0)))
             ' Lithologies shown, the view below the formation with no name nor bottom: nothing fails on its NULLs.
-            f.rbShowLithologies.Checked = True : f.GoToMD(1, 2000) : f.RenderTV(0, True) : f.rbShowLithologies.Checked = False
+            f.rbShowLithologies.Checked = True : f.GoToMD(1, 2000) : f.RenderTV(0, True)
+            ' At 1600 ft the Formation readout reads well A's Shale B; after Work Set on well B, with no formations, it reads none.
+            f.GoToMD(1, 1600) : f.RenderTV(0, True)
+            Assert.Contains("Formation: Shale B", f.Screenmsg)
+            CurContextCurve = 4 : f.mnuWorkSet.PerformClick() : f.GoToMD(1, 1600) : f.RenderTV(0, True) : f.rbShowLithologies.Checked = False
+            Assert.DoesNotContain("Formation:", f.Screenmsg)
             Assert.DoesNotContain("DBNull", If(IO.File.Exists(log), IO.File.ReadAllText(log).Substring(logged), ""))
         End Using
     End Sub
