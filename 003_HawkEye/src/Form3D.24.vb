@@ -521,6 +521,7 @@ Partial Public Class Form3D
                         CurProject.CurSlotReference = rowTarget("Slot_ID")
                         CurProject.LastStructure = rowTarget("Struct_ID")
                         CurProject.OpenedStructures = CurProject.LastStructure
+                        DataSet_Target.WinSURV3DSettings.Rows(0)("OpenedStructures") = CurProject.OpenedStructures
                         CurProject.OpenedSlots = CurProject.LastDrillingSite
                     Else
                         ' rowTarget is Nothing when the stored slot is not among this project's

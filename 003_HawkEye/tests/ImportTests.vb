@@ -195,14 +195,16 @@ Public Class ImportTests
     ''' File > Open Compass DB: the transfer file picked in the file dialog, checked, filtered around well W1 (W2 within the
     ''' distance given), written as a field and project with the site's structure, a slot a well with its curve of three
     ''' stations, W1's casings chained in depth order and its formations; the project then opens with those curves, each tied
-    ''' on at the file's offsets from its slot on the project's grid north. The same file imported again takes that project,
-    ''' structure, slots and wells over and refills them.
+    ''' on at the file's offsets from its slot on the project's grid north, and W1's target in the ribbon's first target list.
+    ''' The same file imported again takes that project, structure, slots and wells over and refills them.
     ''' </summary>
     <Fact>
     Public Sub CompassTransferFileImportsWellsCasingsAndFormations()
         Using p As New TestProject
             p.Open("Alpha")
             ImportTransferFile(p)
+            ' The ribbon's target lists hold W1's target as the first and no second, as a reopen picks them.
+            Assert.Equal({"Frio Top", ""}, {p.Form.rbFirstTarget.Text, p.Form.rbSecondTarget.Text})
             ' The new project's work curve, made current, is the grid's, in place of the former project's curve.
             Assert.Same(CurXSurveys(CStr(indexWorkCurve)).XSurvey, p.Form.GridWellData.DataSource)
             ImportTransferFile(p)
