@@ -131,7 +131,9 @@ Partial Module NAV_Module
 
                 ' Only the newest day is checked against the last survey. If its last MD falls
                 ' short, that day's table entry is refreshed and the file is read again, so a log
-                ' still being written can catch up.
+                ' still being written can catch up. A newest day with no file yet (its rows came
+                ' after the job was opened) is loaded the same way first.
+                If checkdate = MaxDate AndAlso Not IO.File.Exists(SurvyFile) Then CheckAllTblLogDetail(New Object() {New Date(MaxDate.Year, MaxDate.Month, MaxDate.Day), New Date(MaxDate.Year, MaxDate.Month, MaxDate.Day), curJob.wbuid, curJob.timeloguid, True})
                 If checkdate = MaxDate AndAlso IO.File.Exists(SurvyFile) Then
                     ReadXMLFileToGetActiveDrilling(SurvyFile, "", InPutList_Current, Minmd, MaxMD)
                     If InPutList_Current Is Nothing Then

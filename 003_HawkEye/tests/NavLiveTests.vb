@@ -77,7 +77,7 @@ Public Class NavLiveTests
         j.Form.ThreadTraj.Join()
         If j.Form.ThreadSurveyAnalysis IsNot Nothing Then j.Form.ThreadSurveyAnalysis.Join()
         j.Form.CreateThreadForTimeLog()
-        j.Form.ThreadTime.Join()
+        If j.Form.ThreadTime IsNot Nothing Then j.Form.ThreadTime.Join()
         j.Form.CreateThreadForRTSlide()
         j.Form.ThreadRTSlide.Join()
         j.Form.CallShineItDll()
@@ -124,9 +124,9 @@ Public Class NavLiveTests
     End Sub
 
     ''' <summary>
-    ''' Job 67: the time log grows while the loop runs (rotating from 2000 ft to 2030, then a slide and rotation); the
-    ''' virtual curve, tied on at the last survey, follows the hole depth, and the slide is found on it (the NAV slides of
-    ''' the loop). A survey posted at 2050 ft is analysed by the loop: the motor-yield grid shows the course 2000-2050 with
+    ''' Job 67, the job opened before its time log's first rows: the time log grows while the loop runs (rotating from
+    ''' 2000 ft to 2030, then a slide, which the dial shows, and rotation); the virtual curve, tied on at the last survey,
+    ''' follows the hole depth, and the slide is found on it (the NAV slides of the loop). A survey posted at 2050 ft is analysed by the loop: the motor-yield grid shows the course 2000-2050 with
     ''' its slide and a motor yield, from the data points the loop kept on the server.
     ''' A yield another DD approves then reaches this DD's input at the DD's next poll, and stays the current yield
     ''' after a course drilled without a slide (whose estimate is rejected). A restart's load analyses the stored course
@@ -136,11 +136,13 @@ Public Class NavLiveTests
     Public Sub LiveLoopBuildsTheVirtualCurveAndTheMotorYieldAnalysis()
         Using j As New RTJobFixture(TypeUsage.NAV)
             Try
-                Feed(j, 0, 59, False)
+                Feed(j, 0, -1, False)
                 LoadJob(j)
                 blnForm3DLoading = False
                 Tick(j)
+                Drill(j, 0, 59, False)
                 Drill(j, 60, 89, True)
+                Assert.Equal(1, intDrillMode)
                 Drill(j, 90, 100, False)
                 Assert.Equal(2050.0, VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last.MD, 1)
                 Dim slides = CurXSurveys(indexWorkCurve).SlideStuff(-9999.95)
