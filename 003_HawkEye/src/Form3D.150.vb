@@ -31,17 +31,18 @@ Partial Public Class Form3D
 
     ''' <summary>
     ''' Paints the formations from MinD to MaxD (their patterns, or their colours by parity, with their
-    ''' names where blnShowLithText) on the lithology planes 2 and 3, sized to the span.
+    ''' names where blnShowLithText) on the lithology planes 2 and 3, sized to the span. With no span (a well
+    ''' without formations) the planes get no bands and no height: none of the previous well's stay.
     ''' </summary>
     Public Sub UpdateLithologyDynamic()
-        If Lithology_Data Is Nothing OrElse Lithology_Data.MaxD <= Lithology_Data.MinD Then Exit Sub
-        Dim span As Double = Lithology_Data.MaxD - Lithology_Data.MinD, h As Integer = 512
+        If Lithology_Data Is Nothing Then Exit Sub
+        Dim span As Double = Math.Max(Lithology_Data.MaxD - Lithology_Data.MinD, 0), h As Integer = 512
         Dim file As String = Path.Combine(Path.GetTempPath, "HawkEyeLithology.bmp")
         Using bmp As New Bitmap(64, h), g As Graphics = Graphics.FromImage(bmp), f As New Font(strAnnotationFontName, 7)
             g.Clear(Color.White)
             Dim n As Integer = 0
             For Each r As DataRow In Lithology_Data.DataSet.tblWellpathFormation.Rows
-                If r.RowState = DataRowState.Deleted Then Continue For
+                If r.RowState = DataRowState.Deleted OrElse span = 0 Then Continue For
                 Dim y1 As Integer = CInt((r("Top") - Lithology_Data.MinD) / span * h), y2 As Integer = CInt((If(IsDBNull(r("Bottom")), r("Top"), r("Bottom")) - Lithology_Data.MinD) / span * h)
                 Dim img As String = If(IsDBNull(r("Pattern")), "", LithFolderPath & CStr(r("Pattern")))
                 If img <> "" AndAlso Not img.EndsWith(".bmp") Then img &= ".bmp"

@@ -400,7 +400,7 @@ Public Class CurveJobTests
     ''' the work curve spans them (a letter typed into the third's top first is refused by Save, the cell still edited);
     ''' a top typed over in the editor's grid and saved while the row is still being edited is
     ''' saved too; the lithologies shown in the view below the third, nothing fails on its empty cells; the Formation
-    ''' readout reads well A's formation, and none after Work Set on well B, which has none.
+    ''' readout reads well A's formation, and none after Work Set on well B, which has none; nor do the lithology planes show well A's bands.
     ''' </summary>
     <Fact>
     Public Sub LithologyOfTheCurveIsSavedAndShown()
@@ -450,8 +450,10 @@ Public Class CurveJobTests
             ' At 1600 ft the Formation readout reads well A's Shale B; after Work Set on well B, with no formations, it reads none.
             f.GoToMD(1, 1600) : f.RenderTV(0, True)
             Assert.Contains("Formation: Shale B", f.Screenmsg)
+            Assert.Equal(27.5F, TrueVision3D_Stuffs.Plane(2).GetMeshScale.y)      ' the lithology plane spans 1250 to 1800 ft
             CurContextCurve = 4 : f.mnuWorkSet.PerformClick() : f.GoToMD(1, 1600) : f.RenderTV(0, True) : f.rbShowLithologies.Checked = False
             Assert.DoesNotContain("Formation:", f.Screenmsg)
+            Assert.Equal(0F, TrueVision3D_Stuffs.Plane(2).GetMeshScale.y)         ' and holds none of well A's bands
             Assert.DoesNotContain("DBNull", If(IO.File.Exists(log), IO.File.ReadAllText(log).Substring(logged), ""))
         End Using
     End Sub
