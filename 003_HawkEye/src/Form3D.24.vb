@@ -828,7 +828,7 @@ Partial Public Class Form3D
     End Sub
 
 
-    ''' <summary>The lithology of the work curve, else of the proposal curve, loaded and drawn (at the open and after Work Set).</summary>
+    ''' <summary>The lithology of the work curve, else of the proposal curve, loaded and drawn (at the open, after Work Set and Proposal Set).</summary>
     Public Sub LoadLithologyOfWorkOrProposalCurve()
         If Lithology_Data Is Nothing = True Then
             Lithology_Data = New clsLithology

@@ -315,6 +315,8 @@ Partial Public Class Form3D
                 End If
                 ChangeCurCurve("PROPOSAL", False,,)
                 EnableProjectionTools("PROPOSAL")
+                ' The 3-D lithology and the Formation readout follow the new work curve, else the proposal, as at the open.
+                LoadLithologyOfWorkOrProposalCurve()
             End If
         Catch ex As Exception
             LogException(ex)

@@ -454,6 +454,11 @@ Public Class CurveJobTests
             CurContextCurve = 4 : f.mnuWorkSet.PerformClick() : f.GoToMD(1, 1600) : f.RenderTV(0, True) : f.rbShowLithologies.Checked = False
             Assert.DoesNotContain("Formation:", f.Screenmsg)
             Assert.Equal(0F, TrueVision3D_Stuffs.Plane(2).GetMeshScale.y)         ' and holds none of well A's bands
+            ' Proposal Set onto the plan of a new slot makes that slot's survey, with no formations, the work curve: A's bands go.
+            CurContextCurve = 3 : f.mnuWorkSet.PerformClick()
+            selectedNode = TargetPlanTests.Find(p.Root, "CUR`3").ParentItem.ParentItem : p.Answer = "OK" : f.mnuAddNewSlot.PerformClick() : p.Answer = Nothing
+            CurContextCurve = 6 : f.mnuProposalSet.PerformClick()
+            Assert.Equal(5, indexWorkCurve) : Assert.Equal(0F, TrueVision3D_Stuffs.Plane(2).GetMeshScale.y)
             Assert.DoesNotContain("DBNull", If(IO.File.Exists(log), IO.File.ReadAllText(log).Substring(logged), ""))
         End Using
     End Sub
