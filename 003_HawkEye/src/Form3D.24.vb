@@ -848,7 +848,7 @@ Partial Public Class Form3D
         Lithology_Data.TblLithologyTableAdapter = TblLithologyTableAdapter
         Lithology_Data.TblStructFormationTableAdapter = TblStructFormationTableAdapter
         Lithology_Data.TblWellpathFormationTableAdapter = TblWellpathFormationTableAdapter
-        ' A lithology failure is logged and does not stop the open or the Work Set.
+        ' A lithology failure is logged and does not stop the open, Work Set or Proposal Set.
         Try
             If Lithology_Data.WellID > 0 Then
                 Lithology_Data.LoadUpLithology()
