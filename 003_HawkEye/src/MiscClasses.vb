@@ -317,6 +317,10 @@ Public Class clsLithology
 
     Public Sub LoadUpLithology()
         TblWellpathFormationTableAdapter.FillByWellID(DataSet.tblWellpathFormation, WellID)
+        ' A formation saved without a Top is left out of the range, the bands and the readout, as if it were not there.
+        For Each r As DataRow In DataSet.tblWellpathFormation.Select("Top IS NULL")
+            DataSet.tblWellpathFormation.Rows.Remove(r)
+        Next
         TblLithologyTableAdapter.Fill(DataSet.tblLithology)
         SetRange()
     End Sub

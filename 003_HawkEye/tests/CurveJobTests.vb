@@ -396,8 +396,9 @@ Public Class CurveJobTests
     ''' <summary>
     ''' Job 26: Lithology on well A's tree menu (well A made the work curve by Work Set) opens its empty formations; two formations typed
     ''' into the grid's new row one after the other (1200 to 1500 ft, 1500 to 1800 ft, the dip emptied: level), and a third
-    ''' at 1800 ft with no name nor bottom, and saved are read back from the file with the well, and the lithology shown with
-    ''' the work curve spans them (a letter typed into the third's top first is refused by Save, the cell still edited);
+    ''' at 1800 ft with no name nor bottom, and a fourth with a name and bottom (2500 ft) but no top, and saved are read back from the
+    ''' file with the well, and the lithology shown with the work curve spans them but the fourth, left out of it (a letter typed into
+    ''' the third's top first is refused by Save, the cell still edited);
     ''' a top typed over in the editor's grid and saved while the row is still being edited is
     ''' saved too; the lithologies shown in the view below the third, nothing fails on its empty cells; the Formation
     ''' readout reads well A's formation, and none after Work Set on well B, which has none; nor do the lithology planes show well A's bands.
@@ -414,7 +415,7 @@ Public Class CurveJobTests
             Using New Answering(p).Answer(Of Lithology)(
                       Sub(l)
                           Dim g As DataGridView = l.Controls.OfType(Of DataGridView).Single
-                          For Each formation In {({"Sand A", "1200", "1500", ""}), ({"Shale B", "1500", "1800", ""}), ({Nothing, "1800", "", ""})}
+                          For Each formation In {({"Sand A", "1200", "1500", ""}), ({"Shale B", "1500", "1800", ""}), ({Nothing, "1800", "", ""}), ({"Clay C", Nothing, "2500", ""})}
                               Dim row As Integer = g.NewRowIndex
                               For i As Integer = 0 To 3
                                   If formation(i) Is Nothing Then Continue For
@@ -432,7 +433,7 @@ Public Class CurveJobTests
             Assert.Equal(1200, Lithology_Data.MinD)
             Assert.Equal(1800, Lithology_Data.MaxD)
             f.OpenHawkEyeFile(file)
-            Assert.Equal({"Sand A|1200|1500|0", "Shale B|1500|1800|0", "|1800||0"},
+            Assert.Equal({"Clay C||2500|0", "Sand A|1200|1500|0", "Shale B|1500|1800|0", "|1800||0"},
                          Rows("SELECT Name, [Top], Bottom, Dip_Angle FROM tblWellpathFormation WHERE Struct_ID = 3 ORDER BY [Top]").Select(Function(r) r(0) & "|" & r(1) & "|" & r(2) & "|" & r(3)))
             ' Its top typed over in the grid and saved at once, the row still being edited.
             CurContextCurve = 3
