@@ -56,21 +56,27 @@ Partial Public Class Form3D
     End Sub
 
     ''' <summary>
-    ''' Adds every field, project, structure, slot, well path, survey and target of strFromDB to
+    ''' Adds every field, project, structure, slot, well path, survey, target and formation of strFromDB to
     ''' strToDB under new IDs. NewProjid and NewFieldID are the IDs of the last project and field added.
     ''' </summary>
     Private Sub MergeHawkEyeDataFile(ByRef NewProjid As Integer, ByRef NewFieldID As Integer)
-        Dim Maps As New Dictionary(Of String, Dictionary(Of Object, Object))
+        Dim Maps As New Dictionary(Of String, Dictionary(Of Object, Object)), Later As New List(Of Action)
+        Dim Link = Sub(n As DataRow, Refs As IEnumerable(Of String))
+                       For Each ref As String In Refs
+                           Dim m() As String = ref.Split("="c)
+                           If Not IsDBNull(n(m(0))) AndAlso Maps(m(1)).ContainsKey(n(m(0))) Then n(m(0)) = Maps(m(1))(n(m(0)))
+                       Next
+                   End Sub
+        ' A reference to a table merged later (a project's last structure and slot, a structure's reference slot, a well's
+        ' parent) is mapped once that table's rows have their new IDs.
         Dim Merge = Sub(Src As DataTable, Adapter As TypedTableAdapter, Key As String, Refs() As String)
                         FillSourceDatatable(Src)
                         Dim dest As DataTable = Src.Clone, pairs As New List(Of KeyValuePair(Of Object, DataRow)), tmp As Integer = -1
+                        Dim late() As String = Refs.Where(Function(ref) Not Maps.ContainsKey(ref.Split("="c)(1))).ToArray
                         For Each r As DataRow In Src.Rows
                             Dim n As DataRow = dest.NewRow
                             n.ItemArray = r.ItemArray
-                            For Each ref As String In Refs
-                                Dim m() As String = ref.Split("="c)
-                                If Not IsDBNull(n(m(0))) AndAlso Maps(m(1)).ContainsKey(n(m(0))) Then n(m(0)) = Maps(m(1))(n(m(0)))
-                            Next
+                            Link(n, Refs.Except(late))
                             n(Key) = tmp : tmp -= 1
                             dest.Rows.Add(n)
                             pairs.Add(New KeyValuePair(Of Object, DataRow)(r(Key), n))
@@ -78,17 +84,26 @@ Partial Public Class Form3D
                         Adapter.Connection = ToDBConnection
                         Adapter.Update(dest)
                         Maps(Src.TableName) = pairs.ToDictionary(Function(p) p.Key, Function(p) p.Value(Key))
+                        Later.Add(Sub()
+                                      For Each n As DataRow In dest.Rows
+                                          Link(n, late)
+                                      Next
+                                      Adapter.Update(dest)
+                                  End Sub)
                     End Sub
         Dim ds As New Dataset_Target
         Merge(ds.WinField, New Dataset_TargetTableAdapters.WinFieldTableAdapter, "Field_ID", {})
-        Merge(ds.tblProjects, New Dataset_TargetTableAdapters.tblProjectsTableAdapter, "ProjectID", {"FieldID=WinField"})
-        Merge(ds.Struct, New Dataset_TargetTableAdapters.StructTableAdapter, "Struct_ID", {"Field_ID=WinField"})
+        Merge(ds.tblProjects, New Dataset_TargetTableAdapters.tblProjectsTableAdapter, "ProjectID", {"FieldID=WinField", "LastStructure=Struct", "LastDrillingSite=Slots"})
+        Merge(ds.Struct, New Dataset_TargetTableAdapters.StructTableAdapter, "Struct_ID", {"Field_ID=WinField", "Slot_Reference=Slots"})
         Merge(ds.tblprojectitems, New Dataset_TargetTableAdapters.tblprojectitemsTableAdapter, "ItemID", {"ProjectID=tblProjects", "StructID=Struct", "FieldID=WinField"})
         Merge(ds.Slots, New Dataset_TargetTableAdapters.SlotsTableAdapter, "Slot_ID", {"Struct_ID=Struct"})
-        Merge(ds.survinfo, New Dataset_TargetTableAdapters.survinfoTableAdapter, "Well_ID", {"Slot_ID=Slots"})
+        Merge(ds.survinfo, New Dataset_TargetTableAdapters.survinfoTableAdapter, "Well_ID", {"Slot_ID=Slots", "parent_well_id=survinfo"})
         Merge(ds.SURVEYS, New Dataset_TargetTableAdapters.SURVEYSTableAdapter, "MD_ID", {"Well_ID=survinfo"})
         Merge(ds.TARGETS, New Dataset_TargetTableAdapters.TARGETSTableAdapter, "TARG_ID", {"Struct_ID=Struct", "SLOT_Assigned=Slots"})
         Merge(ds.TARGPOLY, New Dataset_TargetTableAdapters.TARGPOLYTableAdapter, "POLY ID", {"TARG ID=TARGETS"})
+        Merge(ds.tblStructFormation, New Dataset_TargetTableAdapters.tblStructFormationTableAdapter, "FormID", {"Struct_ID=Struct"})
+        Merge(ds.tblWellpathFormation, New Dataset_TargetTableAdapters.tblWellpathFormationTableAdapter, "FormID", {"Struct_ID=survinfo"})
+        Later.ForEach(Sub(a) a())
         If Maps("tblProjects").Count > 0 Then NewProjid = Maps("tblProjects").Values.Last
         If Maps("WinField").Count > 0 Then NewFieldID = Maps("WinField").Values.Last
         If Not UploadToServer Then MessageBox.Show(Maps("tblProjects").Count & " project(s) merged into the current file.", strProgramName)

@@ -201,12 +201,19 @@ Public Class ProjectFileTests
 
     ''' <summary>
     ''' Merge from the File menu: the fields and projects of a second file are added to the open one and shown; the merged
-    ''' project, never opened, offers only Delete This Project on its menu, which takes it out of the file.
+    ''' project, never opened, offers only Delete This Project on its menu, which takes it out of the file. Merged again, it
+    ''' opens from the tree on its own structure and slot (their IDs in the second file are the open project's), with the
+    ''' formations of its well and structure.
     ''' </summary>
     <Fact>
     Public Sub MergeASecondProjectFile()
         Using p As New TestProject, a As New Answers(p)
-            Dim beta As String = Open(p, "Beta"), alpha As String = Open(p, "Alpha")
+            Dim beta As String = Open(p, "Beta")
+            Using con As New Data.SqlClient.SqlConnection(ConnectString), cmd As New Data.SqlClient.SqlCommand("INSERT INTO tblWellpathFormation (Struct_ID, Name, [Top], Bottom) SELECT MIN(Well_ID), 'Chalk', 100, 200 FROM survinfo", con)
+                con.Open() : cmd.ExecuteNonQuery()
+                cmd.CommandText = "INSERT INTO tblStructFormation (Struct_ID, Name, [Top], Bottom) SELECT MIN(Struct_ID), 'Clay', 0, 100 FROM Struct" : cmd.ExecuteNonQuery()
+            End Using
+            Dim alpha As String = Open(p, "Alpha")
             a.File(beta)
             p.Form.MergeHawkeyeDatabases.PerformClick()
             Assert.Equal({"1 project(s) merged into the current file."}, p.Shown.Select(Function(s) s.Substring(s.IndexOf(":") + 2)).ToArray)
@@ -218,6 +225,15 @@ Public Class ProjectFileTests
             Menu(p, Find(p, "Beta", "PRO"), "mnuDeleteThisProject")
             Assert.Equal({"mnuDeleteThisProject"}, p.Form.ContextMenuForProject.Items.Cast(Of ToolStripItem).Where(Function(i) i.Available).Select(Function(i) i.Name).ToArray)
             Assert.Equal({"Alpha"}, Column(alpha, "SELECT Project_Name FROM tblProjects"))
+            a.File(beta)
+            p.Form.MergeHawkeyeDatabases.PerformClick()
+            Expand(All(p.Root).Last(Function(n) n.Text = "Beta"))
+            Expand(Find(p, "Beta", "PRO"))
+            Assert.Equal("Beta", CurProject.Project_Name)
+            Dim slot As String = Column(alpha, "SELECT l.Slot_ID FROM Slots l JOIN tblprojectitems i ON i.StructID = l.Struct_ID JOIN tblProjects p ON p.ProjectID = i.ProjectID WHERE p.Project_Name = 'Beta'").Single
+            Assert.Equal({slot, slot}, {CStr(CurProject.LastDrillingSite), Column(alpha, "SELECT s.Slot_Reference FROM Struct s JOIN tblProjects p ON p.LastStructure = s.Struct_ID WHERE p.Project_Name = 'Beta'").Single})
+            Assert.Equal({"Clay"}, Column(alpha, "SELECT f.Name FROM tblStructFormation f JOIN tblProjects p ON p.LastStructure = f.Struct_ID WHERE p.Project_Name = 'Beta'"))
+            Assert.Equal("Chalk", Lithology_Data.GetFormation(150, 0, 0))
             Assert.True(a.AllUsed)
         End Using
     End Sub

@@ -1186,6 +1186,44 @@ CREATE TABLE [dbo].[TARGPOLY] (
 );
 GO
 
+CREATE TABLE [dbo].[tblStructFormation] (
+    [FormID] INT IDENTITY(1,1) NOT NULL,
+    [Struct_ID] INT NULL,
+    [Name] NVARCHAR(MAX) NULL,
+    [Top] FLOAT NULL,
+    [Bottom] FLOAT NULL,
+    [Pattern] NVARCHAR(MAX) NULL,
+    [Description] NVARCHAR(MAX) NULL,
+    [Dip_Angle] FLOAT NULL,
+    [Dip_Direction] FLOAT NULL,
+    [Depth_Type] INT NULL,
+    [PointsData] NVARCHAR(MAX) NULL,
+    [Lith_Type] NVARCHAR(MAX) NULL,
+    [CasingSize] NVARCHAR(MAX) NULL,
+    [CasingOffset] FLOAT NULL,
+    CONSTRAINT [PK_tblStructFormation] PRIMARY KEY ([FormID])
+);
+GO
+
+CREATE TABLE [dbo].[tblWellpathFormation] (
+    [FormID] INT IDENTITY(1,1) NOT NULL,
+    [Struct_ID] INT NULL,
+    [Name] NVARCHAR(MAX) NULL,
+    [Top] FLOAT NULL,
+    [Bottom] FLOAT NULL,
+    [Pattern] NVARCHAR(MAX) NULL,
+    [Description] NVARCHAR(MAX) NULL,
+    [Dip_Angle] FLOAT NULL,
+    [Dip_Direction] FLOAT NULL,
+    [Depth_Type] INT NULL,
+    [PointsData] NVARCHAR(MAX) NULL,
+    [Lith_Type] NVARCHAR(MAX) NULL,
+    [CasingSize] NVARCHAR(MAX) NULL,
+    [CasingOffset] FLOAT NULL,
+    CONSTRAINT [PK_tblWellpathFormation] PRIMARY KEY ([FormID])
+);
+GO
+
 
 -- Database: iscwsa -- ISCWSA.mdf beside HawkEye.exe and in InstallFiles (conToIPM, ISCWSADataSet)
 SET NOCOUNT ON;
