@@ -31,11 +31,12 @@ Partial Public Class Form3D
             For iG As Integer = 0 To arrGCurve.Count - 1
                 If CurXSurveys.IsContain(arrGCurve(iG).WellID) Then
                     ' Reparent every live child of the deleted curve to the deleted curve's own
-                    ' parent. If several match, WellID keeps only the last one.
+                    ' parent, in the file too. If several match, WellID keeps only the last one.
                     If Not CurXSurveys(CStr(arrGCurve(iG).WellID)).IsDeleted AndAlso CurXSurveys(CStr(arrGCurve(iG).WellID)).ParentWellID = DeleteCurveID Then
                         WellID = CStr(arrGCurve(iG).WellID)
                         CurXSurveys(WellID).ParentWellID = ParentWellID
                         CurXSurveys(WellID).IsModified = True
+                        ExecuteProjectSql("UPDATE survinfo SET parent_well_id = @p WHERE Well_ID = @f", CInt(WellID), CInt(ParentWellID))
                     End If
                 End If
             Next

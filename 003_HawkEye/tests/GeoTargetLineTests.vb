@@ -25,7 +25,7 @@ Public Class GeoTargetLineTests
     ''' target renumbered (both changed while another file is open), so an ID is not a place among the loaded curves or targets.
     ''' Update, at dip 25, turns the target line on its branch point and moves its plane and end cylinder to its new end, making no other. Create draws the plane on the section
     ''' with the end cylinder, which spans the line's last step as its mesh is placed. Delete from the target line's tree
-    ''' menu, the current proposal, makes "GC-0 Original" the proposal, and G Delete of that last line (all lines of the plan) the plan; each stands in the tree in its colour.
+    ''' menu, the current proposal (after a line made from it and G Delete of the middle line, reopened), makes "GC-0 Original" the proposal, and G Delete of that last line (all lines of the plan) the plan; each stands in the tree in its colour.
     ''' </summary>
     <Fact>
     Public Sub TargetLineCreatedFromThePlanIsSavedToTheFile()
@@ -122,6 +122,17 @@ Public Class GeoTargetLineTests
                 Assert.Equal(400 + across + reach, CDbl(t("Northing")), 0.1)
                 Assert.Equal(300 + across + reach, CDbl(t("Easting")), 0.1)
             Next
+            ' A line made from the target line at 2500, then G Delete of the middle one: the new line branches from
+            ' "GC-0 Original" now, and so it is read back.
+            f.rbGFromCurve.SelectedIndex = 1
+            f.rbGStartMD.Text = "2500"
+            Raise(f.rbGStartMD, "OnLostFocus")
+            Raise(f.rbGCreate, "OnClick")
+            f.rbGCurve.SelectedIndex = 1
+            Raise(f.rbGDelete, "OnClick")
+            f.OpenHawkEyeFile(file)
+            f.rbGCurve.SelectedIndex = 0
+            Assert.Equal({"GC-2 Target Line", "GC-0 Original"}, {f.rbGCurve.Text, f.rbGFromCurve.Text})
             GetType(Form3D).GetMethod("GetGeneralSettings", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, Nothing)   ' as the start's Load reads them
             For Each proposal As String In {"GC-0 Original", "Plan"}
                 f.rbGCurve.SelectedIndex = 0
