@@ -531,7 +531,8 @@ Partial Module LT_Viewer
             End If
 
             ' Runs after all four logs are loaded, because it reads the shared fields filled in
-            ' above.
+            ' above, and after the store's range, so that its windows end at the log's last row.
+            If ConnectedToWITSML Then QueryCriticalDataForTimeLog()
             frm3D.GetTimeLog()
             If checkTimingAll Then GetInterval("GetTimeLog", t1, mess1)
 

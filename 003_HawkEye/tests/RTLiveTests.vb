@@ -104,6 +104,27 @@ Public Class RTLiveTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Job 55 after a pause in the rows: a job loaded while its log had no rows, then loaded again 10 minutes after its
+    ''' last row, and again 7 minutes after the next one (each past the live window), shows that last row at the load.
+    ''' </summary>
+    <Fact>
+    Public Sub ReloadAfterAPauseShowsTheLastRow()
+        Using j As New RTJobFixture
+            Feed(j, True)
+            LoadJob(j)
+            For Each r In {"-600,2151,2151,21,90", "-420,2152,2152,21,90"}
+                Feed(j, False, r)
+                j.Restart()
+                j.SignIn("dd1", "secret")
+                Assert.True(j.Load())
+                j.Form.ThreadObjWells.Join()
+                Tick(j)
+                Assert.Equal(r.Split(","c)(1) & ".00", j.Form.txtHoleDepth2.Text)
+            Next
+        End Using
+    End Sub
+
     ''' <summary>The user types a key (a digit or Enter) on the window: its key-down and character go to the control that holds the focus, if one does.</summary>
     Private Shared Sub Key(ByVal Window As Windows.Forms.Form, ByVal k As Windows.Forms.Keys)
         For Each m As Integer In {&H100, &H102}
