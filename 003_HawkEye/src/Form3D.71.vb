@@ -518,7 +518,7 @@ Partial Public Class Form3D
 
                         p1 = Vector(NS1 * 0.05, -TVD1 * 0.05, EW1 * 0.05)
                         p2 = Vector(NS2 * 0.05, -TVD2 * 0.05, EW2 * 0.05)
-                        If .Rows(i).Item("Lith_Type") = "Euclidian" Then
+                        If .Rows(i).Item("Lith_Type") = "Euclidian" AndAlso Not IsDBNull(.Rows(i).Item("Top")) Then
                             If CheckIntersection(.Rows(i).Item("Top"), .Rows(i).Item("Dip_Angle"), .Rows(i).Item("Dip_Direction"), p1, p2, intersection) Then
                                 flagWellpathFound = True
                                 intCount = intCount + 1

@@ -391,7 +391,7 @@ Partial Public Class frmSurveyReport
                                 With .tblWellpathFormation.Rows(ii)
                                     ' Top is shifted by RefTVDToMSL. A top of 1500 with 25 gives
                                     ' "1525,|% " followed by the description.
-                                    AddStrArray(ii) = CStr(.Item("Top") + CurProject.RefTVDToMSL & ",|% " & .Item("Description"))
+                                    If Not IsDBNull(.Item("Top")) Then AddStrArray(ii) = CStr(.Item("Top") + CurProject.RefTVDToMSL & ",|% " & .Item("Description"))
                                 End With
                             Next ii
 

@@ -400,7 +400,7 @@ Public Class CurveJobTests
     ''' file with the well, and the lithology shown with the work curve spans them but the fourth, left out of it (a letter typed into
     ''' the third's top first is refused by Save, the cell still edited);
     ''' a top typed over in the editor's grid and saved while the row is still being edited is
-    ''' saved too; the lithologies shown in the view below the third, nothing fails on its empty cells; the Formation
+    ''' saved too; the interpolated survey report with lithology marks the three tops; the lithologies shown in the view below the third, nothing fails on its empty cells; the Formation
     ''' readout reads well A's formation, and none after Work Set on well B, which has none; nor do the lithology planes show well A's bands.
     ''' </summary>
     <Fact>
@@ -446,6 +446,14 @@ Public Class CurveJobTests
                 f.mnuWorkLithology.PerformClick()
             End Using
             Assert.Equal(1250, CDbl(Rows("SELECT [Top] FROM tblWellpathFormation WHERE Struct_ID = 3 AND Name = 'Sand A'").Single()(0)))
+            ' The interpolated survey report with lithology marks the tops of well A's formations but the fourth's, which has none.
+            Dim marked As Integer
+            SurveyReportTests.OnReport(p, Function() "", Sub(r)
+                                                            r.radInterpolateSurvey.PerformClick() : r.chkWithLith.Checked = True
+                                                            marked = r.Curve.XSurvey.Where(Function(s) (s.Comment & "").Contains("|%")).Count
+                                                            r.chkWithLith.Checked = False                 ' the setting left as it was
+                                                        End Sub)
+            Assert.Equal(3, marked)
             ' Lithologies shown, the view below the formation with no name nor bottom: nothing fails on its NULLs.
             f.rbShowLithologies.Checked = True : f.GoToMD(1, 2000) : f.RenderTV(0, True)
             ' At 1600 ft the Formation readout reads well A's Shale B; after Work Set on well B, with no formations, it reads none.

@@ -264,7 +264,7 @@ Public Class SceneTests
 
     ''' <summary>
     ''' Job 26: Casing's Create Casings From Lithology on the proposal (Switch Curve) makes a casing from the surface to where
-    ''' the proposal crosses each formation typed into Lithology that gives a casing size (TVD 1000 and 2000 ft), labelled at its top on the section;
+    ''' the proposal crosses each formation typed into Lithology that gives a casing size (TVD 1000 and 2000 ft; a third with no top is left out), labelled at its top on the section;
     ''' in a file whose first curve was deleted, so that the proposal's ID is not its load position.
     ''' </summary>
     <Fact>
@@ -276,9 +276,10 @@ Public Class SceneTests
             ImportTests.WithDialogs(p, Function(d)          ' the formations typed into the Lithology editor's grid, then saved
                                            If TypeOf d IsNot Lithology Then Return False
                                            Dim g As DataGridView = d.Controls.OfType(Of DataGridView).Single
-                                           For Each l In {({"F", "1000", "1500", "9.625"}), ({"F", "2000", "2500", "7"})}
+                                           For Each l In {({"F", "1000", "1500", "9.625"}), ({"F", "2000", "2500", "7"}), ({"G", Nothing, "2600", "5"})}
                                                Dim row As Integer = g.NewRowIndex
                                                For i As Integer = 0 To 3
+                                                   If l(i) Is Nothing Then Continue For
                                                    g.CurrentCell = g.Rows(row).Cells({"Name", "Top", "Bottom", "CasingSize"}(i)) : g.BeginEdit(True) : g.EditingControl.Text = l(i)
                                                Next
                                            Next
