@@ -68,7 +68,7 @@ Partial Public Class Form3D
                        Next
                    End Sub
         ' A reference to a table merged later (a project's last structure and slot, a structure's reference slot, a well's
-        ' parent) is mapped once that table's rows have their new IDs.
+        ' parent and root plan (int2)) is mapped once that table's rows have their new IDs; a target's Field10 is its curve.
         Dim Merge = Sub(Src As DataTable, Adapter As TypedTableAdapter, Key As String, Refs() As String)
                         FillSourceDatatable(Src)
                         Dim dest As DataTable = Src.Clone, pairs As New List(Of KeyValuePair(Of Object, DataRow)), tmp As Integer = -1
@@ -97,9 +97,9 @@ Partial Public Class Form3D
         Merge(ds.Struct, New Dataset_TargetTableAdapters.StructTableAdapter, "Struct_ID", {"Field_ID=WinField", "Slot_Reference=Slots"})
         Merge(ds.tblprojectitems, New Dataset_TargetTableAdapters.tblprojectitemsTableAdapter, "ItemID", {"ProjectID=tblProjects", "StructID=Struct", "FieldID=WinField"})
         Merge(ds.Slots, New Dataset_TargetTableAdapters.SlotsTableAdapter, "Slot_ID", {"Struct_ID=Struct"})
-        Merge(ds.survinfo, New Dataset_TargetTableAdapters.survinfoTableAdapter, "Well_ID", {"Slot_ID=Slots", "parent_well_id=survinfo"})
+        Merge(ds.survinfo, New Dataset_TargetTableAdapters.survinfoTableAdapter, "Well_ID", {"Slot_ID=Slots", "parent_well_id=survinfo", "int2=survinfo"})
         Merge(ds.SURVEYS, New Dataset_TargetTableAdapters.SURVEYSTableAdapter, "MD_ID", {"Well_ID=survinfo"})
-        Merge(ds.TARGETS, New Dataset_TargetTableAdapters.TARGETSTableAdapter, "TARG_ID", {"Struct_ID=Struct", "SLOT_Assigned=Slots"})
+        Merge(ds.TARGETS, New Dataset_TargetTableAdapters.TARGETSTableAdapter, "TARG_ID", {"Struct_ID=Struct", "SLOT_Assigned=Slots", "Field10=survinfo"})
         Merge(ds.TARGPOLY, New Dataset_TargetTableAdapters.TARGPOLYTableAdapter, "POLY ID", {"TARG ID=TARGETS"})
         Merge(ds.tblStructFormation, New Dataset_TargetTableAdapters.tblStructFormationTableAdapter, "FormID", {"Struct_ID=Struct"})
         Merge(ds.tblWellpathFormation, New Dataset_TargetTableAdapters.tblWellpathFormationTableAdapter, "FormID", {"Struct_ID=survinfo"})
