@@ -28,16 +28,15 @@ Partial Public Class Form3D
             ' still change the current proposal.
             If CurXSurveys(CStr(DeleteCurveID)).IsDeleted Then Exit Sub
             ParentWellID = CStr(CurXSurveys(CStr(DeleteCurveID)).ParentWellID)
-            For iG As Integer = 0 To arrGCurve.Count - 1
-                If CurXSurveys.IsContain(arrGCurve(iG).WellID) Then
-                    ' Reparent every live child of the deleted curve to the deleted curve's own
-                    ' parent, in the file too. If several match, WellID keeps only the last one.
-                    If Not CurXSurveys(CStr(arrGCurve(iG).WellID)).IsDeleted AndAlso CurXSurveys(CStr(arrGCurve(iG).WellID)).ParentWellID = DeleteCurveID Then
-                        WellID = CStr(arrGCurve(iG).WellID)
-                        CurXSurveys(WellID).ParentWellID = ParentWellID
-                        CurXSurveys(WellID).IsModified = True
-                        ExecuteProjectSql("UPDATE survinfo SET parent_well_id = @p WHERE Well_ID = @f", CInt(WellID), CInt(ParentWellID))
-                    End If
+            ' Reparent every live child of the deleted curve to the deleted curve's own
+            ' parent, in the file too, also where the tree's menu deletes a line of another
+            ' plan than the proposal's. If several match, WellID keeps only the last one.
+            For iG As Integer = 1 To CurXSurveys.Count
+                If Not CurXSurveys(iG).IsDeleted AndAlso CurXSurveys(iG).ParentWellID = DeleteCurveID Then
+                    WellID = CStr(CurXSurveys(iG).Well_ID)
+                    CurXSurveys(WellID).ParentWellID = ParentWellID
+                    CurXSurveys(WellID).IsModified = True
+                    ExecuteProjectSql("UPDATE survinfo SET parent_well_id = @p WHERE Well_ID = @f", CInt(WellID), CInt(ParentWellID))
                 End If
             Next
 
