@@ -99,6 +99,12 @@ Public Class Casing
 
         If WellID = 0 Then Me.Close()
         Me.Text = "Casing Editor For Curve """ & CurXSurveys(WellID).Curvename & """"
+        ' A curve without stations is refused, as Switch Curve refuses it (the depth limits below need one).
+        If CurXSurveys(WellID).XSurvey.Count = 0 Then
+            MessageBox.Show("The curve """ & CurXSurveys(WellID).Curvename & """ has no survey. Please add survey(s) to that curve before editing its casings.", "No Survey", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Me.Close()
+            Exit Sub
+        End If
         If WellID = indexProposalCurve Then
             Me.btnCreateCasingsFromLith.Visible = True
         End If

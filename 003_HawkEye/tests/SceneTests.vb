@@ -265,7 +265,8 @@ Public Class SceneTests
     ''' <summary>
     ''' Job 26: Casing's Create Casings From Lithology on the proposal (Switch Curve) makes a casing from the surface to where
     ''' the proposal crosses each formation typed into Lithology that gives a casing size (TVD 1000 and 2000 ft; a third with no top is left out), labelled at its top on the section;
-    ''' in a file whose first curve was deleted, so that the proposal's ID is not its load position.
+    ''' in a file whose first curve was deleted, so that the proposal's ID is not its load position. A new slot's plan made the
+    ''' proposal while it has no stations is refused by Casing with a message, and the program goes on.
     ''' </summary>
     <Fact>
     Public Sub CasingsFromTheLithologiesOfTheProposal()
@@ -302,6 +303,27 @@ Public Class SceneTests
             Assert.InRange(CDbl(casings(0)("Set Depth")), 1000, 1010)
             Assert.InRange(CDbl(casings(1)("Set Depth")), 2300, 2320)   ' on the proposal (the other slot's well reaches TVD 2000 at MD 2006)
             Assert.Contains("CSG., 9.625 @ 0.00", f.TChartVSP.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Select(Function(a) a.Text))
+            ' A new slot with only its plan, made the proposal while it has no stations: Casing refuses it with a message.
+            TargetPlanTests.RightClick(p, p.Root.Items(0).Items(0).Items(0))
+            ImportTests.WithDialogs(p, Function(d)
+                                           If TypeOf d IsNot frmSlotEditor Then Return False
+                                           CType(d, frmSlotEditor).chkAddWorkCurve.Checked = False : CType(d, frmSlotEditor).btnOK.PerformClick()
+                                           Return True
+                                       End Function, Sub() f.mnuAddNewSlot.PerformClick())
+            TargetPlanTests.RightClick(p, CurXSurveys(CurXSurveys.Count).CheckBoxCurve)
+            f.mnuProposalSet.PerformClick()
+            Assert.Equal(0, CurXSurveys(CStr(indexCurrentCurve)).XSurvey.Count)
+            p.Shown.Clear()
+            Dim errors As New List(Of Exception)
+            Dim onError As Threading.ThreadExceptionEventHandler = Sub(s, e) errors.Add(e.Exception)
+            AddHandler Application.ThreadException, onError
+            Try
+                ImportTests.WithDialogs(p, Function(d) TypeOf d Is Casing AndAlso errors.Count = 0, Sub() RTJobFixture.Click(f.rbCasing))   ' the editor left to close itself
+            Finally
+                RemoveHandler Application.ThreadException, onError
+            End Try
+            Assert.Empty(errors)
+            Assert.Equal({"No Survey"}, p.Shown)
         End Using
     End Sub
 
