@@ -532,7 +532,7 @@ Partial Module LT_Viewer
 
             ' Runs after all four logs are loaded, because it reads the shared fields filled in
             ' above, and after the store's range, so that its windows end at the log's last row.
-            If ConnectedToWITSML Then QueryCriticalDataForTimeLog()
+            If ConnectedToWITSML Then GetDateRange(NeedSaveMaxRow)
             frm3D.GetTimeLog()
             If checkTimingAll Then GetInterval("GetTimeLog", t1, mess1)
 
