@@ -486,9 +486,9 @@ Partial Public Class Form3D
             Else
                 If blnCreateCurveNode = True Then
 
-                    ' If the selected node is not a slot node (tag prefix "SLO"), the slot node of
+                    ' If the selected node is not this well's slot node (tag "SLO`" & its slot), the slot node of
                     ' this well's structure and slot is searched for first.
-                    If selectedNode Is Nothing OrElse Not selectedNode.Tag.ToString.StartsWith("SLO") Then
+                    If selectedNode Is Nothing OrElse Not selectedNode.Tag.ToString.StartsWith("SLO`" & If(CurXSurveys.IsContain(CStr(NewWellID)), CurXSurveys(CStr(NewWellID)).SlotID & "`", "")) Then
                         If CurXSurveys.IsContain(CStr(NewWellID)) Then SearchSlotNode(CurXSurveys(CStr(NewWellID)).STRUCTID, CurXSurveys(CStr(NewWellID)).SlotID)
                     End If
                     If Not selectedNode Is Nothing Then

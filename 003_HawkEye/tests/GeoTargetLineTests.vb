@@ -25,7 +25,7 @@ Public Class GeoTargetLineTests
     ''' target renumbered (both changed while another file is open), so an ID is not a place among the loaded curves or targets.
     ''' Update, at dip 25, turns the target line on its branch point and moves its plane and end cylinder to its new end, making no other. Create draws the plane on the section
     ''' with the end cylinder, which spans the line's last step as its mesh is placed. Delete from the target line's tree
-    ''' menu, the current proposal (after a line made from it and G Delete of the middle line, another made from that and the middle line deleted from the tree while another slot's plan was the proposal, reopened), makes "GC-0 Original" the proposal, and G Delete of that last line (all lines of the plan) the plan; each stands in the tree in its colour.
+    ''' menu, the current proposal (after a line made from it and G Delete of the middle line, another made from that and the middle line deleted from the tree while a plan made from the list in its slot was the proposal, reopened), makes "GC-0 Original" the proposal, and G Delete of that last line (all lines of the plan) the plan; each stands in the tree in its colour.
     ''' </summary>
     <Fact>
     Public Sub TargetLineCreatedFromThePlanIsSavedToTheFile()
@@ -124,7 +124,8 @@ Public Class GeoTargetLineTests
             Next
             ' A line made from the target line at 2500, then G Delete of the middle one: the new line branches from
             ' "GC-0 Original" now. A line made from that at 2750, then Delete TL of the middle one from the tree while a plan
-            ' in a new slot is the proposal: the last line branches from "GC-0 Original" too, and so it is read back.
+            ' made from the list in the plan's slot is the proposal: the last line branches from "GC-0 Original" too, and so it
+            ' is read back. Proposal Set back on the plan and on the last line lists the plan's lines in From Curve.
             For Each md As String In {"2500", "2750"}
                 f.rbGFromCurve.SelectedIndex = 1
                 f.rbGStartMD.Text = md
@@ -135,17 +136,17 @@ Public Class GeoTargetLineTests
             Dim middle As Integer = f.arrGCurveID(1), last As Integer = f.arrGCurveID(0)
             TargetPlanTests.RightClick(p, CurXSurveys("2").CheckBoxCurve)
             ImportTests.WithDialogs(p, Function(d)
-                                           If TypeOf d Is frmSlotEditor Then CType(d, frmSlotEditor).txtName.Text = "Gamma" : CType(d, frmSlotEditor).btnOK.PerformClick() : Return True
                                            Dim w As AddNewWellPath = TryCast(d, AddNewWellPath)
                                            If w Is Nothing Then Return False
-                                           w.txtName.Text = "Gamma" : w.radProposal.Checked = True : w.btnOK.PerformClick()
+                                           w.txtName.Text = "Gamma" : w.radProposal.Checked = True : w.cmbSlot.SelectedValue = CurXSurveys("2").SlotID : w.btnOK.PerformClick()
                                            Return True
-                                       End Function, Sub() f.mnuAddNewCurveInNewSlot.PerformClick())
+                                       End Function, Sub() f.mnuCreateCurveFromList.PerformClick())
             Dim gamma As Integer = Enumerable.Range(1, CurXSurveys.Count).Select(Function(i) CurXSurveys(i)).Single(Function(c) c.Curvename = "Gamma").Well_ID
             For Each pick In {(gamma, f.mnuProposalSet), (middle, f.mnuDeleteTL), (2, f.mnuProposalSet), (last, f.mnuProposalSetTL)}
                 TargetPlanTests.RightClick(p, CurXSurveys(CStr(pick.Item1)).CheckBoxCurve)
                 pick.Item2.PerformClick()
             Next
+            Assert.Equal({"- Select Curve -", "GC-3 Target Line", "GC-0 Original", "Plan"}, f.rbGFromCurve.Items.Cast(Of String).ToArray)
             f.OpenHawkEyeFile(file)
             f.rbGCurve.SelectedIndex = 0
             Assert.Equal({"GC-3 Target Line", "GC-0 Original"}, {f.rbGCurve.Text, f.rbGFromCurve.Text})
