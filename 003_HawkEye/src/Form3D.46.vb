@@ -271,7 +271,7 @@ Partial Public Class Form3D
                     OverwriteDataToThisCurve(NewSurveyListForm.NewCurveID, False, True)
                 End If
             End If
-            SearchSlotNode(CurProject.LastStructure, CInt(NewSurveyListForm.cmbSlot.SelectedValue))
+            SearchSlotNode(CType(NewSurveyListForm.cmbSlot.SelectedItem, DataRowView)("Struct_ID"), CInt(NewSurveyListForm.cmbSlot.SelectedValue))
             ' The slot node is expanded and the new curve is checked and loaded into the grids
             ' only when the search lands on a slot node.
             If selectedNode IsNot Nothing AndAlso selectedNode.Tag.ToString.StartsWith("SLO") Then

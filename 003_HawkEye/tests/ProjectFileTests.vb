@@ -334,20 +334,27 @@ Public Class ProjectFileTests
     End Function
 
     ''' <summary>
-    ''' The project tree filled from the file: a structure and a slot with its curves made through the tree's menus, then
-    ''' the file opened again: the field, project, structures, slots, curves and targets come back from it, and a right click
-    ''' on each kind of node gives that kind's menu.
+    ''' The project tree filled from the file: a structure and a slot with its curves made through the tree's menus, and a
+    ''' curve made from a list on Alpha's curve menu into that other structure's slot (checked there, Alpha's curves left on
+    ''' their nodes), then the file opened again: the field, project, structures, slots, curves and targets come back from it,
+    ''' and a right click on each kind of node gives that kind's menu.
     ''' </summary>
     <Fact>
     Public Sub TheTreeShowsTheFile()
         Using p As New TestProject, a As New Answers(p)
             Dim alpha As String = Open(p, "Alpha")
             AddPadB(p, a)
+            Clipboard.SetText(String.Join(vbCr, "0" & vbTab & "0" & vbTab & "0", "1000" & vbTab & "10" & vbTab & "45"))
+            a.Fill("AddNewWellPath", "btnOK", "txtName", "B-1 Listed", "cmbSlot", "B-1")
+            Dim actual As SmartItem = Find(p, "Actual", "CUR")
+            Menu(p, actual, "mnuCreateCurveFromList")
+            Assert.True(CurXSurveys(CStr(CurveID(p, "B-1 Listed"))).CheckBoxCurve.Checked)
+            Assert.Same(actual, Find(p, "Actual", "CUR"))
             p.Form.OpenHawkEyeFile(alpha)
             ExpandAll(p)
             Assert.Equal(String.Join(vbLf, "ROO Alpha.HawkEye.mdf", "  FIE Alpha", "    PRO Alpha", "      STR Alpha", "        SLO Alpha",
                                      "          CUR Actual", "          CUR Plan", "          TAL Alpha Target (5000.00)", "      STR Pad B",
-                                     "        SLO B-1", "          CUR B-1 Survey", "          CUR B-1 Plan", "        SLO Default Slot",
+                                     "        SLO B-1", "          CUR B-1 Survey", "          CUR B-1 Plan", "          CUR B-1 Listed", "        SLO Default Slot",
                                      "          CUR Actual", "          CUR Plan"), Outline(p))
             Assert.Equal({"1010"}, Column(alpha, "SELECT Easting FROM Slots WHERE Slot_Name = 'B-1' AND Northing = 2020"))
             For Each k In {New With {.Node = Find(p, "Alpha", "PRO"), .Menu = p.Form.ContextMenuForProject}, New With {.Node = Find(p, "Pad B", "STR"), .Menu = p.Form.ContextMenuForStruct},
