@@ -261,6 +261,7 @@ Partial Public Class Form3D
             ' selections.
             LoadingRTWell = True
             LT_Viewer.curJob.Initialize()
+            objWells = Nothing
             LT_Viewer.curJob.welluid = cmbWellList.SelectedValue
             LT_Viewer.curJob.wellname = cmbWellList.Text
             LT_Viewer.curJob.wellname = LT_Viewer.curJob.wellname.Trim
@@ -276,6 +277,8 @@ Partial Public Class Form3D
             ' welluid.
             WorkingRTFile = My.Application.Info.DirectoryPath & "\" & LT_Viewer.curJob.welluid & ".hawkeye.mdf"
             HawkEyeFilePath = WorkingRTFile
+            ConnectString = strSQLLocalDB & WorkingRTFile
+            SetConnectString(ConnectString)
             Dim welluid As String = cmbWellList.SelectedValue
             Dim drWell As DataRow
             drWell = LT_Viewer.WellListTable.Rows.Find(welluid)
