@@ -277,8 +277,6 @@ Partial Public Class Form3D
             ' welluid.
             WorkingRTFile = My.Application.Info.DirectoryPath & "\" & LT_Viewer.curJob.welluid & ".hawkeye.mdf"
             HawkEyeFilePath = WorkingRTFile
-            ConnectString = strSQLLocalDB & WorkingRTFile
-            SetConnectString(ConnectString)
             Dim welluid As String = cmbWellList.SelectedValue
             Dim drWell As DataRow
             drWell = LT_Viewer.WellListTable.Rows.Find(welluid)

@@ -69,7 +69,7 @@ Public Class RTJobTests
         Using j As New RTJobFixture
             For Each f In Directory.GetFiles(Path.Combine(j.Folder, "witsml"), "*.xml", SearchOption.AllDirectories).Where(Function(x) x.Contains("W-RT1"))
                 Directory.CreateDirectory(Path.GetDirectoryName(f.Replace("W-RT1", "W-RT2")))
-                File.WriteAllText(f.Replace("W-RT1", "W-RT2"), File.ReadAllText(f).Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H").Replace(">2.5<", ">3.5<"))
+                File.WriteAllText(f.Replace("W-RT1", "W-RT2"), File.ReadAllText(f).Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H").Replace(">2.5<", ">3.5<").Replace(">MWD<", ">MWD 2<"))
             Next
             Dim signIn As String = Path.Combine(j.Folder, "signin.json"), json As String = File.ReadAllText(signIn)
             File.WriteAllText(signIn, json.Replace("}]}]", "}," & json.Split({"""jobs"":["}, StringSplitOptions.None)(1).Replace("]}]", "").Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H") & "]}]"))
@@ -96,7 +96,7 @@ Public Class RTJobTests
                     LT_Viewer.StopTimer1Thread() : LT_Viewer.StopTimersForMessages()
                     j.Form.ThreadTraj.Join() : If j.Form.ThreadTime IsNot Nothing Then j.Form.ThreadTime.Join()
                     Dim name As String = If(well = "W-RT1", "Rtload 1H", "Rtload 2H"), inc As String = If(well = "W-RT1", "2.5", "3.5")
-                    Assert.Equal({well & ".hawkeye.mdf", "WITSML", "WITSML", name, name, "MWD"}, Texts(j.Form.SmartTreeView1.Items).Take(6))
+                    Assert.Equal({well & ".hawkeye.mdf", "WITSML", "WITSML", name, name, If(well = "W-RT1", "MWD", "MWD 2")}, Texts(j.Form.SmartTreeView1.Items).Take(6))
                     Assert.Equal({"0|0|0", "1000|" & inc & "|45", "2000|10|50"}, Rows(ConnectString, "SELECT MD, Inc, AZIMUTH FROM SURVEYS WHERE Well_ID = 1 ORDER BY MD"))
                 Next
             Finally
