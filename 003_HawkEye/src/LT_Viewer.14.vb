@@ -236,7 +236,6 @@ Partial Module LT_Viewer
         File.Copy(DefaultRTPath, WorkingRTFile, True)
 
         ConnectString = strSQLLocalDB & WorkingRTFile
-        frm3D.SetConnectString(ConnectString)
         Dim mode As String = "WITSML"
         Dim intdatum As Integer = 0
         Dim Datum As Integer
