@@ -84,12 +84,12 @@ Partial Public Class Form3D
                         Adapter.Connection = ToDBConnection
                         Adapter.Update(dest)
                         Maps(Src.TableName) = pairs.ToDictionary(Function(p) p.Key, Function(p) p.Value(Key))
-                        Later.Add(Sub()
-                                      For Each n As DataRow In dest.Rows
-                                          Link(n, late)
-                                      Next
-                                      Adapter.Update(dest)
-                                  End Sub)
+                        If late.Length > 0 Then Later.Add(Sub()
+                                                              For Each n As DataRow In dest.Rows
+                                                                  Link(n, late)
+                                                              Next
+                                                              Adapter.Update(dest)
+                                                          End Sub)
                     End Sub
         Dim ds As New Dataset_Target
         Merge(ds.WinField, New Dataset_TargetTableAdapters.WinFieldTableAdapter, "Field_ID", {})
