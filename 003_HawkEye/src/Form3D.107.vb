@@ -56,7 +56,7 @@ Partial Public Class Form3D
     End Sub
 
     ''' <summary>
-    ''' Adds every field, project, structure, slot, well path, survey, target and formation of strFromDB to
+    ''' Adds every field, project, structure, slot, well path, survey, target, formation and casing of strFromDB to
     ''' strToDB under new IDs. NewProjid and NewFieldID are the IDs of the last project and field added.
     ''' </summary>
     Private Sub MergeHawkEyeDataFile(ByRef NewProjid As Integer, ByRef NewFieldID As Integer)
@@ -103,6 +103,7 @@ Partial Public Class Form3D
         Merge(ds.TARGPOLY, New Dataset_TargetTableAdapters.TARGPOLYTableAdapter, "POLY ID", {"TARG ID=TARGETS"})
         Merge(ds.tblStructFormation, New Dataset_TargetTableAdapters.tblStructFormationTableAdapter, "FormID", {"Struct_ID=Struct"})
         Merge(ds.tblWellpathFormation, New Dataset_TargetTableAdapters.tblWellpathFormationTableAdapter, "FormID", {"Struct_ID=survinfo"})
+        Merge(ds.tblWellPathCasing, New Dataset_TargetTableAdapters.tblWellPathCasingTableAdapter, "CasingID", {"Well_ID=survinfo"})
         Later.ForEach(Sub(a) a())
         If Maps("tblProjects").Count > 0 Then NewProjid = Maps("tblProjects").Values.Last
         If Maps("WinField").Count > 0 Then NewFieldID = Maps("WinField").Values.Last

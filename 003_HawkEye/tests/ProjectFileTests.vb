@@ -203,7 +203,7 @@ Public Class ProjectFileTests
     ''' Merge from the File menu: the fields and projects of a second file are added to the open one and shown; the merged
     ''' project, never opened, offers only Delete This Project on its menu, which takes it out of the file. Merged again, it
     ''' opens from the tree on its own structure and slot (their IDs in the second file are the open project's), with the
-    ''' formations of its well and structure, and its target line and target on its own plan.
+    ''' formations of its well and structure, its well's casing, and its target line and target on its own plan.
     ''' </summary>
     <Fact>
     Public Sub MergeASecondProjectFile()
@@ -212,9 +212,10 @@ Public Class ProjectFileTests
             Using con As New Data.SqlClient.SqlConnection(ConnectString), cmd As New Data.SqlClient.SqlCommand("INSERT INTO tblWellpathFormation (Struct_ID, Name, [Top], Bottom) SELECT MIN(Well_ID), 'Chalk', 100, 200 FROM survinfo", con)
                 con.Open() : cmd.ExecuteNonQuery()
                 cmd.CommandText = "INSERT INTO tblStructFormation (Struct_ID, Name, [Top], Bottom) SELECT MIN(Struct_ID), 'Clay', 0, 100 FROM Struct" : cmd.ExecuteNonQuery()
+                cmd.CommandText = "INSERT INTO tblWellPathCasing (Well_ID, Size, [Top Depth], [Set Depth]) SELECT MIN(Well_ID), '13 3/8', 0, 600 FROM survinfo" : cmd.ExecuteNonQuery()
             End Using
             Dim alpha As String = Open(p, "Alpha")
-            Using con As New Data.SqlClient.SqlConnection(strSQLLocalDB & beta), cmd As New Data.SqlClient.SqlCommand("INSERT INTO survinfo (Slot_ID, Wellpath_NAME, SurveyType, parent_well_id, int2) SELECT Slot_ID, 'GC-0 Original', 'GCURVE', Well_ID, Well_ID FROM survinfo WHERE SurveyType = 'PROPOSAL'; UPDATE TARGETS SET Field10 = (SELECT Well_ID FROM survinfo WHERE SurveyType = 'PROPOSAL')", con)
+            Using con As New Data.SqlClient.SqlConnection(strSQLLocalDB & beta), cmd As New Data.SqlClient.SqlCommand("INSERT INTO survinfo (Slot_ID, Wellpath_NAME, SurveyType, AutoCadColor, parent_well_id, int2) SELECT Slot_ID, 'GC-0 Original', 'GCURVE', AutoCadColor, Well_ID, Well_ID FROM survinfo WHERE SurveyType = 'PROPOSAL'; UPDATE TARGETS SET Field10 = (SELECT Well_ID FROM survinfo WHERE SurveyType = 'PROPOSAL')", con)
                 con.Open() : cmd.ExecuteNonQuery()
             End Using
             a.File(beta)
@@ -237,6 +238,7 @@ Public Class ProjectFileTests
             Assert.Equal({slot, slot}, {CStr(CurProject.LastDrillingSite), Column(alpha, "SELECT s.Slot_Reference FROM Struct s JOIN tblProjects p ON p.LastStructure = s.Struct_ID WHERE p.Project_Name = 'Beta'").Single})
             Assert.Equal({"Clay"}, Column(alpha, "SELECT f.Name FROM tblStructFormation f JOIN tblProjects p ON p.LastStructure = f.Struct_ID WHERE p.Project_Name = 'Beta'"))
             Assert.Equal("Chalk", Lithology_Data.GetFormation(150, 0, 0))
+            Assert.Equal({"13 3/8"}, Enumerable.Range(1, curXCasings.Count).Select(Function(i) curXCasings(i).CasingSizes).Where(Function(c) c <> "").ToArray)
             Assert.Equal({"0", "0"}, Column(alpha, "SELECT w.int2 - w.parent_well_id FROM survinfo w JOIN tblProjects p ON p.LastDrillingSite = w.Slot_ID WHERE p.Project_Name = 'Beta' AND w.SurveyType = 'GCURVE' UNION ALL " &
                                            "SELECT t.Field10 - w.Well_ID FROM TARGETS t JOIN survinfo w ON w.Slot_ID = t.SLOT_Assigned JOIN tblProjects p ON p.LastDrillingSite = w.Slot_ID WHERE p.Project_Name = 'Beta' AND w.SurveyType = 'PROPOSAL'"))
             Assert.True(a.AllUsed)

@@ -1224,6 +1224,29 @@ CREATE TABLE [dbo].[tblWellpathFormation] (
 );
 GO
 
+CREATE TABLE [dbo].[tblWellPathCasing] (
+    [CasingID] INT IDENTITY(1,1) NOT NULL,
+    [Well_ID] INT NULL,
+    [JobID] NVARCHAR(MAX) NULL,
+    [Size] NVARCHAR(MAX) NULL,
+    [Weight] FLOAT NULL,
+    [ID] FLOAT NULL,
+    [OD] FLOAT NULL,
+    [ID mm] FLOAT NULL,
+    [OD mm] FLOAT NULL,
+    [Weight Kg/m] FLOAT NULL,
+    [Top Depth] FLOAT NULL,
+    [Set Depth] FLOAT NULL,
+    [Color] INT NULL,
+    [Depth_Flag] INT NULL,
+    [Comment] NVARCHAR(MAX) NULL,
+    [extra_data] NVARCHAR(MAX) NULL,
+    [assembly_id] NVARCHAR(MAX) NULL,
+    [Run_After_BHA_No] INT NULL,
+    CONSTRAINT [PK_tblWellPathCasing] PRIMARY KEY ([CasingID])
+);
+GO
+
 
 -- Database: iscwsa -- ISCWSA.mdf beside HawkEye.exe and in InstallFiles (conToIPM, ISCWSADataSet)
 SET NOCOUNT ON;
