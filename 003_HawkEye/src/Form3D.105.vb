@@ -238,6 +238,7 @@ Partial Public Class Form3D
             SaveSetting(strAppName, "Magnetics", "strMagFile", strMagFile)
             SaveSetting(strAppName, "Form3DSettings", "Winsurv2FilePath", Winsurv2FilePath)
             If intViewer = TypeUsage.Field AndAlso HawkEyeFilePath <> "" Then SaveSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath", HawkEyeFilePath)
+            If intViewer = TypeUsage.Field AndAlso CurProject IsNot Nothing Then SaveSetting(strAppName, "Form3DSettings", "WinSURV3DOpenNode", CurProject.FieldID & "|" & CurProject.Project_ID)
             SaveSetting(strAppName, "Form3DSettings", "strRecentFiles", String.Join("|", OpenedHawkeyeFiles.Cast(Of Object).Select(Function(o) CStr(o))))
             SaveSetting(strAppName, "Form3DSettings", "strRecentProjects", String.Join("|", OpenedProjects.Cast(Of Object).Select(Function(o) CStr(o))))
             If WindowState = FormWindowState.Normal Then SaveSetting(strAppName, "Form3DSettings", "SplitContainer1Dis", CStr(SplitContainer1.SplitterDistance))

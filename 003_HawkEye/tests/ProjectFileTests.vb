@@ -615,8 +615,9 @@ Public Class ProjectFileTests
 
     ''' <summary>
     ''' Save and exit from the File menu: the settings and the open project's view are kept, and the next start reads them
-    ''' back: the file to open, the recent files and projects, the autosave interval; the file keeps the reference slot. A name
-    ''' left unvalidated in the edit panel of the file open before is written into no target of this one.
+    ''' back: the file to open and the project open in it (Beta, merged in), the recent files and projects, the autosave
+    ''' interval; the file keeps the reference slot. A name left unvalidated in the edit panel of the file open before is
+    ''' written into no target of this one.
     ''' </summary>
     <Fact>
     Public Sub SaveAndExitThenStartAgain()
@@ -629,6 +630,10 @@ Public Class ProjectFileTests
             AddPadB(p, a)
             ExpandAll(p)
             Menu(p, Find(p, "B-1", "SLO"), "mnuSetReferenceSlot")
+            a.File(beta)
+            p.Form.MergeHawkeyeDatabases.PerformClick()
+            Expand(Find(p, "Beta", "FIE"))
+            Expand(Find(p, "Beta", "PRO"))
             p.Form.AutoSaveMinutes = 20
             Assert.NotEqual(IntPtr.Zero, p.Form.Handle)                 ' the main window is up, and its sort read, as after the start
             p.Form.strSortSlot = GetSetting(strAppName, "Form3DSettings", "strSortSlot", "Name")
@@ -640,7 +645,7 @@ Public Class ProjectFileTests
                                            End Sub
             p.Form.Saveandexit.PerformClick()
             Assert.True(closing)
-            Assert.Equal("Alpha Target", p.Form.XTARGETS(1).TargetInfo.NAME)  ' Mono's close validates every box, not the hidden panel's
+            Assert.Equal("Beta Target", p.Form.XTARGETS(1).TargetInfo.NAME)  ' Mono's close validates every box, not the hidden panel's
             HawkEyeFilePath = ""
             Using f As New Form3D
                 Run(f, "GetSavedSettings")
@@ -648,10 +653,14 @@ Public Class ProjectFileTests
                 Run(f, "GetGeneralSettings")
                 Assert.Equal(alpha, HawkEyeFilePath)
                 Assert.Equal({alpha, beta}, f.rbRecentFiles.DropDownItems.Cast(Of ToolStripItem).Take(2).Select(Function(i) i.Text).ToArray)
-                Assert.Equal({"Alpha", "Beta"}, f.rbRecentProjects.DropDownItems.Cast(Of ToolStripItem).Take(2).Select(Function(i) i.Text).ToArray)
+                Assert.Equal({"Beta", "Alpha"}, f.rbRecentProjects.DropDownItems.Cast(Of ToolStripItem).Take(2).Select(Function(i) i.Text).ToArray)
                 Assert.Equal(20, f.AutoSaveMinutes)
+                p.Form.WinSURV3DOpenNode = f.WinSURV3DOpenNode
             End Using
-            Assert.Equal({"3"}, Column(alpha, "SELECT LastDrillingSite FROM tblProjects"))
+            p.Form.ProcessInputFormatChanged(True, "")                  ' the start opens the file on the project read
+            Assert.Equal("Beta", CurProject.Project_Name)
+            SaveSetting(strAppName, "Form3DSettings", "WinSURV3DOpenNode", "~|~")   ' as never saved, for the starts of the next tests
+            Assert.Equal({"3"}, Column(alpha, "SELECT LastDrillingSite FROM tblProjects WHERE Project_Name = 'Alpha'"))
         End Using
     End Sub
 
