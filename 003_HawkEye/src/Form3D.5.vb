@@ -166,6 +166,10 @@ Partial Public Class Form3D
             'one time disable or enable
             rbRTTab.Visible = True
             pnlListOfWells.Visible = True
+            cmbWellList.DataSource = LT_Viewer.WellListTable
+            cmbWellList.DisplayMember = "wellname"
+            cmbWellList.ValueMember = "welluid"
+            cmbWellList.SelectedValue = LT_Viewer.curJob.welluid
             pnlSortSlots.Visible = False
             pnlListOfWells.Top = 5
             pnlMessage.Visible = True

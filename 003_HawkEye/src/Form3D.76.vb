@@ -261,6 +261,7 @@ Partial Public Class Form3D
             ' selections.
             LoadingRTWell = True
             LT_Viewer.curJob.Initialize()
+            objWells = Nothing
             LT_Viewer.curJob.welluid = cmbWellList.SelectedValue
             LT_Viewer.curJob.wellname = cmbWellList.Text
             LT_Viewer.curJob.wellname = LT_Viewer.curJob.wellname.Trim

@@ -236,6 +236,8 @@ Partial Module LT_Viewer
         File.Copy(DefaultRTPath, WorkingRTFile, True)
 
         ConnectString = strSQLLocalDB & WorkingRTFile
+        frm3D.SetConnectString(ConnectString)
+        frm3D.DataSet_Target.TARGETS.Clear()
         Dim mode As String = "WITSML"
         Dim intdatum As Integer = 0
         Dim Datum As Integer

@@ -60,11 +60,19 @@ Public Class RTJobTests
     ''' <summary>
     ''' Job 55: a job signed in on the web page is loaded as the RT viewer's start loads it: the working file made from
     ''' the template holds the store's well, its trajectory's stations, target, formation and casing, the tree shows
-    ''' them, and the server keeps the job's UniqueJob and JobData rows with its wellbore and time log.
+    ''' them, and the server keeps the job's UniqueJob and JobData rows with its wellbore and time log. The RT setup
+    ''' gives the Project tab's well list the user's jobs at the one loaded; choosing the user's second job (well
+    ''' W-RT2 of the store) loads it into its own working file, and choosing the first again opens its file as it was.
     ''' </summary>
     <Fact>
     Public Sub JobLoadsFromTheStoreAndTheServer()
         Using j As New RTJobFixture
+            For Each f In Directory.GetFiles(Path.Combine(j.Folder, "witsml"), "*.xml", SearchOption.AllDirectories).Where(Function(x) x.Contains("W-RT1"))
+                Directory.CreateDirectory(Path.GetDirectoryName(f.Replace("W-RT1", "W-RT2")))
+                File.WriteAllText(f.Replace("W-RT1", "W-RT2"), File.ReadAllText(f).Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H").Replace(">2.5<", ">3.5<").Replace(">MWD<", ">MWD 2<"))
+            Next
+            Dim signIn As String = Path.Combine(j.Folder, "signin.json"), json As String = File.ReadAllText(signIn)
+            File.WriteAllText(signIn, json.Replace("}]}]", "}," & json.Split({"""jobs"":["}, StringSplitOptions.None)(1).Replace("]}]", "").Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H") & "]}]"))
             Assert.Equal("", j.SignIn("dd1", "secret"))
             Assert.True(LT_Viewer.ConnectedToWITSML AndAlso LT_Viewer.ConnectedToSQL)
             Assert.True(j.Load())
@@ -76,6 +84,32 @@ Public Class RTJobTests
             Assert.Equal({"0|1500|9.625"}, Rows(ConnectString, "SELECT [Top Depth], [Set Depth], OD FROM tblWellPathCasing WHERE Well_ID = 1"))
             Assert.Equal({"W-RT1"}, Rows(RTConnect, "SELECT Job FROM UniqueJob WHERE Company = '7'"))
             Assert.Equal({"B-RT1|L-TIME"}, Rows(RTConnect, "SELECT workingWbUID, WorkingTimeLog FROM JobData"))
+            blnForm3DLoading = True                                               ' as Form3D_Load runs the setup
+            j.Form.RunCriticalSetupForHawkEyeRT()
+            LT_Viewer.TestThread.Join()
+            Dim working As String = WorkingRTFile
+            blnForm3DLoading = False                                              ' as the form's Load leaves it
+            Try
+                Assert.Equal({"W-RT1|Rtload 1H", "W-RT2|Rtload 2H"}, j.Form.cmbWellList.Items.Cast(Of Data.DataRowView).Select(Function(r) r("welluid") & "|" & r("wellname")))
+                Assert.Equal("W-RT1", j.Form.cmbWellList.SelectedValue)
+                For Each well As String In {"W-RT2", "W-RT1"}
+                    j.Form.cmbWellList.SelectedValue = well
+                    LT_Viewer.StopTimer1Thread() : LT_Viewer.StopTimersForMessages()
+                    j.Form.ThreadTraj.Join() : If j.Form.ThreadTime IsNot Nothing Then j.Form.ThreadTime.Join()
+                    Dim name As String = If(well = "W-RT1", "Rtload 1H", "Rtload 2H"), inc As String = If(well = "W-RT1", "2.5", "3.5")
+                    Assert.Equal({well & ".hawkeye.mdf", "WITSML", "WITSML", name, name, If(well = "W-RT1", "MWD", "MWD 2"), "Landing (5000.00)"},
+                                 Texts(j.Form.SmartTreeView1.Items).Where(Function(t) Not t.StartsWith("Shade - ")))     ' the copy the RT poll draws of the store's trajectory
+                    Assert.Equal({"0|0|0", "1000|" & inc & "|45", "2000|10|50"}, Rows(ConnectString, "SELECT MD, Inc, AZIMUTH FROM SURVEYS WHERE Well_ID = 1 ORDER BY MD"))
+                    Assert.Equal({"Landing|5000"}, Rows(ConnectString, "SELECT Name, TVD FROM TARGETS"))
+                    Assert.Equal({"Austin Chalk|4500|4700"}, Rows(ConnectString, "SELECT Name, [Top], Bottom FROM tblWellpathFormation WHERE Struct_ID = 1"))
+                    Assert.Equal({"0|1500|9.625"}, Rows(ConnectString, "SELECT [Top Depth], [Set Depth], OD FROM tblWellPathCasing WHERE Well_ID = 1"))
+                Next
+            Finally
+                blnForm3DLoading = True
+                j.Form.cmbWellList.DataSource = Nothing                               ' the jobs' table outlives this form, as it does not in the program
+                File.Delete(working.Replace("W-RT1", "W-RT2"))
+                If Directory.Exists(LT_Viewer.FolderRTJob.Replace("W-RT1", "W-RT2")) Then Directory.Delete(LT_Viewer.FolderRTJob.Replace("W-RT1", "W-RT2"), True)
+            End Try
         End Using
     End Sub
 
