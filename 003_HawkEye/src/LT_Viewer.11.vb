@@ -578,6 +578,8 @@ Partial Module LT_Viewer
             ' when none is stored.
             Dim comp As String = GetSetting(strAppName, "CompanySettings", "Lastname", "Valnelin")
 
+            ' The log files of an earlier job go with their templates and scales; the viewer makes them again for this job.
+            WF.Clear()
             InitLoggerScreen(comp)
 
             If checkTimingAll Then GetInterval("InitLoggerScreen", t1, mess1)

@@ -190,7 +190,8 @@ Public Class RTLiveTests
     ''' hold them (at this first load the viewer is made before the rows, older than the live window, map the log's
     ''' columns), and the viewer lists a readout for each mapped channel (the log's DEPT as the hole depth). RT Log shows
     ''' on the Home ribbon where the RT start puts it, clear of the ribbon's minimize button. A row that reaches the store
-    ''' while it is open is appended by the live loop and stays when RT Log is clicked again.
+    ''' while it is open is appended by the live loop and stays when RT Log is clicked again. A job loaded again (as a well
+    ''' chosen in the Project tab's list is loaded) shows its rows on scales that hold them, not the earlier load's.
     ''' </summary>
     <Fact>
     Public Sub RTLogShowsTheJobsLogInTheLogViewer()
@@ -213,6 +214,16 @@ Public Class RTLiveTests
                 ThreadTick()
                 RTJobFixture.ClickPlaced(j.Form.rbRTLog)
                 Assert.Equal({2155.5, 2156}, HawkeyeLog.CurrentDataFile.CurveData(track(0).RTLogCurveInfo).LASCurveData.Skip(11).Select(Function(p) CDbl(p.Value)))
+            End Using
+            Feed(j, False, "-1,2156.5,2156.5,40,93")
+            j.Form.CreateThreadForTimeLog()
+            j.Form.ThreadTime.Join()
+            Assert.True(j.Load())
+            j.Form.ThreadObjWells.Join()
+            RTJobFixture.ClickPlaced(j.Form.rbRTLog)
+            Using LoggerScreen
+                Dim wob = HawkeyeLog.CurrentLogDefinition.TracksCollection(1).LogTrackSettings.Single(Function(s) s.Mnemonic = "WOB")
+                Assert.Equal("20|40", wob.Leftval & "|" & wob.RightVal)
             End Using
         End Using
     End Sub
