@@ -273,6 +273,8 @@ Partial Public Class Form3D
 
             LT_Viewer.frm3D.OpenfrmProgress("Please wait while loading data for the job """ & LT_Viewer.curJob.wellname & """", True)
 
+            ' The open well's view is kept in its own file before the next well's file is named.
+            UpdateSettingsForProjectNode(False)
             ' Each well has its own working database in the application folder, named by its
             ' welluid.
             WorkingRTFile = My.Application.Info.DirectoryPath & "\" & LT_Viewer.curJob.welluid & ".hawkeye.mdf"
@@ -302,7 +304,7 @@ Partial Public Class Form3D
                 LT_Viewer.LoadCriticalDataForJob(LT_Viewer.curJob.welluid, errDesc, False)
             End If
 
-            ProcessInputFormat(2, True, "", True)
+            ProcessInputFormat(2, True, "", False)
 
             LT_Viewer.frm3D.OpenfrmProgress("Please wait while loading data for the job """ & LT_Viewer.curJob.wellname & """", True)
 

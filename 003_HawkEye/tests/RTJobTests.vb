@@ -93,6 +93,8 @@ Public Class RTJobTests
                 Assert.Equal({"W-RT1|Rtload 1H", "W-RT2|Rtload 2H"}, j.Form.cmbWellList.Items.Cast(Of Data.DataRowView).Select(Function(r) r("welluid") & "|" & r("wellname")))
                 Assert.Equal("W-RT1", j.Form.cmbWellList.SelectedValue)
                 For Each well As String In {"W-RT2", "W-RT1"}
+                    Dim before As String = ConnectString, radius As Single = If(well = "W-RT1", 321, 123)
+                    sngRadius = radius
                     j.Form.cmbWellList.SelectedValue = well
                     LT_Viewer.StopTimer1Thread() : LT_Viewer.StopTimersForMessages()
                     j.Form.ThreadTraj.Join() : If j.Form.ThreadTime IsNot Nothing Then j.Form.ThreadTime.Join()
@@ -101,9 +103,11 @@ Public Class RTJobTests
                                  Texts(j.Form.SmartTreeView1.Items).Where(Function(t) Not t.StartsWith("Shade - ")))     ' the copy the RT poll draws of the store's trajectory
                     Assert.Equal({"0|0|0", "1000|" & inc & "|45", "2000|10|50"}, Rows(ConnectString, "SELECT MD, Inc, AZIMUTH FROM SURVEYS WHERE Well_ID = 1 ORDER BY MD"))
                     Assert.Equal({"Landing|5000"}, Rows(ConnectString, "SELECT Name, TVD FROM TARGETS"))
+                    Assert.Equal(CStr(radius), Rows(before, "SELECT CameraSetup FROM WinSURV3DSettings").Single.Split("|"c)(8))   ' the view left is kept in its own well's file
                     Assert.Equal({"Austin Chalk|4500|4700"}, Rows(ConnectString, "SELECT Name, [Top], Bottom FROM tblWellpathFormation WHERE Struct_ID = 1"))
                     Assert.Equal({"0|1500|9.625"}, Rows(ConnectString, "SELECT [Top Depth], [Set Depth], OD FROM tblWellPathCasing WHERE Well_ID = 1"))
                 Next
+                Assert.Equal(123, sngRadius)                                           ' W-RT1's view as it was left
             Finally
                 blnForm3DLoading = True
                 j.Form.cmbWellList.DataSource = Nothing                               ' the jobs' table outlives this form, as it does not in the program
