@@ -74,6 +74,8 @@ Partial Public Class Form3D
                         Dim dest As DataTable = Src.Clone, pairs As New List(Of KeyValuePair(Of Object, DataRow)), tmp As Integer = -1
                         Dim late() As String = Refs.Where(Function(ref) Not Maps.ContainsKey(ref.Split("="c)(1))).ToArray
                         For Each r As DataRow In Src.Rows
+                            ' A well's row (survey, formation, casing) whose well is not in the file (its curve deleted, its project exported away) stays behind.
+                            If Refs.Length > 0 AndAlso Refs(0).EndsWith("=survinfo") AndAlso Not Maps("survinfo").ContainsKey(r(Refs(0).Split("="c)(0))) Then Continue For
                             Dim n As DataRow = dest.NewRow
                             n.ItemArray = r.ItemArray
                             Link(n, Refs.Except(late))

@@ -217,12 +217,15 @@ Public Class ProjectFileTests
             Dim alpha As String = Open(p, "Alpha")
             Using con As New Data.SqlClient.SqlConnection(strSQLLocalDB & beta), cmd As New Data.SqlClient.SqlCommand("INSERT INTO survinfo (Slot_ID, Wellpath_NAME, SurveyType, AutoCadColor, parent_well_id, int2) SELECT Slot_ID, 'GC-0 Original', 'GCURVE', AutoCadColor, Well_ID, Well_ID FROM survinfo WHERE SurveyType = 'PROPOSAL'; UPDATE TARGETS SET Field10 = (SELECT Well_ID FROM survinfo WHERE SurveyType = 'PROPOSAL')", con)
                 con.Open() : cmd.ExecuteNonQuery()
+                ' The casing of a deleted curve stays behind, not on the merged well that takes its old ID.
+                cmd.CommandText = "INSERT INTO tblWellPathCasing (Well_ID, Size, [Top Depth], [Set Depth]) SELECT MAX(Well_ID) + 1, '7', 0, 900 FROM survinfo" : cmd.ExecuteNonQuery()
             End Using
             a.File(beta)
             p.Form.MergeHawkeyeDatabases.PerformClick()
             Assert.Equal({"1 project(s) merged into the current file."}, p.Shown.Select(Function(s) s.Substring(s.IndexOf(":") + 2)).ToArray)
             Assert.Equal({"Alpha", "Beta"}, Column(alpha, "SELECT Project_Name FROM tblProjects ORDER BY Project_Name"))
             Assert.Equal({"Alpha", "Beta"}, Column(alpha, "SELECT Field_Name FROM WinField ORDER BY Field_Name"))
+            Assert.Equal({"13 3/8"}, Column(alpha, "SELECT Size FROM tblWellPathCasing"))
             Assert.Equal({"Alpha", "Beta"}, p.Root.Items.Cast(Of SmartItem).Select(Function(n) n.Text).OrderBy(Function(t) t).ToArray)
             p.Answer = "Yes"
             Expand(Find(p, "Beta", "FIE"))
