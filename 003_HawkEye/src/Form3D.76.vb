@@ -262,6 +262,7 @@ Partial Public Class Form3D
             LoadingRTWell = True
             LT_Viewer.curJob.Initialize()
             objWells = Nothing
+            LT_Viewer.LatestValidDateTime = DefaultDate        ' the readouts take this well's last row, also one older than the previous well's
             LT_Viewer.curJob.welluid = cmbWellList.SelectedValue
             LT_Viewer.curJob.wellname = cmbWellList.Text
             LT_Viewer.curJob.wellname = LT_Viewer.curJob.wellname.Trim

@@ -62,14 +62,14 @@ Public Class RTJobTests
     ''' the template holds the store's well, its trajectory's stations, target, formation and casing, the tree shows
     ''' them, and the server keeps the job's UniqueJob and JobData rows with its wellbore and time log. The RT setup
     ''' gives the Project tab's well list the user's jobs at the one loaded; choosing the user's second job (well
-    ''' W-RT2 of the store) loads it into its own working file, and choosing the first again opens its file as it was.
+    ''' W-RT2 of the store) loads it into its own working file, its readouts on its time log's last row, and choosing the first again opens its file as it was.
     ''' </summary>
     <Fact>
     Public Sub JobLoadsFromTheStoreAndTheServer()
         Using j As New RTJobFixture
             For Each f In Directory.GetFiles(Path.Combine(j.Folder, "witsml"), "*.xml", SearchOption.AllDirectories).Where(Function(x) x.Contains("W-RT1"))
                 Directory.CreateDirectory(Path.GetDirectoryName(f.Replace("W-RT1", "W-RT2")))
-                File.WriteAllText(f.Replace("W-RT1", "W-RT2"), File.ReadAllText(f).Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H").Replace(">2.5<", ">3.5<").Replace(">MWD<", ">MWD 2<"))
+                File.WriteAllText(f.Replace("W-RT1", "W-RT2"), File.ReadAllText(f).Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H").Replace(">2.5<", ">3.5<").Replace(">MWD<", ">MWD 2<").Replace(",1991,", ",2991,"))
             Next
             Dim signIn As String = Path.Combine(j.Folder, "signin.json"), json As String = File.ReadAllText(signIn)
             File.WriteAllText(signIn, json.Replace("}]}]", "}," & json.Split({"""jobs"":["}, StringSplitOptions.None)(1).Replace("]}]", "").Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H") & "]}]"))
@@ -84,6 +84,13 @@ Public Class RTJobTests
             Assert.Equal({"0|1500|9.625"}, Rows(ConnectString, "SELECT [Top Depth], [Set Depth], OD FROM tblWellPathCasing WHERE Well_ID = 1"))
             Assert.Equal({"W-RT1"}, Rows(RTConnect, "SELECT Job FROM UniqueJob WHERE Company = '7'"))
             Assert.Equal({"B-RT1|L-TIME"}, Rows(RTConnect, "SELECT workingWbUID, WorkingTimeLog FROM JobData"))
+            Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("UPDATE tblLogMaster SET strCurveInfos = @Infos; INSERT INTO UniqueJob (ID, Company, Job) VALUES (@ID, '7', 'W-RT2'); " &
+                    "INSERT INTO tblLogMaster (ID, wbUID, LogUID, usingUID, strCurveInfos) VALUES (@ID, 'B-RT1', 'L-TIME', 0, @Infos)", con)    ' both jobs' time log channels mapped
+                cmd.Parameters.AddWithValue("@ID", Guid.NewGuid)
+                cmd.Parameters.AddWithValue("@Infos", "`TIME|`DEPT|`BDEP")
+                con.Open()
+                cmd.ExecuteNonQuery()
+            End Using
             blnForm3DLoading = True                                               ' as Form3D_Load runs the setup
             j.Form.RunCriticalSetupForHawkEyeRT()
             LT_Viewer.TestThread.Join()
@@ -103,6 +110,8 @@ Public Class RTJobTests
                     Assert.Equal({"Landing|5000"}, Rows(ConnectString, "SELECT Name, TVD FROM TARGETS"))
                     Assert.Equal({"Austin Chalk|4500|4700"}, Rows(ConnectString, "SELECT Name, [Top], Bottom FROM tblWellpathFormation WHERE Struct_ID = 1"))
                     Assert.Equal({"0|1500|9.625"}, Rows(ConnectString, "SELECT [Top Depth], [Set Depth], OD FROM tblWellPathCasing WHERE Well_ID = 1"))
+                    NavLiveTests.Tick(j.Form.Timer12)
+                    Assert.Equal(If(well = "W-RT1", "1991.00", "2991.00"), j.Form.txtHoleDepth2.Text)             ' its last row, as old as the other well's
                 Next
             Finally
                 blnForm3DLoading = True
