@@ -262,6 +262,9 @@ Partial Public Class Form3D
             LoadingRTWell = True
             LT_Viewer.curJob.Initialize()
             objWells = Nothing
+            ' The new well's time log is mapped again and its rows shown from the first, as at the start.
+            LT_Viewer.NeedBuilLogCurveInfos = True
+            LT_Viewer.LatestValidDateTime = DefaultDate
             LT_Viewer.curJob.welluid = cmbWellList.SelectedValue
             LT_Viewer.curJob.wellname = cmbWellList.Text
             LT_Viewer.curJob.wellname = LT_Viewer.curJob.wellname.Trim

@@ -53,12 +53,13 @@ Friend NotInheritable Class RTJobFixture
 
     Public Sub New(Optional ByVal Viewer As TypeUsage = TypeUsage.RTViewer)
         Directory.CreateDirectory(Folder)
-        ' The time log's channel mapping (made again from the first rows read) and the last row's time shown as at the program's
-        ' start (an earlier job's mapping is kept where a new one has no channel, and a row no newer than the last shown is not shown).
+        ' The time log's channel mapping (made again from the first rows read), the company's log templates (read once) and the
+        ' last row's time shown as at the program's start (an earlier job's mapping is kept where a new one has no channel, and a row no newer than the last shown is not shown).
         LT_Viewer.TS = Nothing
         LT_Viewer.NeedBuilLogCurveInfos = True
         LT_Viewer.arrTimeIndex = Nothing
         LT_Viewer.LatestValidDateTime = DefaultDate
+        LT_Viewer.tableLogTemplates = Nothing
         GeneralModule.ApplicationPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar)
         DefaultRTPath = Path.Combine(GeneralModule.ApplicationPath, "Database", "Standard.hawkeye")
         Sql = SqlServer.Server.Start(0, Path.Combine(Folder, "sql"))

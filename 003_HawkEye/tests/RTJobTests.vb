@@ -69,12 +69,20 @@ Public Class RTJobTests
         Using j As New RTJobFixture
             For Each f In Directory.GetFiles(Path.Combine(j.Folder, "witsml"), "*.xml", SearchOption.AllDirectories).Where(Function(x) x.Contains("W-RT1"))
                 Directory.CreateDirectory(Path.GetDirectoryName(f.Replace("W-RT1", "W-RT2")))
-                File.WriteAllText(f.Replace("W-RT1", "W-RT2"), File.ReadAllText(f).Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H").Replace(">2.5<", ">3.5<").Replace(">MWD<", ">MWD 2<"))
+                File.WriteAllText(f.Replace("W-RT1", "W-RT2"), File.ReadAllText(f).Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H").Replace(">2.5<", ">3.5<").Replace(">MWD<", ">MWD 2<").Replace(",1991,", ",2991,"))
+            Next
+            For Each f In Directory.GetFiles(Path.Combine(j.Folder, "witsml", "log"), "*.xml", SearchOption.AllDirectories)     ' both logs' last row at one time, of now
+                File.WriteAllText(f, File.ReadAllText(f).Replace("2024-05-01T10:00:05.000Z", Format(Date.UtcNow.AddSeconds(-20), "yyyy-MM-ddTHH:mm:ss.000Z")))
             Next
             Dim signIn As String = Path.Combine(j.Folder, "signin.json"), json As String = File.ReadAllText(signIn)
             File.WriteAllText(signIn, json.Replace("}]}]", "}," & json.Split({"""jobs"":["}, StringSplitOptions.None)(1).Replace("]}]", "").Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H") & "]}]"))
             Assert.Equal("", j.SignIn("dd1", "secret"))
             Assert.True(LT_Viewer.ConnectedToWITSML AndAlso LT_Viewer.ConnectedToSQL)
+            Using con As New Data.SqlClient.SqlConnection(RTConnect), cmd As New Data.SqlClient.SqlCommand(
+                    "INSERT INTO tblLogTemplates (Company, Name, LogType, usingUID, strCurveInfos) VALUES ('7', 'Rig', 'Time', 0, '`TIME|`DEPT|`BDEP|`|`WOB')", con)
+                con.Open()
+                cmd.ExecuteNonQuery()
+            End Using
             Assert.True(j.Load())
             Assert.Equal({"W-RT1.hawkeye.mdf", "WITSML", "WITSML", "Rtload 1H", "Rtload 1H", "MWD", "Landing (5000.00)"}, Texts(j.Form.SmartTreeView1.Items))
             Dim c As XSurv = CurXSurveys(1)
@@ -103,6 +111,12 @@ Public Class RTJobTests
                     Assert.Equal({"Landing|5000"}, Rows(ConnectString, "SELECT Name, TVD FROM TARGETS"))
                     Assert.Equal({"Austin Chalk|4500|4700"}, Rows(ConnectString, "SELECT Name, [Top], Bottom FROM tblWellpathFormation WHERE Struct_ID = 1"))
                     Assert.Equal({"0|1500|9.625"}, Rows(ConnectString, "SELECT [Top Depth], [Set Depth], OD FROM tblWellPathCasing WHERE Well_ID = 1"))
+                    For read As Integer = 1 To 2                                          ' the thread timer's reads (the second on the template's mapping), then the form's timer
+                        LT_Viewer.CountSkip = 0 : LT_Viewer.CountBadResult = 0 : LT_Viewer.intTimer1Thread = 59 : LT_Viewer.OnTimer1ThreadEvent(Nothing, Nothing)
+                    Next
+                    GetType(Windows.Forms.Timer).GetMethod("OnTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(j.Form.Timer12, {EventArgs.Empty})
+                    Assert.Equal({"TIME", "DEPT", "BDEP", "", "WOB"}, LT_Viewer.curJob.arrTime)        ' the company's template, which RT Log's tracks take
+                    Assert.Equal(If(well = "W-RT1", "1991.00", "2991.00"), j.Form.txtHoleDepth2.Text)      ' its last row, as old as the other well's
                 Next
             Finally
                 blnForm3DLoading = True
