@@ -85,9 +85,10 @@ Public Class RTJobTests
             Assert.Equal({"W-RT1"}, Rows(RTConnect, "SELECT Job FROM UniqueJob WHERE Company = '7'"))
             Assert.Equal({"B-RT1|L-TIME"}, Rows(RTConnect, "SELECT workingWbUID, WorkingTimeLog FROM JobData"))
             Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("UPDATE tblLogMaster SET strCurveInfos = @Infos; INSERT INTO UniqueJob (ID, Company, Job) VALUES (@ID, '7', 'W-RT2'); " &
-                    "INSERT INTO tblLogMaster (ID, wbUID, LogUID, usingUID, strCurveInfos) VALUES (@ID, 'B-RT1', 'L-TIME', 0, @Infos)", con)    ' both jobs' time log channels mapped
+                    "INSERT INTO tblLogMaster (ID, wbUID, LogUID, usingUID, strCurveInfos) VALUES (@ID, 'B-RT1', 'L-TIME', 0, @Infos2)", con)    ' both jobs' time log channels mapped, the second's hole depth on BDEP
                 cmd.Parameters.AddWithValue("@ID", Guid.NewGuid)
                 cmd.Parameters.AddWithValue("@Infos", "`TIME|`DEPT|`BDEP")
+                cmd.Parameters.AddWithValue("@Infos2", "`TIME|`BDEP|`DEPT")
                 con.Open()
                 cmd.ExecuteNonQuery()
             End Using
@@ -114,7 +115,7 @@ Public Class RTJobTests
                     Assert.Equal({"Austin Chalk|4500|4700"}, Rows(ConnectString, "SELECT Name, [Top], Bottom FROM tblWellpathFormation WHERE Struct_ID = 1"))
                     Assert.Equal({"0|1500|9.625"}, Rows(ConnectString, "SELECT [Top Depth], [Set Depth], OD FROM tblWellPathCasing WHERE Well_ID = 1"))
                     NavLiveTests.Tick(j.Form.Timer12)
-                    Assert.Equal(If(well = "W-RT1", "1991.00", "2991.00"), j.Form.txtHoleDepth2.Text)             ' its last row, as old as the other well's
+                    Assert.Equal(If(well = "W-RT1", "1991.00", "1986.00"), j.Form.txtHoleDepth2.Text)             ' its last row, as old as the other well's, on its own channels
                 Next
                 Assert.Equal(123, sngRadius)                                           ' W-RT1's view as it was left
             Finally
