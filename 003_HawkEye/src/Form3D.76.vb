@@ -263,6 +263,7 @@ Partial Public Class Form3D
             LT_Viewer.curJob.Initialize()
             objWells = Nothing
             LT_Viewer.LatestValidDateTime = DefaultDate        ' the readouts take this well's last row, also one older than the previous well's
+            DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False : QuickSurveyCalculator.HistoryVirtSurveys.Clear()   ' NAV's virtual curve starts at this well's last survey
             LT_Viewer.curJob.welluid = cmbWellList.SelectedValue
             LT_Viewer.curJob.wellname = cmbWellList.Text
             LT_Viewer.curJob.wellname = LT_Viewer.curJob.wellname.Trim

@@ -350,4 +350,49 @@ Public Class NavLiveTests
             End Try
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Job 55b in NAV: a well chosen in the Project tab's list (W-RT2, its last survey at 3000 ft) has its own virtual
+    ''' curve, tied on at its last survey and run to its hole depth, not the previous well's (drilled from 2000 ft).
+    ''' </summary>
+    <Fact>
+    Public Sub WellChosenInTheListHasItsOwnVirtualCurve()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Try
+                For Each f In Directory.GetFiles(Path.Combine(j.Folder, "witsml"), "*.xml", SearchOption.AllDirectories).Where(Function(x) x.Contains("W-RT1"))
+                    Directory.CreateDirectory(Path.GetDirectoryName(f.Replace("W-RT1", "W-RT2")))
+                    File.WriteAllText(f.Replace("W-RT1", "W-RT2"), File.ReadAllText(f).Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H").Replace(">2000<", ">3000<"))
+                Next
+                Dim signIn As String = Path.Combine(j.Folder, "signin.json"), json As String = File.ReadAllText(signIn)
+                File.WriteAllText(signIn, json.Replace("}]}]", "}," & json.Split({"""jobs"":["}, StringSplitOptions.None)(1).Replace("]}]", "").Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H") & "]}]"))
+                Feed(j, 0, -1, False)
+                LoadJob(j)
+                blnForm3DLoading = False
+                Tick(j)
+                Drill(j, 0, 30, False)
+                Dim log = XElement.Load(Path.Combine(j.Folder, "witsml", "log", "W-RT1", "B-RT1", "L-TIME.xml"))     ' the second well's rows, 1000 ft deeper
+                For Each d In log.Descendants(Witsml + "data")
+                    Dim v = d.Value.Split(","c) : v(1) = CStr(CDbl(v(1)) + 1000) : v(2) = v(1) : d.Value = String.Join(",", v)
+                Next
+                log.@uidWell = "W-RT2"
+                log.Save(Path.Combine(j.Folder, "witsml", "log", "W-RT2", "B-RT1", "L-TIME.xml"))
+                blnForm3DLoading = True                                               ' as Form3D_Load runs the setup
+                j.Form.RunCriticalSetupForHawkEyeRT()
+                LT_Viewer.TestThread.Join()
+                blnForm3DLoading = False
+                j.Form.cmbWellList.SelectedValue = "W-RT2"
+                LT_Viewer.StopTimer1Thread() : LT_Viewer.StopTimersForMessages()
+                j.Form.ThreadTraj.Join() : If j.Form.ThreadTime IsNot Nothing Then j.Form.ThreadTime.Join()
+                Tick(j) : Tick(j, True) : Tick(j)
+                Assert.Equal({3000.0, 3015.0}, {VirtualCurve.XSurvey.Cast(Of Surveys.Survey).First.MD, VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last.MD})
+            Finally
+                Reset()
+                j.Form.cmbWellList.DataSource = Nothing                               ' the jobs' table outlives this form, as it does not in the program
+                objWells = Nothing                                                    ' the second well's store list, as no start holds it
+                File.Delete(WorkingRTFile)
+                If Directory.Exists(LT_Viewer.FolderRTJob) Then Directory.Delete(LT_Viewer.FolderRTJob, True)
+            End Try
+        End Using
+    End Sub
+
 End Class
