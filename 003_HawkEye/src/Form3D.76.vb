@@ -262,9 +262,6 @@ Partial Public Class Form3D
             LoadingRTWell = True
             LT_Viewer.curJob.Initialize()
             objWells = Nothing
-            ' The new well's time log is mapped again and its rows shown from the first, as at the start.
-            LT_Viewer.NeedBuilLogCurveInfos = True
-            LT_Viewer.LatestValidDateTime = DefaultDate
             DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False : QuickSurveyCalculator.HistoryVirtSurveys.Clear()   ' NAV's virtual curve starts at this well's last survey
             LT_Viewer.curJob.welluid = cmbWellList.SelectedValue
             LT_Viewer.curJob.wellname = cmbWellList.Text

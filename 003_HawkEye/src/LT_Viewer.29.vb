@@ -87,11 +87,14 @@ Partial Module LT_Viewer
             arrSurfDepth = Nothing
 
             ' Besides the structure's own fields, this also resets module-level run state (message
-            ' variables, FirstTimeRunLog, valid times, RTWorkingCurveID).
+            ' variables, FirstTimeRunLog, valid times, RTWorkingCurveID), and the time log's channels
+            ' cleared above are mapped again from its first rows read.
             ResetMessageVar(Now.AddYears(-30))
             FirstTimeRunLog = True
             StartValidTime = ""
             EndValidTime = ""
+            LatestValidDateTime = DefaultDate
+            NeedBuilLogCurveInfos = True
 
             RTWorkingCurveID = 0
 
