@@ -12,6 +12,8 @@ Public Class NavLiveTests
     Private Shared ReadOnly Witsml As XNamespace = "http://www.witsml.org/schemas/131"
     ''' <summary>The rig's channels: mnemonic, unit and the place the job's mapping gives it (README: 0 time, 1 hole depth, ...).</summary>
     Private Shared ReadOnly Channels() As String = {"TIME|s|0", "DEPT|ft|1", "BDEP|ft|2", "FLOW|gpm|3", "WOB|klbf|4", "SPP|psi|5", "RPM|rpm|7", "ROP|ft/h|8", "TQ|kft.lbf|9", "GTF|dega|12", "DIFP|psi|79"}
+    ''' <summary>The channels above as the server maps them (strCurveInfos: each at its place).</summary>
+    Private Shared ReadOnly Mapping As String = String.Join("|", Enumerable.Range(0, 80).Select(Function(i) "`" & Channels.Where(Function(c) c.EndsWith("|" & i)).Select(Function(c) c.Split("|"c)(0)).FirstOrDefault))
     ''' <summary>The times of the rows, 2 s apart and ending a second ago (or from just after midnight, so all fall on today).</summary>
     Private ReadOnly Times As New List(Of Date)
 
@@ -52,13 +54,7 @@ Public Class NavLiveTests
     ''' </summary>
     Private Shared Sub LoadJob(ByVal j As RTJobFixture, Optional ByVal SecondStart As Boolean = True)
         j.SignIn("dd1", "secret")
-        Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("INSERT INTO UniqueJob (ID, Company, Job) VALUES (@ID, '7', 'W-RT1'); " &
-                "INSERT INTO tblLogMaster (ID, wbUID, LogUID, usingUID, strCurveInfos) VALUES (@ID, 'B-RT1', 'L-TIME', 0, @Infos)", con)
-            cmd.Parameters.AddWithValue("@ID", Guid.NewGuid)
-            cmd.Parameters.AddWithValue("@Infos", String.Join("|", Enumerable.Range(0, 80).Select(Function(i) "`" & Channels.Where(Function(c) c.EndsWith("|" & i)).Select(Function(c) c.Split("|"c)(0)).FirstOrDefault)))
-            con.Open()
-            cmd.ExecuteNonQuery()
-        End Using
+        RTJobFixture.MapChannels("W-RT1", Mapping)
         Assert.True(j.Load())
         j.Form.ThreadObjWells.Join()
         If SecondStart Then
@@ -376,12 +372,7 @@ Public Class NavLiveTests
                 Next
                 log.@uidWell = "W-RT2"
                 log.Save(Path.Combine(j.Folder, "witsml", "log", "W-RT2", "B-RT1", "L-TIME.xml"))
-                Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("INSERT INTO UniqueJob (ID, Company, Job) VALUES (@ID, '7', 'W-RT2'); " &
-                        "INSERT INTO tblLogMaster (ID, wbUID, LogUID, usingUID, strCurveInfos) SELECT @ID, wbUID, LogUID, usingUID, strCurveInfos FROM tblLogMaster", con)    ' its channels mapped as the first well's
-                    cmd.Parameters.AddWithValue("@ID", Guid.NewGuid)
-                    con.Open()
-                    cmd.ExecuteNonQuery()
-                End Using
+                RTJobFixture.MapChannels("W-RT2", Mapping)                            ' its channels mapped as the first well's
                 blnForm3DLoading = True                                               ' as Form3D_Load runs the setup
                 j.Form.RunCriticalSetupForHawkEyeRT()
                 LT_Viewer.TestThread.Join()

@@ -133,6 +133,18 @@ Friend NotInheritable Class RTJobFixture
         Return True
     End Function
 
+    ''' <summary>Maps the time log's channels (Infos) of customer 7's job on its server, as its web portal keeps them: tblLogMaster of the job's UniqueJob row.</summary>
+    Public Shared Sub MapChannels(ByVal Job As String, ByVal Infos As String)
+        Using con As New Data.SqlClient.SqlConnection(RTConnect), cmd As New Data.SqlClient.SqlCommand("INSERT INTO UniqueJob (ID, Company, Job) VALUES (@ID, '7', @Job); " &
+                "INSERT INTO tblLogMaster (ID, wbUID, LogUID, usingUID, strCurveInfos) VALUES (@ID, 'B-RT1', 'L-TIME', 0, @Infos)", con)
+            cmd.Parameters.AddWithValue("@ID", Guid.NewGuid)
+            cmd.Parameters.AddWithValue("@Job", Job)
+            cmd.Parameters.AddWithValue("@Infos", Infos)
+            con.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
     ''' <summary>Clicks a control of the form, which is not shown (PerformClick needs it visible): its Click handlers run.</summary>
     Public Shared Sub Click(ByVal Control As Control)
         GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Control, {EventArgs.Empty})

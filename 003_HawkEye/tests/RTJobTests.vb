@@ -84,14 +84,8 @@ Public Class RTJobTests
             Assert.Equal({"0|1500|9.625"}, Rows(ConnectString, "SELECT [Top Depth], [Set Depth], OD FROM tblWellPathCasing WHERE Well_ID = 1"))
             Assert.Equal({"W-RT1"}, Rows(RTConnect, "SELECT Job FROM UniqueJob WHERE Company = '7'"))
             Assert.Equal({"B-RT1|L-TIME"}, Rows(RTConnect, "SELECT workingWbUID, WorkingTimeLog FROM JobData"))
-            Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("UPDATE tblLogMaster SET strCurveInfos = @Infos; INSERT INTO UniqueJob (ID, Company, Job) VALUES (@ID, '7', 'W-RT2'); " &
-                    "INSERT INTO tblLogMaster (ID, wbUID, LogUID, usingUID, strCurveInfos) VALUES (@ID, 'B-RT1', 'L-TIME', 0, @Infos2)", con)    ' both jobs' time log channels mapped, the second's hole depth on BDEP
-                cmd.Parameters.AddWithValue("@ID", Guid.NewGuid)
-                cmd.Parameters.AddWithValue("@Infos", "`TIME|`DEPT|`BDEP")
-                cmd.Parameters.AddWithValue("@Infos2", "`TIME|`BDEP|`DEPT")
-                con.Open()
-                cmd.ExecuteNonQuery()
-            End Using
+            Rows(RTConnect, "UPDATE tblLogMaster SET strCurveInfos = '`TIME|`DEPT|`BDEP'")           ' both jobs' time log channels mapped, the second's hole depth on BDEP
+            RTJobFixture.MapChannels("W-RT2", "`TIME|`BDEP|`DEPT")
             blnForm3DLoading = True                                               ' as Form3D_Load runs the setup
             j.Form.RunCriticalSetupForHawkEyeRT()
             LT_Viewer.TestThread.Join()
@@ -346,12 +340,7 @@ Public Class RTJobTests
             File.WriteAllText(log, Text.RegularExpressions.Regex.Replace(File.ReadAllText(log), "<data>.*</data>", String.Concat(Enumerable.Range(0, 12).Select(
                 Function(n) "<data>" & Format(first.AddSeconds(gap * n).ToUniversalTime, "yyyy-MM-ddTHH:mm:ss.fffZ") & "," & (1990 + n) & ",1985,12.5</data>")), Text.RegularExpressions.RegexOptions.Singleline))
             j.SignIn("dd1", "secret")
-            Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("INSERT INTO UniqueJob (ID, Company, Job) VALUES (@ID, '7', 'W-RT1'); " &
-                    "INSERT INTO tblLogMaster (ID, wbUID, LogUID, usingUID, strCurveInfos) VALUES (@ID, 'B-RT1', 'L-TIME', 0, '`TIME|`DEPT|`BDEP|`|`WOB')", con)
-                cmd.Parameters.AddWithValue("@ID", Guid.NewGuid)
-                con.Open()
-                cmd.ExecuteNonQuery()
-            End Using
+            RTJobFixture.MapChannels("W-RT1", "`TIME|`DEPT|`BDEP|`|`WOB")
             Assert.True(j.Load())
             ' The window is up with the time-log viewer open (the "." key), and goes on with its messages while the thread
             ' works: the thread lists the day it writes in that viewer.

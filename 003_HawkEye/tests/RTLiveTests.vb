@@ -15,13 +15,7 @@ Public Class RTLiveTests
     ''' <summary>Signs in as dd1 and loads the job, whose time log's channels TIME, DEPT, BDEP, WOB and GTF the server maps (tblLogMaster); the start's read of the log's range is waited for.</summary>
     Private Shared Sub LoadJob(ByVal j As RTJobFixture)
         j.SignIn("dd1", "secret")
-        Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("INSERT INTO UniqueJob (ID, Company, Job) VALUES (@ID, '7', 'W-RT1'); " &
-                "INSERT INTO tblLogMaster (ID, wbUID, LogUID, usingUID, strCurveInfos) VALUES (@ID, 'B-RT1', 'L-TIME', 0, @Infos)", con)
-            cmd.Parameters.AddWithValue("@ID", Guid.NewGuid)
-            cmd.Parameters.AddWithValue("@Infos", "`TIME|`DEPT|`BDEP|`|`WOB|`|`|`|`|`|`|`|`GTF")
-            con.Open()
-            cmd.ExecuteNonQuery()
-        End Using
+        RTJobFixture.MapChannels("W-RT1", "`TIME|`DEPT|`BDEP|`|`WOB|`|`|`|`|`|`|`|`GTF")
         Assert.True(j.Load())
         j.Form.ThreadObjWells.Join()
         ' The reads the live loop skips after a read without rows start at none, as at the program's start.
