@@ -49,7 +49,9 @@ Public Class AddNewWellPath
                 .SlotID = SlotID
                 .IsModified = True
                 If .CheckBoxCurve IsNot Nothing Then .CheckBoxCurve.Text = .Curvename
+                If .IndexCurve >= 0 Then LT_Viewer.frm3D.ShowCurveOnCharts(CurXSurveys(CStr(CurContextCurve)))
             End With
+            If CStr(LT_Viewer.frm3D.GridWellData.Tag) = CStr(CurContextCurve) Then LT_Viewer.frm3D.FillGrids(CurContextCurve)
         End If
         If SearchSlotNode Then LT_Viewer.frm3D.SearchSlotNode(CurProject.LastStructure, SlotID)
         Me.DialogResult = DialogResult.OK

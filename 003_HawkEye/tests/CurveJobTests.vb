@@ -160,23 +160,26 @@ Public Class CurveJobTests
     End Class
 
     ''' <summary>
-    ''' Job 45: well B edited to a new name from its tree menu, its RKB typed into the RKB panel of that menu, and its
-    ''' magnetics typed into the magnetics window (Home > Magnetics on it as the current curve); well A deleted from its
-    ''' tree menu. The file opened again holds well B so named, with that RKB and declination, and no well A; well B's
-    ''' targets list opens from its tree menu.
+    ''' Job 45: well B set as work curve and edited to a new name from its tree menu (the survey grid's title and the
+    ''' plan view's legend take it at once), its RKB typed into the RKB panel of that menu, and its magnetics typed into
+    ''' the magnetics window (Home > Magnetics on it as the current curve); well A deleted from its tree menu. The file
+    ''' opened again holds well B so named, with that RKB and declination, and no well A; well B's targets list opens
+    ''' from its tree menu.
     ''' </summary>
     <Fact>
     Public Sub CurveEditedDeletedAndItsMagneticsAreReadBack()
         Using p As New TestProject
             Dim file As String = OpenWithTwoWells(p)
             Dim f As Form3D = p.Form
-            CurContextCurve = 4 : f.curCheckBoxCurve = CurXSurveys("4").CheckBoxCurve
+            CurContextCurve = 4 : f.curCheckBoxCurve = CurXSurveys("4").CheckBoxCurve : f.mnuWorkSet.PerformClick()
             Using New Answering(p).Answer(Of AddNewWellPath)(Sub(d)
                                                                  d.txtName.Text = "Well B2"
                                                                  d.btnOK.PerformClick()
                                                              End Sub)
                 f.mnuEditWorkCurve.PerformClick()
             End Using
+            Assert.Equal("Survey data for well : Well B2", f.TextRow1.Text)
+            Assert.Contains("Well B2", f.TChartTopView.Series.Cast(Of Steema.TeeChart.Styles.Series).Select(Function(s) s.Title))
             f.ContextMenuForWorkCurve.Tag = 4
             f.mnuWorkRKB.PerformClick()
             f.txtRKBValue.Text = "250"
