@@ -130,12 +130,17 @@ Partial Public Class QP_frmPlot
         If Not chkCasing.Checked Then Exit Sub
         For i As Integer = 1 To curXCasings.Count
             Dim crv As XSurv = curXCasings.Item(i)
-            If crv.XSurvey.Count < 2 Then Continue For
-            Dim pts() As PointF = CurvePoints(crv, b, c, off, Scaler, strX, strY, YSign, XOrigin, YOrigin)
-            GR.DrawLines(New Pen(Color.DimGray, MyGraphs.CurveThickness + 3), pts)
-            Dim shoe As PointF = pts(pts.Length - 1)
-            GR.FillPolygon(Brushes.Black, {shoe, New PointF(shoe.X - 6, shoe.Y), New PointF(shoe.X - 6, shoe.Y - 8)})
-            GR.DrawString(crv.Curvename, Fnt, Brushes.Black, shoe.X + 4, shoe.Y - Fnt.Height / 2)
+            Dim sizes() As String = crv.CasingSizes.Split("|"c)
+            ' Four stations a casing (CreateXCasings): its shoe at k + 1, its top at k + 2; drawn from the top along the well to the shoe.
+            For k As Integer = 0 To crv.XSurvey.Count - 4 Step 4
+                Dim top As Surveys.Survey = crv.XSurvey(k + 2), bottom As Surveys.Survey = crv.XSurvey(k + 1)
+                Dim path = {top}.Concat(CurXSurveys(CStr(crv.Well_ID)).XSurvey.Where(Function(s) s.MD > top.MD AndAlso s.MD < bottom.MD)).Concat({bottom})
+                Dim pts() As PointF = path.Select(Function(s) ToScreen(b, c, off, Scaler, Coord(s, strX), Coord(s, strY), YSign, XOrigin, YOrigin)).ToArray
+                GR.DrawLines(New Pen(Color.DimGray, MyGraphs.CurveThickness + 3), pts)
+                Dim shoe As PointF = pts(pts.Length - 1)
+                GR.FillPolygon(Brushes.Black, {shoe, New PointF(shoe.X - 6, shoe.Y), New PointF(shoe.X - 6, shoe.Y - 8)})
+                GR.DrawString(sizes(k \ 4), Fnt, Brushes.Black, shoe.X + 4, shoe.Y - Fnt.Height / 2)
+            Next
         Next
     End Sub
 

@@ -22,10 +22,16 @@ Public Class PlotTests
             LT_Viewer.frm3D = f
             TVEngineSettings(f, f.Picture0)
             CurXSurveys.Clear() : CurProject = New clsProject
-            Dim c As New XSurv With {.Curvename = "Work", .LineColor = -Color.Red.ToArgb}
+            Dim c As New XSurv With {.Curvename = "Work", .LineColor = -Color.Red.ToArgb, .Well_ID = 1}
             c.AddRow(0, 0, 0, 0, "") : c.AddRow(500, 0, 0, 0, "") : c.AddRow(700, 20, 45, 0, "")
             Xsurveycalculation(0, c, 2, False, False)
             CurXSurveys.Add(c, "1")
+            ' Its casings 20 (0-300) and 13 3/8 (100-450) as CreateXCasings lays them out: each its shoe's piece, shoe, top and top's piece.
+            Dim xc As New XSurv With {.Well_ID = 1, .CasingSizes = "20|13 3/8"}
+            For Each md As Integer In {270, 300, 0, 30, 415, 450, 100, 135}
+                xc.AddRow(md, 0, 0, 0, "") : xc.XSurvey(xc.XSurvey.Count - 1).TVD = md
+            Next
+            curXCasings.Clear() : curXCasings.Add(xc, "1")
             indexWorkCurve = 1 : indexCurrentCurve = 1 : indexProposalCurve = -1
             Using qp As New QP_frmPlot
                 qp.Show()
@@ -42,11 +48,18 @@ Public Class PlotTests
                 closer.Start() : qp.ActiveControl = qp.MaxTVD : qp.MaxTVD.Text = "abc" : qp.ActiveControl = qp.TXTVSP : closer.Stop()
                 Assert.Equal("", qp.MaxTVD.Text)
                 ' Auto (its question closed) fits the section to the well: the axis at the next 1000 below it, the well drawn above the axis.
+                ' With Casing ticked each casing has its shoe mark (black, left of and above the shoe) at its own shoe.
+                qp.chkCasing.Checked = True
                 closer.Start() : qp.btnVertAuto.PerformClick() : closer.Stop()
                 Assert.Equal(1000.0, MyGraphs.MaxTVD)
                 Using vs As Bitmap = Snap(qp.VertsecPic)
                     Dim y As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y + (c.XSurvey(1).TVD - MyGraphs.MaxTVD) * MyGraphs.Vscaler)
-                    Assert.Contains(True, From dx In Enumerable.Range(-2, 5) Select IsRed(vs.GetPixel(CInt(vs.Width * MyGraphs.VertOffPt.X) + dx, y)))
+                    Dim x0 As Integer = CInt(vs.Width * MyGraphs.VertOffPt.X)
+                    Assert.Contains(True, From dx In Enumerable.Range(-2, 5) Select IsRed(vs.GetPixel(x0 + dx, y)))
+                    For Each shoe In {300, 450}
+                        Dim ys As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y + (shoe - MyGraphs.MaxTVD) * MyGraphs.Vscaler)
+                        Assert.True(vs.GetPixel(x0 - 5, ys - 2).GetBrightness < 0.2, "shoe mark at " & shoe)
+                    Next
                 End Using
                 qp.Close()
             End Using
