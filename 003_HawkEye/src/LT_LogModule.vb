@@ -109,12 +109,14 @@ Public Module LT_LogModule
                 LT_Viewer.ClearDataForLAS_File(F)
                 LT_Viewer.FillDataForDetailsFile_LWD(F, LT_Viewer.CurDepthLog, -9999.95, -9999.95, False)
         End Select
-        ' Templates made for other columns (a job's first load makes the viewer before the time log's columns are mapped) are made again for these.
-        If Renamed Then F.LogList.Clear()
+        ' Templates made for other columns (a job's first load makes the viewer before the time log's columns are mapped), or while the
+        ' viewer is not shown (a load makes it on the day's file as the load before left it, before its time-log thread rewrites it), are made again for these rows.
+        Dim Remake As Boolean = Renamed OrElse Not LoggerScreen.Visible
+        If Remake Then F.LogList.Clear()
         Do While F.LogList.Count <= RT_Template.RealtimeTemplate6
             F.LogList.Add(ReadLogTemplate(F, Mode, F.LogList.Count))
         Loop
-        If Renamed AndAlso HawkeyeLog IsNot Nothing AndAlso HawkeyeLog.CurrentDataFile Is F Then HawkeyeLog.CurrentLogDefinition = F.LogList(CurrentLogListPntr)
+        If Remake AndAlso HawkeyeLog IsNot Nothing AndAlso HawkeyeLog.CurrentDataFile Is F Then HawkeyeLog.CurrentLogDefinition = F.LogList(CurrentLogListPntr)
         ' A curve of the default templates that had no samples when they were made (the job's load makes them
         ' before the day's log is read) takes its scale from the samples now loaded.
         For Each S As LT_LogTrackSettings In F.LogList.SelectMany(Function(Def) Def.TracksCollection).SelectMany(Function(T) T.LogTrackSettings)

@@ -184,8 +184,8 @@ Public Class RTLiveTests
     ''' hold them (at this first load the viewer is made before the rows, older than the live window, map the log's
     ''' columns), and the viewer lists a readout for each mapped channel (the log's DEPT as the hole depth). RT Log shows
     ''' on the Home ribbon where the RT start puts it, clear of the ribbon's minimize button. A row that reaches the store
-    ''' while it is open is appended by the live loop and stays when RT Log is clicked again. A job loaded again (as a well
-    ''' chosen in the Project tab's list is loaded) shows its rows on scales that hold them, not the earlier load's.
+    ''' while it is open is appended by the live loop and stays when RT Log is clicked again. The job loaded again by a new
+    ''' start, whose time-log thread rewrites the day after the load made the viewer, shows its rows on scales that hold them, not the earlier load's.
     ''' </summary>
     <Fact>
     Public Sub RTLogShowsTheJobsLogInTheLogViewer()
@@ -210,10 +210,12 @@ Public Class RTLiveTests
                 Assert.Equal({2155.5, 2156}, HawkeyeLog.CurrentDataFile.CurveData(track(0).RTLogCurveInfo).LASCurveData.Skip(11).Select(Function(p) CDbl(p.Value)))
             End Using
             Feed(j, False, "-1,2156.5,2156.5,40,93")
-            j.Form.CreateThreadForTimeLog()
-            j.Form.ThreadTime.Join()
+            j.Restart()
+            j.SignIn("dd1", "secret")
             Assert.True(j.Load())
             j.Form.ThreadObjWells.Join()
+            j.Form.CreateThreadForTimeLog()
+            j.Form.ThreadTime.Join()
             RTJobFixture.ClickPlaced(j.Form.rbRTLog)
             Using LoggerScreen
                 Dim wob = HawkeyeLog.CurrentLogDefinition.TracksCollection(1).LogTrackSettings.Single(Function(s) s.Mnemonic = "WOB")
