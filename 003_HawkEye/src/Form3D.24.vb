@@ -240,6 +240,7 @@ Partial Public Class Form3D
 
                     FieldOpen = CurProject.FieldID
                     ProjectOpen = CurProject.Project_ID
+                    WinSURV3DOpenNode = FieldOpen & "|" & ProjectOpen
 
 
                     curContextMenuTarget = -1

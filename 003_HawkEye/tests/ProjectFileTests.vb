@@ -203,7 +203,8 @@ Public Class ProjectFileTests
     ''' Merge from the File menu: the fields and projects of a second file are added to the open one and shown; the merged
     ''' project, never opened, offers only Delete This Project on its menu, which takes it out of the file. Merged again, it
     ''' opens from the tree on its own structure and slot (their IDs in the second file are the open project's), with the
-    ''' formations of its well and structure, its well's casing, and its target line and target on its own plan.
+    ''' formations of its well and structure, its well's casing, and its target line and target on its own plan; a third
+    ''' merge leaves it open.
     ''' </summary>
     <Fact>
     Public Sub MergeASecondProjectFile()
@@ -244,6 +245,10 @@ Public Class ProjectFileTests
             Assert.Equal({"13 3/8"}, Enumerable.Range(1, curXCasings.Count).Select(Function(i) curXCasings(i).CasingSizes).Where(Function(c) c <> "").ToArray)
             Assert.Equal({"0", "0"}, Column(alpha, "SELECT w.int2 - w.parent_well_id FROM survinfo w JOIN tblProjects p ON p.LastDrillingSite = w.Slot_ID WHERE p.Project_Name = 'Beta' AND w.SurveyType = 'GCURVE' UNION ALL " &
                                            "SELECT t.Field10 - w.Well_ID FROM TARGETS t JOIN survinfo w ON w.Slot_ID = t.SLOT_Assigned JOIN tblProjects p ON p.LastDrillingSite = w.Slot_ID WHERE p.Project_Name = 'Beta' AND w.SurveyType = 'PROPOSAL'"))
+            Dim projectID As Integer = CurProject.Project_ID
+            a.File(beta)
+            p.Form.MergeHawkeyeDatabases.PerformClick()
+            Assert.Equal(projectID, CurProject.Project_ID)             ' the merge reopens the project open from the tree
             Assert.True(a.AllUsed)
         End Using
     End Sub
