@@ -114,12 +114,14 @@ Partial Public Class Form3D
         FillNode_WinSURV3D(ProjectNode)
     End Sub
 
-    ''' <summary>The open project node is shown checked and bold, the others plain.</summary>
+    ''' <summary>The open project node is shown checked and bold, the others of every field plain.</summary>
     Private Sub CheckProjetNode()
         If OpenedFieldNode Is Nothing Then Exit Sub
-        For Each it As Xceed.SmartUI.SmartItem In OpenedFieldNode.Items
-            it.Checked = it Is OpenedProjectNode
-            If it Is OpenedProjectNode Then it.Font = BoldTreeviewFont Else it.Font = NormalTreeviewFont
+        For Each field As Xceed.SmartUI.SmartItem In OpenedFieldNode.ParentItem.Items
+            For Each it As Xceed.SmartUI.SmartItem In field.Items
+                it.Checked = it Is OpenedProjectNode
+                If it Is OpenedProjectNode Then it.Font = BoldTreeviewFont Else it.Font = NormalTreeviewFont
+            Next
         Next
     End Sub
 

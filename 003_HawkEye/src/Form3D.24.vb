@@ -495,11 +495,7 @@ Partial Public Class Form3D
                         End If
                     End If
 
-                    'Make sure project node check box is checked in
-
                     GetProjectSettings()
-
-                    CheckProjetNode()
 
                     Dim rowTarget As DataRow
                     TblProjectsTableAdapter.Connection.ConnectionString = ConnectString
@@ -675,6 +671,8 @@ Partial Public Class Form3D
                     currentFillNode = nodeToFill
                     OpenedFieldNode = nodeToFill.ParentItem
                     OpenedProjectNode = nodeToFill
+                    'Make sure project node check box is checked in
+                    CheckProjetNode()
 
                     'Expand the slot nodes of plotted wells
                     Dim intNumOfXSurv As Integer = curXSurveys.Count

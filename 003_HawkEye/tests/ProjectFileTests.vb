@@ -342,7 +342,7 @@ Public Class ProjectFileTests
     ''' The project tree filled from the file: a structure and a slot with its curves made through the tree's menus, and a
     ''' curve made from a list on Alpha's curve menu into that other structure's slot (checked there, Alpha's curves left on
     ''' their nodes), then the file opened again: the field, project, structures, slots, curves and targets come back from it,
-    ''' and a right click on each kind of node gives that kind's menu.
+    ''' and a right click on each kind of node gives that kind's menu. The open project's node is the one ticked and bold.
     ''' </summary>
     <Fact>
     Public Sub TheTreeShowsTheFile()
@@ -366,6 +366,18 @@ Public Class ProjectFileTests
                            New With {.Node = Find(p, "B-1", "SLO"), .Menu = p.Form.ContextMenuSlotNode}, New With {.Node = Find(p, "B-1 Survey", "CUR"), .Menu = p.Form.ContextMenuForWorkCurve}}
                 Run(p.Form, "SmartTreeView1_ItemMouseDown", p.Form.SmartTreeView1, New SmartItemMouseEventArgs(k.Node, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)))
                 Assert.Same(k.Menu, p.Form.SmartTreeView1.ContextMenuStrip)
+            Next
+            ' A second project of the field and one of a second field: the open project is the one ticked and bold, after the file's open and after each open from the tree.
+            Using con As New Data.SqlClient.SqlConnection(ConnectString), cmd As New Data.SqlClient.SqlCommand("INSERT INTO WinField (Field_Name, DatabaseID) VALUES ('Beta', 2); " &
+                    "INSERT INTO tblProjects (FieldID, Project_Name, NorthRef, LenUnit, GEOMAGNETICS) SELECT FieldID, 'Alpha South', NorthRef, LenUnit, GEOMAGNETICS FROM tblProjects UNION ALL SELECT (SELECT MAX(Field_ID) FROM WinField), 'Beta', NorthRef, LenUnit, GEOMAGNETICS FROM tblProjects", con)
+                con.Open() : cmd.ExecuteNonQuery()
+            End Using
+            p.Form.NormalTreeviewFont = p.Form.SmartTreeView1.Font : p.Form.BoldTreeviewFont = New Drawing.Font(p.Form.SmartTreeView1.Font, Drawing.FontStyle.Bold)     ' as the start sets them
+            p.Form.OpenHawkEyeFile(alpha)
+            Expand(Find(p, "Beta", "FIE"))
+            For Each name In {"Alpha", "Alpha South", "Beta", "Alpha"}
+                If name <> CurProject.Project_Name Then Expand(Find(p, name, "PRO"))
+                Assert.Equal({name & " True True"}, All(p.Root).Where(Function(n) Convert.ToString(n.Tag).StartsWith("PRO") AndAlso (n.Checked OrElse n.Font IsNot Nothing AndAlso n.Font.Bold)).Select(Function(n) n.Text & " " & n.Checked & " " & n.Font.Bold).ToArray)
             Next
             Assert.True(a.AllUsed AndAlso p.Shown.Count = 0, String.Join(vbLf, p.Shown))
         End Using
