@@ -593,13 +593,7 @@ Partial Public Class Form3D
 
                 SetupInterfacesForHawkEyeField()
             Else
-                If intViewer = TypeUsage.NAV Then
-                    ' NAV titles start with the well name. RT titles put it after the customer
-                    ' name.
-                    Me.Text = LT_Viewer.curJob.wellname & " | HawkEye™ NAV - Version " & My.Application.Info.Version.ToString & " | " & RT_CustomerName & " | " & UserID & " : " & RT_UserRole
-                Else
-                    Me.Text = "HawkEye™ RT - Version " & My.Application.Info.Version.ToString & " | " & RT_CustomerName & " | " & LT_Viewer.curJob.wellname & " | " & UserID & " : " & RT_UserRole
-                End If
+                SetRTTitle()
 
 
                 SetWorkView()
@@ -730,6 +724,17 @@ Partial Public Class Form3D
 
         End Try
 
+    End Sub
+
+    ''' <summary>The RT and NAV window title, naming the loaded well (curJob.wellname); the well switch names its well again.</summary>
+    Public Sub SetRTTitle()
+        If intViewer = TypeUsage.NAV Then
+            ' NAV titles start with the well name. RT titles put it after the customer
+            ' name.
+            Me.Text = LT_Viewer.curJob.wellname & " | HawkEye™ NAV - Version " & My.Application.Info.Version.ToString & " | " & RT_CustomerName & " | " & UserID & " : " & RT_UserRole
+        Else
+            Me.Text = "HawkEye™ RT - Version " & My.Application.Info.Version.ToString & " | " & RT_CustomerName & " | " & LT_Viewer.curJob.wellname & " | " & UserID & " : " & RT_UserRole
+        End If
     End Sub
 
 #End Region

@@ -266,6 +266,7 @@ Partial Public Class Form3D
             LT_Viewer.curJob.welluid = cmbWellList.SelectedValue
             LT_Viewer.curJob.wellname = cmbWellList.Text
             LT_Viewer.curJob.wellname = LT_Viewer.curJob.wellname.Trim
+            SetRTTitle()
 
             ' Initialize clears curJob, so the customer details are copied back from the RT_
             ' values.
@@ -291,6 +292,11 @@ Partial Public Class Form3D
                 frmPassword = drWell("password")
             End If
             UpdateWITSMLPanelWhenNoLogData()
+            ' Nothing read of the well left stays shown (readouts, activity, dial, set points): as at a start, this well's first row fills them.
+            For Each c As Control In LayoutReadings.Controls.Cast(Of Control).Concat({txtActivity2, txtTimeSpanActivity}).Concat(LayoutDDSetPoints.Controls.OfType(Of TextBox)).Concat(LayoutDDSetPoints.Controls.OfType(Of ComboBox))
+                c.Text = ""
+            Next
+            pic2DGauges.Image = Nothing
 
             LT_Viewer.GetServer()
             LT_Viewer.CheckRTFolder()

@@ -63,6 +63,7 @@ Public Class RTJobTests
     ''' them, and the server keeps the job's UniqueJob and JobData rows with its wellbore and time log. The RT setup
     ''' gives the Project tab's well list the user's jobs at the one loaded; choosing the user's second job (well
     ''' W-RT2 of the store) loads it into its own working file, its readouts on its time log's last row, and choosing the first again opens its file as it was.
+    ''' The title names the well chosen; back on the first while its time log has no rows, no readout of the second stays shown until its rows come.
     ''' </summary>
     <Fact>
     Public Sub JobLoadsFromTheStoreAndTheServer()
@@ -97,6 +98,8 @@ Public Class RTJobTests
                 For Each well As String In {"W-RT2", "W-RT1"}
                     Dim before As String = ConnectString, radius As Single = If(well = "W-RT1", 321, 123)
                     sngRadius = radius
+                    Dim log As String = Path.Combine(j.Folder, "witsml", "log", well, "B-RT1", "L-TIME.xml"), logRows As String = File.ReadAllText(log)
+                    If well = "W-RT1" Then File.WriteAllText(log, Text.RegularExpressions.Regex.Replace(logRows, "<data>.*?</data>", ""))      ' back on W-RT1 before its time log's next rows
                     j.Form.cmbWellList.SelectedValue = well
                     LT_Viewer.StopTimer1Thread() : LT_Viewer.StopTimersForMessages()
                     j.Form.ThreadTraj.Join() : If j.Form.ThreadTime IsNot Nothing Then j.Form.ThreadTime.Join()
@@ -109,6 +112,12 @@ Public Class RTJobTests
                     Assert.Equal({"Austin Chalk|4500|4700"}, Rows(ConnectString, "SELECT Name, [Top], Bottom FROM tblWellpathFormation WHERE Struct_ID = 1"))
                     Assert.Equal({"0|1500|9.625"}, Rows(ConnectString, "SELECT [Top Depth], [Set Depth], OD FROM tblWellPathCasing WHERE Well_ID = 1"))
                     NavLiveTests.Tick(j.Form.Timer12)
+                    Assert.Contains(" | " & name & " | ", j.Form.Text)                                          ' the title names the well shown
+                    If well = "W-RT1" Then                                                ' nothing read of W-RT2 is shown until W-RT1's rows come
+                        Assert.Equal("", j.Form.txtHoleDepth2.Text)
+                        File.WriteAllText(log, logRows.Replace("2024-05-01T10:00:0", Format(Date.UtcNow.AddSeconds(-30), "yyyy-MM-ddTHH:mm:0")))
+                        j.Form.GetTimeLog() : NavLiveTests.Tick(j.Form.Timer12)                ' the loop's next read of the time log
+                    End If
                     Assert.Equal(If(well = "W-RT1", "1991.00", "1986.00"), j.Form.txtHoleDepth2.Text)             ' its last row, as old as the other well's, on its own channels
                 Next
                 Assert.Equal(123, sngRadius)                                           ' W-RT1's view as it was left
