@@ -306,6 +306,7 @@ Partial Public Class Form3D
             End If
 
             ProcessInputFormat(2, True, "", False)
+            ChangeCurCurve("SURVEY", True, False, True)      ' the look-at point on this well's work curve, as the start's SetWorkView puts it, in the view its file keeps
 
             LT_Viewer.frm3D.OpenfrmProgress("Please wait while loading data for the job """ & LT_Viewer.curJob.wellname & """", True)
 

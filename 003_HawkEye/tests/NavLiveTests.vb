@@ -349,12 +349,15 @@ Public Class NavLiveTests
 
     ''' <summary>
     ''' Job 55b in NAV: a well chosen in the Project tab's list (W-RT2, its last survey at 3000 ft) has its own virtual
-    ''' curve, tied on at its last survey and run to its hole depth, not the previous well's (drilled from 2000 ft).
+    ''' curve, tied on at its last survey and run to its hole depth, not the previous well's (drilled from 2000 ft); the set
+    ''' point of its plan's build (1000-4000 ft, tool face 0° at 45°) shows the tool face 0.0 that a start on it shows, its
+    ''' look-at point being its last survey (10°, not near vertical) by the timer's next tick.
     ''' </summary>
     <Fact>
     Public Sub WellChosenInTheListHasItsOwnVirtualCurve()
         Using j As New RTJobFixture(TypeUsage.NAV)
             Try
+                NavToolTests.SavePlan(j, "4000")
                 For Each f In Directory.GetFiles(Path.Combine(j.Folder, "witsml"), "*.xml", SearchOption.AllDirectories).Where(Function(x) x.Contains("W-RT1"))
                     Directory.CreateDirectory(Path.GetDirectoryName(f.Replace("W-RT1", "W-RT2")))
                     File.WriteAllText(f.Replace("W-RT1", "W-RT2"), File.ReadAllText(f).Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H").Replace(">2000<", ">3000<"))
@@ -382,6 +385,7 @@ Public Class NavLiveTests
                 j.Form.ThreadTraj.Join() : If j.Form.ThreadTime IsNot Nothing Then j.Form.ThreadTime.Join()
                 Tick(j) : Tick(j, True) : Tick(j)
                 Assert.Equal({3000.0, 3015.0}, {VirtualCurve.XSurvey.Cast(Of Surveys.Survey).First.MD, VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last.MD})
+                Assert.Equal("0.0", j.Form.txtTargetTFCur.Text)
             Finally
                 Reset()
                 j.Form.cmbWellList.DataSource = Nothing                               ' the jobs' table outlives this form, as it does not in the program

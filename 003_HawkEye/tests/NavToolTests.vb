@@ -29,19 +29,24 @@ Public Class NavToolTests
         j.Form.SetupInterfacesForHawkEyeRT()
     End Sub
 
-    ''' <summary>
-    ''' The job loaded by a DD with a plan in the store (vertical to 1000 ft, built to 40° at 45° by 3000 ft, then held to
-    ''' 6000 ft), and the virtual curve tied on at the last survey (2000 ft) and drilled on to 2060 ft; returns the form.
-    ''' </summary>
-    Private Shared Function DrillOnThePlan(ByVal j As RTJobFixture) As Form3D
+    ''' <summary>The job's plan in the store: vertical to 1000 ft, built to 40° at 45° by EndOfBuild ft, then held to 6000 ft.</summary>
+    Friend Shared Sub SavePlan(ByVal j As RTJobFixture, ByVal EndOfBuild As String)
         Dim plan = XElement.Parse("<trajectory uidWell=""W-RT1"" uidWellbore=""B-RT1"" uid=""T-PLAN""><nameWell>Rtload 1H</nameWell><name>Plan 1</name>" &
-            String.Concat({"0|0|0", "1000|0|45", "3000|40|45", "6000|40|45"}.Select(Function(s, i) "<trajectoryStation uid=""P" & i & """><md uom=""ft"">" & s.Split("|"c)(0) &
+            String.Concat({"0|0|0", "1000|0|45", EndOfBuild & "|40|45", "6000|40|45"}.Select(Function(s, i) "<trajectoryStation uid=""P" & i & """><md uom=""ft"">" & s.Split("|"c)(0) &
             "</md><incl uom=""dega"">" & s.Split("|"c)(1) & "</incl><azi uom=""dega"">" & s.Split("|"c)(2) & "</azi></trajectoryStation>")) &
             "<commonData><itemState>plan</itemState></commonData></trajectory>")
         For Each e In plan.DescendantsAndSelf
             e.Name = XNamespace.Get("http://www.witsml.org/schemas/131") + e.Name.LocalName
         Next
         plan.Save(Path.Combine(j.Folder, "witsml", "trajectory", "W-RT1", "B-RT1", "T-PLAN.xml"))
+    End Sub
+
+    ''' <summary>
+    ''' The job loaded by a DD with a plan in the store (vertical to 1000 ft, built to 40° at 45° by 3000 ft, then held to
+    ''' 6000 ft), and the virtual curve tied on at the last survey (2000 ft) and drilled on to 2060 ft; returns the form.
+    ''' </summary>
+    Private Shared Function DrillOnThePlan(ByVal j As RTJobFixture) As Form3D
+        SavePlan(j, "3000")
         SignInAs(j, UserRightsEnum.DD)
         curNAVMotorYield = 10 : DoneToLoadVirtualPts = True : HadTieInForVirtualSurveys = False
         QuickSurveyCalculator.HistoryVirtSurveys.Clear()
