@@ -125,11 +125,12 @@ Partial Public Class QP_frmPlot
         Next
     End Sub
 
-    ''' <summary>Casing strings of the current curves, drawn thick with a shoe mark at their end.</summary>
+    ''' <summary>Casing strings of the plotted curves, drawn thick with a shoe mark at their end.</summary>
     Public Sub DrawCasings(ByVal GR As Graphics, ByVal b As Integer, ByVal c As Integer, ByVal off As Point, ByVal Pic As PictureBox, ByVal Scaler As Single, ByVal Fnt As Font, ByVal Output As Outputto, ByVal strX As String, ByVal strY As String, ByVal YSign As Integer, ByVal XOrigin As Double, ByVal YOrigin As Double)
         If Not chkCasing.Checked Then Exit Sub
         For i As Integer = 1 To curXCasings.Count
             Dim crv As XSurv = curXCasings.Item(i)
+            If Not crv.plotflag Then Continue For
             Dim sizes() As String = crv.CasingSizes.Split("|"c)
             ' Four stations a casing (CreateXCasings): its shoe at k + 1, its top at k + 2; drawn from the top along the well to the shoe.
             For k As Integer = 0 To crv.XSurvey.Count - 4 Step 4

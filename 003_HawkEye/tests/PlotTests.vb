@@ -48,7 +48,7 @@ Public Class PlotTests
                 closer.Start() : qp.ActiveControl = qp.MaxTVD : qp.MaxTVD.Text = "abc" : qp.ActiveControl = qp.TXTVSP : closer.Stop()
                 Assert.Equal("", qp.MaxTVD.Text)
                 ' Auto (its question closed) fits the section to the well: the axis at the next 1000 below it, the well drawn above the axis.
-                ' With Casing ticked each casing has its shoe mark (black, left of and above the shoe) at its own shoe.
+                ' With Casing ticked each casing has its shoe mark (black, left of and above the shoe) at its own shoe, while its well is ticked.
                 qp.chkCasing.Checked = True
                 closer.Start() : qp.btnVertAuto.PerformClick() : closer.Stop()
                 Assert.Equal(1000.0, MyGraphs.MaxTVD)
@@ -60,6 +60,12 @@ Public Class PlotTests
                         Dim ys As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y + (shoe - MyGraphs.MaxTVD) * MyGraphs.Vscaler)
                         Assert.True(vs.GetPixel(x0 - 5, ys - 2).GetBrightness < 0.2, "shoe mark at " & shoe)
                     Next
+                End Using
+                ' The well unticked (as a deleted well is) takes its casings off the section with it.
+                c.plotflag = False : f.ShowCurveOnCharts(c)
+                Using vs As Bitmap = Snap(qp.VertsecPic)
+                    Dim ys As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y + (300 - MyGraphs.MaxTVD) * MyGraphs.Vscaler)
+                    Assert.False(vs.GetPixel(CInt(vs.Width * MyGraphs.VertOffPt.X) - 5, ys - 2).GetBrightness < 0.2)
                 End Using
                 qp.Close()
             End Using
