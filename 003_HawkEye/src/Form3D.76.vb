@@ -293,7 +293,8 @@ Partial Public Class Form3D
             End If
             UpdateWITSMLPanelWhenNoLogData()
             ' Nothing read of the well left stays shown (readouts, activity, dial, set points): as at a start, this well's first row fills them.
-            For Each c As Control In LayoutReadings.Controls.Cast(Of Control).Concat({txtActivity2, txtTimeSpanActivity}).Concat(LayoutDDSetPoints.Controls.OfType(Of TextBox)).Concat(LayoutDDSetPoints.Controls.OfType(Of ComboBox))
+            ' The activity lists first: emptied, they write their inputs (UpdateCurInputControls, UpdateNextInputControls), which are emptied after.
+            For Each c As Control In LayoutReadings.Controls.Cast(Of Control).Concat({txtActivity2, txtTimeSpanActivity}).Concat(LayoutDDSetPoints.Controls.OfType(Of ComboBox)).Concat(LayoutDDSetPoints.Controls.OfType(Of TextBox))
                 c.Text = ""
             Next
             pic2DGauges.Image = Nothing

@@ -351,7 +351,7 @@ Public Class NavLiveTests
     ''' Job 55b in NAV: a well chosen in the Project tab's list (W-RT2, its last survey at 3000 ft) has its own virtual
     ''' curve, tied on at its last survey and run to its hole depth, not the previous well's (drilled from 2000 ft); the set
     ''' point of its plan's build (1000-4000 ft, tool face 0° at 45°) shows the tool face 0.0 that a start on it shows, its
-    ''' look-at point being its last survey (10°, not near vertical) by the timer's next tick.
+    ''' look-at point being its last survey (10°, not near vertical) by the timer's next tick; until that tick no set point is shown, as at a start on it.
     ''' </summary>
     <Fact>
     Public Sub WellChosenInTheListHasItsOwnVirtualCurve()
@@ -383,6 +383,7 @@ Public Class NavLiveTests
                 j.Form.cmbWellList.SelectedValue = "W-RT2"
                 LT_Viewer.StopTimer1Thread() : LT_Viewer.StopTimersForMessages()
                 j.Form.ThreadTraj.Join() : If j.Form.ThreadTime IsNot Nothing Then j.Form.ThreadTime.Join()
+                Assert.Equal("", String.Concat(j.Form.LayoutDDSetPoints.Controls.OfType(Of Windows.Forms.TextBox).Select(Function(c) c.Text)))   ' no set point shown before the tick's, as at a start on it
                 Tick(j) : Tick(j, True) : Tick(j)
                 Assert.Equal({3000.0, 3015.0}, {VirtualCurve.XSurvey.Cast(Of Surveys.Survey).First.MD, VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last.MD})
                 Assert.Equal("0.0", j.Form.txtTargetTFCur.Text)
