@@ -5,7 +5,7 @@ Imports Surveys
 Partial Module GeneralModule
     ''' <summary>
     ''' Recomputes stations StartIndex (at least 1) to EndIndex of Curve from the station before each:
-    ''' TVD, NS, EW, course length, DLS, build, turn and toolface; with blnFull also the vertical
+    ''' TVD, NS, EW, course length, DLS, build, turn and toolface (also as TFA of the station before, the course's start); with blnFull also the vertical
     ''' section (along Curve.VSP, from the reference, as the charts and report take it), closure (from the slot), subsea and absolute depth (from the project's datum) and grid easting/northing.
     ''' Station 0 holds the tie-in and is kept. blnFlagModified marks the curve changed.
     ''' </summary>
@@ -36,6 +36,7 @@ Partial Module GeneralModule
                 b.Build = If(cl > 0, (b.Inc - a.Inc) / cl * unit, 0)
                 b.Turn = If(cl > 0, turn / cl * unit, 0)
                 b.TF = If(dl < 0.0000001, 0, QuickSurveyCalculator.CourseTF(a.Inc, a.Azm, b.Inc, b.Azm))
+                a.TFA = b.TF
             End If
             If blnFull Then
                 Dim ns As Double = b.NS - slotNS, ew As Double = b.EW - slotEW

@@ -29,10 +29,10 @@ Public Class NavToolTests
         j.Form.SetupInterfacesForHawkEyeRT()
     End Sub
 
-    ''' <summary>The job's plan in the store: vertical to 1000 ft, built to 40° at 45° by EndOfBuild ft, then held to 6000 ft.</summary>
-    Friend Shared Sub SavePlan(ByVal j As RTJobFixture, ByVal EndOfBuild As String)
+    ''' <summary>The job's plan in the store: vertical to 1000 ft (at 45°), built to 40° at Azimuth by EndOfBuild ft, then held to 6000 ft.</summary>
+    Friend Shared Sub SavePlan(ByVal j As RTJobFixture, ByVal EndOfBuild As String, Optional ByVal Azimuth As Integer = 45)
         Dim plan = XElement.Parse("<trajectory uidWell=""W-RT1"" uidWellbore=""B-RT1"" uid=""T-PLAN""><nameWell>Rtload 1H</nameWell><name>Plan 1</name>" &
-            String.Concat({"0|0|0", "1000|0|45", EndOfBuild & "|40|45", "6000|40|45"}.Select(Function(s, i) "<trajectoryStation uid=""P" & i & """><md uom=""ft"">" & s.Split("|"c)(0) &
+            String.Concat({"0|0|0", "1000|0|45", EndOfBuild & "|40|" & Azimuth, "6000|40|" & Azimuth}.Select(Function(s, i) "<trajectoryStation uid=""P" & i & """><md uom=""ft"">" & s.Split("|"c)(0) &
             "</md><incl uom=""dega"">" & s.Split("|"c)(1) & "</incl><azi uom=""dega"">" & s.Split("|"c)(2) & "</azi></trajectoryStation>")) &
             "<commonData><itemState>plan</itemState></commonData></trajectory>")
         For Each e In plan.DescendantsAndSelf
@@ -42,11 +42,11 @@ Public Class NavToolTests
     End Sub
 
     ''' <summary>
-    ''' The job loaded by a DD with a plan in the store (vertical to 1000 ft, built to 40° at 45° by 3000 ft, then held to
+    ''' The job loaded by a DD with a plan in the store (vertical to 1000 ft, built to 40° at Azimuth by 3000 ft, then held to
     ''' 6000 ft), and the virtual curve tied on at the last survey (2000 ft) and drilled on to 2060 ft; returns the form.
     ''' </summary>
-    Private Shared Function DrillOnThePlan(ByVal j As RTJobFixture) As Form3D
-        SavePlan(j, "3000")
+    Private Shared Function DrillOnThePlan(ByVal j As RTJobFixture, Optional ByVal Azimuth As Integer = 45) As Form3D
+        SavePlan(j, "3000", Azimuth)
         SignInAs(j, UserRightsEnum.DD)
         curNAVMotorYield = 10 : DoneToLoadVirtualPts = True : HadTieInForVirtualSurveys = False
         QuickSurveyCalculator.HistoryVirtSurveys.Clear()
@@ -221,18 +221,20 @@ Public Class NavToolTests
 
     ''' <summary>
     ''' Job 66, the set points the plan gives: with the virtual curve drilled on to 2060 ft, the next tick of the live loop
-    ''' offers the DD the plan's section the bit is in as the current set point (a slide from 1000 to 3000 ft) and the
-    ''' hold after it as the next one (rotating from 3000 to 6000 ft), both to accept.
+    ''' offers the DD the plan's section the bit is in as the current set point (a slide from 1000 to 3000 ft at the
+    ''' section's tool face at its start, 30° as it turns from 45° to 75°) and the hold after it as the next one (rotating
+    ''' from 3000 to 6000 ft), both to accept.
     ''' </summary>
     <Fact>
     Public Sub LiveLoopOffersThePlansSectionAtTheBitAsSetPoints()
         Using j As New RTJobFixture(TypeUsage.NAV)
             Try
-                Dim f As Form3D = DrillOnThePlan(j)
+                Dim f As Form3D = DrillOnThePlan(j, 75)
                 blnForm3DLoading = False
+                f.ChangeCurCurve("SURVEY", True) : f.RenderTV(0, True)  ' the look-at point on the last survey (10°), where the start puts it
                 NavLiveTests.Tick(f.Timer12)
-                Assert.Equal({"Slide", "1000.00", "3000.00", "Rotate", "3000.00", "6000.00", "Accept"},
-                             {f.cmbActCur.Text, f.txtStartMDCur.Text, f.txtEndMDCur.Text, f.cmbActNextNAV.Text, f.txtStartMDNextNAV.Text, f.txtEndMDNextNAV.Text, f.btnAcceptCurSP.Text})
+                Assert.Equal({"Slide", "1000.00", "3000.00", "30.0", "Rotate", "3000.00", "6000.00", "Accept"},
+                             {f.cmbActCur.Text, f.txtStartMDCur.Text, f.txtEndMDCur.Text, f.txtTargetTFCur.Text, f.cmbActNextNAV.Text, f.txtStartMDNextNAV.Text, f.txtEndMDNextNAV.Text, f.btnAcceptCurSP.Text})
             Finally
                 NavLiveTests.Reset()
             End Try
