@@ -320,7 +320,7 @@ Partial Public Class Form3D
                     xs.FirstSurveyEasting = tempE + xs.Easting
                     xs.FirstSurveyNorthing = tempN + xs.Northing
                     ' The first station stands at the tie-in, as the curve's load places it.
-                    xs.XSurvey(0).NS = TieN : xs.XSurvey(0).EW = TieE : xs.XSurvey(0).Easting = xs.FirstSurveyEasting : xs.XSurvey(0).Northing = xs.FirstSurveyNorthing
+                    xs.XSurvey(0).NS = TieN : xs.XSurvey(0).EW = TieE : xs.XSurvey(0).TVD = TieT : xs.XSurvey(0).Easting = xs.FirstSurveyEasting : xs.XSurvey(0).Northing = xs.FirstSurveyNorthing
                     xs = Nothing
 
                     row = Nothing

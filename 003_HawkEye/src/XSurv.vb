@@ -127,11 +127,11 @@ Public Class XSurv
         Dim s As New Survey(MD, Inc, Azm, Comment, Type)
         s.BHAno = If(BHAno, 0)
         s.SurvTie = SurvTie
-        ' A curve's first station is its tie-in: it stands at the curve's slot and tie offsets from the origin, as the load places it.
+        ' A curve's first station, added to an empty curve or above its first one, is its tie-in: it stands at the curve's slot and tie offsets from the origin, as the load places it.
         Dim Project As HawkEye.clsProject = HawkEye.GeneralModule.CurProject
-        If XSurvey.Count = 0 AndAlso Project IsNot Nothing Then
+        If Index = 0 AndAlso Project IsNot Nothing Then
             HawkEye.GeneralModule.NorthRefXY(False, Project.NorthRef, ReferenceEasting, ReferenceNorthing, FirstSurveyEasting, FirstSurveyNorthing, Project.Convergence, 0, 0, s.EW, s.NS)
-            s.Easting = FirstSurveyEasting : s.Northing = FirstSurveyNorthing
+            s.Easting = FirstSurveyEasting : s.Northing = FirstSurveyNorthing : s.TVD = TieTVD
         End If
         XSurvey.Insert(Index, s)
         For i As Integer = Index To XSurvey.Count - 1

@@ -469,9 +469,9 @@ Public Class ProjectFileTests
             Assert.Equal(3, CurProject.CurSlotReference)
             Assert.Equal(CurveID(p, "B-1 Survey"), indexWorkCurve)
             ' Stations added from the ribbon to the slot's new survey, made the work curve from its menu, start at the slot, 1030/2020
-            ' from the origin.
+            ' from the origin, also when the surface station is added last, above the first one.
             Menu(p, Find(p, "B-1A ST", "CUR"), "mnuWorkSet")
-            For Each st In {({"0", "0", "0"}), ({"800", "5", "270"})}
+            For Each st In {({"800", "5", "270"}), ({"0", "0", "0"})}
                 a.Fill("AddSurvey", "btnOK", "txtMD", st(0), "txtInc", st(1), "txtAzm", st(2))
                 Run(p.Form, "rbAddSurvey_Click", p.Form.rbAddSurvey, EventArgs.Empty)
             Next
