@@ -130,7 +130,7 @@ Partial Public Class QP_frmPlot
         If Not chkCasing.Checked Then Exit Sub
         For i As Integer = 1 To curXCasings.Count
             Dim crv As XSurv = curXCasings.Item(i)
-            If Not crv.plotflag Then Continue For
+            If Not CurXSurveys(CStr(crv.Well_ID)).plotflag Then Continue For
             Dim sizes() As String = crv.CasingSizes.Split("|"c)
             ' Four stations a casing (CreateXCasings): its shoe at k + 1, its top at k + 2; drawn from the top along the well to the shoe.
             For k As Integer = 0 To crv.XSurvey.Count - 4 Step 4

@@ -7,7 +7,7 @@ Public Class PlotTests
         Return c.R > 200 AndAlso c.G < 80 AndAlso c.B < 80
     End Function
 
-    Private Shared Function Snap(ByVal pic As PictureBox) As Bitmap
+    Friend Shared Function Snap(ByVal pic As PictureBox) As Bitmap
         Dim bmp As New Bitmap(pic.Width, pic.Height)
         pic.DrawToBitmap(bmp, New Rectangle(0, 0, bmp.Width, bmp.Height))
         Return bmp

@@ -672,7 +672,8 @@ Partial Public Class TargetPlanTests
 
     ''' <summary>
     ''' The quick plot's casing overlay: a right click on Casing opens the casing editor of the work curve, a casing
-    ''' added there is kept in the file; ticked, the casing list on the plot shows it.
+    ''' added there is kept in the file; ticked, the casing list on the plot shows it. Quick Plot closed and opened again,
+    ''' Casing ticked draws the casing with its shoe mark.
     ''' </summary>
     <Fact>
     Public Sub QuickPlotCasingListShowsTheWorkCurvesCasing()
@@ -696,6 +697,14 @@ Partial Public Class TargetPlanTests
             Assert.Equal("Casing Editor For Curve ""Actual""", title)
             Dim row As DataRow = ImportTests.Rows("tblWellPathCasing").Single
             Assert.Equal({1.0, 30}, {CDbl(row("Well_ID")), CDbl(row("Set Depth"))})
+            ' Its close set the casings' own flags to the chart's casing-label switch (off); the well's tick decides.
+            QuickPlot(p, Function(f) False, Sub(qp)
+                                                qp.chkCasing.Checked = True : qp.ActiveControl = qp.MaxTVD : qp.MaxTVD.Text = "100" : qp.ActiveControl = qp.TXTVSP
+                                                Using vs As Drawing.Bitmap = PlotTests.Snap(qp.VertsecPic)
+                                                    Dim ys As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y + (30 - MyGraphs.MaxTVD) * MyGraphs.Vscaler)
+                                                    Assert.True(vs.GetPixel(CInt(vs.Width * MyGraphs.VertOffPt.X) - 5, ys - 2).GetBrightness < 0.2)
+                                                End Using
+                                            End Sub)
         End Using
     End Sub
 
