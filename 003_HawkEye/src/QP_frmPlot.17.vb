@@ -168,17 +168,25 @@ Partial Public Class QP_frmPlot
 
     ''' <summary>
     ''' Draws one label set: each entry is created at its anchor the first time, then drawn at its
-    ''' logical or graphical position with an optional box and a leader line to the anchor.
+    ''' logical or graphical position with an optional box and a leader line to the anchor. Given IDs (the curves'
+    ''' Well_IDs), an anchor takes the label made for its ID (ParentID) or, kept from before, one that bears its name,
+    ''' else a free entry; without, the n-th label goes with the n-th anchor.
     ''' </summary>
-    Private Sub DrawLabelSet(ByVal GR As Graphics, ByVal Labels() As ClsLabels, ByVal Anchors As List(Of KeyValuePair(Of String, PointF)), ByVal ArrayName As String, ByVal b As Integer, ByVal c As Integer, ByVal Scaler As Single, ByVal Fnt As Font)
+    Private Sub DrawLabelSet(ByVal GR As Graphics, ByVal Labels() As ClsLabels, ByVal Anchors As List(Of KeyValuePair(Of String, PointF)), ByVal ArrayName As String, ByVal b As Integer, ByVal c As Integer, ByVal Scaler As Single, ByVal Fnt As Font, Optional ByVal IDs As List(Of Integer) = Nothing)
         If Labels Is Nothing Then Exit Sub
-        For i As Integer = 0 To Math.Min(Anchors.Count, Labels.GetUpperBound(0)) - 1
+        For i As Integer = 0 To Anchors.Count - 1
             Dim n As Integer = i + 1
+            If IDs IsNot Nothing Then
+                n = Array.FindIndex(Labels, 1, Function(l) l IsNot Nothing AndAlso (l.ParentID = IDs(i) OrElse l.ParentID = 0 AndAlso l.Text = Anchors(i).Key))
+                If n < 0 Then n = Array.FindIndex(Labels, 1, Function(l) l Is Nothing)
+            End If
+            If n < 1 OrElse n > Labels.GetUpperBound(0) Then Continue For
             Dim a As PointF = Anchors(i).Value
             If Labels(n) Is Nothing Then
                 Labels(n) = New ClsLabels With {.Text = Anchors(i).Key, .ArrayName = ArrayName, .ArrayIndex = n, .AnchorType = MyGraphs.DefComAnchor, .GraphicalPT = New Point(8, -8)}
                 Labels(n).LogicalPt = GraphtoLogical(a.X + 8, a.Y - 8, b, c, 0, 0, Scaler)
             End If
+            If IDs IsNot Nothing Then Labels(n).ParentID = IDs(i)
             With Labels(n)
                 .AnchorPt = GraphtoLogical(a.X, a.Y, b, c, 0, 0, Scaler)
                 If Not .Visible Then Continue For
@@ -193,19 +201,22 @@ Partial Public Class QP_frmPlot
         Next
     End Sub
 
-    Private Function CurveAnchors(ByVal Crvs As XSurvs, ByVal b As Integer, ByVal c As Integer, ByVal off As Point, ByVal Scaler As Single, ByVal strX As String, ByVal strY As String, ByVal YSign As Integer, ByVal XOrigin As Double, ByVal YOrigin As Double) As List(Of KeyValuePair(Of String, PointF))
+    ''' <summary>The end of each plotted curve with its name; IDs, where given, gets their Well_IDs in the same order.</summary>
+    Private Function CurveAnchors(ByVal Crvs As XSurvs, ByVal b As Integer, ByVal c As Integer, ByVal off As Point, ByVal Scaler As Single, ByVal strX As String, ByVal strY As String, ByVal YSign As Integer, ByVal XOrigin As Double, ByVal YOrigin As Double, Optional ByVal IDs As List(Of Integer) = Nothing) As List(Of KeyValuePair(Of String, PointF))
         Dim res As New List(Of KeyValuePair(Of String, PointF))
         For i As Integer = 1 To Crvs.Count
             Dim crv As XSurv = Crvs.Item(i)
             If Not crv.plotflag OrElse crv.XSurvey.Count = 0 Then Continue For
             Dim pts() As PointF = CurvePoints(crv, b, c, off, Scaler, strX, strY, YSign, XOrigin, YOrigin)
             res.Add(New KeyValuePair(Of String, PointF)(crv.Curvename, pts(pts.Length - 1)))
+            If IDs IsNot Nothing Then IDs.Add(crv.Well_ID)
         Next
         Return res
     End Function
 
     Public Sub DrawCurveLabels(ByVal GR As Graphics, ByVal b As Integer, ByVal c As Integer, ByVal off As Point, ByVal Pic As PictureBox, ByVal Scaler As Single, ByVal Fnt As Font, ByVal BoldFnt As Font, ByVal Output As Outputto, ByVal strX As String, ByVal strY As String, ByVal YSign As Integer, ByVal XOrigin As Double, ByVal YOrigin As Double, ByVal ArrayName As String, ByVal GroupName As String, ByVal Labels() As ClsLabels)
-        DrawLabelSet(GR, Labels, CurveAnchors(CurXSurveys, b, c, off, Scaler, strX, strY, YSign, XOrigin, YOrigin), ArrayName, b + off.X, c + off.Y, Scaler, BoldFnt)
+        Dim ids As New List(Of Integer)
+        DrawLabelSet(GR, Labels, CurveAnchors(CurXSurveys, b, c, off, Scaler, strX, strY, YSign, XOrigin, YOrigin, ids), ArrayName, b + off.X, c + off.Y, Scaler, BoldFnt, ids)
     End Sub
 
     Public Sub DrawProjectionLabels(ByVal GR As Graphics, ByVal b As Integer, ByVal c As Integer, ByVal off As Point, ByVal Pic As PictureBox, ByVal Scaler As Single, ByVal Fnt As Font, ByVal BoldFnt As Font, ByVal Output As Outputto, ByVal strX As String, ByVal strY As String, ByVal YSign As Integer, ByVal XOrigin As Double, ByVal YOrigin As Double, ByVal ArrayName As String, ByVal GroupName As String, ByVal Labels() As ClsLabels)

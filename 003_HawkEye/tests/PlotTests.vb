@@ -42,6 +42,22 @@ Public Class PlotTests
                     Assert.Contains(True, From dx In Enumerable.Range(-2, 5) From dy In Enumerable.Range(-2, 5) Select IsRed(xy.GetPixel(x + dx, y + dy)))
                     Assert.False(IsRed(xy.GetPixel(CInt(xy.Width / 2 - s.EW / 2 * k), y)))
                 End Using
+                ' Each curve's name label stays with its curve: labelled with both ticked (a project without plot settings: MasterReset; labels that
+                ' follow their anchors), then Work unticked (as a deleted well is), the one label at the second well's end names it. Then Work ticked
+                ' again, the second well off the plot, labels anchored as before.
+                Dim c2 As New XSurv With {.Curvename = "Second", .LineColor = -Color.Blue.ToArgb, .Well_ID = 2}
+                c2.AddRow(0, 0, 0, 0, "") : c2.AddRow(400, 0, 0, 0, "") : c2.AddRow(600, 20, 225, 0, "")
+                Xsurveycalculation(0, c2, 2, False, False)
+                CurXSurveys.Add(c2, "2") : qp.MasterReset() : MyGraphs.DefComAnchor = TypeAnchor.Graphical
+                qp.UpdateXYPlot() : Snap(qp.XYPLOTPic).Dispose()
+                c.plotflag = False : qp.UpdateXYPlot()
+                Using xy As Bitmap = Snap(qp.XYPLOTPic)
+                    Dim e2 As Survey = c2.XSurvey(2), k As Single = MyGraphs.HScaler
+                    Dim p As New Point(CInt(xy.Width / 2 + e2.EW * k) + 12, CInt(xy.Height / 2 - e2.NS * k) - 4)
+                    Dim labels() As ClsLabels = CType(GetType(QP_frmPlot).GetField("CurvesXY", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(qp), ClsLabels())
+                    Assert.Equal({"Second"}, labels.Where(Function(l) l IsNot Nothing AndAlso l.LabelRegion IsNot Nothing AndAlso l.LabelRegion.IsVisible(p)).Select(Function(l) l.Text))
+                End Using
+                c.plotflag = True : c2.plotflag = False : MyGraphs.DefComAnchor = TypeAnchor.Logical : qp.UpdateXYPlot()
                 Dim closer As New Timer With {.Interval = 300}
                 AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(o) o.Modal AndAlso o IsNot qp).ToList.ForEach(Sub(o) o.Close())
                 ' A non-number in Max TVD is refused as in the other boxes (its message closed) when the box is left: cleared.
