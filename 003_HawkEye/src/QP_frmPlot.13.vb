@@ -370,13 +370,17 @@ Partial Public Class QP_frmPlot
         dbtn = GetClosestScale_Modified(CSng(-dbtn))
         ' The larger of the two scales is kept so that both spans fit.
         MyGraphs.VScale = CSng(IIf(dLeft > dbtn, dLeft, dbtn))
+        ' Rounds up to the next whole multiple of the scale and always adds one step. Example:
+        ' 7350 at scale 500 gives (14 + 1) * 500 = 7500, and 7000 also gives 7500.
+        MyGraphs.MaxTVD = CSng((Int(d / MyGraphs.VScale) + 1) * MyGraphs.VScale)
+        MaxTVD.Text = MyGraphs.MaxTVD.ToString
 
         Dim xTarget As Single
         Dim yTarget As Single
 
-        ' Projects the top-left data corner (MinXVert, MaxYVert) to find how far the plot must
-        ' shift.
-        pff = New PointF(CSng(MinXVert), CSng(MaxYVert))
+        ' Projects the top-left corner, MinXVert and the surface Max TVD above the axis (the value the axis reads),
+        ' to find how far the plot must shift.
+        pff = New PointF(CSng(MinXVert), CSng(MyGraphs.MaxTVD))
         If MyGraphs.ScaleinInches = False Then 'do the zooming out check
             dPIXELEVERYFOOT = 600 / (2 * MyGraphs.VScale) * VZoomer * Screen_Printer_Ratio
         Else
@@ -402,10 +406,6 @@ Partial Public Class QP_frmPlot
         MyGraphs.VSP = CSng(CurProject.VSPAngle)
 
         TXTVSP.Text = Format(CSng(CurProject.VSPAngle), "0.00")
-        ' Rounds up to the next whole multiple of the scale and always adds one step. Example:
-        ' 7350 at scale 500 gives (14 + 1) * 500 = 7500, and 7000 also gives 7500.
-        MyGraphs.MaxTVD = CSng((Int(d / MyGraphs.VScale) + 1) * MyGraphs.VScale)
-        MaxTVD.Text = MyGraphs.MaxTVD.ToString
         If ans = vbYes Then ResetSELECTLABELS(LABELSCOPE.VERTICAL)
         ResetVerticalPlot()
         ' StartForm stays raised while the scale controls are set, so handlers that test it, such

@@ -63,7 +63,7 @@ Public Class PlotTests
                 ' A non-number in Max TVD is refused as in the other boxes (its message closed) when the box is left: cleared.
                 closer.Start() : qp.ActiveControl = qp.MaxTVD : qp.MaxTVD.Text = "abc" : qp.ActiveControl = qp.TXTVSP : closer.Stop()
                 Assert.Equal("", qp.MaxTVD.Text)
-                ' Auto (its question closed) fits the section to the well: the axis at the next 1000 below it, the well drawn above the axis.
+                ' Auto (its question closed) fits the section to the well: the axis at the next 1000 below it, the well drawn above the axis from its surface station (in its casing) in the picture.
                 ' With Casing ticked each casing has its shoe mark (black, left of and above the shoe) at its own shoe, while its well is ticked.
                 qp.chkCasing.Checked = True
                 closer.Start() : qp.btnVertAuto.PerformClick() : closer.Stop()
@@ -72,6 +72,9 @@ Public Class PlotTests
                     Dim y As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y + (c.XSurvey(1).TVD - MyGraphs.MaxTVD) * MyGraphs.Vscaler)
                     Dim x0 As Integer = CInt(vs.Width * MyGraphs.VertOffPt.X)
                     Assert.Contains(True, From dx In Enumerable.Range(-2, 5) Select IsRed(vs.GetPixel(x0 + dx, y)))
+                    Dim y0 As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y - MyGraphs.MaxTVD * MyGraphs.Vscaler)
+                    Assert.InRange(y0, 0, vs.Height - 3)
+                    Assert.Equal(Color.DimGray.ToArgb, vs.GetPixel(x0, y0 + 2).ToArgb)
                     For Each shoe In {300, 450}
                         Dim ys As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y + (shoe - MyGraphs.MaxTVD) * MyGraphs.Vscaler)
                         Assert.True(vs.GetPixel(x0 - 5, ys - 2).GetBrightness < 0.2, "shoe mark at " & shoe)
