@@ -298,6 +298,7 @@ Partial Public Class Form3D
                 c.Text = ""
             Next
             pic2DGauges.Image = Nothing
+            InTargetTF = 0                                                  ' the dial's set-point needle, which a start shows at 0 until this well's set point is read
 
             LT_Viewer.GetServer()
             LT_Viewer.CheckRTFolder()

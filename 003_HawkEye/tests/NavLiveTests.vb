@@ -351,7 +351,7 @@ Public Class NavLiveTests
     ''' Job 55b in NAV: a well chosen in the Project tab's list (W-RT2, its last survey at 3000 ft) has its own virtual
     ''' curve, tied on at its last survey and run to its hole depth, not the previous well's (drilled from 2000 ft); the set
     ''' point of its plan's build (1000-4000 ft, tool face 0° at 45°) shows the tool face 0.0 that a start on it shows, its
-    ''' look-at point being its last survey (10°, not near vertical) by the timer's next tick; until that tick no set point is shown, as at a start on it.
+    ''' look-at point being its last survey (10°, not near vertical) by the timer's next tick; until that tick no set point is shown, and the dial's set-point needle left by the DD's target tool face on the first well stands at 0, as at a start on it.
     ''' </summary>
     <Fact>
     Public Sub WellChosenInTheListHasItsOwnVirtualCurve()
@@ -368,7 +368,10 @@ Public Class NavLiveTests
                 LoadJob(j)
                 blnForm3DLoading = False
                 Tick(j)
-                Drill(j, 0, 30, False)
+                Drill(j, 0, 29, False)
+                j.Form.txtTargetTFInput.Text = "38.2"                                 ' the DD's target tool face, on the dial's set-point needle at the next row on bottom
+                Drill(j, 30, 30, False)
+                Assert.Equal(38.2, j.Form.InTargetTF)
                 Dim log = XElement.Load(Path.Combine(j.Folder, "witsml", "log", "W-RT1", "B-RT1", "L-TIME.xml"))     ' the second well's rows, 1000 ft deeper
                 For Each d In log.Descendants(Witsml + "data")
                     Dim v = d.Value.Split(","c) : v(1) = CStr(CDbl(v(1)) + 1000) : v(2) = v(1) : d.Value = String.Join(",", v)
@@ -384,6 +387,7 @@ Public Class NavLiveTests
                 LT_Viewer.StopTimer1Thread() : LT_Viewer.StopTimersForMessages()
                 j.Form.ThreadTraj.Join() : If j.Form.ThreadTime IsNot Nothing Then j.Form.ThreadTime.Join()
                 Assert.Equal("", String.Concat(j.Form.LayoutDDSetPoints.Controls.OfType(Of Windows.Forms.TextBox).Select(Function(c) c.Text)))   ' no set point shown before the tick's, as at a start on it
+                Assert.Equal(0.0, j.Form.InTargetTF)                                  ' nor on the dial's needle
                 Tick(j) : Tick(j, True) : Tick(j)
                 Assert.Equal({3000.0, 3015.0}, {VirtualCurve.XSurvey.Cast(Of Surveys.Survey).First.MD, VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last.MD})
                 Assert.Equal("0.0", j.Form.txtTargetTFCur.Text)
