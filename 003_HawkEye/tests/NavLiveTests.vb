@@ -352,6 +352,8 @@ Public Class NavLiveTests
     ''' curve, tied on at its last survey and run to its hole depth, not the previous well's (drilled from 2000 ft); the set
     ''' point of its plan's build (1000-4000 ft, tool face 0° at 45°) shows the tool face 0.0 that a start on it shows, its
     ''' look-at point being its last survey (10°, not near vertical) by the timer's next tick; until that tick no set point is shown, as at a start on it.
+    ''' The set point the DD accepted on the first well leaves the driller's page and the DD's copy of it, and the driller's
+    ''' next poll shows the second well's own, older one.
     ''' </summary>
     <Fact>
     Public Sub WellChosenInTheListHasItsOwnVirtualCurve()
@@ -363,7 +365,7 @@ Public Class NavLiveTests
                     File.WriteAllText(f.Replace("W-RT1", "W-RT2"), File.ReadAllText(f).Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H").Replace(">2000<", ">3000<"))
                 Next
                 Dim signIn As String = Path.Combine(j.Folder, "signin.json"), json As String = File.ReadAllText(signIn)
-                File.WriteAllText(signIn, json.Replace("}]}]", "}," & json.Split({"""jobs"":["}, StringSplitOptions.None)(1).Replace("]}]", "").Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H") & "]}]"))
+                File.WriteAllText(signIn, json.Replace("}]}]", "}," & json.Split({"""jobs"":["}, StringSplitOptions.None)(1).Replace("]}]", "").Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H") & "]}]").Replace("""role"":3", """role"":" & UserRightsEnum.DD_Driller))
                 Feed(j, 0, -1, False)
                 LoadJob(j)
                 blnForm3DLoading = False
@@ -376,6 +378,16 @@ Public Class NavLiveTests
                 log.@uidWell = "W-RT2"
                 log.Save(Path.Combine(j.Folder, "witsml", "log", "W-RT2", "B-RT1", "L-TIME.xml"))
                 RTJobFixture.MapChannels("W-RT2", Mapping)                            ' its channels mapped as the first well's
+                Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("INSERT INTO NavSetPts (ID, TimeStamp, SmallInt1, SetPointData) SELECT ID, @TS, 1, @Data FROM UniqueJob WHERE Job = 'W-RT2'", con)
+                    cmd.Parameters.AddWithValue("@TS", Date.UtcNow.Date.AddSeconds(1))       ' its set point, accepted before the first well's
+                    cmd.Parameters.AddWithValue("@Data", "Start`3000|Hole`3000|End`3500|Activity`Slide|TF`120|OffTF`0|MY`12|WOB`20|DP`300|RPM`0|S1`90|S2`0|Bias`0|Eff`0")
+                    con.Open() : cmd.ExecuteNonQuery()
+                End Using
+                j.Form.cmbActInput.Text = "Slide" : j.Form.txtEndMDInput.Text = "2300" : j.Form.txtTargetTFInput.Text = "45" : j.Form.txtWOBInput.Text = "18"
+                j.Form.txtDiffPressInput.Text = "300" : j.Form.txtRPMInput.Text = "0" : j.Form.txtSPM1Input.Text = "90" : j.Form.txtMYInput.Text = "12"
+                RTJobFixture.Click(j.Form.btnAcceptCurSP)
+                Tick(j.Form.TimerDriller)
+                Assert.Equal({"45", "45"}, {j.Form.txtTargetTFDriller.Text, j.Form.DCurTargetTF.Text})
                 blnForm3DLoading = True                                               ' as Form3D_Load runs the setup
                 j.Form.RunCriticalSetupForHawkEyeRT()
                 LT_Viewer.TestThread.Join()
@@ -384,6 +396,9 @@ Public Class NavLiveTests
                 LT_Viewer.StopTimer1Thread() : LT_Viewer.StopTimersForMessages()
                 j.Form.ThreadTraj.Join() : If j.Form.ThreadTime IsNot Nothing Then j.Form.ThreadTime.Join()
                 Assert.Equal("", String.Concat(j.Form.LayoutDDSetPoints.Controls.OfType(Of Windows.Forms.TextBox).Select(Function(c) c.Text)))   ' no set point shown before the tick's, as at a start on it
+                Assert.Equal("", String.Concat({j.Form.txtActDriller, j.Form.txtTargetTFDriller, j.Form.txtDrillerACK, j.Form.DCurActivity, j.Form.DCurTargetTF, j.Form.TimeReceivedFromDD}.Select(Function(c) c.Text)))
+                Tick(j.Form.TimerDriller)
+                Assert.Equal({"3500", "120", ""}, {j.Form.DCurEndMD.Text, j.Form.DCurTargetTF.Text, j.Form.txtTargetTFDriller.Text})
                 Tick(j) : Tick(j, True) : Tick(j)
                 Assert.Equal({3000.0, 3015.0}, {VirtualCurve.XSurvey.Cast(Of Surveys.Survey).First.MD, VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last.MD})
                 Assert.Equal("0.0", j.Form.txtTargetTFCur.Text)
