@@ -218,8 +218,10 @@ Partial Public Class QP_frmPlot
             If .MaxAxisfontsize <= 0 Then .MaxAxisfontsize = 10
             If .MaxFontsize < 4 OrElse .MaxFontsize > 22 Then .MaxFontsize = 8
             If .Max_H_Fontsize <= 0 Then .Max_H_Fontsize = 10
-            If .XYOFFPT.X < 0 OrElse .XYOFFPT.X > 1 OrElse .XYOFFPT.Y < 0 OrElse .XYOFFPT.Y > 1 Then .XYOFFPT = New PointF(0.5, 0.5)
-            If .VertOffPt.X < 0 OrElse .VertOffPt.X > 1 OrElse .VertOffPt.Y < 0 OrElse .VertOffPt.Y > 1 Then .VertOffPt = New PointF(0.1, 0.9)
+            ' An origin is a fraction of its picture that Auto or a pan may put outside 0..1; only one that is no number is damaged.
+            Dim damaged = Function(p As PointF) Single.IsNaN(p.X) OrElse Single.IsNaN(p.Y) OrElse Single.IsInfinity(p.X) OrElse Single.IsInfinity(p.Y)
+            If damaged(.XYOFFPT) Then .XYOFFPT = New PointF(0.5, 0.5)
+            If damaged(.VertOffPt) Then .VertOffPt = New PointF(0.1, 0.9)
             If String.IsNullOrEmpty(.PlotDisplayString) Then .PlotDisplayString = "BUTPVH"
         End With
     End Sub

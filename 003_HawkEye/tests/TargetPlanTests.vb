@@ -697,12 +697,23 @@ Partial Public Class TargetPlanTests
             Assert.Equal("Casing Editor For Curve ""Actual""", title)
             Dim row As DataRow = ImportTests.Rows("tblWellPathCasing").Single
             Assert.Equal({1.0, 30}, {CDbl(row("Well_ID")), CDbl(row("Set Depth"))})
-            ' Its close set the casings' own flags to the chart's casing-label switch (off); the well's tick decides.
+            ' Its close set the casings' own flags to the chart's casing-label switch (off); the well's tick decides. Then the section's Auto.
+            Dim fit As Drawing.PointF
             QuickPlot(p, Function(f) False, Sub(qp)
                                                 qp.chkCasing.Checked = True : qp.ActiveControl = qp.MaxTVD : qp.MaxTVD.Text = "100" : qp.ActiveControl = qp.TXTVSP
                                                 Using vs As Drawing.Bitmap = PlotTests.Snap(qp.VertsecPic)
                                                     Dim ys As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y + (30 - MyGraphs.MaxTVD) * MyGraphs.Vscaler)
                                                     Assert.True(vs.GetPixel(CInt(vs.Width * MyGraphs.VertOffPt.X) - 5, ys - 2).GetBrightness < 0.2)
+                                                End Using
+                                                qp.btnVertAuto.PerformClick() : fit = MyGraphs.VertOffPt
+                                            End Sub)
+            ' Opened again, the section is as Auto left it (its axis below the picture): Alpha's station at 2000 ft where Auto drew it.
+            QuickPlot(p, Function(f) False, Sub(qp)
+                                                Assert.Equal(fit, MyGraphs.VertOffPt)
+                                                Using vs As Drawing.Bitmap = PlotTests.Snap(qp.VertsecPic)
+                                                    Dim s As Surveys.Survey = CurXSurveys("1").XSurvey(2), k As Single = MyGraphs.Vscaler
+                                                    Dim x As Integer = CInt(vs.Width * fit.X + s.VS * k), y As Integer = CInt(vs.Height * fit.Y + (s.TVD - MyGraphs.MaxTVD) * k)
+                                                    Assert.Contains(True, From dx In Enumerable.Range(-2, 5) From dy In Enumerable.Range(-2, 5) Let c = vs.GetPixel(x + dx, y + dy) Select c.R > 200 AndAlso c.G < 80 AndAlso c.B < 80)
                                                 End Using
                                             End Sub)
         End Using

@@ -29,7 +29,7 @@ Friend NotInheritable Class TestProject
         strSQLLocalDB = "Data Source=127.0.0.1," & Server.Port & ";User ID=hawkeye;Password=hawkeye;Connect Timeout=30;AttachDbFilename="
         GeneralModule.ApplicationPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar)
         intViewer = TypeUsage.Field
-        CurProject = Nothing : selectedNode = Nothing
+        CurProject = Nothing : selectedNode = Nothing : MyGraphs = New GraphSettings
         Form = New Form3D
         LT_Viewer.frm3D = Form
         Form.currentFillNode = New Node("Temp")
