@@ -292,16 +292,19 @@ Partial Public Class Form3D
                 frmPassword = drWell("password")
             End If
             UpdateWITSMLPanelWhenNoLogData()
-            ' Nothing read of the well left stays shown (readouts, activity, dial, set points, the driller's set points and the DD's copy of the one sent): as at a start, this well's first row fills them.
+            ' Nothing read of the well left stays shown (readouts, activity, dial, set points and their colours, the driller's set points and the DD's copy of the one sent): as at a start, this well's first row fills them.
             ' The activity lists first: emptied, they write their inputs (UpdateCurInputControls, UpdateNextInputControls), which are emptied after.
             For Each c As Control In LayoutReadings.Controls.Cast(Of Control).Concat({txtActivity2, txtTimeSpanActivity}).Concat(LayoutDDSetPoints.Controls.OfType(Of ComboBox)).Concat(LayoutDDSetPoints.Controls.OfType(Of TextBox)).Concat(TableLayoutPanel18.Controls.OfType(Of TextBox)).Concat(TableLayoutPanel24.Controls.Cast(Of Control).Where(Function(x) x.Name <> "" AndAlso Not TypeOf x Is ButtonBase)).Concat({txtDDComment})
-                c.Text = ""
+                c.Text = "" : If TypeOf c Is TextBox Then c.BackColor = Color.Empty           ' the To next and To survey boxes' colours; a list keeps its own
             Next
             pic2DGauges.Image = Nothing
             InTargetTF = 0                                                  ' the dial's set-point needle, which a start shows at 0 until this well's set point is read
             ' The driller's timer reads this well's newest set points from nothing, as at a start, and the DD's copy of the one sent is none.
             CurDrillerSP = New SP : Driller_NextSP = New SP : DrillerMaxCurSPTime = Nothing : DrillerMaxNextSPTime = Nothing : LastTimeDrillerConfirmed = Nothing
-            ChangeButtonProperties(txtDrillerACK, "", Color.Empty) : ChangeButtonProperties(btnDrillerConfirm, "Confirm", Color.Empty)
+            ChangeButtonProperties(txtDrillerACK, "", Color.Empty)
+            For Each b As Button In {btnAcceptCurSP, btnAcceptNextSP, btnDDApply, btnDrillerConfirm}     ' the accept, apply and confirm buttons as a start shows them, until this well's set points are read
+                ChangeButtonProperties(b, Caption(b.Name), Color.Empty)
+            Next
 
             LT_Viewer.GetServer()
             LT_Viewer.CheckRTFolder()

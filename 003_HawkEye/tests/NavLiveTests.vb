@@ -353,7 +353,7 @@ Public Class NavLiveTests
     ''' point of its plan's build (1000-4000 ft, tool face 0° at 45°) shows the tool face 0.0 that a start on it shows, its
     ''' look-at point being its last survey (10°, not near vertical) by the timer's next tick; until that tick no set point is shown, and the dial's set-point needle left by the DD's target tool face on the first well stands at 0, as at a start on it.
     ''' The set point the DD accepted on the first well leaves the driller's page and the DD's copy of it, and the driller's
-    ''' next poll shows the second well's own, older one.
+    ''' next poll shows the second well's own, older one; its accept button and coloured To next box are as a start shows them.
     ''' </summary>
     <Fact>
     Public Sub WellChosenInTheListHasItsOwnVirtualCurve()
@@ -400,6 +400,7 @@ Public Class NavLiveTests
                 j.Form.ThreadTraj.Join() : If j.Form.ThreadTime IsNot Nothing Then j.Form.ThreadTime.Join()
                 Assert.Equal("", String.Concat(j.Form.LayoutDDSetPoints.Controls.OfType(Of Windows.Forms.TextBox).Select(Function(c) c.Text)))   ' no set point shown before the tick's, as at a start on it
                 Assert.Equal(0.0, j.Form.InTargetTF)                                  ' nor on the dial's needle
+                Assert.Equal({"Accept Cur SP", j.Form.txtHoleDepthDD.BackColor.Name}, {j.Form.btnAcceptCurSP.Text, j.Form.txtDistToNextDD.BackColor.Name})
                 Assert.Equal("", String.Concat({j.Form.txtActDriller, j.Form.txtTargetTFDriller, j.Form.txtDrillerACK, j.Form.DCurActivity, j.Form.DCurTargetTF, j.Form.TimeReceivedFromDD}.Select(Function(c) c.Text)))
                 Tick(j.Form.TimerDriller)
                 Assert.Equal({"3500", "120", ""}, {j.Form.DCurEndMD.Text, j.Form.DCurTargetTF.Text, j.Form.txtTargetTFDriller.Text})
