@@ -70,7 +70,7 @@ Partial Public Class QP_frmPlot
 
     Public Sub UpdateXYPlot()
         PaintXYflag = True
-        XYPLOTPic.Invalidate()
+        XYBorder.Invalidate() : XYPLOTPic.Invalidate()   ' the border's caption shows the scale
     End Sub
     Public Sub UpdateVertPlot()
         PaintVertFlag = True
@@ -160,7 +160,7 @@ Partial Public Class QP_frmPlot
             bp.Value.SetBounds(40, 20, Math.Max(10, bp.Key.Width - 60), Math.Max(10, bp.Key.Height - 40))
         Next
         TRACKHEADERPIC.SetBounds(VertsecPic.Left, 0, VertsecPic.Width, 20)
-        If RESET Then ResetDrawing(True, False)
+        If RESET Then ResetDrawing(True, False) Else SetXYReference(mc, False)   ' the plan's origin in pixels follows the new size
     End Sub
 
     ''' <summary>Clears the axis labels of the section (True: depth axis, False: section axis).</summary>

@@ -538,13 +538,15 @@ Partial Public Class TargetPlanTests
     ''' <summary>
     ''' Quick Plots on the ribbon, the main window being the program's main form; Job acts on the open quick plot, which
     ''' is then closed with its Close button. Both wait, as a user does, for the plot to be shown: it is visible to the
-    ''' program through its Load, whose drawing lets timers run. Dialogs that come up meanwhile go to Answer.
+    ''' program through its Load, whose drawing lets timers run. Dialogs that come up meanwhile go to Answer. Loaded acts
+    ''' on the plot at the end of its Load, before it is drawn, as a pointer resting where the plot opens does.
     ''' </summary>
-    Private Shared Sub QuickPlot(ByVal p As TestProject, ByVal Answer As Func(Of Form, Boolean), ByVal Job As Action(Of QP_frmPlot))
+    Private Shared Sub QuickPlot(ByVal p As TestProject, ByVal Answer As Func(Of Form, Boolean), ByVal Job As Action(Of QP_frmPlot), Optional ByVal Loaded As Action(Of QP_frmPlot) = Nothing)
         Dim forms As Object = GetType(Form3D).Assembly.GetType("HawkEye.My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static).GetValue(Nothing)
         Dim main As FieldInfo = forms.GetType.GetField("m_Form3D", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance), before As Object = main.GetValue(forms)
         main.SetValue(forms, p.Form)
         Dim seen As QP_frmPlot = CType(forms.GetType.GetProperty("QP_frmPlot").GetValue(forms), QP_frmPlot), shown As Boolean, failed As Exception = Nothing
+        If Loaded IsNot Nothing Then AddHandler seen.Load, Sub() Loaded(seen)
         AddHandler seen.Shown, Sub()
                                    shown = True
                                    Dim t As New Timer With {.Interval = 50}
@@ -697,8 +699,9 @@ Partial Public Class TargetPlanTests
             Assert.Equal("Casing Editor For Curve ""Actual""", title)
             Dim row As DataRow = ImportTests.Rows("tblWellPathCasing").Single
             Assert.Equal({1.0, 30}, {CDbl(row("Well_ID")), CDbl(row("Set Depth"))})
-            ' Its close set the casings' own flags to the chart's casing-label switch (off); the well's tick decides. Then the section's Auto.
-            Dim fit As Drawing.PointF
+            ' Its close set the casings' own flags to the chart's casing-label switch (off); the well's tick decides. Then the
+            ' section's and the plan's Auto; the plan's border caption is drawn anew with the plan's new scale.
+            Dim fit, planFit As Drawing.PointF, captions As Integer
             QuickPlot(p, Function(f) False, Sub(qp)
                                                 qp.chkCasing.Checked = True : qp.ActiveControl = qp.MaxTVD : qp.MaxTVD.Text = "100" : qp.ActiveControl = qp.TXTVSP
                                                 Using vs As Drawing.Bitmap = PlotTests.Snap(qp.VertsecPic)
@@ -706,16 +709,21 @@ Partial Public Class TargetPlanTests
                                                     Assert.True(vs.GetPixel(CInt(vs.Width * MyGraphs.VertOffPt.X) - 5, ys - 2).GetBrightness < 0.2)
                                                 End Using
                                                 qp.btnVertAuto.PerformClick() : fit = MyGraphs.VertOffPt
+                                                AddHandler qp.XYBorder.Invalidated, Sub() captions += 1
+                                                qp.btnHorzAuto.PerformClick() : planFit = MyGraphs.XYOFFPT
                                             End Sub)
-            ' Opened again, the section is as Auto left it (its axis below the picture): Alpha's station at 2000 ft where Auto drew it.
+            Assert.NotEqual(0, captions)
+            ' Opened again under the pointer, the section and the plan are as Auto left them (the section's axis below the
+            ' picture): Alpha's station at 2000 ft where Auto drew it.
             QuickPlot(p, Function(f) False, Sub(qp)
-                                                Assert.Equal(fit, MyGraphs.VertOffPt)
+                                                Dim px = Function(f As Drawing.PointF) New Drawing.Point(CInt(qp.XYPLOTPic.Width * f.X), CInt(qp.XYPLOTPic.Height * f.Y))
+                                                Assert.Equal(fit, MyGraphs.VertOffPt) : Assert.Equal(px(planFit), px(MyGraphs.XYOFFPT))
                                                 Using vs As Drawing.Bitmap = PlotTests.Snap(qp.VertsecPic)
                                                     Dim s As Surveys.Survey = CurXSurveys("1").XSurvey(2), k As Single = MyGraphs.Vscaler
                                                     Dim x As Integer = CInt(vs.Width * fit.X + s.VS * k), y As Integer = CInt(vs.Height * fit.Y + (s.TVD - MyGraphs.MaxTVD) * k)
                                                     Assert.Contains(True, From dx In Enumerable.Range(-2, 5) From dy In Enumerable.Range(-2, 5) Let c = vs.GetPixel(x + dx, y + dy) Select c.R > 200 AndAlso c.G < 80 AndAlso c.B < 80)
                                                 End Using
-                                            End Sub)
+                                            End Sub, Sub(qp) GetType(Control).GetMethod("OnMouseMove", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(qp.XYPLOTPic, {New MouseEventArgs(MouseButtons.None, 0, 100, 100, 0)}))
         End Using
     End Sub
 
