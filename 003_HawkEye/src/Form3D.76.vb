@@ -262,7 +262,7 @@ Partial Public Class Form3D
             LoadingRTWell = True
             LT_Viewer.curJob.Initialize()
             objWells = Nothing
-            DoneToLoadVirtualPts = False : HadTieInForVirtualSurveys = False : QuickSurveyCalculator.HistoryVirtSurveys.Clear()   ' NAV's virtual curve starts at this well's last survey
+            DoneToLoadVirtualPts = True : HadTieInForVirtualSurveys = False : QuickSurveyCalculator.HistoryVirtSurveys.Clear()   ' no virtual curve is loaded before this well's curves are read
             LT_Viewer.curJob.welluid = cmbWellList.SelectedValue
             LT_Viewer.curJob.wellname = cmbWellList.Text
             LT_Viewer.curJob.wellname = LT_Viewer.curJob.wellname.Trim
@@ -317,6 +317,7 @@ Partial Public Class Form3D
 
             LT_Viewer.frm3D.OpenfrmProgress("Please wait while loading data for the job """ & LT_Viewer.curJob.wellname & """", True)
 
+            DoneToLoadVirtualPts = False   ' NAV's virtual curve starts at this well's last survey
             GetTimeLog()
 
             LT_Viewer.CheckTrajChanged()

@@ -196,8 +196,8 @@ Partial Module NAV_Module
                         Dim lastsurveydepth As Double = CurXSurveys(indexWorkCurve).XSurvey(CurXSurveys(indexWorkCurve).XSurvey.Count - 1).MD
                         'Get Intervals
 
-                        Dim intervals_start As Double = CLng(lastsurveydepth) \ DepthInterval_NavDataPoints * DepthInterval_NavDataPoints
-                        Dim intervals_end As Double = CLng(GeneralModule.curNavHoleDepth) \ DepthInterval_NavDataPoints * DepthInterval_NavDataPoints
+                        Dim intervals_start As Double = (CLng(lastsurveydepth) \ DepthInterval_NavDataPoints) * DepthInterval_NavDataPoints
+                        Dim intervals_end As Double = (CLng(GeneralModule.curNavHoleDepth) \ DepthInterval_NavDataPoints) * DepthInterval_NavDataPoints
                         Dim beginDepth As Double = lastsurveydepth
                         While intervals_start < intervals_end
                             ' The first chunk starts at the survey depth itself. Later chunks

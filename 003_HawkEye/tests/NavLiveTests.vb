@@ -89,6 +89,13 @@ Public Class NavLiveTests
         Tick(j.Form.Timer12)
     End Sub
 
+    ''' <summary>Rows on to 2129.5 ft, past the 100-ft mark below the last survey (2000 ft): the 120 rows' times shared among 260.</summary>
+    Private Sub RowsPastTheNextMark()
+        Dim t = Times.ToArray
+        Times.Clear()
+        Times.AddRange(Enumerable.Range(0, 260).Select(Function(n) t(0).AddTicks((t(119) - t(0)).Ticks * n \ 259)))
+    End Sub
+
     ''' <summary>A tick of a timer of the form, as the running program gets it.</summary>
     Friend Shared Sub Tick(ByVal Timer As Windows.Forms.Timer)
         GetType(Windows.Forms.Timer).GetMethod("OnTick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Timer, {EventArgs.Empty})
@@ -184,9 +191,10 @@ Public Class NavLiveTests
     End Sub
 
     ''' <summary>
-    ''' Job 67 at the job's first start: the working trajectory is chosen with the wellbore, so the trajectory check ties
-    ''' the virtual curve on at the last survey, and the bit's marker, placed at the bit depth as the loop places it,
-    ''' stands on it. Before the tie-in the markers are not moved, and placing them, or the empty motor-yield grid, logs no
+    ''' Job 67 at the job's first start, the hole past the next 100-ft mark below the last survey: the working trajectory
+    ''' is chosen with the wellbore, so the trajectory check ties the virtual curve on at the last survey, with a point for
+    ''' each row from there to the hole depth, and the bit's marker, placed at the bit depth as the loop places it, stands
+    ''' on it. Before the tie-in the markers are not moved, and placing them, or the empty motor-yield grid, logs no
     ''' exception. The read that ties it on comes from the thread timer while the window is still being made, and places the gauges;
     ''' the KPI thread started then shows its progress on the window's thread.
     ''' </summary>
@@ -197,7 +205,8 @@ Public Class NavLiveTests
             Dim logged As Integer = If(File.Exists(log), File.ReadAllText(log).Length, 0)
             Try
                 Reset()
-                Feed(j, 0, 59, False)
+                RowsPastTheNextMark()
+                Feed(j, 0, 259, False)
                 LoadJob(j, False)
                 blnForm3DLoading = False
                 Dim before = Bitmesh.GetPosition
@@ -227,9 +236,9 @@ Public Class NavLiveTests
                 Tick(j.Form.Timer12)
                 Dim side As Integer = Math.Min(j.Form.pic2DGauges.Parent.Width, j.Form.pic2DGauges.Parent.Height)
                 Assert.Equal({side, side}, {j.Form.pic2DGauges.Width, j.Form.pic2DGauges.Height})
+                Assert.Equal(Enumerable.Range(0, 260).Select(Function(n) 2000 + n / 2), VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD))
                 Dim v As Surveys.Survey = VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last
-                Assert.Equal(2029.5, v.MD, 1)
-                j.Form.Locate3DBHAItems(2029.5, CurXSurveys(indexWorkCurve))
+                j.Form.Locate3DBHAItems(2129.5, CurXSurveys(indexWorkCurve))
                 Dim p = Bitmesh.GetPosition
                 Assert.Equal(v.NS / 20, p.X, 3)
                 Assert.Equal((CurXSurveys(indexWorkCurve).RefTVDtosubsea - v.TVD) / 20, p.Y, 3)
@@ -348,10 +357,12 @@ Public Class NavLiveTests
     End Sub
 
     ''' <summary>
-    ''' Job 55b in NAV: a well chosen in the Project tab's list (W-RT2, its last survey at 3000 ft) has its own virtual
+    ''' Job 55b in NAV: a well chosen in the Project tab's list (W-RT2, its last survey at 2300 ft) has its own virtual
     ''' curve, tied on at its last survey and run to its hole depth, not the previous well's (drilled from 2000 ft); the set
     ''' point of its plan's build (1000-4000 ft, tool face 0° at 45°) shows the tool face 0.0 that a start on it shows, its
     ''' look-at point being its last survey (10°, not near vertical) by the timer's next tick; until that tick no set point is shown, as at a start on it.
+    ''' Chosen again, the first well, drilled on past its next 100-ft mark while the second was shown, has its own curve
+    ''' again, from its last survey to its hole depth with a point a row.
     ''' </summary>
     <Fact>
     Public Sub WellChosenInTheListHasItsOwnVirtualCurve()
@@ -360,18 +371,19 @@ Public Class NavLiveTests
                 NavToolTests.SavePlan(j, "4000")
                 For Each f In Directory.GetFiles(Path.Combine(j.Folder, "witsml"), "*.xml", SearchOption.AllDirectories).Where(Function(x) x.Contains("W-RT1"))
                     Directory.CreateDirectory(Path.GetDirectoryName(f.Replace("W-RT1", "W-RT2")))
-                    File.WriteAllText(f.Replace("W-RT1", "W-RT2"), File.ReadAllText(f).Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H").Replace(">2000<", ">3000<"))
+                    File.WriteAllText(f.Replace("W-RT1", "W-RT2"), File.ReadAllText(f).Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H").Replace(">2000<", ">2300<"))
                 Next
                 Dim signIn As String = Path.Combine(j.Folder, "signin.json"), json As String = File.ReadAllText(signIn)
                 File.WriteAllText(signIn, json.Replace("}]}]", "}," & json.Split({"""jobs"":["}, StringSplitOptions.None)(1).Replace("]}]", "").Replace("W-RT1", "W-RT2").Replace("Rtload 1H", "Rtload 2H") & "]}]"))
+                RowsPastTheNextMark()
                 Feed(j, 0, -1, False)
                 LoadJob(j)
                 blnForm3DLoading = False
                 Tick(j)
                 Drill(j, 0, 30, False)
-                Dim log = XElement.Load(Path.Combine(j.Folder, "witsml", "log", "W-RT1", "B-RT1", "L-TIME.xml"))     ' the second well's rows, 1000 ft deeper
+                Dim log = XElement.Load(Path.Combine(j.Folder, "witsml", "log", "W-RT1", "B-RT1", "L-TIME.xml"))     ' the second well's rows, 300 ft deeper
                 For Each d In log.Descendants(Witsml + "data")
-                    Dim v = d.Value.Split(","c) : v(1) = CStr(CDbl(v(1)) + 1000) : v(2) = v(1) : d.Value = String.Join(",", v)
+                    Dim v = d.Value.Split(","c) : v(1) = CStr(CDbl(v(1)) + 300) : v(2) = v(1) : d.Value = String.Join(",", v)
                 Next
                 log.@uidWell = "W-RT2"
                 log.Save(Path.Combine(j.Folder, "witsml", "log", "W-RT2", "B-RT1", "L-TIME.xml"))
@@ -385,13 +397,19 @@ Public Class NavLiveTests
                 j.Form.ThreadTraj.Join() : If j.Form.ThreadTime IsNot Nothing Then j.Form.ThreadTime.Join()
                 Assert.Equal("", String.Concat(j.Form.LayoutDDSetPoints.Controls.OfType(Of Windows.Forms.TextBox).Select(Function(c) c.Text)))   ' no set point shown before the tick's, as at a start on it
                 Tick(j) : Tick(j, True) : Tick(j)
-                Assert.Equal({3000.0, 3015.0}, {VirtualCurve.XSurvey.Cast(Of Surveys.Survey).First.MD, VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last.MD})
+                Assert.Equal({2300.0, 2315.0}, {VirtualCurve.XSurvey.Cast(Of Surveys.Survey).First.MD, VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last.MD})
                 Assert.Equal("0.0", j.Form.txtTargetTFCur.Text)
+                Feed(j, 31, 259, False)
+                j.Form.cmbWellList.SelectedValue = "W-RT1"
+                LT_Viewer.StopTimer1Thread() : LT_Viewer.StopTimersForMessages()
+                j.Form.ThreadTraj.Join() : If j.Form.ThreadTime IsNot Nothing Then j.Form.ThreadTime.Join()
+                Tick(j) : Tick(j, True) : Tick(j)
+                Assert.Equal(Enumerable.Range(0, 260).Select(Function(n) 2000 + n / 2), VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD))
             Finally
                 Reset()
                 j.Form.cmbWellList.DataSource = Nothing                               ' the jobs' table outlives this form, as it does not in the program
                 objWells = Nothing                                                    ' the second well's store list, as no start holds it
-                File.Delete(WorkingRTFile)
+                File.Delete(WorkingRTFile) : File.Delete(WorkingRTFile.Replace("W-RT1", "W-RT2"))        ' both wells' files, the first chosen again
                 If Directory.Exists(LT_Viewer.FolderRTJob) Then Directory.Delete(LT_Viewer.FolderRTJob, True)
             End Try
         End Using
