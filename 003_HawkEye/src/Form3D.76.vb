@@ -299,6 +299,7 @@ Partial Public Class Form3D
             Next
             pic2DGauges.Image = Nothing
             InTargetTF = 0                                                  ' the dial's set-point needle, which a start shows at 0 until this well's set point is read
+            curNAVMotorYield = 0                                            ' the motor yield, which a start reads from this well's NAVMotorYield row, else the motor's (CheckAndGetMotorYield)
             ' The driller's timer reads this well's newest set points from nothing, as at a start, and the DD's copy of the one sent is none.
             CurDrillerSP = New SP : Driller_NextSP = New SP : DrillerMaxCurSPTime = Nothing : DrillerMaxNextSPTime = Nothing : LastTimeDrillerConfirmed = Nothing
             ChangeButtonProperties(txtDrillerACK, "", Color.Empty)

@@ -406,7 +406,7 @@ Public Class NavLiveTests
                 Assert.Equal({"3500", "120", ""}, {j.Form.DCurEndMD.Text, j.Form.DCurTargetTF.Text, j.Form.txtTargetTFDriller.Text})
                 Tick(j) : Tick(j, True) : Tick(j)
                 Assert.Equal({3000.0, 3015.0}, {VirtualCurve.XSurvey.Cast(Of Surveys.Survey).First.MD, VirtualCurve.XSurvey.Cast(Of Surveys.Survey).Last.MD})
-                Assert.Equal("0.0", j.Form.txtTargetTFCur.Text)
+                Assert.Equal({"0.0", "0.5"}, {j.Form.txtTargetTFCur.Text, j.Form.txtMYCur.Text})     ' and the motor yield a start on it shows (it has no NAVMotorYield row), not the 12 accepted on the first well
             Finally
                 Reset()
                 j.Form.cmbWellList.DataSource = Nothing                               ' the jobs' table outlives this form, as it does not in the program
