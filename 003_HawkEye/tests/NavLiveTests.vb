@@ -256,14 +256,15 @@ Public Class NavLiveTests
 
     ''' <summary>
     ''' Job 67 with a time log begun the day before, later in the day than now: the loop's points start at the log's
-    ''' first row and its first drilled depth reaches the server, as the day walk reads the first day too.
+    ''' first row and its first drilled depth reaches the server, as the day walk reads the first day too. Its 30 rows
+    ''' all fall on that day: the day's fetch keeps no page of fewer than 10 rows.
     ''' </summary>
     <Fact>
     Public Sub PointsOfTheTimeLogsFirstDayBegunLaterInTheDay()
         Using j As New RTJobFixture(TypeUsage.NAV)
             Try
                 Dim late As Date = Date.Today.AddDays(-1).Add(Date.Now.TimeOfDay).AddMinutes(5)
-                If late.Date = Date.Today Then late = Date.Today.AddSeconds(-60)
+                If late.AddSeconds(29).Date = Date.Today Then late = Date.Today.AddSeconds(-60)
                 For n As Integer = 0 To 29
                     Times(n) = late.AddSeconds(n).ToUniversalTime
                 Next
