@@ -110,11 +110,7 @@ Public Class Survey_QC_Connector
                 Dim responseText As String = reader.ReadToEnd
 
                 Dim o = JsonConvert.DeserializeObject(Of List(Of SurConWellbore))(responseText)
-                WellboreList.Clear()
-                For Each w In o
-                    WellboreList.Add(w.wellboreId, w)
-                Next
-                Return (o)
+                Return o.Where(Function(w) w.wellboreId = WellboreID).ToList()
 
             End Using
 
