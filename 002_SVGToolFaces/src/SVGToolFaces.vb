@@ -19,7 +19,7 @@ Public Class SVGToolFaces
 
     Public Property JobName As String = ""
     ''' <summary>
-    ''' Holds the result of the last parse. GetSlideData clears and refills it and returns this same
+    ''' Holds the result of the last parse. GetSlideData starts it as a new list and returns this same
     ''' list.
     ''' </summary>
     Public Property SLideSurvs As New List(Of clsSlideData)
@@ -62,7 +62,7 @@ Public Class SVGToolFaces
     ''' Intervals break at drill-mode changes, and slides also break when the toolface type changes.
     ''' NoConnections lets an interval run on across rows of other modes. OnlySLides turns rotate
     ''' rows into survey-only entries. Linecnt counts processed rows through ByRef. SLideSurvs is
-    ''' cleared first, so each call replaces earlier results.
+    ''' made new first, so each call replaces earlier results.
     ''' </summary>
     Public Function GetSlideData(ByRef ARR As String(), ByRef Linecnt As Integer, NoConnections As Boolean, OnlySLides As Boolean) As List(Of clsSlideData)
         '=======================================================
@@ -104,7 +104,7 @@ Public Class SVGToolFaces
             Dim strPressure As Integer
 
             Dim Slide As clsSlideData = Nothing
-            SLideSurvs.Clear()
+            SLideSurvs = New List(Of clsSlideData)
             LineCount = 0
 
             Dim AVGTorque As Single
@@ -328,7 +328,7 @@ Public Class SVGToolFaces
                                 LastDepth = .MDStart
                                 .INC = Fields(SurvIncCol)
                                 .AZM = Fields(SurvAzmCol)
-                                FlowrateFromSconds = True
+                                FlowrateFromSconds = (Flowtype = "")
                                 If Not NoConnections Then
                                     Do Until strDrillingMode <> "ROTATE" Or i > ARR.GetUpperBound(0)
                                         ' Each row is weighted by the depth drilled since the
@@ -339,7 +339,7 @@ Public Class SVGToolFaces
                                         ' first row of an interval has DeltaMD 0, because
                                         ' LastDepth starts at MDStart, so its values carry no
                                         ' weight.
-                                        Dim DeltaMD As Double = If(String.IsNullOrEmpty(Fields(KPCols("HOLE DEPTH"))), 0, Fields(KPCols("HOLE DEPTH"))) - LastDepth
+                                        Dim DeltaMD As Double = If(String.IsNullOrEmpty(Fields(KPCols("HOLE DEPTH"))), LastDepth, Fields(KPCols("HOLE DEPTH"))) - LastDepth
                                         AVGTorque += DeltaMD * If(String.IsNullOrEmpty(Fields(KPCols("TORQUE"))), 0, Fields(KPCols("TORQUE")))
                                         AvgRPM += DeltaMD * If(String.IsNullOrEmpty(Fields(KPCols("RPM"))), 0, Fields(KPCols("RPM")))
                                         If FlowrateFromSconds Then
@@ -363,7 +363,7 @@ Public Class SVGToolFaces
                                         EndDepth = CheckforNull(Fields(KPCols("HOLE DEPTH")))
                                         .Inc2 = Fields(SurvIncCol)
                                         .Azm2 = Fields(SurvAzmCol)
-                                        LastDepth = CheckforNull(Fields(KPCols("HOLE DEPTH")))
+                                        If Not String.IsNullOrEmpty(Fields(KPCols("HOLE DEPTH"))) Then LastDepth = CheckforNull(Fields(KPCols("HOLE DEPTH")))
                                         EndTime = Convert.ToDateTime(Fields(KPCols("LOG TIME")))
                                         Connections += 1
                                         .Count = Connections
@@ -384,7 +384,7 @@ Public Class SVGToolFaces
                                     ' ROTATE rows are added.
                                     Do Until strDrillingMode = "SLIDE" Or i > ARR.GetUpperBound(0)
                                         If strDrillingMode = "ROTATE" Then
-                                            Dim DeltaMD As Double = If(String.IsNullOrEmpty(Fields(KPCols("HOLE DEPTH"))), 0, Fields(KPCols("HOLE DEPTH"))) - LastDepth
+                                            Dim DeltaMD As Double = If(String.IsNullOrEmpty(Fields(KPCols("HOLE DEPTH"))), LastDepth, Fields(KPCols("HOLE DEPTH"))) - LastDepth
                                             AVGTorque += DeltaMD * If(String.IsNullOrEmpty(Fields(KPCols("TORQUE"))), 0, Fields(KPCols("TORQUE")))
                                             AvgRPM += DeltaMD * If(String.IsNullOrEmpty(Fields(KPCols("RPM"))), 0, Fields(KPCols("RPM")))
                                             If FlowrateFromSconds Then
@@ -406,7 +406,7 @@ Public Class SVGToolFaces
                                             EndDepth = CheckforNull(Fields(KPCols("HOLE DEPTH")))
                                             .Inc2 = Fields(SurvIncCol)
                                             .Azm2 = Fields(SurvAzmCol)
-                                            LastDepth = Fields(KPCols("HOLE DEPTH"))
+                                            If Not String.IsNullOrEmpty(Fields(KPCols("HOLE DEPTH"))) Then LastDepth = Fields(KPCols("HOLE DEPTH"))
                                             EndTime = Convert.ToDateTime(Fields(KPCols("LOG TIME")))
                                             Connections += 1
                                             .Count = Connections
@@ -520,7 +520,7 @@ Public Class SVGToolFaces
                                     Else
                                         AVGTorque += DeltaMD * If(String.IsNullOrEmpty(Fields(KPCols("TORQUE"))), 0, Fields(KPCols("TORQUE")))
                                         AvgRPM += DeltaMD * If(String.IsNullOrEmpty(Fields(KPCols("RPM"))), 0, Fields(KPCols("RPM")))
-                                        FlowrateFromSconds = True
+                                        FlowrateFromSconds = (Flowtype = "")
                                         If FlowrateFromSconds Then
                                             Dim SPM(3) As Single
                                             If HaspmCol1 Then SPM(0) = If(String.IsNullOrEmpty(Fields(KPCols("SPM1"))), "0", Fields(KPCols("SPM1")))
@@ -558,7 +558,7 @@ Public Class SVGToolFaces
                                         .Inc2 = Fields(SurvIncCol)
                                         .Azm2 = Fields(SurvAzmCol)
                                         ' Motor yield keeps the value from the last row added.
-                                        Slide.MyYieldCalc = CheckforNull(Fields(motyieldCol))
+                                        If motyieldCol <> 0 Then Slide.MyYieldCalc = CheckforNull(Fields(motyieldCol))
                                         AccumlateSurvey(ARR, i)
                                         CheckToUpdateSUrvey(Fields, Slide, LastInc, LastAzm)
                                         strDrillingMode = Fields(strDrillMode).ToUpper
@@ -645,6 +645,10 @@ Public Class SVGToolFaces
                                 Dim TurnSum As Double = 0
                                 Dim TFLength As Double = 0
                                 Dim PrevDepth As Single = .TFS.ElementAt(0).Key
+                                PrevCos = Math.Cos(.TFS.ElementAt(0).Value * DTR)
+                                PrevSin = Math.Sin(.TFS.ElementAt(0).Value * DTR)
+                                LeftSweep = 0
+                                RightSweep = 0
                                 Dim DeltaAngle As Double
                                 For k = 0 To .TFS.Count - 1
                                     Dim CurDepth As Single = .TFS.ElementAt(k).Key
@@ -662,8 +666,8 @@ Public Class SVGToolFaces
                                         End If
                                         ' The angle between this reading and the average toolface,
                                         ' 0 to π.
-                                        DeltaAngle = Math.Acos(AvgSin * SinTF + AvgCos * CosTF)
-                                        Dim TurnAngle As Double = Math.Acos(PrevSin * SinTF + PrevCos * CosTF)
+                                        DeltaAngle = Math.Acos(Math.Max(-1.0, Math.Min(1.0, AvgSin * SinTF + AvgCos * CosTF)))
+                                        Dim TurnAngle As Double = Math.Acos(Math.Max(-1.0, Math.Min(1.0, PrevSin * SinTF + PrevCos * CosTF)))
                                         ' CrossTF equals sin(CurTF - previous TF). It is positive
                                         ' when this reading has moved clockwise from the previous
                                         ' one and negative when it has moved counterclockwise.
