@@ -97,7 +97,10 @@ Public Class Casing
         LithologySender = "CUR"
         WellID = CurContextCurve
 
-        If WellID = 0 Then Me.Close()
+        If WellID = 0 Then
+            Me.Close()
+            Exit Sub
+        End If
         Me.Text = "Casing Editor For Curve """ & CurXSurveys(WellID).Curvename & """"
         ' A curve without stations is refused, as Switch Curve refuses it (the depth limits below need one).
         If CurXSurveys(WellID).XSurvey.Count = 0 Then
@@ -843,6 +846,7 @@ Public Class Casing
                 ' mode they are not checked, matching the load code, which restricts controls only
                 ' outside Field mode.
                 If intViewer <> TypeUsage.Field AndAlso Not User.DeleteCasing Then Exit Sub
+                curGridRow = DirectCast(Me.GridWellData.SelectedRows(0), Xceed.Grid.DataRow)
                 GridDataChange(Me.GridWellData.Tag, 1)
 
             Case Keys.Insert
@@ -876,6 +880,7 @@ Public Class Casing
             If result = Windows.Forms.DialogResult.No Then Exit Sub
             LT_Viewer.frm3D.CreateCasingsFromLithologies(WellID, casingDepths, casingSize_ID)
             Me.TblWellPathCasingTableAdapter.FillByWellID(Me.DataSet_Target.tblWellPathCasing, WellID)
+            ConvertToMeterSystem()
             Dim i As Integer = Me.DataSet_Target.tblWellPathCasing.Rows.Count - 1
 
             With Me.GridWellData
