@@ -77,10 +77,10 @@ Partial Public Class Form3D
             For i = f To 0 Step -1
                 Dim InputMD As Double = InputVirt(i).MD
                 If Not TargetVirt.Exists(Function(x) x.MD = InputMD) Then
-                    Dim ClosestVirt As clsQuickSurvey = TargetVirt.Find(Function(x) x.MD = InputMD)
+                    Dim ClosestVirt As clsQuickSurvey = TargetVirt.Find(Function(x) x.MD > InputMD)
                     Dim iClose As Integer = TargetVirt.IndexOf(ClosestVirt)
                     If iClose < 0 Then
-                        TargetVirt.Insert(0, InputVirt(i))
+                        TargetVirt.Add(InputVirt(i))
                         NoOfDataPtsInserted += 1
                     Else
                         TargetVirt.Insert(iClose, InputVirt(i))
@@ -208,8 +208,8 @@ Partial Public Class Form3D
                         ' gives 1200, 1300 and 1400, so three passes.
                         While ModuloMD + DepthInterval_NavDataPoints < ModHoleDpt
                             Dim LookupkeyDatPts As String = ""
-                            Dim DatPtsExists As Boolean = CheckDatPointsExists(indexWorkCurve & "_" & curJob.timeloguid, LastSurveyMD, DepthInterval_NavDataPoints)
-                            tmplistDatPts = GetDataPointsFromDB(indexWorkCurve & "_" & curJob.timeloguid, LastSurveyMD, DepthInterval_NavDataPoints)
+                            Dim DatPtsExists As Boolean = CheckDatPointsExists(indexWorkCurve & "_" & curJob.timeloguid, ModuloMD, DepthInterval_NavDataPoints)
+                            tmplistDatPts = GetDataPointsFromDB(indexWorkCurve & "_" & curJob.timeloguid, ModuloMD, DepthInterval_NavDataPoints)
                             If tmplistDatPts IsNot Nothing AndAlso tmplistDatPts.Count > 0 Then
                                 Dim mdLastPt As Double = tmplistDatPts.Item(0).MD
                                 Dim mdStartPt As Double = tmplistDatPts.Item(tmplistDatPts.Count - 1).MD
@@ -226,6 +226,7 @@ Partial Public Class Form3D
                                     Dim nextDepth = tmplistDatPts.Item(i + 1).MD
                                     If tmplistDatPts(i).MD > tmplistDatPts(i + 1).MD Then
                                         firstIncreasingIndex = i
+                                        NumDeletingPts = 0
                                         For j = firstIncreasingIndex - 1 To 0 Step -1
                                             If tmplistDatPts(j).MD > nextDepth Then
                                                 NumDeletingPts += 1
@@ -267,7 +268,7 @@ Partial Public Class Form3D
                                     Dim directoryName As String = LocalPath("C:\HawkEye\Data\" & curJob.wellname)
                                     If Not Directory.Exists(directoryName) Then Directory.CreateDirectory(directoryName)
                                     If Directory.Exists(directoryName) Then _
-                                        WriteTextToAFile(directoryName & "\DataPoints_" & CInt(LastSurveyMD) & ".txt", AllTextLines)
+                                        WriteTextToAFile(directoryName & "\DataPoints_" & CInt(ModuloMD) & ".txt", AllTextLines)
                                 End If
                             End If
                             ModuloMD += DepthInterval_NavDataPoints
@@ -292,6 +293,7 @@ Partial Public Class Form3D
                                 Dim nextDepth = listDataPoints.Item(i + 1).MD
                                 If listDataPoints(i).MD > listDataPoints(i + 1).MD Then
                                     firstIncreasingIndex = i
+                                    NumDeletingPts = 0
                                     For j = firstIncreasingIndex - 1 To 0 Step -1
                                         If listDataPoints(j).MD > nextDepth Then
                                             NumDeletingPts += 1
@@ -307,11 +309,13 @@ Partial Public Class Form3D
                                 End If
                             Next
 
-                            ' If every point was beyond hole depth, Item(0) throws and the Catch
-                            ' ends this pass.
-                            Dim firstMD As Double = listDataPoints.Item(0).MD
-                            Dim lastMD As Double = listDataPoints.Item(listDataPoints.Count - 1).MD
-                            Dim ind As Integer = listDataPoints.Count - 1
+                            ' If every point was beyond hole depth, the list is empty and the
+                            ' end points are not read.
+                            If listDataPoints.Count > 0 Then
+                                Dim firstMD As Double = listDataPoints.Item(0).MD
+                                Dim lastMD As Double = listDataPoints.Item(listDataPoints.Count - 1).MD
+                                Dim ind As Integer = listDataPoints.Count - 1
+                            End If
                             If listDataPoints IsNot Nothing AndAlso listDataPoints.Count > 2 Then
                                 Dim AllTextLines As String = ""
                                 Dim curDP As clsQuickSurvey
