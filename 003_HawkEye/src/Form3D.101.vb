@@ -51,7 +51,7 @@ Partial Public Class Form3D
             ' a slide.
             If idx = 1 Then
                 If NextApprovedSP.Activity = "Slide" Then
-                    Me.txtTargetTFNextInput.Text = Format(CurApprovedSP.TargetTF, "0.0")
+                    Me.txtTargetTFNextInput.Text = Format(NextApprovedSP.TargetTF, "0.0")
                 Else
                     Me.txtTargetTFNextInput.Text = ""
                 End If
