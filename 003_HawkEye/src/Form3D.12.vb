@@ -90,6 +90,7 @@ Partial Public Class Form3D
                                 StartSlideDepth = CurMD
                                 lastMD = CurMD
                                 CurrentTF = CurTF
+                                StartIndex = i
                             End If
                         End If
                     Next
@@ -116,7 +117,11 @@ Partial Public Class Form3D
                                 If SlideTag Is Nothing Then SlideTag = New List(Of String)
                                 Dim NewTag As String = "TFPointer`" & Format(StartSlideDepth, "0.00") & "`" & Format(EndSlideDepth - StartSlideDepth, "0.00") & "`" & Format(avgCurAngleAndReset, "0.00") & "`" & strChannel
                                 SlideTag.Add(NewTag)
+                            Else
+                                GetAvgTFOAndReset()
                             End If
+                        Else
+                            GetAvgTFOAndReset()
                         End If
                     End If
 
