@@ -153,47 +153,47 @@ Partial Public Class Form3D
             ' -9999.95 marks a value as absent. Absent SurveysTF, SurveysDLS, PreviousMY, From/To
             ' and DeltaHL values are left out of the SET list, so their stored values stay. The
             ' other absent fields are written as null.
-            logLines &= IIf(Not SurveysTF = -9999.95, "SurveysTF = " & SurveysTF & ", ", "")
-            logLines &= IIf(Not SurveysDLS = -9999.95, "SurveysDLS = " & SurveysDLS & ", ", "")
+            logLines &= IIf(Not SurveysTF = -9999.95, "SurveysTF = " & SqlNum(SurveysTF) & ", ", "")
+            logLines &= IIf(Not SurveysDLS = -9999.95, "SurveysDLS = " & SqlNum(SurveysDLS) & ", ", "")
 
             ' This clause is always added, so the SET list after DateTimeModified is never empty.
             ' The @DrillProfile parameter is added below under the same test, and the two must
             ' change together.
             logLines &= IIf(Not DrillProfile = "", "DrillProfile = @DrillProfile, ", "DrillProfile = null, ")
-            logLines &= IIf(Not SlideLength = -9999.95, "SlideLength = " & SlideLength & ", ", "SlideLength = null, ")
-            logLines &= IIf(Not SlideFraction = -9999.95, "SlideFraction = " & SlideFraction & ", ", "SlideFraction = null, ")
-            logLines &= IIf(Not MotorYield = -9999.95, "MotorYield = " & MotorYield & ", ", "MotorYield =  null, ")
-            logLines &= IIf(Not MinDistance = -9999.95, "MinDistance = " & MinDistance & ", ", "MinDistance = null, ")
+            logLines &= IIf(Not SlideLength = -9999.95, "SlideLength = " & SqlNum(SlideLength) & ", ", "SlideLength = null, ")
+            logLines &= IIf(Not SlideFraction = -9999.95, "SlideFraction = " & SqlNum(SlideFraction) & ", ", "SlideFraction = null, ")
+            logLines &= IIf(Not MotorYield = -9999.95, "MotorYield = " & SqlNum(MotorYield) & ", ", "MotorYield =  null, ")
+            logLines &= IIf(Not MinDistance = -9999.95, "MinDistance = " & SqlNum(MinDistance) & ", ", "MinDistance = null, ")
 
-            logLines &= IIf(Not RotateWR = -9999.95, "RotateWR = " & RotateWR & ", ", "RotateWR = null, ")
-            logLines &= IIf(Not RotateBR = -9999.95, "RotateBR = " & RotateBR & ", ", "RotateBR = null, ")
-            logLines &= IIf(Not TFBias = -9999.95, "TFBias = " & TFBias & ", ", "TFBias = null, ")
-            logLines &= IIf(Not TargetTF = -9999.95, "TargetTF = " & TargetTF & ", ", "TargetTF = null, ")
-            logLines &= IIf(Not TFEfficiency = -9999.95, "TFEfficiency = " & TFEfficiency & ", ", "TFEfficiency = null, ")
-            logLines &= IIf(Not PreviousMY = -9999.95, "PreviousMY = " & PreviousMY & ", ", "")
+            logLines &= IIf(Not RotateWR = -9999.95, "RotateWR = " & SqlNum(RotateWR) & ", ", "RotateWR = null, ")
+            logLines &= IIf(Not RotateBR = -9999.95, "RotateBR = " & SqlNum(RotateBR) & ", ", "RotateBR = null, ")
+            logLines &= IIf(Not TFBias = -9999.95, "TFBias = " & SqlNum(TFBias) & ", ", "TFBias = null, ")
+            logLines &= IIf(Not TargetTF = -9999.95, "TargetTF = " & SqlNum(TargetTF) & ", ", "TargetTF = null, ")
+            logLines &= IIf(Not TFEfficiency = -9999.95, "TFEfficiency = " & SqlNum(TFEfficiency) & ", ", "TFEfficiency = null, ")
+            logLines &= IIf(Not PreviousMY = -9999.95, "PreviousMY = " & SqlNum(PreviousMY) & ", ", "")
 
-            logLines &= IIf(Not SlideRPM = -9999.95, "SlideRPM = " & SlideRPM & ", ", "SlideRPM = null, ")
-            logLines &= IIf(Not SlideROP = -9999.95, "SlideROP = " & SlideROP & ", ", "SlideROP = null, ")
-            logLines &= IIf(Not SlideTorque = -9999.95, "SlideTorque = " & SlideTorque & ", ", "SlideTorque = null, ")
-            logLines &= IIf(Not SlideWOB = -9999.95, "SlideWOB = " & SlideWOB & ", ", "SlideWOB = null, ")
-            logLines &= IIf(Not SlideFlowRate = -9999.95, "SlideFlowRate = " & SlideFlowRate & ", ", "SlideFlowRate = null, ")
-            logLines &= IIf(Not SlideDiffPRess = -9999.95, "SlideDiffPRess = " & SlideDiffPRess & ", ", "SlideDiffPress = null, ")
-            logLines &= IIf(Not RotateRPM = -9999.95, "RotateRPM = " & RotateRPM & ", ", "RotateRPM = null, ")
-            logLines &= IIf(Not RotateROP = -9999.95, "RotateROP = " & RotateROP & ", ", "RotateROP = null, ")
-            logLines &= IIf(Not RotateTorque = -9999.95, "RotateTorque = " & RotateTorque & ", ", "RotateTorque = null, ")
-            logLines &= IIf(Not RotateWOB = -9999.95, "RotateWOB = " & RotateWOB & ", ", "RotateWOB = null, ")
-            logLines &= IIf(Not RotateFlowRate = -9999.95, "RotateFlowRate = " & RotateFlowRate & ", ", "RotateFlowRate = null, ")
-            logLines &= IIf(Not RotateDiffPRess = -9999.95, "RotateDiffPress = " & RotateDiffPRess & ", ", "RotateDiffPress = null, ")
+            logLines &= IIf(Not SlideRPM = -9999.95, "SlideRPM = " & SqlNum(SlideRPM) & ", ", "SlideRPM = null, ")
+            logLines &= IIf(Not SlideROP = -9999.95, "SlideROP = " & SqlNum(SlideROP) & ", ", "SlideROP = null, ")
+            logLines &= IIf(Not SlideTorque = -9999.95, "SlideTorque = " & SqlNum(SlideTorque) & ", ", "SlideTorque = null, ")
+            logLines &= IIf(Not SlideWOB = -9999.95, "SlideWOB = " & SqlNum(SlideWOB) & ", ", "SlideWOB = null, ")
+            logLines &= IIf(Not SlideFlowRate = -9999.95, "SlideFlowRate = " & SqlNum(SlideFlowRate) & ", ", "SlideFlowRate = null, ")
+            logLines &= IIf(Not SlideDiffPRess = -9999.95, "SlideDiffPRess = " & SqlNum(SlideDiffPRess) & ", ", "SlideDiffPress = null, ")
+            logLines &= IIf(Not RotateRPM = -9999.95, "RotateRPM = " & SqlNum(RotateRPM) & ", ", "RotateRPM = null, ")
+            logLines &= IIf(Not RotateROP = -9999.95, "RotateROP = " & SqlNum(RotateROP) & ", ", "RotateROP = null, ")
+            logLines &= IIf(Not RotateTorque = -9999.95, "RotateTorque = " & SqlNum(RotateTorque) & ", ", "RotateTorque = null, ")
+            logLines &= IIf(Not RotateWOB = -9999.95, "RotateWOB = " & SqlNum(RotateWOB) & ", ", "RotateWOB = null, ")
+            logLines &= IIf(Not RotateFlowRate = -9999.95, "RotateFlowRate = " & SqlNum(RotateFlowRate) & ", ", "RotateFlowRate = null, ")
+            logLines &= IIf(Not RotateDiffPRess = -9999.95, "RotateDiffPress = " & SqlNum(RotateDiffPRess) & ", ", "RotateDiffPress = null, ")
 
-            logLines &= IIf(Not FromInc = -9999.95, "dbl1 = " & FromInc & ", ", "")
+            logLines &= IIf(Not FromInc = -9999.95, "dbl1 = " & SqlNum(FromInc) & ", ", "")
 
-            logLines &= IIf(Not ToInc = -9999.95, "dbl2 = " & ToInc & ", ", "")
-            logLines &= IIf(Not FromAzm = -9999.95, "dbl3 = " & FromAzm & ", ", "")
-            logLines &= IIf(Not ToAzm = -9999.95, "dbl4 = " & ToAzm & ", ", "")
-            logLines &= IIf(Not FromTVD = -9999.95, "dbl5 = " & FromTVD & ", ", "")
+            logLines &= IIf(Not ToInc = -9999.95, "dbl2 = " & SqlNum(ToInc) & ", ", "")
+            logLines &= IIf(Not FromAzm = -9999.95, "dbl3 = " & SqlNum(FromAzm) & ", ", "")
+            logLines &= IIf(Not ToAzm = -9999.95, "dbl4 = " & SqlNum(ToAzm) & ", ", "")
+            logLines &= IIf(Not FromTVD = -9999.95, "dbl5 = " & SqlNum(FromTVD) & ", ", "")
 
-            logLines &= IIf(Not DeltaHLConnection = -9999.95, "DeltaHLConnection = " & DeltaHLConnection & ", ", "")
-            logLines &= IIf(Not DeltaHLRotToSlide = -9999.95, "DeltaHLRotToSlide = " & DeltaHLRotToSlide & ", ", "")
+            logLines &= IIf(Not DeltaHLConnection = -9999.95, "DeltaHLConnection = " & SqlNum(DeltaHLConnection) & ", ", "")
+            logLines &= IIf(Not DeltaHLRotToSlide = -9999.95, "DeltaHLRotToSlide = " & SqlNum(DeltaHLRotToSlide) & ", ", "")
 
 
             ' A byte array that is Nothing leaves its column unchanged rather than cleared. No
@@ -253,6 +253,10 @@ Partial Public Class Form3D
         cmd.Parameters.AddWithValue("@StartSurvey", StartSurvey)
         cmd.Parameters.AddWithValue("@EndSurvey", EndSurvey)
     End Sub
+
+    Private Function SqlNum(ByVal value As Double) As String
+        Return value.ToString(System.Globalization.CultureInfo.InvariantCulture)
+    End Function
 
     Private Sub Form3D_MouseWheel(sender As Object, e As MouseEventArgs) Handles Me.MouseWheel
 
