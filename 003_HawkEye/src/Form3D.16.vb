@@ -23,6 +23,8 @@ Partial Public Class Form3D
     ''' </summary>
     Dim tmpMouseB1 As Short
 
+    Private PopupFonts As New System.Collections.Generic.List(Of System.Drawing.Font)
+
     Friend WithEvents ContextMenuForProposalCurve As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents EllRow1 As System.Windows.Forms.ToolStripTextBox
     Friend WithEvents EllRow2 As System.Windows.Forms.ToolStripTextBox
@@ -43,6 +45,13 @@ Partial Public Class Form3D
     Friend WithEvents mnuAddNewCurveInNewSlot As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ContextMenuForTL As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents tabSurvey As System.Windows.Forms.TabPage
+
+    Private Sub SwapPopupFont(ByVal tb As System.Windows.Forms.TextBox, ByVal newFont As System.Drawing.Font)
+        Dim oldFont As System.Drawing.Font = tb.Font
+        tb.Font = newFont
+        If PopupFonts.RemoveAll(Function(f) f Is oldFont) > 0 Then oldFont.Dispose()   ' by reference: Font.Equals would match the shared default font
+        PopupFonts.Add(newFont)
+    End Sub
 
     Private Sub GetEllipsoidData(ByVal strObj As String, Optional ByVal Tag As Object = Nothing)
         Try
@@ -79,10 +88,10 @@ Partial Public Class Form3D
 
             EllRow1.TextBox.ForeColor = System.Drawing.Color.Black
             Dim NewFont As New System.Drawing.Font(EllRow1.Font, System.Drawing.FontStyle.Regular)
-            EllRow1.TextBox.Font = NewFont
+            SwapPopupFont(EllRow1.TextBox, NewFont)
 
             Dim NewFont1 As New System.Drawing.Font(EllRow5.Font, System.Drawing.FontStyle.Regular)
-            EllRow5.TextBox.Font = NewFont1
+            SwapPopupFont(EllRow5.TextBox, NewFont1)
             EllRow5.TextBox.ForeColor = System.Drawing.Color.Black
 
             Select Case strObj
@@ -119,7 +128,7 @@ Partial Public Class Form3D
 
                     EllRow1.TextBox.ForeColor = System.Drawing.Color.Red
                     NewFont = New System.Drawing.Font(EllRow1.Font, System.Drawing.FontStyle.Bold)
-                    EllRow1.TextBox.Font = NewFont
+                    SwapPopupFont(EllRow1.TextBox, NewFont)
 
                     With CurXSurveys.Item(sTag(1)).XSurvey.Item(CInt(sTag(0)))
 
@@ -199,7 +208,7 @@ Partial Public Class Form3D
                         ' This bold maroon style outlives this popup. The reset at the top of the
                         ' method puts EllRow5 back to regular black on the next call.
                         Dim NewFont1X As New System.Drawing.Font(EllRow5.Font, System.Drawing.FontStyle.Bold)
-                        EllRow5.TextBox.Font = NewFont1X
+                        SwapPopupFont(EllRow5.TextBox, NewFont1X)
                         EllRow5.TextBox.ForeColor = System.Drawing.Color.Maroon
                         EllRow5.TextBox.Text = "TFO = " & sTag(3) & " (QC Failed)"
                     End If
@@ -277,7 +286,7 @@ Partial Public Class Form3D
 
                     EllRow1.TextBox.ForeColor = System.Drawing.Color.Red
                     NewFont = New System.Drawing.Font(EllRow1.Font, System.Drawing.FontStyle.Bold)
-                    EllRow1.TextBox.Font = NewFont
+                    SwapPopupFont(EllRow1.TextBox, NewFont)
                     EllRow1.TextBox.Text = "Slot Name: " & tName
 
                     ' Slot coordinates are shown only when both latitude and longitude came back
