@@ -39,8 +39,10 @@ Partial Public Class Form3D
                 Exit Sub
             End If
             txtRow1.TextBox.ForeColor = Color.Red
-            Dim fntBold As New Font(txtRow1.Font, FontStyle.Bold)
-            txtRow1.TextBox.Font = fntBold
+            If Not txtRow1.TextBox.Font.Bold Then
+                Dim fntBold As New Font(txtRow1.Font, FontStyle.Bold)
+                txtRow1.TextBox.Font = fntBold
+            End If
             Dim iSurveyNumber As Integer = -1
             If curWellID > 0 AndAlso CurXSurveys.IsContain(curWellID) Then
                 For SurveyIndex As Integer = 0 To CurXSurveys(CStr(curWellID)).XSurvey.Count - 1
@@ -154,7 +156,7 @@ Partial Public Class Form3D
                     If CollisionResult.IsCollision() Then
                         ' A slightly improved version of the finding the current location of the target in TV3D
                         Dim strTmpMeshName As String = CollisionResult.GetCollisionMesh.GetMeshName
-                        If strTmpMeshName.StartsWith("Handle") Or strTmpMeshName = ParentMeshName Then ' This has to be for ProHandle or TP Handle
+                        If blnTPHandle AndAlso (strTmpMeshName.StartsWith("Handle") Or strTmpMeshName = ParentMeshName) Then ' This has to be for ProHandle or TP Handle
                             ' If it finds a mesh name that starts with handle then we want to tie the vector location to that tag
                             ' Where this code get a little wacky is the fact that the mouse uses absolute screen locations
                             ' We are using the parent mesh to get Top, Left, Width and Height. All Target Prophandle meshes
@@ -169,7 +171,7 @@ Partial Public Class Form3D
                             ' pass before any drag frame runs.
                             TV8math.TVVec3TransformCoord(vtCollisionProjHandle, tmpImpactPoint, RevMatPlane1)
                             curHandle.SetPosition(vtCollisionProjHandle.x, 0, vtCollisionProjHandle.z)
-                        Else ' If they move the mouse outside of the parent then the mesh.
+                        ElseIf Not blnTPHandle Then ' If they move the mouse outside of the parent then the mesh.
                             Dim tmpImpactPoint As D3DVECTOR = CollisionResult.GetImpactPoint
                             TV8math.TVVec3TransformCoord(vtCollisionProjHandle, tmpImpactPoint, RevMatPlane1)
                             ' Outside the parent mesh, ProHandle only follows while the local
