@@ -541,7 +541,7 @@ Partial Public Class Form3D
             End If
             ' The frame is presented only after all 3D, line and text drawing.
             TrueVision3D_Stuffs.TV8.RenderToScreen()
-            FreememoryEvery = 1
+            FreememoryEvery += 1
             If FreememoryEvery Mod 20 = 0 Then
                 ReleaseMemory()
             End If
