@@ -172,9 +172,9 @@ Partial Public Class Form3D
 
                                                     If NAV_Module.APShootFromLastSurvey Then
 
-                                                        If NAV_Module.UseNBRProj Then
+                                                        If Not NAV_Module.UseNBRProj Then
                                                             ' These projections need at least three stations,
-                                                            ' not two. With UseNBRProj set, projection 6 is
+                                                            ' not two. With UseNBRProj clear, projection 6 is
                                                             ' used; otherwise projection 8. If that projection
                                                             ' is not usable, the view goes to the target curve.
                                                             If curXProjections IsNot Nothing AndAlso curXProjections.IsContain(CStr(6)) AndAlso curXProjections.Item(CStr(6)).XSurvey.Count > 2 Then
