@@ -82,6 +82,8 @@ Partial Public Class Form3D
 
     ' for cursors
     Private Declare Function LoadCursorFromFile Lib "user32.dll" Alias "LoadCursorFromFileA" (ByVal filename As String) As Integer
+    Private Declare Function DestroyCursor Lib "user32.dll" (ByVal hCursor As IntPtr) As Boolean
+    Private loadedCursors As System.Collections.Generic.List(Of IntPtr)
     ' Create cursor from file
     Dim new_cursor As IntPtr
     ''' <summary>
@@ -93,8 +95,20 @@ Partial Public Class Form3D
         new_cursor = CType(LoadCursorFromFile(filename), IntPtr)
 
         Dim the_cursor As Cursor = New Cursor(new_cursor)
+        If loadedCursors Is Nothing Then
+            loadedCursors = New System.Collections.Generic.List(Of IntPtr)
+            AddHandler Me.Disposed, AddressOf ReleaseLoadedCursors
+        End If
+        loadedCursors.Add(new_cursor)
         Return the_cursor
     End Function
+
+    Private Sub ReleaseLoadedCursors(ByVal sender As Object, ByVal e As EventArgs)
+        For Each handle As IntPtr In loadedCursors
+            DestroyCursor(handle)
+        Next
+        loadedCursors.Clear()
+    End Sub
 
     Public Event TreeView_ItemExpandChanging As TreeView_ItemExpandChangingEventHandler
 
