@@ -71,9 +71,9 @@ Partial Public Class Form3D
                             Dim chkExistingCurveOnSight = CurXSurveys(CollisionCurve(9)).CheckBoxCurve
                             Dim TmpFont As Font
                             If CollisionCurve(9) = indexWorkCurve Or CollisionCurve(9) = indexProposalCurve Then
-                                TmpFont = New Font(chkExistingCurveOnSight.Font, FontStyle.Bold)
+                                TmpFont = If(chkExistingCurveOnSight.Font.Style = FontStyle.Bold, chkExistingCurveOnSight.Font, New Font(chkExistingCurveOnSight.Font, FontStyle.Bold))
                             Else
-                                TmpFont = New Font(chkExistingCurveOnSight.Font, FontStyle.Regular)
+                                TmpFont = If(chkExistingCurveOnSight.Font.Style = FontStyle.Regular, chkExistingCurveOnSight.Font, New Font(chkExistingCurveOnSight.Font, FontStyle.Regular))
                             End If
                             chkExistingCurveOnSight.Font = TmpFont
                             If grpProjectCurves.Visible Then
