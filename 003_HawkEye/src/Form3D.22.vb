@@ -64,14 +64,14 @@ Partial Public Class Form3D
                         If CurXSurveys(CollisionCurve(9)).CheckBoxCurve IsNot Nothing Then
 
                             Dim lbl As Xceed.SmartUI.Controls.OptionList.CheckBoxNode = CurXSurveys(CollisionCurve(9)).CheckBoxCurve
-                            Dim f As Font
+                            Dim f As Font = Nothing
                             'CollisionCurve(9) holds the curve number
                             If (CollisionCurve(9) = indexWorkCurve Or CollisionCurve(9) = indexProposalCurve) Then
-                                f = New Font(CType(lbl, Xceed.SmartUI.SmartItem).Font, FontStyle.Bold)
+                                If CType(lbl, Xceed.SmartUI.SmartItem).Font.Style <> FontStyle.Bold Then f = New Font(CType(lbl, Xceed.SmartUI.SmartItem).Font, FontStyle.Bold)
                             Else
-                                f = New Font(CType(lbl, Xceed.SmartUI.SmartItem).Font, FontStyle.Regular)
+                                If CType(lbl, Xceed.SmartUI.SmartItem).Font.Style <> FontStyle.Regular Then f = New Font(CType(lbl, Xceed.SmartUI.SmartItem).Font, FontStyle.Regular)
                             End If
-                            CType(lbl, Xceed.SmartUI.SmartItem).Font = f
+                            If f IsNot Nothing Then CType(lbl, Xceed.SmartUI.SmartItem).Font = f
 
                             If grpProjectCurves.Visible Then
                                 Dim tmpBtn As Button = Nothing
