@@ -608,11 +608,9 @@ Partial Public Class Form3D
                     Exit For
                 End If
             Next
-            ' The closing tag is added only when at least one geo node was copied. Otherwise the
-            ' bare "<TOPLEVEL>" is returned, which is not well-formed XML.
-            If strReturn <> "<TOPLEVEL>" Then
-                strReturn &= "</TOPLEVEL>"
-            End If
+            ' The closing tag is always added, so a node without geo entries gives an empty
+            ' TOPLEVEL element.
+            strReturn &= "</TOPLEVEL>"
             Return strReturn
         Catch ex As System.Exception
             LogException(ex, "", "")
@@ -695,6 +693,7 @@ Partial Public Class Form3D
         Dim frmX As New frmFilterCompass
         Dim dwl As DialogResult = frmX.ShowDialog
         If dwl = Windows.Forms.DialogResult.Cancel Then
+            frmX.Dispose()
             frmX = Nothing
             Exit Sub
         End If
@@ -741,6 +740,7 @@ Partial Public Class Form3D
 
         End If
 
+        frmX.Dispose()
         frmX = Nothing
 
         OpenfrmProgress("Please wait while HawkEye is processing data ...", True)
