@@ -330,7 +330,6 @@ Partial Public Class Form3D
 
 
                             If strNodeName = "" Then
-                                intCountStructEmpty = intCountStructEmpty + 1
                                 arrStructEmpty(intCountStructEmpty) = dtr("StructID")
                             End If
 
@@ -392,10 +391,10 @@ Partial Public Class Form3D
                             StrucKeyLocal = CreateNewStruct(CurProject.Project_Name, CurProject.FieldID, CurProject.Project_ID, 0)
                             slotKeyLocal = CreateNewHawkeyeSlot(CurProject.Project_Name, StrucKeyLocal, CurProject.GeoMagnetics, " ", 0)
                         Else
-                            If Not LT_Viewer.curJob.wellname = "" Then 'Well view and well is checked in
+                            If LT_Viewer.curJob.wellname = "" Then 'Well view and well is not checked in
                                 StrucKeyLocal = CreateNewStruct(CurProject.Project_Name, CurProject.FieldID, CurProject.Project_ID, 0)
                                 slotKeyLocal = CreateNewHawkeyeSlot(CurProject.Project_Name, StrucKeyLocal, CurProject.GeoMagnetics, " ", 0)
-                            Else 'well view and well is not checked in
+                            Else 'well view and well is checked in
                                 StrucKeyLocal = CreateNewStruct(LT_Viewer.curJob.wellname, CurProject.FieldID, CurProject.Project_ID, 0)
                                 slotKeyLocal = CreateNewHawkeyeSlot(LT_Viewer.curJob.wellname, StrucKeyLocal, CurProject.GeoMagnetics, " ", 0)
                             End If
@@ -529,7 +528,7 @@ Partial Public Class Form3D
 
                     ' "~" marks an empty list of shown structures. It is replaced by a
                     ' comma-wrapped list holding the reference structure, e.g. ",12,".
-                    If CurProject.TurnOnStructures = "~" Then
+                    If CurProject.TurnOnStructures = "~" AndAlso Not rowTarget Is Nothing Then
                         CurProject.TurnOnStructures = "," & rowTarget("Struct_ID") & ","
                     End If
 
@@ -541,7 +540,7 @@ Partial Public Class Form3D
                             CurProject.OriginNorthing = 0.0#
                             CurProject.OriginEasting = 0.0#
                         Else
-                            If rowTarget("Northing") Is Nothing Then
+                            If IsDBNull(rowTarget("Northing")) Then
                                 CurProject.OriginNorthing = 0.0#
                                 CurProject.OriginEasting = 0.0#
                             Else
@@ -746,13 +745,14 @@ Partial Public Class Form3D
 
                             If strNodeName <> "" Then
                                 ' When the structure's reference slot differs from the project's
-                                ' last drilling site, that slot becomes the reference. This
+                                ' last drilling site and that slot belongs to this structure, it
+                                ' becomes the reference. This
                                 ' updates the node tag, tooltip and key, and saves the structure's
                                 ' reference and coordinates.
                                 If Not intSlotRef = CurProject.LastDrillingSite Then
                                     Dim rowSlot As DataRow = DataSet_Target.Slots.FindBySLOT_ID(CurProject.LastDrillingSite)
 
-                                    If Not rowSlot Is Nothing Then
+                                    If Not rowSlot Is Nothing AndAlso rowSlot("Struct_ID") = PROJECT_ID Then
                                         With rowSlot
                                             intSlotRef = rowSlot("Slot_ID")
                                             nodeToFill.Tag = "STR" & "`" & PROJECT_ID & "`" & rowSlot("Slot_ID")
@@ -806,6 +806,10 @@ Partial Public Class Form3D
 
             sqlConn.Close()
         Catch ex As SqlException
+            If Key_Plugin = "PRO" Then
+                blnLoadingProjectNode = False
+                SetInvisiblefrmProgress()
+            End If
 
             If DebugMode Then
                 MessageBox.Show(arrStr(0) & vbCrLf & ex.Message & vbCrLf & ex.Source, "Fillnode_WinSurv3D")
@@ -816,6 +820,10 @@ Partial Public Class Form3D
             ' Other errors are logged, and shown only in debug mode.
             LogException(ex, "", "") : If DebugMode Then MessageBox.Show(arrStr(0) & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "Error in loading data")
             sqlConn.Close()
+            If Key_Plugin = "PRO" Then
+                blnLoadingProjectNode = False
+                SetInvisiblefrmProgress()
+            End If
 
         Finally
 
