@@ -270,6 +270,10 @@ Partial Public Class Form3D
 
         Dim SlotID As Long = CurXSurveys(CStr(WellID)).SlotID
         Dim dr As DataRow = DataSet_Target.Slots.FindBySLOT_ID(SlotID)
+        If dr Is Nothing Then
+            SlotsTableAdapter.FillByProjectID(DataSet_Target.Slots, CurProject.Project_ID)
+            dr = DataSet_Target.Slots.FindBySLOT_ID(SlotID) 'Reload
+        End If
 
         With Geo
             .strMagneticsFile = strMagFile
