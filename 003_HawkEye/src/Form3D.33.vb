@@ -111,7 +111,7 @@ Partial Public Class Form3D
                             ' APHoldToMD is read again when those projections get their hold
                             ' station further down.
                             GetTieInForActivePlan(APShootFromLastSurvey, APTieMD, APTieInc, APTieAzm, APTieTVD, APTieNS, APTieEW)
-                            If APTieMD = -9999.95 Then Exit Sub
+                            If APTieMD = -9999.95 Then Cursor = Cursors.Default : Exit Sub
                             StartMD = APTieMD
                             StartInc = APTieInc
                             StartAzm = APTieAzm
@@ -120,7 +120,7 @@ Partial Public Class Form3D
                             StartEW = APTieEW
                         Else
                             GetTieInForActivePlan(chkFromLastSurvey.Checked, Temp, Temp1, Temp2, Temp3, Temp4, Temp5)
-                            If Temp = -9999.95 Then Exit Sub
+                            If Temp = -9999.95 Then Cursor = Cursors.Default : Exit Sub
                             StartMD = Temp
                             StartInc = Temp1
                             StartAzm = Temp2
@@ -437,7 +437,7 @@ Partial Public Class Form3D
                         ' least two stations are required, and QuijaBoard rebuilds the path from
                         ' the DLS, TFO and bit-to-sensor text boxes. Text that cannot convert to
                         ' Double throws, and the remaining projections are not built.
-                        If index = 1 AndAlso ClassProjection.BitProjAutoFlag = 1 AndAlso StartMD = -1000 Then
+                        If index = 1 AndAlso ClassProjection.BitProjAutoFlag = 1 AndAlso StartMD = -1000 AndAlso indexWorkCurve <> -1 Then
                             'the first point needs to be the same as the last point
 
                             curXProjections(index).FirstSurveyEasting = CurXSurveys(indexWorkCurve).XSurvey(CurXSurveys(indexWorkCurve).XSurvey.Count - 1).Easting
@@ -873,8 +873,9 @@ ByPassSurveyCalculations:
                                             TLParentNS = StartNS
                                             TLParentEW = StartEW
                                             ' Use the same datum shift as the explicit tie-in
-                                            ' above, but with the working curve's TVD reference.
-                                            TLParentTVD = StartTVD - (CurXSurveys(indexWorkCurve).RefTVDtosubsea - CurProject.RefTVDToMSL)
+                                            ' above, but with the working curve's TVD reference,
+                                            ' or the current curve's when no working curve is set.
+                                            TLParentTVD = StartTVD - (CurXSurveys(If(indexWorkCurve = -1, indexCurrentCurve, indexWorkCurve)).RefTVDtosubsea - CurProject.RefTVDToMSL)
 
                                             Dim strToolFace As String
                                             strToolFace = ""
