@@ -149,12 +149,16 @@ Partial Public Class Form3D
                                 If Not tmpSlot.Contains("," & CurProject.LastDrillingSite & ",") Then
                                     tmpSlot = tmpSlot & CurProject.LastDrillingSite & ","
                                 End If
+                                If intCurrSlot > 0 AndAlso Not tmpSlot.Contains("," & intCurrSlot & ",") Then
+                                    tmpSlot = tmpSlot & intCurrSlot & ","
+                                End If
                                 tmpSlot = tmpSlot.TrimEnd(",")
                                 tmpSlot = tmpSlot.TrimStart(",")
                                 SlotOpenArray = tmpSlot.Split(",")
                             Else
                                 ' Splitting "5," gives two entries, "5" and an empty one.
                                 tmpSlot = CurProject.LastDrillingSite & ","
+                                If intCurrSlot > 0 AndAlso Not intCurrSlot = CurProject.LastDrillingSite Then tmpSlot = tmpSlot & intCurrSlot & ","
                                 SlotOpenArray = tmpSlot.Split(",")
                             End If
                         Else
