@@ -58,6 +58,7 @@ Partial Public Class Form3D
                             strSiteName = rowSite.Item("site_name")
                             Dim StructExistRowCompass As DataRow = Nothing
                             Dim blnStructAlreadyExist As Boolean = False
+                            Dim blnClearSlotsTargets As Boolean = False
                             Dim dr As DialogResult
                             ' OutArr(0) is a string converted to a number here, so a
                             ' non-numeric value throws and the import returns -1. When column
@@ -102,17 +103,14 @@ Partial Public Class Form3D
                                             For IndZ = Me.CompassDataset.Slots.Rows.Count - 1 To 0 Step -1
                                                 Me.CompassDataset.Slots.Rows.Item(IndZ).Delete()
                                             Next
-                                            ' Slots are deleted in the database before the
-                                            ' structure's targets.
-                                            Me.SlotsTableAdapter.Update(Me.CompassDataset.Slots)
                                         End If
                                         Me.TARGETSTableAdapter1.FillByStruct_ID(Me.CompassDataset.TARGETS, StructExistRowCompass.Item("Struct_ID"))
                                         If Me.CompassDataset.TARGETS.Rows.Count > 0 Then
                                             For J = Me.CompassDataset.TARGETS.Rows.Count - 1 To 0 Step -1
                                                 Me.CompassDataset.TARGETS.Rows.Item(J).Delete()
                                             Next
-                                            Me.TARGETSTableAdapter1.Update(Me.CompassDataset.TARGETS)
                                         End If
+                                        blnClearSlotsTargets = True
 
                                     End If
                                 Else
@@ -193,6 +191,10 @@ Partial Public Class Form3D
                                 If GeoLoaded = False Then
                                     MessageBox.Show("Failed to import this project because HawkEye could not locate Geographic Reference System from EDM transfer file.", "HawkEye", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                     indStruct = indStruct - 1
+                                    If blnClearSlotsTargets = True Then
+                                        Me.CompassDataset.Slots.RejectChanges()
+                                        Me.CompassDataset.TARGETS.RejectChanges()
+                                    End If
                                 Else
 
                                     With utmGEO
@@ -267,6 +269,12 @@ Partial Public Class Form3D
                                         AddNewRecordTotblProjectItems(strSiteName, CompasstblProjects(2, indProject), CompasstblProjects(0, indProject), intStructID_Actual)
 
                                     Else
+                                        If blnClearSlotsTargets = True Then
+                                            ' Slots are deleted in the database before the
+                                            ' structure's targets.
+                                            Me.SlotsTableAdapter.Update(Me.CompassDataset.Slots)
+                                            Me.TARGETSTableAdapter1.Update(Me.CompassDataset.TARGETS)
+                                        End If
                                         Me.StructTableAdapter.Update(Me.CompassDataset.Struct)
 
                                         intStructID_Actual = StructExistRowCompass.Item("Struct_ID")
