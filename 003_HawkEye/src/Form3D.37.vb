@@ -257,38 +257,9 @@ Partial Public Class Form3D
         Try
             Dim sentence As String = ""
             Dim i As Integer
-            For i = 0 To countField 'Target
-                If CompassStruct(0, i) > 0 Then sentence = sentence & CompassStruct(0, i) & ","
-            Next i
-            sentence = sentence.Trim(",")
-            If sentence <> "" Then
-                Dim objReader As SqlDataReader = Nothing
-                Dim Sqlconnection1 = New SqlConnection(ConnectString)
-                Try
-                    Dim structIds As String() = sentence.Split(","c)
-                    Dim paramNames(structIds.Length - 1) As String
-                    For p As Integer = 0 To structIds.Length - 1
-                        paramNames(p) = "@id" & p
-                    Next
-                    Dim strSQL = "DELETE FROM Targets WHERE Struct_ID in (" & String.Join(",", paramNames) & ") "
-                    Sqlconnection1.Open()
 
-                    Dim cmd1 As SqlCommand = New SqlCommand(strSQL, Sqlconnection1)
-                    For p As Integer = 0 To structIds.Length - 1
-                        cmd1.Parameters.AddWithValue(paramNames(p), CDbl(structIds(p)))
-                    Next
-                    cmd1.ExecuteNonQuery()
-
-                Catch ex As Exception
-                    LogException(ex, "", "")
-                Finally
-                    Sqlconnection1.Close()
-                    Sqlconnection1.Dispose()
-                End Try
-            End If
-
-            ' The old targets of the chosen structures are already deleted by this point, so
-            ' returning here leaves them removed with nothing imported.
+            ' The old targets of the chosen structures are deleted only after this check, so
+            ' returning here leaves them in place.
             Dim tbl = XMLDataset.Tables("CD_PROJ_TARG_WELL_LINK")  ' 2nd table
             If tbl Is Nothing Then
                 Return -1
@@ -317,6 +288,37 @@ Partial Public Class Form3D
             Next
 
             If cntr = -1 Then Return (-1)
+
+            For i = 0 To countField 'Target
+                If CompassStruct(0, i) > 0 Then sentence = sentence & CompassStruct(0, i) & ","
+            Next i
+            sentence = sentence.Trim(",")
+            If sentence <> "" Then
+                Dim objReader As SqlDataReader = Nothing
+                Dim Sqlconnection1 = New SqlConnection(ConnectString)
+                Try
+                    Dim structIds As String() = sentence.Split(","c)
+                    Dim paramNames(structIds.Length - 1) As String
+                    For p As Integer = 0 To structIds.Length - 1
+                        paramNames(p) = "@id" & p
+                    Next
+                    Dim strSQL = "DELETE FROM Targets WHERE Struct_ID in (" & String.Join(",", paramNames) & ") "
+                    Sqlconnection1.Open()
+
+                    Dim cmd1 As SqlCommand = New SqlCommand(strSQL, Sqlconnection1)
+                    For p As Integer = 0 To structIds.Length - 1
+                        cmd1.Parameters.AddWithValue(paramNames(p), CDbl(structIds(p)))
+                    Next
+                    cmd1.ExecuteNonQuery()
+
+                Catch ex As Exception
+                    LogException(ex, "", "")
+                    Return -1
+                Finally
+                    Sqlconnection1.Close()
+                    Sqlconnection1.Dispose()
+                End Try
+            End If
 
             ' Preserve can only resize the last dimension, so the first must stay as declared. The
             ' last upper bound becomes cntr.
