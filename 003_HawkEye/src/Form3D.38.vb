@@ -226,7 +226,7 @@ Partial Public Class Form3D
                                                 ' written at 462 and read back at 276. Changing its
                                                 ' format in one place breaks re-import cleanup and
                                                 ' the TARG_ID lookup.
-                                                If CompassDataset.TARGETS.Rows(indt).Item("Field2") = CompassPolylines(0, countPol) & "|" & CompassPolylines(1, countPol) Then
+                                                If CompassDataset.TARGETS.Rows(indt).Item("Field2").ToString = CompassPolylines(0, countPol) & "|" & CompassPolylines(1, countPol) Then
                                                     CompassDataset.TARGETS.Rows(indt).Delete()
                                                 End If
                                             End If
@@ -314,8 +314,8 @@ Partial Public Class Form3D
                                 For i = 0 To countPolyl
                                     If Not IsDBNull(readerG("Field2")) Then
                                         ' Each database row sets the TARG_ID of the first polyline
-                                        ' whose header_id begins its Field2.
-                                        If readerG("Field2").ToString.StartsWith(CompassPolylines(0, i)) Then
+                                        ' whose header_id followed by the pipe begins its Field2.
+                                        If readerG("Field2").ToString.StartsWith(CompassPolylines(0, i) & "|") Then
                                             CompassPolylines(10, i) = readerG("TARG_ID").ToString
                                             Exit For
                                         End If
@@ -342,9 +342,8 @@ Partial Public Class Form3D
                 ' Vertices Table
                 Dim tblVert As DataTable = XMLDataset.Tables("CD_POLYLINE_POINT")
 
-                ' This holds at most 5001 vertices. One more throws, the outer handler returns -1,
-                ' and no points are stored.
-                Dim VerticeArray(5, 5000) As Double
+                ' This holds one column per vertex row of the table.
+                Dim VerticeArray(5, tblVert.Rows.Count - 1) As Double
                 Dim countVert As Integer = -1
                 Dim orderVert As Integer = -1
                 Dim polylineVert As String = ""
@@ -562,7 +561,7 @@ Partial Public Class Form3D
         With DataSet_Target.TARGPOLY
             ' Rows(0) and Rows(countArr) are the first and last new points only because the Update
             ' above removed the deleted rows from the table.
-            If .Rows(0)("X Point") = .Rows(countArr)("X Point") AndAlso .Rows(0)("Y Point") = .Rows(countArr)("Y Point") Then
+            If Not (.Rows(0)("X Point") = .Rows(countArr)("X Point") AndAlso .Rows(0)("Y Point") = .Rows(countArr)("Y Point")) Then
                 TARGrow = DataSet_Target.TARGPOLY.NewRow
                 With TARGrow
                     .Item("TARG ID") = TargetID
