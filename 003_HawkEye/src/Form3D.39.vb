@@ -52,7 +52,7 @@ Partial Public Class Form3D
             Next
 
             ReDim Preserve arrAnno(2, indexSurveys)
-            indexSurveys = -1
+            indexSurveys += 1
 
             Return indexSurveys
         Catch ex As Exception
