@@ -57,6 +57,7 @@ Partial Public Class Form3D
         If DetectDotNetFramework() = False Then
             forceEnd = True
             Me.Close()
+            Exit Sub
         End If
         strOS_Bit = GetOSArchitecture()
         SetCultureInfo()
@@ -136,7 +137,7 @@ Partial Public Class Form3D
         ' ISCWSAIsOK defaults to True, so the database is replaced only when the stored
         ' setting is False. The file is then detached, deleted and copied back from
         ' InstallFiles. Detaching comes first because LocalDB locks an attached file. If the
-        ' InstallFiles copy is missing, ISCWSA.mdf is left deleted.
+        ' InstallFiles copy is missing, ISCWSA.mdf is left as it is.
         isISCWSAOK = GetSetting(strAppName, "Form3DSettings", "ISCWSAIsOK", True)
         If Not isISCWSAOK Then
             Try
@@ -144,7 +145,7 @@ Partial Public Class Form3D
                 Dim iscwsaFullPath As String = ApplicationPath & "\ISCWSA.mdf"
 
                 Dim iscwsaInstallFullPath As String = ApplicationPath & "\InstallFiles\ISCWSA.mdf"
-                If System.IO.File.Exists(iscwsaFullPath) Then
+                If System.IO.File.Exists(iscwsaFullPath) AndAlso IO.File.Exists(iscwsaInstallFullPath) Then
 
                     DetachDatabase(iscwsaFullPath)
 
