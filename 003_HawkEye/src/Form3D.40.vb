@@ -60,7 +60,7 @@ Partial Public Class Form3D
                 ' An empty prototype list keeps every survey program header. This happens when the
                 ' table is missing, has no PROTOTYPE rows, or failed to read.
                 If PrototypeDefSurveyHeaderList <> "" Then
-                    If Not PrototypeDefSurveyHeaderList.Contains(weWBHstring) Then
+                    If Not ("|" & PrototypeDefSurveyHeaderList).Contains("|" & weWBHstring & "|") Then
                         indexweCounter = indexweCounter + 1
                         DefSurveyHeaderList(2, indexweCounter) = rowPR.well_id
                         DefSurveyHeaderList(3, indexweCounter) = rowPR.wellbore_id
@@ -115,7 +115,7 @@ Partial Public Class Form3D
                 strCurrent = wellid & "`" & wellboreid & "`" & DefHeaderID
                 ' Headers not in strWewb (prototype ones) are skipped. Stations lacking
                 ' offset_east, offset_north or tvd are skipped too.
-                If strWewb.Contains(strCurrent) = False Then
+                If ("|" & strWewb).Contains("|" & strCurrent & "|") = False Then
                 ElseIf (IsDBNull(rowPR("offset_east")) OrElse IsDBNull(rowPR("offset_north"))) Or (IsDBNull(rowPR("tvd"))) Then
                     'ignore errors and put column control in another strCurrent condition
                 Else
