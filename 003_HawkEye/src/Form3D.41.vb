@@ -514,7 +514,7 @@ Partial Public Class Form3D
                             Dim tieew As Double = IIf(IsDBNull(dr.Item("Tie_in_EW")) = True, 0, dr.Item("Tie_in_EW"))
                             Dim ew As Double
                             Dim ns As Double
-                            GetLocalTieInFromTrueNorth(CurProject.NorthRef, 0, 0, dr.Item("Tie_in_EW"), dr.Item("Tie_in_NS"), CurProject.Convergence, 0, 0, ns, ew)
+                            GetLocalTieInFromTrueNorth(CurProject.NorthRef, 0, 0, tieew, tiens, CurProject.Convergence, 0, 0, ns, ew)
 
                             .TieEW = ns
                             .TieNS = ew
