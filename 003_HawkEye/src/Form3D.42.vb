@@ -359,7 +359,7 @@ Partial Public Class Form3D
                             Dim LTE As Double
                             NS = IIf(Convert.IsDBNull(rdr.Item("Tie_in_NS")), 0, rdr.Item("Tie_in_NS"))
                             EW = IIf(Convert.IsDBNull(rdr.Item("Tie_in_EW")), 0, rdr.Item("Tie_in_EW"))
-                            GetLocalTieInFromTrueNorth(CurProject.NorthRef, 0, 0, rdr.Item("Tie_in_EW"), rdr.Item("Tie_in_NS"), CurProject.Convergence, 0, 0, LTE, LTN)
+                            GetLocalTieInFromTrueNorth(CurProject.NorthRef, 0, 0, EW, NS, CurProject.Convergence, 0, 0, LTE, LTN)
                             .TieEW = LTE
                             .TieNS = LTN
                             .TieTVD = IIf(Convert.IsDBNull(rdr.Item("Tie_in_TVD")), 0, rdr.Item("Tie_in_TVD"))
