@@ -23,6 +23,7 @@ Partial Public Class Form3D
 
 #Region "GridSheets"
     Public Sub FormatGrid(Optional NeedAddHandler As Boolean = False, Optional Filename As String = "")
+        Dim gridInitStarted As Boolean = False
 
         Try
             GridHeader(Filename)
@@ -34,6 +35,7 @@ Partial Public Class Form3D
 
             If GridWellData.Columns.Count > 0 Then
                 GridWellData.BeginInit()
+                gridInitStarted = True
 
                 If NeedAddHandler Then
                     If intViewer <> TypeUsage.Field AndAlso Not User.ModifySurvey Then
@@ -216,7 +218,7 @@ Partial Public Class Form3D
                             With GridWellData.Columns(i)
                                 'Set Readonly
                                 'Set Header
-                                If iHead(1) <> "" Or iHead(1).Contains("%") Then
+                                If iHead(1) <> "" AndAlso iHead(1).Contains("%") Then
                                     Dim iName As String() = iHead(1).Split("%")
                                     With GridWellData.Columns(i)
                                         .ReadOnly = True
@@ -284,6 +286,7 @@ Partial Public Class Form3D
                     If DebugMode Then MessageBox.Show(ex.Message + vbCrLf + vbCrLf + ex.StackTrace, "Set Visible property in FormatGrid")
                 End Try
 
+                gridInitStarted = False
                 GridWellData.EndInit()
 
 
@@ -292,6 +295,7 @@ Partial Public Class Form3D
         Catch ex As Exception
             LogException(ex)
             If DebugMode Then MessageBox.Show(ex.Message + vbCrLf + vbCrLf + ex.StackTrace, "Error in FormatGrid")
+            If gridInitStarted Then GridWellData.EndInit()
         End Try
     End Sub
 
@@ -340,6 +344,8 @@ Partial Public Class Form3D
                     TextRow1.Text = "Part Curve"
                 Case 3
                     TextRow1.Text = "Virtual Curve"
+                Case 4
+                    TextRow1.Text = "Custom Projection Curve"
             End Select
 
             TextRow1.BackColor = Color.FromArgb(CInt(-DisplayCurve.LineColor)) 'TARGET_color
