@@ -196,6 +196,7 @@ Partial Public Class Form3D
                     .CurrentRow = CType(.DataRows(intSize - 1), Xceed.Grid.DataRow)
                     If Me.Visible Then
 
+                        GridWellData.BeginInit()
                         GridWellData.EndInit()
                         .CurrentRow.BringIntoView()
                     End If
