@@ -109,8 +109,8 @@ Partial Public Class Form3D
                         Dim cellEnd As DataGridViewRow = GridView1.SelectedRows(GridView1.SelectedRows.Count - 1)
                         IndexCellEnd = cellEnd.Index
                         ' SelectedRows order follows the way the user selected, so the bounds are
-                        ' sorted; the selection is treated as one range from MinRowSelDel to
-                        ' MaxRowSelDel.
+                        ' taken over every selected row; only the selected rows between
+                        ' MinRowSelDel and MaxRowSelDel are removed.
                         If IndexCellSel < IndexCellEnd Then
                             MinRowSelDel = IndexCellSel
                             MaxRowSelDel = IndexCellEnd
@@ -118,15 +118,23 @@ Partial Public Class Form3D
                             MinRowSelDel = IndexCellEnd
                             MaxRowSelDel = IndexCellSel
                         End If
+                        For Each selRow As DataGridViewRow In GridView1.SelectedRows
+                            MinRowSelDel = Math.Min(MinRowSelDel, selRow.Index)
+                            MaxRowSelDel = Math.Max(MaxRowSelDel, selRow.Index)
+                        Next
 
-                        ' When the first row is deleted, the row right after the selected block
+                        ' When the first row is deleted, the first unselected row
                         ' becomes the first survey. Its computed NS, EW and TVD are read now,
                         ' before removal shifts the indexes, and become the new tie-in.
                         If MinRowSelDel = 0 Then
-                            If GridView1.Rows.Count - 1 >= MaxRowSelDel + 1 Then
+                            Dim firstKept As Integer = 0
+                            While firstKept < GridView1.Rows.Count AndAlso GridView1.Rows(firstKept).Selected
+                                firstKept += 1
+                            End While
+                            If GridView1.Rows.Count - 1 >= firstKept Then
                                 changeTie = True
 
-                                Dim row1 As DataGridViewRow = GridView1.Rows(MaxRowSelDel + 1)
+                                Dim row1 As DataGridViewRow = GridView1.Rows(firstKept)
 
                                 TieN = row1.Cells("NS").Value
                                 TieE = row1.Cells("EW").Value
@@ -152,7 +160,7 @@ Partial Public Class Form3D
                         ' Removing from the highest index down keeps the lower indexes pointing at
                         ' the same surveys.
                         For i As Integer = MaxRowSelDel To MinRowSelDel Step -1
-                            If GridView1.Rows.Count > 1 Then
+                            If GridView1.Rows.Count > 1 AndAlso GridView1.Rows(i).Selected Then
                                 GeneralModule.CurXSurveys(indexcurve).XSurvey.RemoveAt(i)
                             End If
                         Next
@@ -179,11 +187,15 @@ Partial Public Class Form3D
                             MinRowSelDel = IndexCellEnd
                             MaxRowSelDel = IndexCellSel
                         End If
-                        If MinRowSelDel = 0 Then
-                            If GridView.DataRows.Count - 1 >= MaxRowSelDel + 1 Then
+                        If GridView.DataRows(0).IsSelected Then
+                            Dim firstKept As Integer = 0
+                            While firstKept < GridView.DataRows.Count AndAlso GridView.DataRows(firstKept).IsSelected
+                                firstKept += 1
+                            End While
+                            If GridView.DataRows.Count - 1 >= firstKept Then
                                 changeTie = True
 
-                                Dim row1 As Xceed.Grid.CellRow = GridView.DataRows(MaxRowSelDel + 1)
+                                Dim row1 As Xceed.Grid.CellRow = GridView.DataRows(firstKept)
 
                                 Dim cell1 As Xceed.Grid.Cell = row1.Cells("NS")
                                 TieN = cell1.Value
@@ -261,7 +273,12 @@ Partial Public Class Form3D
                         ' 1050, Inc 11, Azm 95.
                         InsMD = (previousSur.MD + GeneralModule.CurXSurveys(indexcurve).XSurvey(indexRow - 1).MD) / 2.0
                         InsInc = (previousSur.Inc + GeneralModule.CurXSurveys(indexcurve).XSurvey(indexRow - 1).Inc) / 2.0
-                        InsAzm = (previousSur.Azm + GeneralModule.CurXSurveys(indexcurve).XSurvey(indexRow - 1).Azm) / 2.0
+                        Dim azmDiff As Double = GeneralModule.CurXSurveys(indexcurve).XSurvey(indexRow - 1).Azm - previousSur.Azm
+                        If azmDiff > 180 Then azmDiff -= 360
+                        If azmDiff < -180 Then azmDiff += 360
+                        InsAzm = previousSur.Azm + azmDiff / 2.0
+                        If InsAzm < 0 Then InsAzm += 360
+                        If InsAzm >= 360 Then InsAzm -= 360
                     End If
                     If TypeGrid = 0 Then
                         ' The selected row and all rows below it move down by one, so their
@@ -487,7 +504,7 @@ Partial Public Class Form3D
             End If
         Catch ex As Exception
             GeneralModule.LogException(ex, "", "")
-            If DebugMode Then MessageBox.Show("WellID = " & WellID & vbNewLine & ex.Message & vbNewLine & ex.StackTrace, "Error in ReadAndUpdateSurvey")
+            MessageBox.Show("WellID = " & WellID & vbNewLine & ex.Message & vbNewLine & ex.StackTrace, "Error in ReadAndUpdateSurvey")
         Finally
             blnCalculateProximity = ltempcalcproximty
         End Try
