@@ -160,7 +160,7 @@ Partial Public Class Form3D
                     ' A survey with a non-blank comment but no annotation gets one first. This way
                     ' the annotation index read below points at it and is updated in place.
                     If CurXSurveys(CStr(WellID)).XSurvey(curIndexRow).IndexOfAnno = -1 Then
-                        Dim strOldComment As String = IIf(IsDBNull(CurXSurveys(CStr(WellID)).XSurvey(curIndexRow).Comment), " ", CurXSurveys(CStr(WellID)).XSurvey(curIndexRow).Comment)
+                        Dim strOldComment As String = IIf(IsDBNull(CellValue), " ", CellValue)
                         If strOldComment IsNot Nothing AndAlso strOldComment.Trim <> "" Then
                             AddOneCommentToAnnotationTable(CurXSurveys(CStr(WellID)).IndexCurve, curIndexRow)
                         End If
@@ -192,7 +192,7 @@ Partial Public Class Form3D
                         OnOfCurveCommentMeshes(WellID, True, False)
                         CurXSurveys(CStr(WellID)).TurnOnComments = 1
                     End If
-                Case "INC", "AZIMUTH"
+                Case "INC", "AZIMUTH", "AZMDISPLAY"
                     blnNeedUpdate = True
                 Case "NOTUSED", "NOTUSE"
                     ' Only checking the box acts. The survey is copied into the encoded not-used
@@ -280,7 +280,7 @@ Partial Public Class Form3D
             RenderTV(0, True)
             CurXSurveys(CStr(WellID)).IsModified = True
             Select Case strFieldName
-                Case "MD", "INC", "AZM", "NS", "EW", "ABSOLUTETVD"
+                Case "MD", "INC", "AZM", "AZMDISPLAY", "NS", "EW", "ABSOLUTETVD"
                     ' The offset text boxes are refreshed only for a first-row edit on the curve
                     ' the grid is showing, and only when its curve type index is 2 or less.
                     If curIndexRow = 0 AndAlso _
