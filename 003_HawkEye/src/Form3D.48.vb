@@ -224,7 +224,7 @@ Partial Public Class Form3D
             ' The row error is cleared before the value is processed, so a message from an earlier
             ' rejected value does not stay after a valid edit.
             theCell.ParentRow.ResetErrorDescription()
-            If theCell.Tag = theCell.Value Then
+            If (TypeOf theCell.Tag Is String) = (TypeOf theCell.Value Is String) AndAlso theCell.Tag = theCell.Value Then
                 Return
             End If
 
