@@ -59,7 +59,7 @@ Partial Public Class Form3D
         .P29_False_Easting = arrTMP(DLScurv)
         If UpperBound < 31 Then
             ReDim Preserve arrTMP(31)
-            arrTMP(30) = ""
+            If UpperBound < 30 Then arrTMP(30) = ""
             arrTMP(31) = ""
         End If
 
@@ -67,11 +67,12 @@ Partial Public Class Form3D
         .P31_Input_UTMScaleFactor = arrTMP(31)
         If UpperBound >= 32 Then ReDim Preserve arrTMP(UpperBound)
         GEOSTRING = ""
-        ' Each field is written back followed by "|", so the rebuilt string ends with a separator.
+        ' Fields are written back joined by "|", with no separator after the last one.
         ' The caller's GEOSTRING is replaced because it is passed ByRef.
         For i = 0 To UpperBound
 
-            GEOSTRING = GEOSTRING & arrTMP(i) & "|"
+            If i > 0 Then GEOSTRING = GEOSTRING & "|"
+            GEOSTRING = GEOSTRING & arrTMP(i)
         Next
 
     End With
@@ -169,6 +170,7 @@ Partial Public Class Form3D
         Finally
             ConGrab.Close()  'finished with it so close it
         End Try
+        Return LenUnit
     End Function
     Private Sub FillInforForCurProject(ByVal ProjectID As String)
         Try
@@ -208,7 +210,7 @@ Partial Public Class Form3D
 
             'Everything is in feet ==> IF LINEAR UNIT = -1 ====> IF THE PROJECT IS American
             If Convert.IsDBNull(.Item("Field2")) Then
-                .Item("Field2") = IIf(CurProject.LinearUnit = -1, "USFEET", "METERS")
+                .Item("Field2") = IIf(CurProject.LinearUnit <> 0, "USFEET", "METERS")
                 blnChange = True
             End If
 
@@ -217,9 +219,9 @@ Partial Public Class Form3D
             GetStringGeodeticUnit()
 
             If Convert.IsDBNull(.Item("Field4")) Then '(in which: 0=US 1=International) 
-                ' -1 (no unit known) gives 1 (feet casing), anything else gives 0. This must run
+                ' Any nonzero unit, including -1 (no unit known), gives 1 (feet casing), and 0 gives 0. This must run
                 ' after LinearUnit is set.
-                .Item("Field4") = IIf(CurProject.LinearUnit = -1, 1, 0)
+                .Item("Field4") = IIf(CurProject.LinearUnit <> 0, 1, 0)
                 blnChange = True
 
             End If
@@ -375,7 +377,7 @@ Partial Public Class Form3D
             Dim NumStats As Integer = curXBHAs(CountCurve).XSurvey.Count
             If NumStats < 2 Then Continue For
             For countStation = 0 To NumStats - 2
-                BHAsMesh(countStation, CountCurve).Enable(blnCreateBHA)
+                If BHAsMesh(countStation, CountCurve) IsNot Nothing Then BHAsMesh(countStation, CountCurve).Enable(blnCreateBHA)
             Next countStation
         Next
 
