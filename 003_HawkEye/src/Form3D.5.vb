@@ -274,9 +274,8 @@ Partial Public Class Form3D
 
             Call Set2DChartsRibbonToolBar()
             Call Set3DScreenRibbonToolBar()
-            ' Picture gauges are positioned only when this test passes after the Or in it is
-            ' evaluated.
-            If intViewer = TypeUsage.NAV Or TypeUsage.RiskOffset Then
+            ' Picture gauges are positioned here only for the NAV and RiskOffset viewers.
+            If intViewer = TypeUsage.NAV Or intViewer = TypeUsage.RiskOffset Then
                 Call positionpic2dGauges()
             End If
         Catch ex As Exception
