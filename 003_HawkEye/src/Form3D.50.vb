@@ -154,9 +154,9 @@ Partial Public Class Form3D
             toRow("Name") = "Need To Select"
             TargetList.Rows.InsertAt(toRow, 0)
 
-            ' With fewer than two entries in XTARGETS, no rows are filtered out. The collection is
+            ' With no entries in XTARGETS, no rows are filtered out. The collection is
             ' indexed from 1.
-            If XTARGETS.Count > 1 Then
+            If XTARGETS.Count >= 1 Then
                 For i = XTARGETS.Count To 1 Step -1
                     ' Rows.Contains and Rows.Find look up the primary key, so TargetList needs a
                     ' key on Targ_ID. Each removal is guarded by Contains, so checking both ids
@@ -474,7 +474,7 @@ Partial Public Class Form3D
                 'If the current row is a number of other row (not p0) 
                 'find the indexrow of P0
                 ind = 1
-                For i = IndRowInGridPlanning - 1 To 1 Step -1
+                For i = IndRowInGridPlanning - 1 To 0 Step -1
                     ind += 1
                     If DataSet_Target.tblWellPlanning.Rows(i).Item("IndexRow") = 1 Then
                         Exit For
