@@ -364,14 +364,14 @@ Partial Public Class Form3D
                     If (tempStationInfo.XSurvey(j).Type = 1) Or (tempStationInfo.XSurvey(j).Type = 2) Then 'Studio 3D-1675
                         If blnCasingOn Then
                             ' Casing follows the visibility of the well's first station mesh.
-                            ' CasingMesh must exist for every type 1 or 2 station, as
-                            ' CreateCasingPath makes them.
-                            CasingMesh(j, i).Enable(StationMesh(0, i).IsMeshEnabled)
+                            ' CasingMesh exists only where CreateCasingPath made it, so a
+                            ' missing mesh is skipped.
+                            If CasingMesh(j, i) IsNot Nothing Then CasingMesh(j, i).Enable(StationMesh(0, i).IsMeshEnabled)
                             If tempStationInfo.XSurvey(j).Type = 2 AndAlso CasingText(j, i) IsNot Nothing Then
                                 CasingText(j, i).Enable(StationMesh(0, i).IsMeshEnabled)
                             End If
                         Else
-                            CasingMesh(j, i).Enable(False)
+                            If CasingMesh(j, i) IsNot Nothing Then CasingMesh(j, i).Enable(False)
                             If CasingText(j, i) IsNot Nothing Then CasingText(j, i).Enable(False)
                         End If
                     End If
