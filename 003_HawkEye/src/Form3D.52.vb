@@ -18,7 +18,7 @@ Partial Public Class Form3D
         MyFiles = e.Data.GetData("FileNameW", True)
         intFileCount = MyFiles.GetLength(0)
         If intFileCount > 0 Then
-            ReDim FileNames(100)
+            ReDim FileNames(intFileCount - 1)
             For i As Integer = 0 To intFileCount - 1
                 FileNames(i) = MyFiles(i)
             Next
@@ -242,6 +242,7 @@ Partial Public Class Form3D
         strCurves = strCurves.TrimEnd(",")
 
         Dim strCurveArr As String() = strCurves.Split(",")
+        Dim cnn As SqlConnection = Nothing
         Try
 
             For i As Integer = 0 To strCurveArr.GetUpperBound(0)
@@ -265,7 +266,7 @@ Partial Public Class Form3D
                 strParams &= "@id" & i
             Next
 
-            Dim cnn As SqlConnection = New SqlConnection(ConnectString)
+            cnn = New SqlConnection(ConnectString)
             Dim cmd As SqlCommand = New SqlCommand("DELETE FROM SURVINFO WHERE WELL_ID IN (" + strParams + ")", cnn)
             For i As Integer = 0 To strCurveArr.GetUpperBound(0)
                 ' Every entry must convert with CInt. A non-numeric entry throws here, after the
@@ -292,6 +293,8 @@ Partial Public Class Form3D
             LogException(ex, "", "")
             MessageBox.Show("Well_ID = " & CurContextCurve & vbCrLf & _
                             ex.Message & vbCrLf & ex.StackTrace, "Error in DeleteThisCurve()")
+        Finally
+            If cnn IsNot Nothing Then cnn.Dispose()
         End Try
     End Sub
 
