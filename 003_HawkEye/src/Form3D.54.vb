@@ -122,7 +122,7 @@ Partial Public Class Form3D
                             If CountCurve <= CurXSurveys.Count Then
                                 If CountCurve > curFastLines.Count - 1 Then
                                     MessageBox.Show("Error in 5")
-                                End If
+                                Else
 
                                 Dim TotCount As Integer = curXSurveys.Item(CountCurve).XSurvey.Count
                                 ' An index equal to the station count means the label belongs to
@@ -135,10 +135,11 @@ Partial Public Class Form3D
                                         Anno.Callout.YPosition = curFastLines(CountCurve).CalcYPos(TotCount - 1)
                                     End If
                                 Else
-                                    If curFastLines(CountCurve).XValues.Count >= index Then
+                                    If curFastLines(CountCurve).XValues.Count > index Then
                                         Anno.Callout.XPosition = curFastLines(CountCurve).CalcXPos(index)
                                         Anno.Callout.YPosition = curFastLines(CountCurve).CalcYPos(index)
                                     End If
+                                End If
                                 End If
                             End If
                         End If
