@@ -271,7 +271,7 @@ Partial Public Class Form3D
             ' Positions build up as a comma-terminated list, for example deleting 3 and then 7
             ' gives "3,7,".
             strDeleteTargets = strDeleteTargets & IndTarget & ","
-            If XTARGETS(IndTarget).TargetInfo.RowState <> DataRowState.Detached AndAlso XTARGETS(IndTarget).TargetInfo.RowState <> DataRowState.Deleted Then
+            If IndTarget <= XTARGETS.Count AndAlso XTARGETS(IndTarget).TargetInfo.RowState <> DataRowState.Detached AndAlso XTARGETS(IndTarget).TargetInfo.RowState <> DataRowState.Deleted Then
                 If XTARGETS(IndTarget).TargetInfo.SHAPE = "LITH" Then
                     Dim filename As String
                     ' Sight image path, for example FieldID 5, Project_ID 12 and TARG_ID 40 give
