@@ -345,11 +345,12 @@ Partial Public Class Form3D
         Me.TChartVSP.Printer.BeginPrint()
         TChartVSP.Printer.Landscape = True
         Me.TChartVSP.Printer.Print(New Rectangle(chartLeft, chartTop, chartWidth, chartHeight))
-        TChartVSP.Printer.Print(Me.TChartTopView.Chart, New Rectangle(200, 2000, WidthOfPrintTopViewChart, HeightOfPrintTopViewChart))
+        TChartVSP.Printer.Print(Me.TChartTopView.Chart, New Rectangle(leftFroTopView, topFroTopView, WidthOfPrintTopViewChart, HeightOfPrintTopViewChart))
         ' ChartPrint raises this count by one each time it draws the header.
         intPrintChart = 1
 
         prev.ShowDialog()
+        prev.Dispose()
 
 
     End Sub
@@ -359,15 +360,16 @@ Partial Public Class Form3D
         Try
 
 
-            Dim f As Font = New Font("Arial", 10, FontStyle.Bold)
+            Using f As Font = New Font("Arial", 10, FontStyle.Bold), br As SolidBrush = New SolidBrush(Color.Black)
             Dim str1 As String = "Job Number: Your Job" & vbCrLf & "Company: Your Company" & vbCrLf & "Lease/Well: Lease" & vbCrLf & "Location: Location" & vbCrLf & "Rig Name: Rig" & vbCrLf & "State/Country: State"
             Dim str2 As String = "Declination: Dec" & vbCrLf & "Grid: Grid" & vbCrLf & "File Name: Filename"
 
 
             ' The header is drawn 50 units above the chart rectangle. The second block starts at
             ' half the chart width plus 200.
-            e.Graphics.DrawString(str1, f, New SolidBrush(Color.Black), 200, DirectCast(sender, Steema.TeeChart.ChartPrintJob).ChartRect.Top - 50)
-            e.Graphics.DrawString(str2, f, New SolidBrush(Color.Black), DirectCast(sender, Steema.TeeChart.ChartPrintJob).ChartRect.Width / 2 + 200, DirectCast(sender, Steema.TeeChart.ChartPrintJob).ChartRect.Top - 50)
+            e.Graphics.DrawString(str1, f, br, 200, DirectCast(sender, Steema.TeeChart.ChartPrintJob).ChartRect.Top - 50)
+            e.Graphics.DrawString(str2, f, br, DirectCast(sender, Steema.TeeChart.ChartPrintJob).ChartRect.Width / 2 + 200, DirectCast(sender, Steema.TeeChart.ChartPrintJob).ChartRect.Top - 50)
+            End Using
 
 
             intPrintChart += 1
