@@ -533,6 +533,11 @@ Partial Public Class Form3D
                 Next I
             End If
 
+            drawPen.Dispose()
+            drawBrush1.Dispose()
+            drawFont1.Dispose()
+            drawFont.Dispose()
+            myPen.Dispose()
         Catch ex As Exception
             LogException(ex, "", "")
             If DebugMode Then
@@ -601,6 +606,7 @@ Partial Public Class Form3D
         p(3) = New Point(S.x, S.y)
 
         e.Graphics.FillPolygon(myBrush1, p)
+        myBrush1.Dispose()
 
 
         'draw line to center
@@ -613,6 +619,7 @@ Partial Public Class Form3D
 
         Dim myPen As New Pen(pickColor, 4)
         e.Graphics.DrawLine(myPen, N.x, N.y, NW.x, NW.y)
+        myPen.Dispose()
 
 
     End Sub
@@ -726,8 +733,8 @@ Partial Public Class Form3D
 
 
     Public Sub ProcessForcmbReferencedCurve()
-        Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
         If cmbReferencedCurve.SelectedIndex = -1 Then Exit Sub
+        Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
         Dim intWell_ID As Integer = CurXSurveys(cmbReferencedCurve.SelectedIndex + 1).Well_ID
 
         ProximityCompCurveChanged_Modified(intWell_ID, 0, 5, minCriticality, 0, "", True)
@@ -752,8 +759,8 @@ Partial Public Class Form3D
     End Sub
 
     Private Sub cmbRefCurveForSepFactor_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
         If cmbRefCurveForSepFactor.SelectedIndex = -1 Then Exit Sub
+        Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
 
 
         lblMessageForCriticality.Text = ""
