@@ -330,7 +330,7 @@ Partial Public Class Form3D
     End Sub
     Public Function CheckAndDownloadHDGMFile(ByVal FileName As String) As Boolean
         Dim exePath As String = Application.StartupPath & "\" & FileName.Replace(".pdf", ".exe")
-        If File.Exists(exePath) Then Exit Function
+        If File.Exists(exePath) Then Return True
         Dim pdfFile As String = ApplicationPath & "\XFiles\" & FileName
         Try
             If Not File.Exists(pdfFile) Then
@@ -355,7 +355,11 @@ Partial Public Class Form3D
     End Sub
     Public Function GetIntergerFromTextbox(ByRef Control As TextBox) As Integer
         If IsNumeric(Control.Text) Then
-            Return CInt(Control.Text)
+            Try
+                Return CInt(Control.Text)
+            Catch ex As OverflowException
+                Return 0
+            End Try
         Else
             Return 0
         End If
