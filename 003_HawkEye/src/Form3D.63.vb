@@ -116,7 +116,7 @@ Partial Public Class Form3D
                     ' 1,2,3,1,2,3,4 in rows 0 to 6 and row 4 selected, this stops at row 3, so
                     ' StartRow is 3. The forward walk then ends at row 6, so rows 3 to 6 are
                     ' deleted.
-                    For k As Integer = IndRowInGridPlanning - 1 To 1 Step -1
+                    For k As Integer = IndRowInGridPlanning - 1 To 0 Step -1
                         nextRow += 1
                         If DataSet_Target.tblWellPlanning.Rows(k).Item("IndexRow") = 1 Then Exit For
                     Next
