@@ -296,9 +296,9 @@ Partial Public Class Form3D
     ''' Colours or locks one cell of the survey data grid by curve type, column and row.
     ''' </summary>
     Private Sub FormatGridWellDataCell(ByVal curCell As Xceed.Grid.Cell)
+        ' Guards against re-entry, since changing cell colours can raise formatting again.
+        If FormatingGridWellCell = True Then Exit Sub
         Try
-            ' Guards against re-entry, since changing cell colours can raise formatting again.
-            If FormatingGridWellCell = True Then Exit Sub
             FormatingGridWellCell = True
 
             If curCell Is Nothing Then Exit Sub
