@@ -354,7 +354,7 @@ Partial Public Class Form3D
                                             ' editable only while it still equals
                                             ' AlignExtensionBefore; any other value locks it.
                                             If clsP.AlignExtensionNextTargetFlag = 1 Then
-                                                If curDeltaMD <> clsP.AlignExtensionBefore Then
+                                                If curDeltaMD <> Math.Round(clsP.AlignExtensionBefore, 2) Then
                                                     curCell.ReadOnly = True
                                                     curCell.BackColor = HSBtoColor(curColor)
                                                 Else
@@ -428,6 +428,7 @@ Partial Public Class Form3D
                                 curCell.BackColor = HSBtoColor(curColor)
                             End If
                         Case Else
+                            curCell.ReadOnly = True
                             curCell.BackColor = HSBtoColor(curColor)
                     End Select
                 Case Else
