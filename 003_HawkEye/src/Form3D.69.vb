@@ -388,6 +388,7 @@ Partial Public Class Form3D
         ' The editor text is checked because the cell value is not committed yet while leaving
         ' edit.
         Dim cellVal As Object = e.CellEditorControl.Text
+        If Not IsNumeric(cellVal) Then Exit Sub
         Dim curCountSurvey = CurXSurveys(CStr(GridWellData.Tag)).XSurvey.Count
         Select Case strFieldName
             Case "MD"
@@ -460,6 +461,7 @@ Partial Public Class Form3D
             End With
         Catch ex As Exception
             LogException(ex)
+            If objReader IsNot Nothing Then objReader.Dispose() : objReader = Nothing
             Dim strDefaultGridTemplatePath As String = DefaultGridPlanPath
             ' When a non-default template fails to read, the defaults are loaded and then copied
             ' over that file. The default path is not retried, which stops recursion.
