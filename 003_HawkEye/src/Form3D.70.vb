@@ -189,7 +189,7 @@ Partial Public Class Form3D
                         BigArr(i, 2) = AddNewSlot(i, TempStrArr, BigArr(i, 1), NewConnectString, blnFirstSlot)
                         If BigArr(i, 2) > 0 Then
                             SearchAndAdd(strSlotNodes, "," & BigArr(i, 2) & ",", True, ","c)
-                            SlotID = BigArr(i, 2) & "|"
+                            SlotID += BigArr(i, 2) & "|"
 
                         End If
 
@@ -199,7 +199,7 @@ Partial Public Class Form3D
                         BigArr(i, 2) = AddNewWell(i, TempStrArr, BigArr(i, 1), NewConnectString)
                         If BigArr(i, 2) > 0 Then
                             SearchAndAdd(strCurveNodes, "," & BigArr(i, 2) & ",", True, ","c)
-                            WellID = BigArr(i, 2) & "|"
+                            WellID += BigArr(i, 2) & "|"
 
                         End If
                     Case "[TARGET]"
@@ -259,6 +259,7 @@ Partial Public Class Form3D
 
             Application.DoEvents()
 
+            Dim PreviousFilePath As String = HawkEyeFilePath
             If UseLocalDB Then
                 HawkEyeFilePath = filename
                 ' The target file is stored in the settings, so the next start reopens the file
@@ -282,6 +283,7 @@ Partial Public Class Form3D
                 ' Restore the backup copy over the project file and reload it, so a failed rebuild
                 ' leaves the project as it was before the paste. BackUpDataFile must exist before
                 ' this method runs.
+                HawkEyeFilePath = PreviousFilePath
                 System.IO.File.Copy(BackUpDataFile, HawkEyeFilePath, True)
                 SaveSetting(strAppName, "Form3DSettings", "DoubleClickedFilePath", HawkEyeFilePath)
                 ProcessInputFormat(2, True, "", False)
@@ -477,7 +479,7 @@ Partial Public Class Form3D
             If intViewer <> TypeUsage.Field Then
 
 
-                ' Each ID holds only the last pasted slot or well followed by a pipe, and the
+                ' Each ID string holds the pasted slot or well IDs, each followed by a pipe, and the
                 ' trailing pipe is removed here.
                 SlotID = SlotID.Trim(CType("|", Char))
                 WellID = WellID.Trim(CType("|", Char))
