@@ -110,11 +110,11 @@ Partial Public Class Form3D
                             ' counterLines counts every sheet row read, headers included, so only
                             ' sheet row 1 takes the Else branch. A numeric row 1 is always kept,
                             ' and in modes 6 and 7 it also supplies the start X and Y; if row 1 is
-                            ' a header, the traverse starts at 0,0. Later rows repeating the last
-                            ' recorded column A and B pair are dropped. LastX and LastY start at
-                            ' 0.
+                            ' a header, the traverse starts at 0,0. Outside modes 6 and 7, later
+                            ' rows repeating the last recorded column A and B pair are dropped.
+                            ' LastX and LastY start at 0.
                             If counterLines > 0 Then
-                                If LastX <> CDbl(strRowList(0)) OrElse LastY <> CDbl(strRowList(1)) Then
+                                If intFlag = 6 OrElse intFlag = 7 OrElse LastX <> CDbl(strRowList(0)) OrElse LastY <> CDbl(strRowList(1)) Then
                                     blnAdded = True
                                     LastX = CDbl(strRowList(0))
                                     LastY = CDbl(strRowList(1))
@@ -424,9 +424,9 @@ Partial Public Class Form3D
                     ' placed in the SQL text.
                     strPolyID = strPolyID.TrimStart(",")
                     strPolyID = strPolyID.TrimEnd(",")
-                    Dim cnWS As New SqlConnection(ConnectString)
+                    Using cnWS As New SqlConnection(ConnectString)
                     cnWS.Open()
-                    Dim cmdDeleteComp As New SqlCommand()
+                    Using cmdDeleteComp As New SqlCommand()
                     Dim polyIDs() As String = strPolyID.Split(","c)
                     Dim paramNames(polyIDs.GetUpperBound(0)) As String
                     For idIndex As Integer = 0 To polyIDs.GetUpperBound(0)
@@ -439,8 +439,10 @@ Partial Public Class Form3D
 
                     cmdDeleteComp.ExecuteNonQuery()
                     cmdDeleteComp.Dispose()
+                    End Using
                     cnWS.Close()
                     cnWS.Dispose()
+                    End Using
 
                     ' The delete ran outside the DataSet, so the table is cleared and refilled
                     ' from the database.
