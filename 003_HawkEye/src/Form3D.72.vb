@@ -37,7 +37,7 @@ Partial Public Class Form3D
 
                         If strToken <> "" Then
                             intColonIndex = InStr(strToken, ":")
-                            strCurrentToken = strToken.Substring(0, intColonIndex - 1)
+                            strCurrentToken = strToken.Substring(0, Max(intColonIndex - 1, 0))
 
                             Select Case strCurrentToken
                                 Case "TARGETDEF1", "T1", "TNSEW", "TARGETDEF2", "T2", "TCLDIR", "TARGETDEF3", "T3", "TLATLONG", "TARGETDEF4", "T4", "TGRIDYX"
@@ -45,6 +45,7 @@ Partial Public Class Form3D
                                     intCommaIndex = InStr(strToken, ",")
                                     strTargetName = strToken.Substring(intColonIndex, intCommaIndex - intColonIndex - 1)
                                     intTokenCount = intTokenCount + 1
+                                    GrowCommandObjects(intTokenCount)
                                     Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = strTargetName
 
                                 Case Else
@@ -66,6 +67,7 @@ Partial Public Class Form3D
                                 If targetsrow.TARGETTYPE = "SHAPE" Then
                                     If targetsrow.SHAPE <> "HARD LINE" And targetsrow.SHAPE <> "LEASE LINE" Then
                                         intTokenCount = intTokenCount + 1
+                                        GrowCommandObjects(intTokenCount)
                                         Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = XTARGETS(indXTargets).TargetInfo.NAME
                                     End If
                                 End If
@@ -79,11 +81,12 @@ Partial Public Class Form3D
 
                             strToken = Me.CtrlCOMMANDLINE1.COMMANDS(i)
                             intColonIndex = InStr(strToken, ":")
-                            strCurrentToken = strToken.Substring(0, intColonIndex - 1)
+                            strCurrentToken = strToken.Substring(0, Max(intColonIndex - 1, 0))
 
                             Select Case strCurrentToken
                                 Case "J", "SLANTDLS", "SLANT", "SLANTWELL"
                                     intTokenCount = intTokenCount + 1
+                                    GrowCommandObjects(intTokenCount)
                                     Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = "Target Array"
                                     Exit For
                                 Case "SLANTKOP", "SK"
@@ -95,6 +98,7 @@ Partial Public Class Form3D
                                                 If targetsrow.TARGETTYPE = "PLANE" Then
                                                     If targetsrow.SHAPE = "LITH" Then
                                                         intTokenCount = intTokenCount + 1
+                                                        GrowCommandObjects(intTokenCount)
                                                         Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = XTARGETS(indXTargets).TargetInfo.NAME
                                                     End If
                                                 End If
@@ -115,6 +119,7 @@ Partial Public Class Form3D
                                 If targetsrow.TARGETTYPE = "SHAPE" Then
                                     If targetsrow.SHAPE <> "HARD LINE" And targetsrow.SHAPE <> "LEASE LINE" Then
                                         intTokenCount = intTokenCount + 1
+                                        GrowCommandObjects(intTokenCount)
                                         Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = XTARGETS(indXTargets).TargetInfo.NAME
                                     End If
                                 End If
@@ -137,6 +142,7 @@ Partial Public Class Form3D
                         If targetsrow.SHAPE = "LITH" Then
 
                             intTokenCount = intTokenCount + 1
+                            GrowCommandObjects(intTokenCount)
                             Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = XTARGETS(indXTargets).TargetInfo.NAME
                         End If
                     End If
@@ -157,6 +163,7 @@ Partial Public Class Form3D
                     If CurXSurveys(ind).SlotID = CurProject.LastDrillingSite Then
                         If CurXSurveys(ind).IsDeleted = False Then
                             intTokenCount = intTokenCount + 1
+                            GrowCommandObjects(intTokenCount)
                             Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = CurXSurveys(ind).Curvename
                         End If
                     End If
@@ -178,6 +185,7 @@ Partial Public Class Form3D
 
                 For i = 0 To Me.DataSet_Target.Struct.Rows.Count - 1
                     intTokenCount = intTokenCount + 1
+                    GrowCommandObjects(intTokenCount)
                     Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = CStr(Me.DataSet_Target.Struct.Rows(i).Item("Structure_Name"))
                 Next i
 
@@ -194,6 +202,7 @@ Partial Public Class Form3D
 
                 For i = 0 To Me.DataSet_Target.Slots.Rows.Count - 1
                     intTokenCount = intTokenCount + 1
+                    GrowCommandObjects(intTokenCount)
                     Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = CStr(Me.DataSet_Target.Slots.Rows(i).Item("Slot_Name"))
                 Next i
 
@@ -210,6 +219,7 @@ Partial Public Class Form3D
 
                 For i = 0 To Me.DataSet_Target.tblJOB.Rows.Count - 1
                     intTokenCount = intTokenCount + 1
+                    GrowCommandObjects(intTokenCount)
                     Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = CStr(Me.DataSet_Target.tblJOB.Rows(i).Item("Job ID"))
                 Next i
 
@@ -225,6 +235,7 @@ Partial Public Class Form3D
 
                 For i = 0 To Me.DataSet_Target.tblProjects.Rows.Count - 1
                     intTokenCount = intTokenCount + 1
+                    GrowCommandObjects(intTokenCount)
                     Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = CStr(Me.DataSet_Target.tblProjects.Rows(i).Item("Project_Name"))
                 Next i
 
@@ -249,6 +260,7 @@ Partial Public Class Form3D
                         For i = 0 To Me.DataSet_Target.tblProjects.Rows.Count - 1
                             If Me.DataSet_Target.tblProjects.Rows(i).Item("ProjectID") <> CurProject.Project_ID Then
                                 intTokenCount = intTokenCount + 1
+                                GrowCommandObjects(intTokenCount)
                                 Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = CStr(Me.DataSet_Target.tblProjects.Rows(i).Item("Project_Name"))
                             End If
                         Next i
@@ -272,6 +284,7 @@ Partial Public Class Form3D
                         For i = 0 To Me.DataSet_Target.Struct.Rows.Count - 1
                             If Me.DataSet_Target.Struct.Rows(i).Item("Struct_ID") <> CurProject.LastStructure Then
                                 intTokenCount = intTokenCount + 1
+                                GrowCommandObjects(intTokenCount)
                                 Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = CStr(Me.DataSet_Target.Struct.Rows(i).Item("Structure_Name"))
                             End If
                         Next i
@@ -290,6 +303,7 @@ Partial Public Class Form3D
                         For i = 0 To Me.DataSet_Target.Slots.Rows.Count - 1
                             If Me.DataSet_Target.Slots.Rows(i).Item("SLOT_ID") <> CurProject.LastDrillingSite Then
                                 intTokenCount = intTokenCount + 1
+                                GrowCommandObjects(intTokenCount)
                                 Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = CStr(Me.DataSet_Target.Slots.Rows(i).Item("Slot_Name"))
                             End If
                         Next i
@@ -307,6 +321,7 @@ Partial Public Class Form3D
                         For i = 1 To CurXSurveys.Count
                             If CurXSurveys(i).IsDeleted = False Then
                                 intTokenCount = intTokenCount + 1
+                                GrowCommandObjects(intTokenCount)
                                 Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = CurXSurveys(i).Curvename
                             End If
                         Next i
@@ -326,6 +341,7 @@ Partial Public Class Form3D
                                 If targetsrow.TARGETTYPE = "SHAPE" Then
                                     If targetsrow.SHAPE <> "HARD LINE" And targetsrow.SHAPE <> "LEASE LINE" Then
                                         intTokenCount = intTokenCount + 1
+                                        GrowCommandObjects(intTokenCount)
                                         Me.CtrlCOMMANDLINE1.arrObject(intTokenCount) = XTARGETS(indXTargets).TargetInfo.NAME
                                     End If
                                 End If
@@ -342,6 +358,12 @@ Partial Public Class Form3D
 
         End Select
 
+    End Sub
+
+    Private Sub GrowCommandObjects(ByVal intIndex As Integer)
+        If intIndex > Me.CtrlCOMMANDLINE1.arrObject.GetUpperBound(0) Then
+            ReDim Preserve Me.CtrlCOMMANDLINE1.arrObject(intIndex * 2)
+        End If
     End Sub
 
     Private Sub mnuStructureManager_Click(sender As System.Object, e As System.EventArgs)
