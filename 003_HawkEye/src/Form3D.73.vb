@@ -6,6 +6,7 @@ Imports Microsoft.VisualBasic.Devices
 Imports CommonHawkeyeClasses
 Imports Geo_Hawk
 Imports System.Text.RegularExpressions
+Imports System.Globalization
 Imports Newtonsoft.Json
 
 Partial Public Class Form3D
@@ -62,8 +63,8 @@ Partial Public Class Form3D
         End If
         strInsert = "INSERT INTO  tbkDATUMS ([DATUMID],[DATUM_NAME],[CALCULATION],[ELLIPSE_MODEL], Field5, Field6, Field7, Field8, Field9, Field10, Field11) Values " &
         "('" & Replace(DATUMID, "'", "''") & "', '" & Replace(DATUM_NAME, "'", "''") & "', " &
-                                "'" & Replace(CALCULATION, "'", "''") & "', '" & Replace(ELLIPSE_MODEL, "'", "''") & "', " & x_shift & ", " & y_shift & ", " & z_shift & ", " &
-                                "" & x_rotate & ", " & y_rotate & ", " & z_rotate & ", " & scale_factor & ")"
+                                "'" & Replace(CALCULATION, "'", "''") & "', '" & Replace(ELLIPSE_MODEL, "'", "''") & "', " & x_shift.ToString(CultureInfo.InvariantCulture) & ", " & y_shift.ToString(CultureInfo.InvariantCulture) & ", " & z_shift.ToString(CultureInfo.InvariantCulture) & ", " &
+                                "" & x_rotate.ToString(CultureInfo.InvariantCulture) & ", " & y_rotate.ToString(CultureInfo.InvariantCulture) & ", " & z_rotate.ToString(CultureInfo.InvariantCulture) & ", " & scale_factor.ToString(CultureInfo.InvariantCulture) & ")"
         ' The Boolean from CheckAndAddNewRow is returned unchanged.
         Return CheckAndAddNewRow(cmdJobID, conUTM_HawkEye, dreader, strSelect, strInsert)
 
@@ -138,9 +139,9 @@ Partial Public Class Form3D
                     "[Projection],[TM_CentralMeridian],[TM_OriginLat],[TM_ScaleFactor]," &
                     "[Lam_Parallel1],[Lam_Parallel2],[Lam_LatOrigin],[Lam_LongOrigin]," &
                     "[False_Easting],[False_Northing],[GROUP_ID]) " &
-                     "Values ('" & Replace(GEO_SYSTEMID, "'", "''") & "', '" & Replace(SYSTEM_NAME, "'", "''") & "', '" & Replace(Datum, "'", "''") & "', '" & Replace(strUnit, "'", "''") & "', '" & Replace(Projection, "'", "''") & "', " & TM_CentralMeridian & ", " & TM_OriginLat & ", " & TM_ScaleFactor & ", " &
-                         "" & Lam_Parallel1 & ", " & Lam_Parallel2 & ", " & Lam_LatOrigin & ", " & Lam_LongOrigin & ", " & False_Easting & ", " &
-                         "" & False_Northing & ", '" & Replace(GROUP_ID, "'", "''") & "')"
+                     "Values ('" & Replace(GEO_SYSTEMID, "'", "''") & "', '" & Replace(SYSTEM_NAME, "'", "''") & "', '" & Replace(Datum, "'", "''") & "', '" & Replace(strUnit, "'", "''") & "', '" & Replace(Projection, "'", "''") & "', " & TM_CentralMeridian.ToString(CultureInfo.InvariantCulture) & ", " & TM_OriginLat.ToString(CultureInfo.InvariantCulture) & ", " & TM_ScaleFactor.ToString(CultureInfo.InvariantCulture) & ", " &
+                         "" & Lam_Parallel1.ToString(CultureInfo.InvariantCulture) & ", " & Lam_Parallel2.ToString(CultureInfo.InvariantCulture) & ", " & Lam_LatOrigin.ToString(CultureInfo.InvariantCulture) & ", " & Lam_LongOrigin.ToString(CultureInfo.InvariantCulture) & ", " & False_Easting.ToString(CultureInfo.InvariantCulture) & ", " &
+                         "" & False_Northing.ToString(CultureInfo.InvariantCulture) & ", '" & Replace(GROUP_ID, "'", "''") & "')"
 
         Return CheckAndAddNewRow(cmdJobID, conUTM_HawkEye, dreader, strSelect, strInsert)
 
@@ -205,20 +206,24 @@ Partial Public Class Form3D
             blnOpen = OpenSQL_Connection(conUTM_HawkEye)
             If blnOpen = False Then
                 'try to detachdatabase and delete mdf file
-                If Not DetachDatabase(DriveName & "HawkEye\UTM_HAWKEYE.mdf") Then
+                If Not DetachDatabase(UTM_HawkEyeFilePath) Then
                     KillProcess("sqlservr")
                 End If
 
-                File.Delete(DriveName & "HawkEye\UTM_HAWKEYE.mdf")
-                File.Delete(DriveName & "HawkEye\UTM_HAWKEYE_log.ldf")
+                File.Delete(UTM_HawkEyeFilePath)
+                File.Delete(UTM_HawkEyeFilePath.Replace(".mdf", "_log.ldf"))
                 CheckUTM_HawkEye()
             End If
         Catch objException As SqlException
-
+            LogException(objException, "", "")
+            If DebugMode Then MessageBox.Show(objException.Message & vbCrLf & objException.StackTrace, "CheckAndAddRows_UTMHawkEye")
+            CloseSQL_Connection(conUTM_HawkEye)
+            conUTM_HawkEye.Dispose()
+            Exit Sub
         End Try
 
-        ' Seeding continues even after an SqlException in the open-or-recreate step, since that
-        ' exception is caught and ignored.
+        ' Seeding stops after an SqlException in the open-or-recreate step, since that
+        ' exception is logged and the connection released.
         Dim blnInserted As Boolean
 
         Try
