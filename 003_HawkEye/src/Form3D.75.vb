@@ -226,7 +226,9 @@ Partial Public Class Form3D
                         OutTable.ReadXml(New StringReader(sData))
 
                         If Not OutTable Is Nothing Then
-                            MessageBox.Show(OutTable.Rows.Count & vbCrLf & OutTable.Rows(0).Item(1))
+                            If OutTable.Rows.Count > 0 AndAlso OutTable.Columns.Count > 1 Then
+                                MessageBox.Show(OutTable.Rows.Count & vbCrLf & OutTable.Rows(0).Item(1))
+                            End If
                             Return True
                         Else
                             Return False
