@@ -70,10 +70,12 @@ Partial Public Class Form3D
                     PerformImportToSql(Dataset1.AnnotationForCurves, WorkingRTFile, "AnnotationForCurves", "WellID", "IN (", tids, ")", "")
                 Case "targets", "targpoly"
                     ReadTableDataFromTablesTrack("targets", Dataset1, False)
+                    ReadTableDataFromTablesTrack("targpoly", Dataset1, False)
                     jids = GetStrIDs(Dataset1.TARGETS)
                     ' Skipped when no target rows were read.
                     If jids <> "" Then
                         PerformImportToSql(Dataset1.TARGETS, WorkingRTFile, "TARGETS", "TARG_ID", "IN (", jids, ")", "")
+                        PerformImportToSql(Dataset1.TARGPOLY, WorkingRTFile, "TARGPOLY", "POLY ID", "IN (", jids, ")", "TARG ID")
                     End If
                 Case "tbljob", "tblbhainfo", "tblbhaitems", "tbljobunits", "tbljobdate", "tbljobdateitems", "tblbhahydinputs", "tbljobcasing"
                     ReadTableDataFromTablesTrack("tbljob", Dataset1, False)
@@ -84,6 +86,7 @@ Partial Public Class Form3D
                     ReadTableDataFromTablesTrack("tbljobdateitems", Dataset1, False)
                     ReadTableDataFromTablesTrack("tblbhaHydInputs", Dataset1, False)
                     ReadTableDataFromTablesTrack("tbljobcasing", Dataset1, False)
+                    ReadTableDataFromTablesTrack("survinfo", Dataset1, False)
                     Dim StrWellIDs As String = ""
                     If Dataset1.survinfo.Rows.Count > 0 Then
                         For i As Integer = 0 To Dataset1.survinfo.Rows.Count - 1
@@ -98,6 +101,7 @@ Partial Public Class Form3D
                     PerformImportToSql(Dataset1.tblJOB, WorkingRTFile, "tblJOB", "Job ID", "IN (", StrWellIDs, ")", "")
                     PerformImportToSql(Dataset1.tblBHAINFO, WorkingRTFile, "tblBHAINFO", "job no id", "IN (", StrWellIDs, ")", "")
                     PerformImportToSql(Dataset1.tblBHAitems, WorkingRTFile, "tblBHAitems", "Job no ID", "IN (", StrWellIDs, ")", "")
+                    PerformImportToSql(Dataset1.tblJOBUNITS, WorkingRTFile, "tblJobUnits", "Job ID", "IN (", StrWellIDs, ")", "")
                     PerformImportToSql(Dataset1.tbljobdate, WorkingRTFile, "tbljobdate", "Job ID", "IN (", StrWellIDs, ")", "")
                     PerformImportToSql(Dataset1.tbljobdateitems, WorkingRTFile, "tbljobdateitems", "Job ID", "IN (", StrWellIDs, ")", "")
                     PerformImportToSql(Dataset1.TBLBHAHYDINPUTS, WorkingRTFile, "tblbhahydinputs", "Job ID", "IN (", StrWellIDs, ")", "")
@@ -381,10 +385,12 @@ Partial Public Class Form3D
                     Dim strOldTimeArr() As String = LT_Viewer.strTablesTime.Split("|"c)
                     Dim strNewTimeArr() As String = New_TablesTime.Split("|"c)
                     If strNewTimeArr.GetUpperBound(0) < 0 Then Return ""
+                    Dim dblOldCount As Double
+                    Dim blnOldCountOk As Boolean = Double.TryParse(strOldTimeArr(0), dblOldCount)
                     For i As Integer = 0 To strNewTimeArr.GetUpperBound(0)
                         ' The first entry of the previous string is read as a number. It limits
                         ' which positions are compared against the new string.
-                        If i <= CDbl(strOldTimeArr(0)) AndAlso strOldTimeArr(i) <> strNewTimeArr(i) Then
+                        If Not blnOldCountOk OrElse i > strOldTimeArr.GetUpperBound(0) OrElse (i <= dblOldCount AndAlso strOldTimeArr(i) <> strNewTimeArr(i)) Then
                             Dim strArrTimeDiff() As String = strNewTimeArr(i).Split("`"c)
                             If strArrTimeDiff.GetUpperBound(0) >= 1 Then
                                 WaitMoreThanOneSeconds &= strArrTimeDiff(0) & "|"
