@@ -495,8 +495,8 @@ Partial Public Class Form3D
             rsLogs = GetDataFromServer(curJob.welluid, curJob.wbuid, curJob.timeloguid, StartTime, "GetLog_StartTime", "")
 
             Dim StartRepeat As Integer = 0
-            ' The loop ends only when GetDataFromServer returns Nothing. Each non-empty block
-            ' writes its own file.
+            ' The loop ends when GetDataFromServer returns Nothing or a block with no log rows.
+            ' Each non-empty block writes its own file.
             While rsLogs IsNot Nothing
                 If StartRepeat > 0 Then
                     'read the next block of reocrds
@@ -560,6 +560,8 @@ Partial Public Class Form3D
                     file = New System.IO.StreamWriter("C:\SlidingsVu_" & StartRepeat & ".txt")
                     file.Write(resultSliding)
                     file.Close()
+                Else
+                    Exit While
                 End If
             End While
             MessageBox.Show("Done to get sliding data.")
