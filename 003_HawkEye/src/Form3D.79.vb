@@ -441,13 +441,13 @@ Partial Public Class Form3D
                                         End If
                                     End If
                                 Else
-                                    Wits0(1) = ",Well Identifier_ 79,2076,3076,4076,5076,6076,7076," & Drill_Simulator.MDout & ",907.6,1007.6" _
+                                    Wits0(1) = ",Well Identifier_ 79,2076,3076,4076,5076,6076,7076," & Convert.ToString(Drill_Simulator.MDout, System.Globalization.CultureInfo.InvariantCulture) & ",907.6,1007.6" _
                                         & ",1107.6," _
                                         & ",1307.6,1407.6,1507.6," _
-                                        & Drill_Simulator.WOBout & ",1707.6,1807.6,1907.6," & Drill_Simulator.RPMTotal & ",2107.6,2207.6" _
+                                        & Convert.ToString(Drill_Simulator.WOBout, System.Globalization.CultureInfo.InvariantCulture) & ",1707.6,1807.6,1907.6," & Convert.ToString(Drill_Simulator.RPMTotal, System.Globalization.CultureInfo.InvariantCulture) & ",2107.6,2207.6" _
                                         & ",23076,24076,25076,2607.6,2707.6,28076,2907.6,3007.6" _
-                                        & ",3107.6,3207.6,3307.6,3407.6,3507.6,3607.6," & Drill_Simulator.Strokesout & ",0,3907.6" _
-                                        & ",4007.6,4107.6,4207.6,4307.6," & QuickSurveyCalculator.dblTFO & "," & QuickSurveyCalculator.dblTFO & ","
+                                        & ",3107.6,3207.6,3307.6,3407.6,3507.6,3607.6," & Convert.ToString(Drill_Simulator.Strokesout, System.Globalization.CultureInfo.InvariantCulture) & ",0,3907.6" _
+                                        & ",4007.6,4107.6,4207.6,4307.6," & Convert.ToString(QuickSurveyCalculator.dblTFO, System.Globalization.CultureInfo.InvariantCulture) & "," & Convert.ToString(QuickSurveyCalculator.dblTFO, System.Globalization.CultureInfo.InvariantCulture) & ","
                                 End If
 
 
@@ -537,6 +537,13 @@ Partial Public Class Form3D
                                     Dim lastXSurvey As Surveys.Survey = CurXSurveys(indexWorkCurve).XSurvey(CurXSurveys(indexWorkCurve).XSurvey.Count - 1)
                                     If LT_Viewer.TS.MDofMWD < 0 Then
                                         MD_Single = CSng(lastXSurvey.MD)
+                                        Rec7_MD = MD_Single
+                                    Else
+                                        If IsNumeric(arrTimeLog(LT_Viewer.TS.MDofMWD)) AndAlso CDbl(arrTimeLog(LT_Viewer.TS.MDofMWD)) >= 0 Then
+                                            MD_Single = CSng(arrTimeLog(LT_Viewer.TS.MDofMWD))
+                                        Else
+                                            MD_Single = CSng(lastXSurvey.MD)
+                                        End If
                                         Rec7_MD = MD_Single
                                     End If
                                     ' A mapped reading is used when it is at least -360. Anything
@@ -724,7 +731,7 @@ Partial Public Class Form3D
                                     ' Record 7 supplies MD in field 8, TVD in 9, inclination in 13
                                     ' and azimuth in 15. It must have at least 16 fields.
                                     If SimulatorRunning = False Then
-                                        If Wits0(7).Trim <> "" Then
+                                        If Wits0 IsNot Nothing AndAlso Wits0.GetUpperBound(0) >= 7 AndAlso Wits0(7) IsNot Nothing AndAlso Wits0(7).Trim <> "" Then
                                             Dim arrwits7() As String = Wits0(7).Split(",")
                                             If arrwits7.GetUpperBound(0) >= 15 Then
                                                 If IsNumeric(arrwits7(8)) Then
@@ -806,7 +813,7 @@ Partial Public Class Form3D
 
                                             If onBottom Then
                                                 If arrwits IsNot Nothing AndAlso arrwits.GetUpperBound(0) >= 18 Then
-                                                    If IsNumeric(arrwits(20)) AndAlso CDbl(arrwits(20)) >= 0 Then
+                                                    If arrwits.GetUpperBound(0) >= 20 AndAlso IsNumeric(arrwits(20)) AndAlso CDbl(arrwits(20)) >= 0 Then
                                                         RPM = CDbl(arrwits(20))
                                                         If RPM >= 0 Then
                                                             ' Sets the drill mode: 0 is rotating and 1 is
@@ -856,7 +863,7 @@ Partial Public Class Form3D
                                                             tq = CDbl(arrwits(18))
                                                             intDrillMode = CInt(IIf(tq > TorqueCap, 0, 1))
                                                         Else
-                                                            If IsNumeric(arrwits(19)) AndAlso CDbl(arrwits(19)) >= 0 Then
+                                                            If arrwits.GetUpperBound(0) >= 19 AndAlso IsNumeric(arrwits(19)) AndAlso CDbl(arrwits(19)) >= 0 Then
                                                                 tq = CDbl(arrwits(19))
                                                                 intDrillMode = CInt(IIf(tq > TorqueCap, 0, 1))
                                                             End If
