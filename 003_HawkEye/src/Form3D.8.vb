@@ -425,7 +425,9 @@ Partial Public Class Form3D
 
             Dim tempPage As System.Windows.Forms.TabPage = tabc.TabPages(e.Index)
 
-            e.Graphics.FillRectangle(New SolidBrush(tempPage.BackColor), e.Bounds)
+            Using backBrush As New SolidBrush(tempPage.BackColor)
+                e.Graphics.FillRectangle(backBrush, e.Bounds)
+            End Using
             Dim paddedBounds As Rectangle = e.Bounds
             ' The selected tab's text is raised 2 pixels and other tabs' text is lowered 1 pixel.
             Dim yOffset As Integer = If(e.State = DrawItemState.Selected, -2, 1)
