@@ -180,7 +180,7 @@ Partial Public Class Form3D
 
         Catch ex As Exception
             GeneralModule.LogException(ex)
-            If DebugMode Then MessageBox.Show(CurXSurveys(indexWorkCurve).SlideTag(-9999.95).Count & vbNewLine & ex.Message & vbNewLine & ex.StackTrace, "CheckNewSlideFromVirtualCurve")
+            If DebugMode Then MessageBox.Show(ex.Message & vbNewLine & ex.StackTrace, "CheckNewSlideFromVirtualCurve")
         Finally
         End Try
     End Sub
@@ -498,13 +498,14 @@ Partial Public Class Form3D
                     End If
                 End If
 
-                ' If an exception is thrown before this line, the function returns 0, not
+                ' If an exception is thrown before this line, the function returns
                 ' InvalidValue.
                 CalculateDiffPressure = DiffPress
 
                 Return CalculateDiffPressure
             Catch ex As Exception
                 LogException(ex)
+                CalculateDiffPressure = InvalidValue
                 If DebugMode Then MessageBox.Show(ex.Message & vbNewLine & ex.StackTrace)
             Finally
             End Try
