@@ -98,14 +98,13 @@ Partial Public Class Form3D
                             dblNextSPStartMD = CritPtsDrillCurve.XSurvey(intIndex + 1).MD
                             dblNextSPEndMD = CritPtsDrillCurve.XSurvey(intIndex + 2).MD
 
-                            ' The next setpoint always takes the opposite mode to the current one.
-                            ' It does not test the DLS of its own segment.
-                            Select Case intCurDrillMode
-                                Case 0
-                                    NextSPRoationMode = 1
-                                Case 1
-                                    NextSPRoationMode = 0
-                            End Select
+                            ' The next setpoint is slide when the DLS at its own end point is above
+                            ' 0.04. Otherwise it is rotate.
+                            If CritPtsDrillCurve.XSurvey(intIndex + 2).DLS > 0.04 Then
+                                NextSPRoationMode = 1
+                            Else
+                                NextSPRoationMode = 0
+                            End If
 
                             If NextSPRoationMode = 1 Then
                                 Dim TFA = CritPtsDrillCurve.XSurvey(intIndex + 1).TFA
@@ -180,7 +179,7 @@ Partial Public Class Form3D
         Dim dblCurSPTargetTF As Double
 
         Try
-            If CritPtsDrillCurve.XSurvey.Count = 1 Then Exit Sub
+            If CritPtsDrillCurve IsNot Nothing AndAlso CritPtsDrillCurve.XSurvey.Count = 1 Then Exit Sub
 
             intIndex = -1
 
@@ -286,17 +285,18 @@ Partial Public Class Form3D
                         dblNextSPStartMD = CritPtsDrillCurve.XSurvey(intIndex + 1).MD
                         dblNextSPEndMD = CritPtsDrillCurve.XSurvey(intIndex + 2).MD
 
-                        Select Case intCurDrillMode
-                            Case 0
-                                NextSPRoationMode = 1
-                            Case 1
-                                NextSPRoationMode = 0
-                        End Select
+                        If CritPtsDrillCurve.XSurvey(intIndex + 2).DLS > 0.04 Then
+                            NextSPRoationMode = 1
+                        Else
+                            NextSPRoationMode = 0
+                        End If
 
                         If NextSPRoationMode = 1 Then
-                            ' The next toolface is used as stored, without the normalization
-                            ' applied to the current one.
-                            dblNextSPTargetTF = CritPtsDrillCurve.XSurvey(intIndex + 1).TFA
+                            ' The next toolface gets the same normalization applied to the
+                            ' current one.
+                            Dim TFA = CritPtsDrillCurve.XSurvey(intIndex + 1).TFA
+                            dblNextSPTargetTF = QuickSurveyCalculator.NormalizeAzmSim(TFA)
+                            NormalizeAzm(dblNextSPTargetTF)
                         End If
                     End If
 
@@ -374,9 +374,9 @@ Partial Public Class Form3D
             Else
                 ' The leading comma leaves field 0 empty. The simulator values land at field 8
                 ' (MD), 16 (WOB), 20 (RPM), 37 (strokes), and 44 and 45 (TFO). The other fields
-                ' are constants. The values are joined using the current culture, so they must not
+                ' are constants. The values are joined using the invariant culture, so they do not
                 ' format with a comma.
-                WitsRec(1) = "," & "Well Identifier_ 79,2076,3076,4076,5076,6076,7076," & Drill_Simulator.MDout & ",907.6,1007.6,1107.6,,1307.6,1407.6,1507.6," & Drill_Simulator.WOBout & ",1707.6,1807.6,1907.6," & Drill_Simulator.RPMTotal & ",2107.6,2207.6,23076,24076,25076,2607.6,2707.6,28076,2907.6,3007.6,3107.6,3207.6,3307.6,3407.6,3507.6,3607.6," & Drill_Simulator.Strokesout & ",0,3907.6,4007.6,4107.6,4207.6,4307.6," & QuickSurveyCalculator.dblTFO & "," & QuickSurveyCalculator.dblTFO & ","
+                WitsRec(1) = "," & "Well Identifier_ 79,2076,3076,4076,5076,6076,7076," & Convert.ToString(Drill_Simulator.MDout, System.Globalization.CultureInfo.InvariantCulture) & ",907.6,1007.6,1107.6,,1307.6,1407.6,1507.6," & Convert.ToString(Drill_Simulator.WOBout, System.Globalization.CultureInfo.InvariantCulture) & ",1707.6,1807.6,1907.6," & Convert.ToString(Drill_Simulator.RPMTotal, System.Globalization.CultureInfo.InvariantCulture) & ",2107.6,2207.6,23076,24076,25076,2607.6,2707.6,28076,2907.6,3007.6,3107.6,3207.6,3307.6,3407.6,3507.6,3607.6," & Convert.ToString(Drill_Simulator.Strokesout, System.Globalization.CultureInfo.InvariantCulture) & ",0,3907.6,4007.6,4107.6,4207.6,4307.6," & Convert.ToString(QuickSurveyCalculator.dblTFO, System.Globalization.CultureInfo.InvariantCulture) & "," & Convert.ToString(QuickSurveyCalculator.dblTFO, System.Globalization.CultureInfo.InvariantCulture) & ","
 
             End If
 
