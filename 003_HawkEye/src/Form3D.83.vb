@@ -38,7 +38,7 @@ Partial Public Class Form3D
                         intExistColor = CurXSurveys(indexWorkCurve).Slide3D(md).Count
                         For kk = 0 To intExistColor - 1
                             intersectMeshA = CurXSurveys(indexWorkCurve).Slide3D(md)(kk)
-                            If intersectMeshA Is Nothing Then Continue For
+                            If intersectMeshA Is Nothing OrElse intersectMeshA.Tag Is Nothing Then Continue For
                             Tags = intersectMeshA.Tag.Split("|")
                             ' A tag with fewer than six fields ends the whole pass with False.
                             ' Meshes already recoloured in this call keep their new material.
@@ -48,11 +48,11 @@ Partial Public Class Form3D
                             ' channel leaves curValue as Nothing, so no mesh is recoloured.
                             Select Case intChannelGradient
                                 Case 1 'SlideF
-                                    If IsNumeric(Tags(6)) Then
+                                    If Tags.GetUpperBound(0) >= 6 AndAlso IsNumeric(Tags(6)) Then
                                         curValue = Tags(6)
                                     End If
                                 Case 2 'ToolF
-                                    If IsNumeric(Tags(9)) Then
+                                    If Tags.GetUpperBound(0) >= 9 AndAlso IsNumeric(Tags(9)) Then
                                         curValue = Tags(9)
                                     End If
                                 Case 3 'Motor Yield
@@ -60,7 +60,7 @@ Partial Public Class Form3D
                                         curValue = Tags(5)
                                     End If
                                 Case 5 'GTF
-                                    If IsNumeric(Tags(10)) Then
+                                    If Tags.GetUpperBound(0) >= 10 AndAlso IsNumeric(Tags(10)) Then
                                         curValue = Tags(10)
                                     End If
                             End Select
@@ -87,17 +87,17 @@ Partial Public Class Form3D
                 If CurXSurveys(indexWorkCurve).Slide3D(-9999.95) IsNot Nothing AndAlso CurXSurveys(indexWorkCurve).Slide3D(-9999.95).Count > 0 Then
                     For kk = 0 To CurXSurveys(indexWorkCurve).Slide3D(-9999.95).Count - 1
                         intersectMeshA = CurXSurveys(indexWorkCurve).Slide3D(-9999.95)(kk)
-                        If intersectMeshA Is Nothing Then Continue For
+                        If intersectMeshA Is Nothing OrElse intersectMeshA.Tag Is Nothing Then Continue For
                         Tags = intersectMeshA.Tag.Split("|")
                         If Tags Is Nothing OrElse Tags.GetUpperBound(0) < 5 Then Return False
                         curValue = Nothing
                         Select Case intChannelGradient
                             Case 1 'SlideF
-                                If IsNumeric(Tags(6)) Then
+                                If Tags.GetUpperBound(0) >= 6 AndAlso IsNumeric(Tags(6)) Then
                                     curValue = Tags(6)
                                 End If
                             Case 2 'ToolF
-                                If IsNumeric(Tags(9)) Then
+                                If Tags.GetUpperBound(0) >= 9 AndAlso IsNumeric(Tags(9)) Then
                                     curValue = Tags(9)
                                 End If
                             Case 3 'Motor Yield
@@ -105,7 +105,7 @@ Partial Public Class Form3D
                                     curValue = Tags(5)
                                 End If
                             Case 5 'GTF
-                                If IsNumeric(Tags(10)) Then
+                                If Tags.GetUpperBound(0) >= 10 AndAlso IsNumeric(Tags(10)) Then
                                     curValue = Tags(10)
                                 End If
                         End Select
@@ -157,7 +157,7 @@ Partial Public Class Form3D
                                     LocateMarker(meshPosition, CurXSurveys(indexWorkCurve), SlideMesh, -9999.95)
                                     ' The marker turns by -90 minus Tags(3); for example, 45 gives
                                     ' -135.
-                                    SlideMesh.RotateY(-90 - Tags(3), True)
+                                    If Tags.GetUpperBound(0) >= 3 Then SlideMesh.RotateY(-90 - Tags(3), True)
                                 End If
                                 ' The Y scale is Tags(2) * 0.02, so a value of 30 gives 0.6. X and
                                 ' Z follow the survey tool mesh's X scale at 0.5 and 0.7, so
@@ -187,7 +187,7 @@ Partial Public Class Form3D
                         If SetPosition Then
                             Dim meshPosition As Double = Tags(1) + Tags(2) / 2
                             LocateMarker(meshPosition, CurXSurveys(indexWorkCurve), SlideMesh, -9999.95)
-                            SlideMesh.RotateY(-90 - Tags(3), True)
+                            If Tags.GetUpperBound(0) >= 3 Then SlideMesh.RotateY(-90 - Tags(3), True)
                         End If
                         SlideMesh.ScaleMesh(scaleFactor * 0.5, Tags(2) * 0.05 * 0.4, scaleFactor * 0.7)
                         SlideMesh.Enable(ShowTFPointers)
