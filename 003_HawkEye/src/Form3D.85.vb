@@ -93,8 +93,8 @@ Partial Public Class Form3D
                     'User selected few rows
                     DeleteSurvey.ToolTipText = "Delete " & SelectedRowsCount & " selected surveys "
                 ElseIf SelectedRowsCount = 1 Then
-                    Dim row As New InsertionRow
-                    row = CType(GridWellData.SelectedRows(0), InsertionRow)
+                    Dim row As CellRow
+                    row = CType(GridWellData.SelectedRows(0), CellRow)
                     Dim strMD As String = CType(row, CellRow).Cells("MD").GetDisplayText & FeetorMeters()
                     Me.InsertSurvey.ToolTipText = "Insert a survey BEFORE the survey @ " & strMD
                     DeleteSurvey.ToolTipText = "Delete the survey @ " & strMD
