@@ -308,6 +308,7 @@ Partial Public Class Form3D
 
             '4.1.3.2019
             If outString = "Nothing" Then
+                F.Dispose()
                 F = Nothing
                 F_you = New Form123
                 F_you.intCode = 8
@@ -358,8 +359,8 @@ Partial Public Class Form3D
                 MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "CheckVersionUpdate_Field")
             End If
         Finally
-            F = Nothing
-            F_you = Nothing
+            If F IsNot Nothing Then F.Dispose()
+            If F_you IsNot Nothing Then F_you.Dispose()
         End Try
     End Sub
 
