@@ -66,7 +66,7 @@ Partial Public Class Form3D
                     ' ends in the Catch, which is silent unless DebugMode is on.
                     If blnOK AndAlso Not log2 Is Nothing Then
                         MessageBox.Show("*** Using FastSerializer *** " & vbCrLf & vbCrLf & _
-                                        "It took " & (Now - dtTest).TotalMilliseconds & " seconds for testing." & vbCrLf & _
+                                        "It took " & (Now - dtTest).TotalSeconds & " seconds for testing." & vbCrLf & _
                                         "Length of array = " & arrData.Length & vbCrLf & _
                                         log2.log(0).logData.Count)
                     Else
