@@ -64,6 +64,7 @@ Partial Public Class Form3D
 
                 Me.lblUnit.Text = "miles."
                 With cmbDistance.Items
+                    .Clear()
                     .Add("5")
                     .Add("10")
                     .Add("15")
@@ -73,6 +74,7 @@ Partial Public Class Form3D
                 Me.cmbDistance.Text = LimitRange
                 Me.lblIntervalUnit.Text = "ft"
                 With cmbIntervalLength.Items
+                    .Clear()
                     .Add(10)
                     .Add(20)
                     .Add(30)
@@ -86,6 +88,7 @@ Partial Public Class Form3D
             Else
                 Me.lblUnit.Text = "km."
                 With cmbDistance.Items
+                    .Clear()
                     .Add("8")
                     .Add("16")
                     .Add("24")
@@ -97,6 +100,7 @@ Partial Public Class Form3D
                 Me.cmbDistance.SelectedIndex = LimitRange / 5 - 1
                 Me.lblIntervalUnit.Text = "m"
                 With cmbIntervalLength.Items
+                    .Clear()
                     .Add(3)
                     .Add(5)
                     .Add(10)
@@ -108,6 +112,7 @@ Partial Public Class Form3D
             End If
 
             With cmbAutoSaveMinutes.Items
+                .Clear()
                 .Add("1")
                 .Add("2")
                 .Add("5")
@@ -330,6 +335,8 @@ Partial Public Class Form3D
         Dim r As New Region(gp)
         ' Replace discards any earlier clip on BufGR.
         BufGR.SetClip(r, Drawing2D.CombineMode.Replace)
+        r.Dispose()
+        gp.Dispose()
 
     End Sub
 
