@@ -369,8 +369,8 @@ Partial Public Class Form3D
     End Sub
 
     Private Sub rbGCurve_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbGCurve.SelectedIndexChanged
+        If DONTDoAnything = True Then Return
         Try
-            If DONTDoAnything = True Then Return
 
             If rbGCurve.SelectedIndex < 0 Then
                 rbGCurve.Text = ""
