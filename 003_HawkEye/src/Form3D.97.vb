@@ -236,9 +236,8 @@ Partial Public Class Form3D
             Dim Angle As Double = GetAngleFrom2Vectors(CustomInfoStation1, TempInfoStation1)
             ' Arc count is the angle between the start and split stations, scaled by DLS1 over the
             ' split DLS, divided by 20 and rounded up. Example: Angle 30, DLS1 2, tempDLS 1 gives
-            ' 60 / 20 = 3 arcs. A zero tempDLS makes the ratio infinite or NaN, and the Integer
-            ' conversion then throws into the Catch below.
-            Dim AngleFactor As Double = Angle * (DLS1 / tempDLS)
+            ' 60 / 20 = 3 arcs. A tempDLS below 0.01 leaves the angle unscaled.
+            Dim AngleFactor As Double = If(Math.Abs(tempDLS) < 0.01, Angle, Angle * (DLS1 / tempDLS))
             Dim NumberArcs As Double = AngleFactor / 20
             Dim NumberArcs2 As Integer = Math.Ceiling(NumberArcs)
 
@@ -298,7 +297,7 @@ Partial Public Class Form3D
                         ' Section 2 runs from the start MD of section 2 to the last target MD. It
                         ' is scaled by DLS2 over the last station's DLS, with the same 20 divisor
                         ' and ceiling as section 1.
-                        Dim AngleFactor3 As Double = Angle3 * (DLS2 / TempDLS1)
+                        Dim AngleFactor3 As Double = If(Math.Abs(TempDLS1) < 0.01, Angle3, Angle3 * (DLS2 / TempDLS1))
                         Dim NumberArcs3 As Double = AngleFactor3 / 20
                         Dim NumberArcs4 As Integer = Math.Ceiling(NumberArcs3)
 
@@ -547,12 +546,12 @@ NewVirtualCurve:
         ' Throws InvalidCastException if the handler is attached to anything but a Button.
         Dim clickedButton As Button = DirectCast(sender, Button)
 
-        ' X adds the panel offset because the button's Location is relative to
+        ' X and Y add the panel offset because the button's Location is relative to
         ' grpUncertaintyOptions. The point is in form client coordinates until PointToScreen.
-        Dim menuSpot As New Point(grpUncertaintyOptions.Location.X + clickedButton.Location.X + 8, clickedButton.Location.Y + clickedButton.Height + 20)
+        Dim menuSpot As New Point(grpUncertaintyOptions.Location.X + clickedButton.Location.X + 8, grpUncertaintyOptions.Location.Y + clickedButton.Location.Y + clickedButton.Height + 20)
         Dim screenPoint As Point = Me.PointToScreen(menuSpot)
 
-        mnuEllipsoidMode.Show(Me, screenPoint)
+        mnuEllipsoidMode.Show(Me, menuSpot)
 
 
     End Sub
@@ -569,10 +568,10 @@ NewVirtualCurve:
 
         Dim clickedButton As Button = DirectCast(sender, Button)
 
-        Dim menuSpot As New Point(grpUncertaintyOptions.Location.X + clickedButton.Location.X + 8, clickedButton.Location.Y + clickedButton.Height + 20)
+        Dim menuSpot As New Point(grpUncertaintyOptions.Location.X + clickedButton.Location.X + 8, grpUncertaintyOptions.Location.Y + clickedButton.Location.Y + clickedButton.Height + 20)
         Dim screenPoint As Point = Me.PointToScreen(menuSpot)
 
-        mnuISCWSADisplays.Show(Me, screenPoint)
+        mnuISCWSADisplays.Show(Me, menuSpot)
     End Sub
 
     Private Sub btnDisplaySettings_Click(sender As Object, e As EventArgs) Handles btnDisplaySettings.Click
