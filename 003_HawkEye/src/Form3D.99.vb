@@ -96,12 +96,18 @@ Partial Public Class Form3D
 
 				If IsNumeric(txtSPM1Input.Text) Then
 					.Stroke1 = txtSPM1Input.Text
+				Else
+					.Stroke1 = 0
 				End If
 				If IsNumeric(txtSPM2Input.Text) Then
 					.Stroke2 = txtSPM2Input.Text
+				Else
+					.Stroke2 = 0
 				End If
 				If IsNumeric(txtSPM3Input.Text) Then
 					.Stroke3 = txtSPM3Input.Text
+				Else
+					.Stroke3 = 0
 				End If
 
 				' At least one of pump 1 or pump 2 must have strokes; pump 3 is optional. This
@@ -251,12 +257,18 @@ Partial Public Class Form3D
 
 				If IsNumeric(txtSPM1NextInput.Text) Then
 					.Stroke1 = txtSPM1NextInput.Text
+				Else
+					.Stroke1 = 0
 				End If
 				If IsNumeric(txtSPM2NextInput.Text) Then
 					.Stroke2 = txtSPM2NextInput.Text
+				Else
+					.Stroke2 = 0
 				End If
 				If IsNumeric(txtSPM3NextInput.Text) Then
 					.Stroke3 = txtSPM3NextInput.Text
+				Else
+					.Stroke3 = 0
 				End If
 
 				SaveApprovedNextSP()
@@ -332,6 +344,7 @@ Partial Public Class Form3D
 				DCurTFEfficiency.Text = .TFEfficiency
 
 				txtDDComment.Text = ""
+				DNextActivity.Text = ""
 				DNextStartMD.Text = ""
 				DNextEndMD.Text = ""
 				DNextTargetTF.Text = ""
@@ -419,7 +432,6 @@ Partial Public Class Form3D
 
 		If UpdateDrillerInterface Then
 			ConfirmedFromDriller()
-			ChangeButtonProperties(btnDrillerConfirm, "Confirmed", Color.Green)
 		End If
 
 	End Sub 'btnDrillerConfirm_Click
@@ -468,6 +480,10 @@ Partial Public Class Form3D
 			sqlcommand.Parameters.AddWithValue("@ID", If(LT_Viewer.curJob.pdtID, ""))
 
 			intRowsAffected = sqlcommand.ExecuteNonQuery()
+
+			If intRowsAffected > 0 Then
+				ChangeButtonProperties(btnDrillerConfirm, "Confirmed", Color.Green)
+			End If
 
 		Catch ex As Exception 'Modifications to the database did not succeed
 			LogException(ex)
