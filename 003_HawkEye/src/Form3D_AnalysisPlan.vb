@@ -137,10 +137,12 @@ Partial Public Class Form3D
                                 curSP.Stroke1 = datarray(1)
                                 datarray = paraArray(11).Split("`")
                                 curSP.Stroke2 = datarray(1)
-                                datarray = paraArray(13).Split("`")
-                                ' A non-numeric efficiency leaves the SP default in place instead
-                                ' of throwing.
-                                If IsNumeric(datarray(1)) Then curSP.TFEfficiency = datarray(1)
+                                ' A non-numeric or missing efficiency leaves the SP default in
+                                ' place instead of throwing.
+                                If paraArray.GetUpperBound(0) >= 13 Then
+                                    datarray = paraArray(13).Split("`")
+                                    If IsNumeric(datarray(1)) Then curSP.TFEfficiency = datarray(1)
+                                End If
                                 ' Stroke 3 is optional. Strings with fewer than 17 fields leave it
                                 ' at the SP default.
                                 If paraArray.GetUpperBound(0) >= 16 Then
@@ -436,9 +438,10 @@ Partial Public Class Form3D
     End Sub
     Private Sub btnPumps_Click(sender As Object, e As EventArgs) Handles btnPumps.Click
         Try
-            Dim BHA As New BHAInput
-            BHA.SelectedTabpage = BHA.tabJobInfo
-            BHA.ShowDialog()
+            Using BHA As New BHAInput
+                BHA.SelectedTabpage = BHA.tabJobInfo
+                BHA.ShowDialog()
+            End Using
             ' Recalculates however the dialog was closed.
             UpdateNavCalcValues()
         Catch ex As Exception
