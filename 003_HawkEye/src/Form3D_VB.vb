@@ -405,6 +405,7 @@ Partial Public Class Form3D
             LogException(ex, "", "")
             CloseSQL_Connection(MyConnection)
             If DebugMode Then MessageBox.Show(ex.Message + vbNewLine + ex.StackTrace, "GetNavBackboneData")
+            ProcessingBackboneData = False
             Exit Sub
         Finally
             CloseSQL_Connection(MyConnection)
