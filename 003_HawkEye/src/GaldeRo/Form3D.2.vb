@@ -200,7 +200,7 @@ Partial Public Class Form3D
                             Next
                             Try
                                 LT_Viewer.frm3D.WebBrowser1.Navigate(strSLideSVG)
-                                LT_Viewer.frm3D.WebBrowser1.Document.Window.ScrollTo(0, 0)
+                                If LT_Viewer.frm3D.WebBrowser1.Document IsNot Nothing Then LT_Viewer.frm3D.WebBrowser1.Document.Window.ScrollTo(0, 0)
                                 LT_Viewer.frm3D.RightTab.SelectedTab = LT_Viewer.frm3D.tabTFEfficiency
                             Catch ex As Exception
                                 LogException(ex)
