@@ -373,14 +373,15 @@ Partial Public Class Form3D
         Dim strTag() As String = ((selectedNode.Tag).ToString).Split("`")
         Dim intStruct_Id As Integer = CInt(strTag(1))
         Dim intProjectID As Integer = CInt(strTag(2))
-        Dim frmNewStruct As New frmStructEditor
-        frmNewStruct.blnAddNewStructure = False
-        frmNewStruct.StructID = intStruct_Id
-        ' The Struct row and project node are refreshed only when the editor returns OK.
-        If frmNewStruct.ShowDialog() = DialogResult.OK Then
-            Me.StructTableAdapter.FillByStruct_ID(Me.DataSet_Target.Struct, intStruct_Id)
-            JustFillProjectNode(OpenedProjectNode)
-        End If
+        Using frmNewStruct As New frmStructEditor
+            frmNewStruct.blnAddNewStructure = False
+            frmNewStruct.StructID = intStruct_Id
+            ' The Struct row and project node are refreshed only when the editor returns OK.
+            If frmNewStruct.ShowDialog() = DialogResult.OK Then
+                Me.StructTableAdapter.FillByStruct_ID(Me.DataSet_Target.Struct, intStruct_Id)
+                JustFillProjectNode(OpenedProjectNode)
+            End If
+        End Using
     End Sub
 
     Private Sub rbCurrentSlot_Click(sender As Object, e As EventArgs) Handles rbCurrentSlot.Click
