@@ -225,6 +225,8 @@ Public Class JobInformation
                                                         "with the job  you want to import from Winsurv2 database." & vbCrLf & _
                                                         "Do you want to overwrite existing job in Hawkeye database with imported data?", "Import Job Data From Winsurv2 Database", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
                     If myResult = Windows.Forms.DialogResult.No Then
+                        blnSaving = False
+                        FillcmbJobIDsWithWinsurv2()
                         Exit Sub
                     End If
                     ' An existing job with this ID is deleted first and then refilled. If the
@@ -321,6 +323,7 @@ Public Class JobInformation
                         TblJOBTableAdapter.Update(selectedRow)
                     End If
                     CurrentJobNo = selectedRow("Job ID")
+                    selectedJobID = CurrentJobNo
                 End If
 
             End If
@@ -455,12 +458,19 @@ Public Class JobInformation
         Dim strCommandText As String = "Select * from tbljob where `Job ID` = ?"
         Dim conObject As New OdbcConnection(strConnectionString)
         Dim comObject As New OdbcCommand(strCommandText, conObject)
-        ' A Nothing job ID is sent as an empty string.
-        comObject.Parameters.AddWithValue("@JobID", If(selectedJobID, ""))
+        ' The job ID is taken from the text in the job combo box.
+        comObject.Parameters.AddWithValue("@JobID", Job_IDComboBox.Text)
 
-        OpenOLEDB_Connection(conObject)
-
-        Dim readerRow As OdbcDataReader = comObject.ExecuteReader()
+        Dim readerRow As OdbcDataReader = Nothing
+        Try
+            OpenOLEDB_Connection(conObject)
+            readerRow = comObject.ExecuteReader()
+        Catch ex As Exception
+            LogException(ex)
+            CloseOLEDB_Connection(conObject)
+            MessageBox.Show(ex.Message, strProgramName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End Try
 
         If readerRow.HasRows Then
 
@@ -499,7 +509,7 @@ Public Class JobInformation
         ' Job ID is the first marker in the INSERT and the last (WHERE) marker in the UPDATE, so
         ' it is added before or after the other values to match.
         If Not isOverWrite Then
-            comObject.Parameters.AddWithValue("@JobID", If(selectedJobID, ""))
+            comObject.Parameters.AddWithValue("@JobID", Job_IDComboBox.Text)
         End If
         comObject.Parameters.AddWithValue("@Company", CompanyTextBox.Text)
         comObject.Parameters.AddWithValue("@Location", LocationTextBox.Text)
@@ -511,7 +521,7 @@ Public Class JobInformation
         comObject.Parameters.AddWithValue("@Comment", CommentTextBox.Text)
         comObject.Parameters.AddWithValue("@LeaseWell", LEASEWELLTEXTBOX.Text)
         If isOverWrite Then
-            comObject.Parameters.AddWithValue("@JobID", If(selectedJobID, ""))
+            comObject.Parameters.AddWithValue("@JobID", Job_IDComboBox.Text)
         End If
 
         Try
@@ -522,7 +532,7 @@ Public Class JobInformation
             Dim strMessage As String
             LogException(ex)
             strMessage = ex.Message & vbCrLf & ex.StackTrace
-            If DebugMode Then MessageBox.Show(strMessage)
+            MessageBox.Show(If(DebugMode, strMessage, ex.Message), strProgramName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             CloseOLEDB_Connection(conObject)
         End Try
@@ -590,10 +600,13 @@ Public Class JobInformation
                 .DefaultExt = "bmp"
                 .Title = TItle
                 .ValidateNames = True
-                .ShowDialog()
                 ' If an exception is thrown, the function returns Nothing. VB treats Nothing as
                 ' equal to "" in the callers' checks.
-                Getfilename = .FileName
+                If .ShowDialog() = Windows.Forms.DialogResult.OK Then
+                    Getfilename = .FileName
+                Else
+                    Getfilename = ""
+                End If
             End With
         Catch ex As Exception
             LogException(ex)
