@@ -13,6 +13,7 @@ Public Class LT_FirstForm
         Dim intCount As Integer = 0
 
         For intCount = 0 To TBoxes.Count - 1
+            RemoveHandler TBoxes(intCount).KeyDown, AddressOf Me.TEXTBOXES_KEYDOWN
             AddHandler TBoxes(intCount).KeyDown, AddressOf Me.TEXTBOXES_KEYDOWN
         Next
         txtID.Focus()
@@ -153,6 +154,7 @@ Public Class LT_FirstForm
                         End If
                     End If
                 Catch ex As WebException
+                    LogException(ex, "", "")
                     If ex.Message.Contains("HTTP status 401") Then
                         MessageBox.Show("The credentials to access to WITSML Server are invalid, please check that information with your WITSML Provider.", "Unauthorized Access")
                     ElseIf ex.Message.Contains("HTTP status 404") Then
@@ -428,6 +430,7 @@ Public Class LT_FirstForm
             If blnDebugTemp Then outstr += "After ShowDialog  intCode = 3" & vbCrLf
             UF.WebBrowser1.Refresh()
             If blnDebugTemp Then outstr += "After Refresh  intCode = 3" & vbCrLf
+            UF.Dispose()
             If outString.Trim <> "" Then
                 lblMessage.Text = ""
                 Dim arrSplit() As String = Split(outString, "`~!}")
@@ -479,6 +482,7 @@ Public Class LT_FirstForm
                 If blnDebugTemp Then outstr += "Before intCode = 4" & vbCrLf
                 UF2.ShowDialog()
                 If blnDebugTemp Then outstr += "After ShowDialog  intCode = 4" & vbCrLf
+                UF2.Dispose()
                 If outString.Trim <> "" Then
 
                     OnOffPanel1(True)
