@@ -126,7 +126,7 @@ Partial Module LT_Viewer
                     strTimeLogList = BuildLogCurveInfo(curJob.arrTime)
                     If strTime <> "" AndAlso strTime.Contains("<?xml version") Then
                         logTime = DeserializeObject(strTime, GetType(WITSML_1_3_1_1.obj_logs))
-                        If logTime IsNot Nothing AndAlso logTime.log.Count > 0 Then
+                        If logTime IsNot Nothing AndAlso logTime.log IsNot Nothing AndAlso logTime.log.Count > 0 Then
                             BuildTblAllLogCurveInfos(logTime, strDepth, arrTimeValues, True)
                             ' Unlike the offline path, TS is rebuilt here only when both hole
                             ' depth and bit depth are not positive.
@@ -396,7 +396,7 @@ Partial Module LT_Viewer
                             Dim i As Integer = -1
 
                             Dim cnt As Integer = CurDepthLog.log(0).logData.Count
-                            maxLWDDepth = CurDepthLog.log(0).endIndex.Value
+                            If CurDepthLog.log(0).endIndex IsNot Nothing Then maxLWDDepth = CurDepthLog.log(0).endIndex.Value
                             ' i ends at cnt - 1, so the Preserve below leaves exactly cnt entries;
                             ' for example, 250 rows give indexes 0 to 249.
                             For j As Integer = 0 To cnt - 1
@@ -441,7 +441,7 @@ Partial Module LT_Viewer
                                 HaveCompressDepthLog = True
                                 Dim i As Integer = -1
                                 Dim cnt As Integer = CurDepthLog.log(0).logData.Count
-                                maxLWDDepth = CurDepthLog.log(0).endIndex.Value
+                                If CurDepthLog.log(0).endIndex IsNot Nothing Then maxLWDDepth = CurDepthLog.log(0).endIndex.Value
                                 For j As Integer = 0 To cnt - 1
                                     i += 1
                                     arrLWDData(i) = CurDepthLog.log(0).logData(j)
@@ -511,12 +511,12 @@ Partial Module LT_Viewer
                         Else
                             SurfDepthStartInd = startSurfDepth
                             SurfDepthEndInd = stopSurfDepth
-                            UpdateAzureTblLogMaster(curJob.wbuid, curJob.depthloguid, bStop, logtmp3, False, False, "", "SurfaceDepth", 0, SurfDepthStartInd, SurfDepthEndInd)
+                            UpdateAzureTblLogMaster(curJob.wbuid, curJob.surfdepthloguid, bStop, logtmp3, False, False, "", "SurfaceDepth", 0, SurfDepthStartInd, SurfDepthEndInd)
                         End If
                     Else
                         SurfDepthStartInd = startSurfDepth
                         SurfDepthEndInd = stopSurfDepth
-                        UpdateAzureTblLogMaster(curJob.wbuid, curJob.depthloguid, bStop, logtmp3, False, False, "", "SurfaceDepth", 0, SurfDepthStartInd, SurfDepthEndInd)
+                        UpdateAzureTblLogMaster(curJob.wbuid, curJob.surfdepthloguid, bStop, logtmp3, False, False, "", "SurfaceDepth", 0, SurfDepthStartInd, SurfDepthEndInd)
                     End If
                 End If
 
