@@ -34,7 +34,7 @@ Partial Module LT_Viewer
                 HaveCompressDepthLog = True
                 Dim p As Integer = -1
                 Dim iCount As Integer = CurDepthLog.log(0).logData.Count
-                maxLWDDepth = CurDepthLog.log(0).endIndex.Value
+                If CurDepthLog.log(0).endIndex IsNot Nothing Then maxLWDDepth = CurDepthLog.log(0).endIndex.Value
                 For m As Integer = 0 To iCount - 1
                     p += 1
                     arrLWDData(p) = CurDepthLog.log(0).logData(m)
@@ -326,14 +326,14 @@ Partial Module LT_Viewer
                     ' grid column 4 takes row 4. LogInfos needs at least nine rows in its first
                     ' dimension, because rows up to 8 are read. Empty cells default to "", except
                     ' column 5 (1), column 7 (0) and column 8 (10000).
-                    newRow1(1) = IIf(i > iCount OrElse LogInfos(0, i) Is Nothing, "", LogInfos(0, i))
-                    newRow1(2) = IIf(i > iCount OrElse LogInfos(1, i) Is Nothing, "", LogInfos(1, i))
-                    newRow1(3) = IIf(i > iCount OrElse LogInfos(2, i) Is Nothing, "", LogInfos(2, i))
-                    newRow1(4) = IIf(i > iCount OrElse LogInfos(4, i) Is Nothing, "", LogInfos(4, i))
-                    newRow1(5) = IIf(i > iCount OrElse LogInfos(5, i) Is Nothing, 1, LogInfos(5, i))
-                    newRow1(6) = IIf(i > iCount OrElse LogInfos(6, i) Is Nothing, "", LogInfos(6, i))
-                    newRow1(7) = IIf(i > iCount OrElse LogInfos(7, i) Is Nothing, 0, LogInfos(7, i))
-                    newRow1(8) = IIf(i > iCount OrElse LogInfos(8, i) Is Nothing, 10000, LogInfos(8, i))
+                    newRow1(1) = If(i > iCount OrElse LogInfos(0, i) Is Nothing, CObj(""), LogInfos(0, i))
+                    newRow1(2) = If(i > iCount OrElse LogInfos(1, i) Is Nothing, CObj(""), LogInfos(1, i))
+                    newRow1(3) = If(i > iCount OrElse LogInfos(2, i) Is Nothing, CObj(""), LogInfos(2, i))
+                    newRow1(4) = If(i > iCount OrElse LogInfos(4, i) Is Nothing, CObj(""), LogInfos(4, i))
+                    newRow1(5) = If(i > iCount OrElse LogInfos(5, i) Is Nothing, CObj(1), LogInfos(5, i))
+                    newRow1(6) = If(i > iCount OrElse LogInfos(6, i) Is Nothing, CObj(""), LogInfos(6, i))
+                    newRow1(7) = If(i > iCount OrElse LogInfos(7, i) Is Nothing, CObj(0), LogInfos(7, i))
+                    newRow1(8) = If(i > iCount OrElse LogInfos(8, i) Is Nothing, CObj(10000), LogInfos(8, i))
                     .Add(newRow1)
                 Next
             End With
