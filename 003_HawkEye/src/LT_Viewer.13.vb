@@ -50,7 +50,8 @@ Partial Module LT_Viewer
     End Sub
 
     Public Sub GetLogListForCurJob(Welluid As String, ByRef NeedUpdateJobData As Boolean)
-        ' wbuid stays "" if no wellbore returns a log list.
+        ' wbuid keeps its previous value if no wellbore returns a log list.
+        Dim prevWbuid As String = curJob.wbuid
         curJob.wbuid = ""
 
         Dim ListLog2 As WITSML_1_3_1_1.obj_logs
@@ -79,6 +80,7 @@ Partial Module LT_Viewer
             GeneralModule.LogException(ex)
             If DebugMode Then MessageBox.Show(ex.Message & vbNewLine & ex.StackTrace, "GetLogListForCurJob")
         Finally
+            If curJob.wbuid = "" Then curJob.wbuid = prevWbuid
         End Try
     End Sub
 
@@ -619,6 +621,7 @@ Partial Module LT_Viewer
                         ' An unreadable message is rebuilt from the WITSML objects only when
                         ' connected to the server.
                         If ConnectedToWITSML Then Return ReadWITSMLObjects(objWells, WellUid)
+                        Return False
                     End If
                     origFormat = origFormat.Remove(lenStr)
                     origFormat &= "</Dataset_Target>"
