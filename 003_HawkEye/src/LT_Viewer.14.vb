@@ -217,6 +217,7 @@ Partial Module LT_Viewer
             Catch ex As Exception
                 LogException(ex, "", "")
                 If DebugMode Then MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "GetObjWellsFromServer")
+                Return False
             End Try
         End If
 
@@ -272,8 +273,8 @@ Partial Module LT_Viewer
 
                 If offsetLocat.Items Is Nothing OrElse offsetLocat.Items.Count = 0 Then Continue For
 
-                Dim offLat As Double
-                Dim offLong As Double
+                Dim offLat As Double = Double.NaN
+                Dim offLong As Double = Double.NaN
 
                 ' Only latitude and longitude are read. Any other location element is ignored.
                 For a As Integer = 0 To offsetLocat.Items.Count - 1
@@ -357,6 +358,7 @@ Partial Module LT_Viewer
                     With reader
                         SPCS_ID = !SPCS_ID
                     End With
+                    reader.Close()
 
                     If intViewer = TypeUsage.Field Then
                         objGeodetic.IsSearchState = True
@@ -370,6 +372,8 @@ Partial Module LT_Viewer
 
                     ' Return code 2 means no datum or zone could be matched. The function stops
                     ' before any slot, structure or wellbore is written.
+                    reader.Close()
+                    HawkEyeConnection.Close()
                     intReturnCode = 2
 
                     Return False
@@ -378,6 +382,8 @@ Partial Module LT_Viewer
                 End If
 
             End If
+
+            HawkEyeConnection.Close()
 
         Else
             ' With no EPSG code and no zone name, the well origin is placed at 0,0.
@@ -473,7 +479,7 @@ Partial Module LT_Viewer
             Dim wellbores As obj_wellbores = CType(GetDataFromServer(WellUID, "", "", "", "wellbores", ""), obj_wellbores)
 
 
-            If wellbores.wellbore IsNot Nothing Then
+            If wellbores IsNot Nothing AndAlso wellbores.wellbore IsNot Nothing Then
 
                 Dim wellboreCount As Integer = wellbores.wellbore.Count
 
