@@ -276,16 +276,16 @@ Partial Module LT_Viewer
                     Next
                     SurveysToSave = tempVirtSurveys
                 Else
-                    ' FilterPts is left False at the save below, so when the database holds
-                    ' nothing for this interval, the whole history list is stored under the
-                    ' interval of its last point.
+                    ' FilterPts is set True at the save below, so when the database holds
+                    ' nothing for this interval, only the history points inside the interval
+                    ' of its last point are stored.
                     SurveysToSave = QuickSurveyCalculator.HistoryVirtSurveys
                 End If
 
                 ' Save records to Table[NavDataPoints] in Database
                 If SurveysToSave IsNot Nothing AndAlso SurveysToSave.Count > 0 Then
                     Dim iCount As Integer = SurveysToSave.Count
-                    SaveClsQuickSurveyToDB(SurveysToSave, SurveysToSave(iCount - 1).MD)
+                    SaveClsQuickSurveyToDB(SurveysToSave, SurveysToSave(iCount - 1).MD, SurveysToSave Is QuickSurveyCalculator.HistoryVirtSurveys)
                 End If
 
             End If
