@@ -87,6 +87,7 @@ Partial Module LT_Viewer
                 MessageBox.Show(ex.Message & vbNewLine & ex.StackTrace, "Timer_TimeLogCvsAllDays_Elapsed")
             End If
         Finally
+            CvsAllDaysRunning = False
         End Try
     End Sub
 
@@ -353,9 +354,10 @@ Partial Module LT_Viewer
             Dim strObjectName As String
             Dim strCodeChange As String
             Dim datTimeChange As Date = Date.MinValue
+            Dim datMaxTimeChange As Date = Date.MinValue
 
-            ' This has room for 1001 changes, and fields 0 to 4 are used. A 1002nd row raises
-            ' IndexOutOfRangeException, and the Catch then returns DefaultDate.
+            ' This starts with room for 1001 changes, and fields 0 to 4 are used. It is grown
+            ' in the loop when more rows arrive.
             ReDim arrRTChanges(10, 1000)
             If reader.HasRows Then
                 While reader.Read
@@ -365,6 +367,8 @@ Partial Module LT_Viewer
                     strCodeChange = IIf(IsDBNull(reader("CodeChange")), "", reader("CodeChange"))
                     datTimeChange = CDate(IIf(IsDBNull(reader("TimeChange")), "", reader("TimeChange")))
                     ctr += 1
+                    If ctr > arrRTChanges.GetUpperBound(1) Then ReDim Preserve arrRTChanges(10, ctr + 1000)
+                    If datTimeChange > datMaxTimeChange Then datMaxTimeChange = datTimeChange
 
                     arrRTChanges(0, ctr) = strTableChange
                     arrRTChanges(1, ctr) = strObjectId
@@ -382,7 +386,7 @@ Partial Module LT_Viewer
 
             If ctr >= 0 Then
                 HaveRTChanges = True
-                Return datTimeChange
+                Return datMaxTimeChange
             Else
                 HaveRTChanges = False
                 Return DefaultDate
@@ -484,6 +488,7 @@ Partial Module LT_Viewer
                         Dim res As Short = Wmls12.WMLS_AddToStore("trajectory", strOpenWorkSpcXml, "", "", strAddToStorahe)
                         If res = 1 Then
                         Else
+                            LogException(New Exception("WMLS_AddToStore trajectory returned " & res & ": " & strAddToStorahe), "", "")
                         End If
                     End If
                 End If
