@@ -177,6 +177,8 @@ Partial Module LT_Viewer
         For CurrentTargetElement = 0 To targetsList.target.Count - 1
             Dim obj_target = targetsList.target(CurrentTargetElement)
             drTarget = frm3D.DataSet_Target.TARGETS.NewRow
+            Easting = 0
+            Northing = 0
             'define targets elements to load in targets table
             Dim Irregularity As Integer
             Dim strTexture As String
@@ -329,8 +331,8 @@ Partial Module LT_Viewer
     End Sub
     ''' <summary>
     ''' Writes a lease or hard line's section points as TARGPOLY rows under NewLeaseHardLineID.
-    ''' Every list entry with the matching uid is processed, so a repeated uid adds its points
-    ''' again.
+    ''' Every list entry with the matching uid is processed, but points are only added to an ID
+    ''' that has none stored.
     ''' </summary>
     Public Sub AddTargPolyForRT(ByVal targetsList As obj_targets, ByVal targetUid As String, _
                                 ByVal NewLeaseHardLineID As Integer)
@@ -372,16 +374,16 @@ Partial Module LT_Viewer
                         ' unchanged, so the Update below sends only the rows added here.
                         .TARGPOLYTableAdapter.ClearBeforeFill = True
 
-                        ' Stored points for this ID are loaded and left in place. The new points
-                        ' are added after them, with ORDER starting again at 0.
+                        ' Stored points for this ID are loaded and left in place. New points are
+                        ' added only when none are stored.
                         .TARGPOLYTableAdapter.FillByTargIDAsc(.DataSet_Target.TARGPOLY, NewLeaseHardLineID)
 
                         Dim strRDP As String = strPointsCollection
                         Dim strVertices As String() = strRDP.Split(New Char() {"|"c})
 
-                        ' Always true after the section check above, since two sections give two
-                        ' vertices.
-                        If strVertices.GetLength(0) >= 2 Then
+                        ' The vertex count is always at least two after the section check above,
+                        ' since two sections give two vertices.
+                        If strVertices.GetLength(0) >= 2 AndAlso .DataSet_Target.TARGPOLY.Rows.Count = 0 Then
                             For CounterPolyVert = 0 To strVertices.GetUpperBound(0)
                                 Dim strCoords As String() = strVertices(CounterPolyVert).Split(New Char() {"`"c})
 
@@ -411,6 +413,7 @@ Partial Module LT_Viewer
     ''' </summary>
     Public Sub LoadTargetFromTargetList_DDS(ByVal targetsList As obj_targets, Optional IsCurrentTarget As Boolean = False)
         If targetsList Is Nothing Then Return
+        If targetsList.target Is Nothing Then Return
         If targetsList.target.Count = 0 Then Return
 
         Dim targLatitude As Double
@@ -427,6 +430,8 @@ Partial Module LT_Viewer
                 'get displacement values
                 Dim dblNsCenter As Double
                 Dim dblEWCenter As Double
+                targEasting = 0
+                targNorthing = 0
                 If targetsList.target(CurrentTargetElement).dispNsCenter IsNot Nothing Then
                     dblNsCenter = targetsList.target(CurrentTargetElement).dispNsCenter.Value
                 Else
