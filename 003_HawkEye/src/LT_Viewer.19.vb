@@ -291,6 +291,18 @@ Partial Module LT_Viewer
                     Call GetCustomDataForTarget(.customData, drXT.Texture_Name, drXT.Color,
                         drXT.Translucency, CInt(drXT.Field6))
                 End With
+            Case 3
+                ' A deleted target's row is gone by now, so its wellbore comes from the server's
+                ' copy of the uid the target kept.
+                Dim stored As WITSML_1_3_1_1.obj_targets = CType(GetDataFromServer(WellID, "", "", "", "GetTarget_List_2", ""), WITSML_1_3_1_1.obj_targets)
+                If stored Is Nothing OrElse stored.target Is Nothing Then Exit Sub
+                Dim storedTarget As WITSML_1_3_1_1.obj_target = stored.target.FirstOrDefault(Function(t) t.uid = frm3D.XTARGETS(i).TargetUid)
+                If storedTarget Is Nothing Then Exit Sub
+                With specTarget.target(0)
+                    .uidWell = WellID
+                    .uidWellbore = storedTarget.uidWellbore
+                    .uid = storedTarget.uid
+                End With
         End Select
 
         Dim objString As String = Program.SerializeObject(specTarget, GetType(WITSML_1_3_1_1.obj_targets))
@@ -559,6 +571,12 @@ Partial Module LT_Viewer
                     Call GetSessionID(.customData)
                     Call GetTrajectoryUid(.customData, TrajectoryUid)
                     '-----------------End Mandatory information---------------------------------------
+                End With
+            Case 3
+                With specLayer.formationMarker(0)
+                    .uidWell = WellID
+                    .uidWellbore = WellboreID
+                    .uid = workingFormation.Rows(ind).Item("Field6")
                 End With
         End Select
 
