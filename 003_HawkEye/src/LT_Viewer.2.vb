@@ -733,6 +733,7 @@ Partial Module LT_Viewer
                     If UseLocalServer_RT Then
                         If .Item("welluid") = "Demo_Operator_Lease_1_1H" Then
                             targetSlotRow = frm3D.DataSet_Target.Slots.Rows(nextWell)
+                            Found = True
                         Else
                             Dim skippedWell As String = ""
                         End If
@@ -748,7 +749,7 @@ Partial Module LT_Viewer
 
         Next
 
-        ' Without a match on the current job's uid, the first slot row is used.
+        ' Without a matching slot, the first slot row is used.
         If Not Found AndAlso frm3D.DataSet_Target.Slots.Rows.Count > 0 Then
             'We get here when we only want one well in the list.
             targetSlotRow = frm3D.DataSet_Target.Slots.Rows(0)
