@@ -179,9 +179,9 @@ Partial Friend Module LT_Viewer
 
         ' remove annotations before removing XSurvey object from the CurveArray
         With CurXSurveys.Item(CStr(WellID)).XSurvey
-            ' A well whose survey list is already empty is left as it was: name, tie-in, database
-            ' row and 3D path are not updated, though IsModified was already set above.
-            If .Count = 0 Then Exit Sub
+            ' A well whose survey list is already empty has no annotations or rows to remove, so
+            ' only the removal below is skipped.
+            If .Count > 0 Then
 
 
             ' Walks backwards so RemoveAt never shifts an index that is still to be visited; each
@@ -192,6 +192,7 @@ Partial Friend Module LT_Viewer
                 .RemoveAt(ind)
 
             Next
+            End If
         End With
 
         ' Get trajectory parameters
@@ -604,7 +605,7 @@ Partial Friend Module LT_Viewer
 
                         ' Size text is read as a whole number plus an optional fraction: "9 5/8"
                         ' gives 9 + 5/8 = 9.625, "7" gives 7. Tokens after the second are ignored.
-                        Dim casingSizeSplit() As String = workingCasing.Rows(r).Item("Size").ToString.Split(" "c)
+                        Dim casingSizeSplit() As String = workingCasing.Rows(r).Item("Size").ToString.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
 
                         Dim diaDriftValue As Double = 4.5
 
@@ -637,9 +638,12 @@ Partial Friend Module LT_Viewer
             Case 1
                 iSuccess = w.WMLS_AddToStore("wbGeometry", strObject, "", "", strError)
                 If iSuccess = 1 Then
+                Else
+                    LogException(New Exception(strError), "", "")
                 End If
             Case 2
                 iSuccess = w.WMLS_UpdateInStore("wbGeometry", strObject, "", "", strError)
+                If iSuccess <> 1 Then LogException(New Exception(strError), "", "")
             Case 3
                 iSuccess = w.WMLS_DeleteFromStore("wbGeometry", strObject, "", "", strError)
         End Select
