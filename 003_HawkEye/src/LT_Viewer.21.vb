@@ -284,7 +284,7 @@ Partial Module LT_Viewer
                     Return False
                 End If
                 If Not xTraj.StartsWith("HE_RT_") Then Return False
-                Return False
+                Return True
             Else
                 Return False
             End If
