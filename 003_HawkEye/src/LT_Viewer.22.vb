@@ -114,7 +114,7 @@ Partial Module LT_Viewer
             If strUtcTime.Contains("Z") Then
             Else
                 ' Takes the sign and hours of a trailing offset, so "+05:30" gives "+05"; the
-                ' minutes are not applied.
+                ' minutes are applied separately below.
                 strZone = (strUtcTime.Substring(strUtcTime.Length - 6, 3))
             End If
             strTime = strZone
@@ -124,6 +124,9 @@ Partial Module LT_Viewer
                     ' Subtracting the offset turns local time into UTC, e.g. 10:00:00+05:00
                     ' becomes 05:00 UTC.
                     dtTime = dtTime.AddHours(-CDbl(strZone))
+                    If strUtcTime.Substring(strUtcTime.Length - 3, 1) = ":" AndAlso (strZone.StartsWith("+") OrElse strZone.StartsWith("-")) AndAlso IsNumeric(strUtcTime.Substring(strUtcTime.Length - 2, 2)) Then
+                        dtTime = dtTime.AddMinutes(If(strZone.StartsWith("-"), 1, -1) * CDbl(strUtcTime.Substring(strUtcTime.Length - 2, 2)))
+                    End If
                 End If
             End If
             Return dtTime
