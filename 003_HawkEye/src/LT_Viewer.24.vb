@@ -313,7 +313,7 @@ Partial Module LT_Viewer
                     UpdateLogCntrl(.Controls(i))
                 End With
             Next
-            If (TS.HoleDepth <> -1) AndAlso (TS.BitDepth <> -1) AndAlso (TS.RPM <> -1) AndAlso (TS.WOB <> -1) AndAlso (TS.FlowRate <> -1) AndAlso (TS.RPM <> -1) Then
+            If (TS.HoleDepth <> -1) AndAlso (TS.BitDepth <> -1) AndAlso (TS.RPM <> -1) AndAlso (TS.WOB <> -1) AndAlso (TS.FlowRate <> -1) AndAlso (TS.Torque <> -1) Then
                 With LoggerScreen
                     ' These read the formatted text written by the loop above, so this block must
                     ' follow it.
