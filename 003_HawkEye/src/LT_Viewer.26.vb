@@ -271,15 +271,15 @@ Partial Module LT_Viewer
 
                             If Increment <> PreSurveyBitDepth AndAlso
                                IsNumeric(arrData(TS.BitDepth)) = True AndAlso
-                               IsNumeric(arrData(TS.FlowRate)) = True AndAlso
+                               (TS.FlowRate = -1 OrElse IsNumeric(arrData(TS.FlowRate)) = True) AndAlso
                                IsNumeric(arrData(TS.RPM)) = True AndAlso
-                               (IsNumeric(arrData(TS.GTF)) = True OrElse IsNumeric(arrData(TS.MTF)) = True) Then
+                               (IsNumeric(ColumnValue(arrData, TS.GTF)) = True OrElse IsNumeric(ColumnValue(arrData, TS.MTF)) = True) Then
 
                                 PreSurveyBitDepth = Increment
                                 BitValue = CDbl(arrData(TS.BitDepth))
                                 ' A flow rate equal to that column's null value in arrTimeNull is
                                 ' passed on as -1.
-                                FR = IIf(arrData(TS.FlowRate) = arrTimeNull(TS.FlowRate), -1, arrData(TS.FlowRate))
+                                FR = If(TS.FlowRate = -1 OrElse arrData(TS.FlowRate) = arrTimeNull(TS.FlowRate), "-1", arrData(TS.FlowRate))
                                 ' MTF here holds the RPM column value passed to
                                 ' GetSlidingSegments.
                                 MTF = arrData(TS.RPM)
@@ -289,9 +289,9 @@ Partial Module LT_Viewer
                                     ' holds bit depth, GTF, flow rate, ROP, WOB and pipe pressure,
                                     ' tab separated and ended with CR LF.
                                     If BitValue > maxBitDepth Then
-                                        outString &= BitValue & Chr(9) & arrData(TS.GTF) & Chr(9)
-                                        outString &= arrData(TS.FlowRate) & Chr(9) & arrData(TS.ROP) & Chr(9)
-                                        outString &= arrData(TS.WOB) & Chr(9) & arrData(TS.PipePress) & Chr(13) & Chr(10)
+                                        outString &= BitValue & Chr(9) & ColumnValue(arrData, TS.GTF) & Chr(9)
+                                        outString &= ColumnValue(arrData, TS.FlowRate) & Chr(9) & ColumnValue(arrData, TS.ROP) & Chr(9)
+                                        outString &= ColumnValue(arrData, TS.WOB) & Chr(9) & ColumnValue(arrData, TS.PipePress) & Chr(13) & Chr(10)
                                     End If
                                 End If
                             End If
@@ -316,6 +316,11 @@ Partial Module LT_Viewer
 
         End Try
     End Sub
+
+    Private Function ColumnValue(ByVal arrData() As String, ByVal idx As Integer) As String
+        If idx < 0 Then Return ""
+        Return arrData(idx)
+    End Function
 
     Function IsFullData(ByVal inputString As String) As Boolean
         If inputString Is Nothing Then Return False
@@ -386,10 +391,10 @@ Partial Module LT_Viewer
 
                 newLog = GetDataFromServer(curJob.welluid, WellboreUid, LogUid, StartInd, strQueryFilename, EndInd)
 
-                If newLog IsNot Nothing AndAlso newLog.log IsNot Nothing AndAlso newLog.log.Count >= 0 Then
+                If newLog IsNot Nothing AndAlso newLog.log IsNot Nothing AndAlso newLog.log.Count > 0 Then
                     Dim ub As Integer = newLog.log(0).logData.Count
 
-                    If ub >= 0 Then
+                    If ub > 0 Then
                         CountNullData = 0
                         strContent = Program.SerializeObject(newLog, GetType(obj_logs))
                         If strContent = "" Then
@@ -560,10 +565,12 @@ Partial Module LT_Viewer
 
         GetMinMaxDepth_LWD(WellboreUid, LogUid, minDepth, maxDepth)
 
-        If curMaxDepth = -99999.99999 AndAlso CurDepthLog IsNot Nothing And CurDepthLog.log IsNot Nothing AndAlso CurDepthLog.log.Count > 0 Then
+        If curMaxDepth = -99999.99999 AndAlso CurDepthLog IsNot Nothing AndAlso CurDepthLog.log IsNot Nothing AndAlso CurDepthLog.log.Count > 0 Then
             minDepth = CurDepthLog.log(0).startIndex.Value
             maxDepth = CurDepthLog.log(0).endIndex.Value
         End If
+
+        If CurDepthLog Is Nothing OrElse CurDepthLog.log Is Nothing OrElse CurDepthLog.log.Count = 0 Then Exit Sub
 
         Dim tempLog As obj_logs = Nothing
         'The newest depth is calculated as difference of 1mins
@@ -643,7 +650,7 @@ Partial Module LT_Viewer
             End If
         End If
 
-        If CurDepthLog IsNot Nothing AndAlso arrLWDData.GetUpperBound(0) > 0 Then
+        If CurDepthLog IsNot Nothing AndAlso arrLWDData IsNot Nothing AndAlso arrLWDData.GetUpperBound(0) > 0 Then
             GetarrDepthLog(CurDepthLog)
             If DS.HoleDepth < 0 Then
                 frm3D.BuildDS(CurDepthLog)
