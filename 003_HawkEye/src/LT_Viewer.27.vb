@@ -56,10 +56,10 @@ Partial Module LT_Viewer
                 DepthStep += 1
 
                 If DepthStep = 1 Then
-                    ' The \ operator rounds the Double to a whole number before dividing. So
-                    ' minDepth 1234.7 gives StartDepth 1200 and EndDepth 1300, but 1299.6 rounds
-                    ' up and gives StartDepth 1300.
-                    StartDepth = (minDepth \ DepthInterval) * DepthInterval
+                    ' The first window is aligned down to a multiple of DepthInterval. So
+                    ' minDepth 1234.7 gives StartDepth 1200 and EndDepth 1300, and 1299.6 also
+                    ' gives StartDepth 1200.
+                    StartDepth = Math.Floor(minDepth / DepthInterval) * DepthInterval
                     EndDepth = StartDepth + DepthInterval
                 Else
                     ' Later windows start 0.01 past the previous end, so their ranges do not
@@ -206,9 +206,9 @@ Partial Module LT_Viewer
                 DepthStep += 1
 
                 If DepthStep = 1 Then
-                    ' Same windowing as GetWholeLWDLog: 100-unit windows, the first one aligned by
-                    ' \ after rounding.
-                    StartDepth = (minDepth \ DepthInterval) * DepthInterval
+                    ' Same windowing as GetWholeLWDLog: 100-unit windows, the first one aligned
+                    ' down to a multiple of the interval.
+                    StartDepth = Math.Floor(minDepth / DepthInterval) * DepthInterval
                     EndDepth = StartDepth + DepthInterval
                 Else
                     StartDepth = EndDepth + 0.01
@@ -298,10 +298,9 @@ Partial Module LT_Viewer
                                 Next
                             End If
 
-                            ' Only the first window's log becomes the container. If that window
-                            ' returned nothing, rows gathered from later windows are not
-                            ' published.
-                            If DepthStep = 1 Then
+                            ' The first window that returns a log becomes the container. Its own
+                            ' logData is replaced below.
+                            If log4 Is Nothing Then
                                 log4 = logTemp
                             End If
                         Else
@@ -429,8 +428,8 @@ Partial Module LT_Viewer
             Overlay = Nothing
         End If
 
-        ' When BHAHydraulics is Nothing, this branch only loads BHA and casing data; the form is
-        ' opened only from the Else branch.
+        ' When BHAHydraulics is Nothing, GetBHADataFromHawkEye loads the BHA and casing data and
+        ' opens the form itself.
         If BHAHydraulics Is Nothing Then
             Hydraulics.GetBHADataFromHawkEye(True, 0, 0)
             BHAHydraulics.CasingList = Hydraulics.GetCasingInfo
@@ -623,14 +622,13 @@ Partial Module LT_Viewer
             Dim TotalLen As Integer = 0
 
             StartDate = curMinDate
-            ' Reads one time log per day, and the first day is always read. StartDate keeps
-            ' curMinDate's time of day, so if that is later than curMaxDate's, the final calendar
-            ' day is not read.
+            ' Reads one time log per day, and the first day is always read. Days are compared by
+            ' calendar date, so the final calendar day is read as well.
             Do
                 logTemp = GetTimeLogFromFile(StartDate, curJob.timeloguid)
                 TotalLen += FillDataForDetailsFile(curFile, logTemp, StartValue, EndValue)
                 StartDate = StartDate.AddDays(1)
-                If StartDate > curMaxDate Then Exit Do
+                If StartDate.Date > curMaxDate.Date Then Exit Do
             Loop
 
         Catch ex As Exception
@@ -815,8 +813,8 @@ Partial Module LT_Viewer
 
         Dim HoleDepth As Double = 9999999
         ' Only the first row is read, and a missing or non-numeric depth returns 0 like a missing
-        ' log. TS.HoleDepth must be a valid column index here, since -1 is not checked.
-        If Not strArr(TS.HoleDepth) Is Nothing AndAlso strArr(TS.HoleDepth).Trim <> "" AndAlso IsNumeric(strArr(TS.HoleDepth)) Then
+        ' log. A TS.HoleDepth of -1 also returns 0.
+        If TS.HoleDepth >= 0 AndAlso Not strArr(TS.HoleDepth) Is Nothing AndAlso strArr(TS.HoleDepth).Trim <> "" AndAlso IsNumeric(strArr(TS.HoleDepth)) Then
             HoleDepth = CDbl(strArr(TS.HoleDepth))
 
         Else
