@@ -285,6 +285,7 @@ Partial Module LT_Viewer
         Try
             For i = 0 To imax
                 Dim strTemp() As String = log4.log(0).logData(i).Split(",")
+                If strTemp.GetUpperBound(0) > curFile.CurveData.Count - 1 Then Continue For
                 tempDate = GetUtcTime(strTemp(0))
                 Dim aqTime As DateTime = Nothing
                 ' The parsed time is relabelled Local with the same wall-clock fields, with no
@@ -683,7 +684,7 @@ Partial Module LT_Viewer
                             End If
                         End If
                         curDate = curDate.AddDays(1)
-                    Loop While Not curDate > EndTime
+                    Loop While Not curDate.Date > EndTime.Date
                 End If
             End If
 
