@@ -259,10 +259,10 @@ Partial Module LT_Viewer
                     Dim fp As StreamReader
                     fp = My.Computer.FileSystem.OpenTextFileReader(Filename)
                     strFromNav = fp.ReadToEnd()
-                    DDEnvelope = JsonConvert.DeserializeObject(Of DD_Envelope)(strFromNav)
                     fp.Close()
                     fp.Dispose()
                     fp = Nothing
+                    DDEnvelope = JsonConvert.DeserializeObject(Of DD_Envelope)(strFromNav)
 
                     Return DDEnvelope
                 Catch ex As Exception
@@ -423,7 +423,9 @@ Partial Module LT_Viewer
                     Dim rInUseImage As Image
                     Using outMemoryStream As New MemoryStream(bytes, 0, bytes.Length)
                         outMemoryStream.Write(bytes, 0, bytes.Length)
-                        rInUseImage = Image.FromStream(outMemoryStream, True)
+                        Using srcImage As Image = Image.FromStream(outMemoryStream, True)
+                            rInUseImage = New Bitmap(srcImage)
+                        End Using
                         If strVal <> "" Then
                             If Not IO.File.Exists(strVal) OrElse OverWrite Then
                                 ' The local copy is always written as BMP, whatever format was
