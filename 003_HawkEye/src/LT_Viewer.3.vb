@@ -105,7 +105,7 @@ Partial Module LT_Viewer
             Dim wmlsClient As New WMLS(strURL, strUsername, strPS)
             ' An existing wellbore counts as success, so this call can repeat without adding the
             ' wellbore a second time.
-            Dim exists As Boolean = CheckWellboreExist(wellboreuid)
+            Dim exists As Boolean = welluid = curJob.welluid AndAlso strURL = CurrentServer.URL AndAlso strUsername = CurrentServer.Username AndAlso CheckWellboreExist(wellboreuid)
             If exists Then
                 Return True
             End If
@@ -412,7 +412,12 @@ Partial Module LT_Viewer
             Dim reader As SqlDataReader = cmd.ExecuteReader()
             If reader.HasRows Then
                 reader.Read()
-                strXML = CStr(reader("strXML"))
+                If IsDBNull(reader("strXML")) Then
+                    GeneralModule.CloseSQL_Connection(conn)
+                    UpdateAzureTblLogList(WbUID, strXML, True)
+                Else
+                    strXML = CStr(reader("strXML"))
+                End If
             Else
                 ' The connection is closed first because UpdateAzureTblLogList opens its own.
                 GeneralModule.CloseSQL_Connection(conn)
@@ -444,7 +449,11 @@ Partial Module LT_Viewer
             Dim reader As SqlDataReader = cmd.ExecuteReader()
             If reader.HasRows Then
                 reader.Read()
-                xmlValue = CStr(reader("strXML"))
+                If IsDBNull(reader("strXML")) Then
+                    ForceQuery = True
+                Else
+                    xmlValue = CStr(reader("strXML"))
+                End If
                 outXML = xmlValue
             Else
                 GeneralModule.CloseSQL_Connection(conn)
