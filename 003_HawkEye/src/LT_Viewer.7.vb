@@ -192,7 +192,7 @@ Partial Module LT_Viewer
                                 End If
                             End If
                             ' On bottom means bit depth within 0.1 of hole depth. The next-day
-                            ' pass uses 0.01.
+                            ' pass uses the same tolerance.
                             If dblCurrentBitDepth >= 0 AndAlso Math.Abs(dblCurrentHoleDepth - dblCurrentBitDepth) < 0.1 Then
                                 If dblFromDepth = -9999.95 Then
                                     dateFromDate = dateDataTime
@@ -286,8 +286,8 @@ NextStep:        '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                                         End If
                                     End If
                                 End If
-                                ' This pass uses the tighter 0.01 tolerance for bit on bottom.
-                                If dblCurrentBitDepth >= 0 AndAlso Math.Abs(dblCurrentHoleDepth - dblCurrentBitDepth) < 0.01 Then
+                                ' This pass uses the same 0.1 tolerance for bit on bottom.
+                                If dblCurrentBitDepth >= 0 AndAlso Math.Abs(dblCurrentHoleDepth - dblCurrentBitDepth) < 0.1 Then
                                     If dblFromDepth = -9999.95 Then
                                         dateFromDate = dateDataTime
                                         dblFromDepth = dblCurrentHoleDepth
