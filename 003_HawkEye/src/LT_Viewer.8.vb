@@ -111,7 +111,6 @@ Partial Module LT_Viewer
                             If CType(tmpData(TS.HoleDepth), Double) - CType(tmpData2(TS.HoleDepth), Double) > 20 Then
 
                                 StartAdjustedInd = j + 1
-                                j = StartAdjustedInd
                             End If
                         End If
                     Next
@@ -504,6 +503,8 @@ Partial Module LT_Viewer
         Catch ex As Exception
             LogException(ex, "", "")
             If DebugMode Then MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "SaveTimeLogDataToSmallXML")
+        Finally
+            CloseSQL_Connection(con)
         End Try
 
     End Sub
