@@ -142,7 +142,7 @@ Partial Module LT_Viewer
     ''' </summary>
     Public Sub GetOverTime(ByVal strInput As String)
         If Not ShowOverTime Then Exit Sub
-        GetTimeSpan(OverTime, "Start Loading main form")
+        GetTimeSpan(OverTime, strInput)
         OverTime = Now
     End Sub
 
@@ -415,9 +415,9 @@ Partial Module LT_Viewer
                 .Item("OriginEasting") = dblEasting
                 .Item("OriginNorthing") = dblNorthing
                 If strGeoDetics.Contains("None|None|") Then .Item("NorthRef") = 0
-                ' Both values come from module settings and are -1 until the project WITSML
+                ' The module-setting values are -1 until the project WITSML
                 ' settings have been set up.
-                .Item("NorthRef") = ProjectWITSMLNorthRef
+                If Not strGeoDetics.Contains("None|None|") Then .Item("NorthRef") = ProjectWITSMLNorthRef
                 .Item("LenUnit") = ProjectWITSMLUnit
             End With
             ' Only the first row is passed to the adapter, so other filled rows are never saved
