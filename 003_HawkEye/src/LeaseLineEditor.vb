@@ -287,7 +287,7 @@ Public Class LeaseLineEditor
                         ' X Point and Y Point are what the closed-line test, GetAllProperties and
                         ' the direction chains read, so grid edits are converted to them right
                         ' away, stored rounded to 2 decimals.
-                        NorthRefXY(False, CurProject.NorthRef, CurProject.OriginEasting, CurProject.OriginNorthing, .Cells("EASTING").Value, .Cells("NORTHING").Value, CurProject.Convergence, 0, 0, XFirstPoint, YFirstPoint)
+                        NorthRefXY(False, CurProject.NorthRef, CurProject.OriginEasting / Geo.InternalConversion, CurProject.OriginNorthing / Geo.InternalConversion, .Cells("EASTING").Value, .Cells("NORTHING").Value, CurProject.Convergence, 0, 0, XFirstPoint, YFirstPoint)
                     End With
                     With Grid.DataRows(intIndex)
                         .Cells("X Point").Value = Format(XFirstPoint, "0.00")
@@ -312,7 +312,7 @@ Public Class LeaseLineEditor
                         Grid.DataRows(intIndex).Cells("NORTHING").Value = CDbl(Format(.Grid_Northing_Y, "0.00"))
                     End With
                     With Grid.DataRows(intIndex)
-                        NorthRefXY(False, CurProject.NorthRef, CurProject.OriginEasting, CurProject.OriginNorthing, .Cells("EASTING").Value, .Cells("NORTHING").Value, CurProject.Convergence, 0, 0, XFirstPoint, YFirstPoint)
+                        NorthRefXY(False, CurProject.NorthRef, CurProject.OriginEasting / Geo.InternalConversion, CurProject.OriginNorthing / Geo.InternalConversion, .Cells("EASTING").Value, .Cells("NORTHING").Value, CurProject.Convergence, 0, 0, XFirstPoint, YFirstPoint)
                     End With
                     With Grid.DataRows(intIndex)
                         .Cells("X Point").Value = Format(XFirstPoint, "0.00")
@@ -529,12 +529,12 @@ Public Class LeaseLineEditor
                     ' skipped.
                     If sFields.GetUpperBound(0) >= 1 AndAlso IsNumeric(sFields(0)) AndAlso IsNumeric(sFields(1)) Then
                         Dim dr As System.Data.DataRow = Dt.NewRow
-                        'We use the first two fields to compare to the last two field values in other words
+                        'In the coordinate modes we use the first two fields to compare to the last two field values in other words
                         'we would skip over or ignore any record who's first two fields match the the last
                         'two field values.  That is instead of the first two fields you could have any two
                         'fields.
                         If intSequence > 0 Then
-                            If dbValue1 = CDbl(sFields(0)) And dbValue2 = CDbl(sFields(1)) Then
+                            If intFlag < 6 AndAlso dbValue1 = CDbl(sFields(0)) And dbValue2 = CDbl(sFields(1)) Then
                             Else
                                 needSave = True
                                 dbValue1 = CDbl(sFields(0))
@@ -1002,13 +1002,16 @@ Public Class LeaseLineEditor
                     ' The DELETE goes to the database directly, outside the adapter, so the table
                     ' is refilled afterwards.
                     Dim SqlConn As New SqlClient.SqlConnection(ConnectString)
-                    SqlConn.Open()
-                    Dim strSqlStatement As String = "DELETE FROM TARGPOLY WHERE [POLY ID] IN (" & strPolyID & ")"
-                    Dim SqlComm As New SqlClient.SqlCommand(strSqlStatement, SqlConn)
-                    SqlComm.ExecuteNonQuery()
-                    SqlComm.Dispose()
-                    SqlConn.Close()
-                    SqlConn.Dispose()
+                    Try
+                        SqlConn.Open()
+                        Dim strSqlStatement As String = "DELETE FROM TARGPOLY WHERE [POLY ID] IN (" & strPolyID & ")"
+                        Dim SqlComm As New SqlClient.SqlCommand(strSqlStatement, SqlConn)
+                        SqlComm.ExecuteNonQuery()
+                        SqlComm.Dispose()
+                    Finally
+                        SqlConn.Close()
+                        SqlConn.Dispose()
+                    End Try
                     TARGPOLYTableAdapter.Connection.ConnectionString = ConnectString
                     TARGPOLYTableAdapter.ClearBeforeFill = True
 
@@ -1256,6 +1259,7 @@ Public Class LeaseLineEditor
             End If
         End With
 
+        frmLas.Dispose()
         frmLas = Nothing
         objImporter = Nothing
         frmViewer = Nothing
