@@ -102,9 +102,9 @@ Partial Module NAV_Module
                 Dim SingleDistance3D As Double = (Math.Sqrt((Math.Abs(tempdepthtemp - tempdepth) ^ 2) + (Math.Abs(VSTemp - tempVS) ^ 2) + (Math.Abs(templateralMDTemp - templateralMD) ^ 2)))
                 If available3d Then
                     BuildDLS = Math.Sqrt((Math.Abs(globXTemp - DeltaTemplateral) ^ 2) + (Math.Abs(gloYTemp - DeltaVS) ^ 2) + (Math.Abs(depthTemp - DeltaTVD) ^ 2))
-                    ' The tangent row is measured from the plan station's own MD. The curved
-                    ' branch instead adds to the MD of the last row already in CustomProjCurve.
-                    CustomProjCurve.AddRow(MD + BuildDLS, Inc, Azm, 0, "", "", "")
+                    ' The tangent row, like the curved branch, adds to the MD of the last row
+                    ' already in CustomProjCurve.
+                    CustomProjCurve.AddRow(CustomProjCurve.XSurvey(CustomProjCurve.XSurvey.Count - 1).MD + BuildDLS, Inc, Azm, 0, "", "", "")
                 Else
 
                     Dim RMin As Double = GetRMinFromCoordinates(DeltaTemplateral, DeltaVS, DeltaTVD, Inc, Azm, globXTemp, gloYTemp, depthTemp)
@@ -125,7 +125,7 @@ Partial Module NAV_Module
                 End With
                 Xsurveycalculation(0, CustomProjCurve, count - 1, False, True)
 
-                CustomProjCurve.plotflag = False
+                CustomProjCurve.plotflag = True
                 CustomProjCurve.LineColor = -Color.Magenta.ToArgb
 
                 If UD = 0.01 AndAlso LR = 0 Then CustomProjCurve.plotflag = False
