@@ -84,7 +84,7 @@ Partial Module NAV_Module
 
                 LastSavedDepthForHistoryVirt = EndDepth
                 ' History ending above the last survey is neither used nor cleared here. It falls
-                ' through to the database rebuild, which inserts in front of it.
+                ' through to the database rebuild, which appends after it.
                 If EndDepth < LastSaveDepth Then
                 Else
 
@@ -248,6 +248,7 @@ Partial Module NAV_Module
                                     Dim last2 As Double = lstVirtPointsBeforeSurvey(k + 1).MD
                                     If lstVirtPointsBeforeSurvey(k).MD > lstVirtPointsBeforeSurvey(k + 1).MD Then
                                         revindex = k
+                                        count = 0
                                         For j As Integer = revindex - 1 To 0 Step -1
                                             If lstVirtPointsBeforeSurvey(j).MD > last2 Then
                                                 count += 1
@@ -361,13 +362,13 @@ Partial Module NAV_Module
                             Dim rev_index As Integer = 0
                             Dim j1 As Integer = 0
                             ' Same backwards-MD pruning as the chunk loop above, applied after the
-                            ' feed points were appended. j1 and rev_index are reset only after a
-                            ' removal.
+                            ' feed points were appended. j1 is reset at each backward step.
                             For k As Integer = lstVirtPointsAtDepth.Count - 2 To 1 Step -1
                                 Dim last1 As Double = lstVirtPointsAtDepth(k).MD
                                 Dim last2 As Double = lstVirtPointsAtDepth(k + 1).MD
                                 If lstVirtPointsAtDepth(k).MD > lstVirtPointsAtDepth(k + 1).MD Then
                                     rev_index = k
+                                    j1 = 0
                                     For j As Integer = rev_index - 1 To 0 Step -1
                                         If lstVirtPointsAtDepth(j).MD > last2 Then
                                             j1 += 1
@@ -456,9 +457,13 @@ Partial Module NAV_Module
                     lastdepth = QuickSurveyCalculator.HistoryVirtSurveys(QuickSurveyCalculator.HistoryVirtSurveys.Count - 1).MD
                 End If
 
-                ' Rebuilt points go in front of whatever the history already holds.
+                ' Rebuilt points go after a history that ends above them, otherwise in front of it.
                 ' GetDrillModeForVC then runs on the combined list.
-                QuickSurveyCalculator.HistoryVirtSurveys.InsertRange(0, lstVirtPoints)
+                If lastdepth < MDStart Then
+                    QuickSurveyCalculator.HistoryVirtSurveys.AddRange(lstVirtPoints)
+                Else
+                    QuickSurveyCalculator.HistoryVirtSurveys.InsertRange(0, lstVirtPoints)
+                End If
                 GetDrillModeForVC()
                 Dim kCount As Integer = QuickSurveyCalculator.HistoryVirtSurveys.Count
                 ' The work curve index is valid here, because the sentinel check on LastSaveDepth
