@@ -189,7 +189,7 @@ Partial Module NAV_Module
 
                         ' The interval analysed runs from the second-last real survey (First) to
                         ' the last one (Second).
-                        With GeneralModule.CurXSurveys(GeneralModule.indexWorkCurve).XSurvey(GeneralModule.CurXSurveys(GeneralModule.indexWorkCurve).XSurvey.Count - 2)
+                        With GeneralModule.CurXSurveys(GeneralModule.indexWorkCurve).XSurvey(Math.Max(GeneralModule.CurXSurveys(GeneralModule.indexWorkCurve).XSurvey.Count - 2, 0))
                             FirstMD = .MD
                             FirstInc = .Inc
                             FirstAzm = .Azm
@@ -481,6 +481,7 @@ Partial Module NAV_Module
                         Catch ex As Exception
                             LogException(ex)
                             If DebugMode Then MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "Readd data points to VirtualSurveys")
+                            Exit Sub
                         Finally
                             ' LoadedVirtualCurve is cleared whether the modeling succeeded or
                             ' threw.
