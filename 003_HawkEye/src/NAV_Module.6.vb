@@ -398,10 +398,10 @@ Partial Module NAV_Module
 
         Dim allDetails As String = ""
         Dim startTime As Date = Now
-        Dim showInterval As Boolean = True
+        Dim showInterval As Boolean = False
 
         Dim startTimeAll As Date = Now
-        Dim showTotal As Boolean = True
+        Dim showTotal As Boolean = False
 
         Dim arrByte As Byte() = WriteFastSerializer(DrillCurve, LT_Viewer.curJob.welluid, "Vcurve", "", True, False)
         If arrByte Is Nothing OrElse arrByte.GetUpperBound(0) < 0 Then
@@ -443,8 +443,8 @@ Partial Module NAV_Module
             rtConnection.Close()
             rtConnection = Nothing
 
-            ' showTotal is True here, so the timing summary is shown after every call,
-            ' including failed ones.
+            ' showTotal is False here, so the timing summary is not shown in normal
+            ' operation.
             If showTotal Then
                 Dim totalTime = Now - startTimeAll
                 MessageBox.Show(allDetails, "Total time: " & totalTime.TotalSeconds & " s.")
