@@ -324,7 +324,7 @@ Partial Module NAV_Module
 
                         If arrData.GetUpperBound(0) >= TS.DateTime AndAlso arrData.GetUpperBound(0) >= TS.HoleDepth Then
                             mdMax = GetUtcTime(arrData(TS.DateTime))
-                            bitDepthMax = arrData(TS.HoleDepth)
+                            bitDepthMax = If(String.IsNullOrEmpty(arrData(TS.HoleDepth)), 0, arrData(TS.HoleDepth))
                             Exit For
                         End If
                     Next
@@ -394,13 +394,13 @@ Partial Module NAV_Module
                             ''fix for datatype cast of gh file: 7/13/15
                             arr(TS.DateTime) = strDT
 
-                            tmpCurHoleDepth = arr(TS.HoleDepth)
+                            If Not String.IsNullOrEmpty(arr(TS.HoleDepth)) Then tmpCurHoleDepth = arr(TS.HoleDepth)
                             If TS.BitDepth > 0 Then tmpCurBitDepth = arr(TS.BitDepth)
 
                             ' A row counts as sliding only when hole depth and bit depth agree
                             ' within 0.01. When TS.BitDepth is not above 0, bit depth stays at
                             ' -9999.95, so no row is treated as sliding.
-                            blnIsSlide = IIf(Math.Abs(tmpCurHoleDepth - tmpCurBitDepth) < 0.01, True, False)
+                            blnIsSlide = IIf(tmpCurHoleDepth <> -9999.95 AndAlso Math.Abs(tmpCurHoleDepth - tmpCurBitDepth) < 0.01, True, False)
 
                             If alsNavSurveyAnalysis.Count > 1 Then
                                 ' This can only run after a segment has been found, because
@@ -595,6 +595,7 @@ Partial Module NAV_Module
             End If
             GetMDonPlanFromTargetCurve = mdToTarget
         Catch ex As Exception
+            GetMDonPlanFromTargetCurve = -9999.95
             LogException(ex, "", "")
         End Try
     End Function
