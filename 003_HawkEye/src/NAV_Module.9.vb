@@ -257,7 +257,7 @@ Partial Module NAV_Module
             Dim KPIDataPath As String = ApplicationPath & "\KPIData\" & curJob.wellname & "\"
             If Not Directory.Exists(KPIDataPath) Then Directory.CreateDirectory(KPIDataPath)
 
-            Dim InputFileName As String = FeedDataForKPI(CurSlideDate)
+            Dim InputFileName As String = FeedDataForKPI(CurSlideDate, ReGenerateFile)
             Dim OutPutSVGTFFileName As String = SVGTFFileName(CurSlideDate)
             Dim jsonStr As String = ""
 
@@ -503,7 +503,7 @@ Partial Module NAV_Module
                                     strline = sr.ReadLine
                                     NdxSelected += 1
                                 Loop
-                                If String.IsNullOrEmpty(strline) Then sw.WriteLine(strline)
+                                If Not String.IsNullOrEmpty(strline) Then sw.WriteLine(strline)
                                 Do Until NdxSelected = SelectedSlide.Endndx
                                     strline = sr.ReadLine
                                     Dim StrSplit As String() = strline.Split(CChar(","))
