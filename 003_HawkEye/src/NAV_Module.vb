@@ -27,7 +27,7 @@ Partial Module NAV_Module
 
         Try
             frm3D.OnOffCommentsBoxes(True)
-            If IsNumeric(frm3D.txtMYInput.Text) = True Then
+            If IsNumeric(If(WorkingOnDDProjection = True AndAlso FormName <> "FORM3D", frmDDProjection.txtMYInput.Text, frm3D.txtMYInput.Text)) = True Then
                 If IsRSS = False Then
                     ' FormName picks the source. "FORM3D" copies frm3D into frmDDProjection, and
                     ' any other value copies the other way. The copy happens before validation, so
