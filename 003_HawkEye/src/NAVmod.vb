@@ -43,9 +43,9 @@ Module NAVmod
             ' value is the second space-separated token of its field.
             stArray(0) = stArray(0).Replace("ft", "")
             Survey.MD = stArray(0)
-            Dim IncString = stArray(1).Split(" ")
+            Dim IncString = stArray(1).Trim().Split(" ")
             Survey.Inc = IncString(1)
-            Dim AzmString = stArray(2).Split(" ")
+            Dim AzmString = stArray(2).Trim().Split(" ")
             Survey.Azm = AzmString(1)
             Return Survey
 
@@ -84,6 +84,7 @@ Module NAVmod
                     LTCasing.Weight = LT_Viewer.frm3D.DataSet_Target.tbljobcasing.Rows(i).Item("WEight")
                     LTCasing.TopDepth = LT_Viewer.frm3D.DataSet_Target.tbljobcasing.Rows(i).Item("Top Depth")
                     LTCasing.SetDepth = LT_Viewer.frm3D.DataSet_Target.tbljobcasing.Rows(i).Item("Set Depth")
+                    Mycasing(i) = LTCasing
 
                 Next
             End If
