@@ -62,6 +62,7 @@ Public Class NavBackboneProperties
             Return _UseNudgeFlag
         End Get
         Set(value As Boolean)
+            NotifyPropertyChanging()
             _UseNudgeFlag = value
             NotifyPropertyChanged()
         End Set
@@ -71,6 +72,7 @@ Public Class NavBackboneProperties
             Return _BackBoneDLS
         End Get
         Set(value As Double)
+            NotifyPropertyChanging()
             _BackBoneDLS = value
             NotifyPropertyChanged()
         End Set
@@ -80,6 +82,7 @@ Public Class NavBackboneProperties
             Return _NudgeType
         End Get
         Set(value As NudgeTypes)
+            NotifyPropertyChanging()
             _NudgeType = value
             NotifyPropertyChanged()
         End Set
@@ -98,6 +101,7 @@ Public Class NavBackboneProperties
             Return _NudgeDLS
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _NudgeDLS = value
             NotifyPropertyChanged()
         End Set
@@ -107,6 +111,7 @@ Public Class NavBackboneProperties
             Return _NudgeMD
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _NudgeMD = value
             NotifyPropertyChanged()
         End Set
@@ -116,6 +121,7 @@ Public Class NavBackboneProperties
             Return _NudgeTFO
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _NudgeTFO = value
             NotifyPropertyChanged()
         End Set
@@ -126,6 +132,7 @@ Public Class NavBackboneProperties
             Return _NudgeInc
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _NudgeInc = value
             NotifyPropertyChanged()
         End Set
@@ -135,6 +142,7 @@ Public Class NavBackboneProperties
             Return _NudgeAzm
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _NudgeAzm = value
             NotifyPropertyChanged()
         End Set
@@ -144,6 +152,7 @@ Public Class NavBackboneProperties
             Return _PreHold
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _PreHold = value
             NotifyPropertyChanged()
         End Set
@@ -153,6 +162,7 @@ Public Class NavBackboneProperties
             Return _DLS1
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _DLS1 = value
             NotifyPropertyChanged()
         End Set
@@ -162,6 +172,7 @@ Public Class NavBackboneProperties
             Return _Tangent
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _Tangent = value
             NotifyPropertyChanged()
         End Set
@@ -172,6 +183,7 @@ Public Class NavBackboneProperties
             Return _DLS2
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _DLS2 = value
             NotifyPropertyChanged()
         End Set
@@ -181,6 +193,7 @@ Public Class NavBackboneProperties
             Return _Target1
         End Get
         Set(value As String)
+            NotifyPropertyChanging()
             _Target1 = value
             NotifyPropertyChanged()
         End Set
@@ -191,6 +204,7 @@ Public Class NavBackboneProperties
             Return _Target2
         End Get
         Set(value As String)
+            NotifyPropertyChanging()
             _Target2 = value
             NotifyPropertyChanged()
         End Set
@@ -201,6 +215,7 @@ Public Class NavBackboneProperties
             Return _SecondTargetAlignFlag
         End Get
         Set(value As Boolean)
+            NotifyPropertyChanging()
             _SecondTargetAlignFlag = value
             NotifyPropertyChanged()
         End Set
@@ -211,6 +226,7 @@ Public Class NavBackboneProperties
             Return _DLS1eqDLS2
         End Get
         Set(value As Boolean)
+            NotifyPropertyChanging()
             _DLS1eqDLS2 = value
             NotifyPropertyChanged()
         End Set
@@ -221,6 +237,7 @@ Public Class NavBackboneProperties
             Return _ExtensionHold
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _ExtensionHold = value
             NotifyPropertyChanged()
         End Set
@@ -231,6 +248,7 @@ Public Class NavBackboneProperties
             Return _FirstTargetUP
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _FirstTargetUP = value
             NotifyPropertyChanged()
         End Set
@@ -245,6 +263,7 @@ Public Class NavBackboneProperties
             Return _SecondTargetUP
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _SecondTargetUP = value
             NotifyPropertyChanged()
         End Set
@@ -255,6 +274,7 @@ Public Class NavBackboneProperties
             Return _FirstTargetRight
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _FirstTargetRight = value
             NotifyPropertyChanged()
         End Set
@@ -265,6 +285,7 @@ Public Class NavBackboneProperties
             Return _SecondTargetRight
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _SecondTargetRight = value
             NotifyPropertyChanged()
         End Set
@@ -274,6 +295,7 @@ Public Class NavBackboneProperties
             Return _FirstTargAZM
         End Get
         Set(value As Double)
+            NotifyPropertyChanging()
             _FirstTargAZM = value
             NotifyPropertyChanged()
         End Set
@@ -284,6 +306,7 @@ Public Class NavBackboneProperties
             Return _FirstTargINC
         End Get
         Set(value As Double)
+            NotifyPropertyChanging()
             _FirstTargINC = value
             NotifyPropertyChanged()
         End Set
@@ -294,6 +317,7 @@ Public Class NavBackboneProperties
             Return _AutoCalculate
         End Get
         Set(value As Boolean)
+            NotifyPropertyChanging()
             _AutoCalculate = value
             NotifyPropertyChanged()
         End Set
@@ -304,6 +328,7 @@ Public Class NavBackboneProperties
             Return _SideTrackMD
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _SideTrackMD = value
             NotifyPropertyChanged()
         End Set
@@ -314,6 +339,7 @@ Public Class NavBackboneProperties
             Return _PostHold
         End Get
         Set(value As Single)
+            NotifyPropertyChanging()
             _PostHold = value
             NotifyPropertyChanged()
         End Set
@@ -324,6 +350,7 @@ Public Class NavBackboneProperties
             Return _TieInFlag
         End Get
         Set(value As TieType)
+            NotifyPropertyChanging()
             _TieInFlag = value
             NotifyPropertyChanged()
         End Set
@@ -348,6 +375,7 @@ Public Class NavBackboneProperties
             Return _Target1Coords
         End Get
         Set(value As NAVTarget1)
+            NotifyPropertyChanging()
             _Target1Coords = value
             NotifyPropertyChanged()
         End Set
@@ -358,6 +386,7 @@ Public Class NavBackboneProperties
             Return _Target2Coords
         End Get
         Set(value As NAVTarget2)
+            NotifyPropertyChanging()
             _Target2Coords = value
             NotifyPropertyChanged()
         End Set
@@ -370,6 +399,7 @@ Public Class NavBackboneProperties
             Return _StartCoords
         End Get
         Set(value As NavCoordinates)
+            NotifyPropertyChanging()
             _StartCoords = value
             NotifyPropertyChanged()
         End Set
