@@ -233,7 +233,11 @@ Public Class ProjectWizard
             Me.Close()
         Catch ex As Exception
             LogException(ex, "", "")
-            If DebugMode = True Then MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "btnOK_Click")
+            If DebugMode = True Then
+                MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "btnOK_Click")
+            Else
+                MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End If
         End Try
     End Sub
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
