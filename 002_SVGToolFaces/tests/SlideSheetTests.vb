@@ -47,6 +47,8 @@ Public Class SlideSheetTests
         Assert.Equal(100 * (3 * Math.Cos(10 * Math.PI / 180) + 1) / 4, first.TFBE, 6)
         Assert.Equal(15.0, first.WOB, 4)
         Assert.Equal(20.0, slides(0).WOB, 4)
+        ' the log's FLOWRATE column is the flow rate of rotate and slide intervals alike
+        Assert.Equal({500.0F, 500.0F}, {slides(0).FlowRate, first.FlowRate})
 
         Assert.Equal(clsSlideData.TFType.MagneticTF, slides(3).TypeTF)
         Assert.Equal(90.0, slides(3).AVGTFO, 6)
@@ -56,7 +58,11 @@ Public Class SlideSheetTests
     Public Sub ParseWithoutADrillModeColumnGivesNothing()
         Dim log = SlideLog()
         log(0) = log(0).Replace("DRILL MODE", "MODE")
-        Assert.Null(New SVGToolFaces().ParseTfEDRdATA(log))
+        Dim svg As New SVGToolFaces()
+        Assert.Null(svg.ParseTfEDRdATA(log))
+        Assert.Null(svg.SLideSurvs)
+        ' the next log parsed by the same instance still gives its intervals
+        Assert.Equal(5, svg.ParseTfEDRdATA(SlideLog()).Count)
     End Sub
 
     <Fact>
