@@ -393,6 +393,19 @@ Public Class CurveJobTests
                 f.mnuWorkCasing.PerformClick()
             End Using
             Assert.Equal({"CSG., 20 @ " & Format(CDbl(cs(0)("Top Depth")), "0.00")}, f.TChartVSP.Chart.Tools.OfType(Of Steema.TeeChart.Tools.Annotation).Select(Function(a) a.Text).Where(Function(t) t.StartsWith("CSG.")))
+            ' A casing added again, then the first row picked with the keyboard and Delete pressed: the first casing goes.
+            indexCurrentCurve = "3"
+            Using New Answering(p).Answer(Of Casing)(
+                      Sub(c)
+                          c.btnAddLayer.PerformClick()
+                          Dim v As DataGridView = c.GridWellData.Controls.OfType(Of DataGridView).Single
+                          v.CurrentCell = v.Rows(0).Cells.Cast(Of DataGridViewCell).First(Function(x) x.Visible)
+                          GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(v, {New KeyEventArgs(Keys.Delete)})
+                          c.btnOK.PerformClick()
+                      End Sub)
+                f.mnuWorkCasing.PerformClick()
+            End Using
+            Assert.Equal({CDbl(cs(0)("Set Depth"))}, Rows("SELECT [Top Depth] FROM tblWellPathCasing WHERE Well_ID = 3").Select(Function(r) CDbl(r(0))))
         End Using
     End Sub
 
