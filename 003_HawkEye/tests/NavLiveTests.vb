@@ -351,6 +351,11 @@ Public Class NavLiveTests
 
                 Drill(j, 51, 61, True)
                 Assert.Equal({"Rotate", "2100", ""}, {f.DCurActivity.Text, f.DCurEndMD.Text, f.DNextEndMD.Text})
+                ' A slide approved as the next set point: its activity picked again shows its own target tool face.
+                f.cmbActNextInput.Text = "Slide" : f.txtStartMDNextInput.Text = "2100" : f.txtEndMDNextInput.Text = "2150" : f.txtTargetTFNextInput.Text = "90"
+                RTJobFixture.Click(f.btnAcceptNextSP)
+                f.cmbActNextInput.Text = "Rotate" : f.cmbActNextInput.Text = "Slide"
+                Assert.Equal("90.0", f.txtTargetTFNextInput.Text)
             Finally
                 Reset()
             End Try
