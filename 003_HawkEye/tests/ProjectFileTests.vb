@@ -533,6 +533,8 @@ Public Class ProjectFileTests
             p.Form.NormalTreeviewFont = p.Form.SmartTreeView1.Font : p.Form.BoldTreeviewFont = New Drawing.Font(p.Form.SmartTreeView1.Font, Drawing.FontStyle.Bold)     ' as the start sets them
             p.Form.OpenHawkEyeFile(alpha)
             Expand(Find(p, "Pad B", "STR"))
+            ' Opening Pad B leaves its reference among its own slots, not the project's last drilling site on another structure.
+            Assert.Equal({"0"}, Column(alpha, "SELECT COUNT(*) FROM Struct s JOIN Slots l ON l.Slot_ID = s.Slot_Reference WHERE s.Structure_Name = 'Pad B' AND l.Struct_ID <> s.Struct_ID"))
             Menu(p, Find(p, "Default Slot", "SLO"), "mnuSetReferenceSlot")
             Assert.Equal({"Default Slot"}, All(p.Root).Where(Function(n) CStr(n.Tag).StartsWith("SLO") AndAlso n.Font IsNot Nothing AndAlso n.Font.Bold).Select(Function(n) n.Text).ToArray)
             Menu(p, Find(p, "Pad B", "STR"), "mnuRemoveStructure")
