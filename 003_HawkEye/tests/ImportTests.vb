@@ -166,12 +166,12 @@ Public Class ImportTests
     ''' File > Open Compass DB on the open file: the transfer file picked in the file dialog, filtered around well W1 (W2 within
     ''' the distance given), W1 the referenced well.
     ''' </summary>
-    Friend Shared Sub ImportTransferFile(ByVal p As TestProject)
+    Friend Shared Sub ImportTransferFile(ByVal p As TestProject, Optional ByVal Text As String = Nothing)
         Dim utm As String = Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
         Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = Path.Combine(p.Folder, "UTM_HAWKEYE.mdf")
         If Not File.Exists(Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath) Then File.Copy(Path.Combine(GeneralModule.ApplicationPath, "InstallFiles", "UTM_HAWKEYE.mdf"), Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath)
         Dim edm As String = Path.Combine(p.Folder, "Gulf.edm.xml")
-        File.WriteAllText(edm, TransferFile)
+        File.WriteAllText(edm, If(Text, TransferFile))
         Try
             WithDialogs(p, Function(f)
                                If TypeOf f Is frmFilterCompass Then
@@ -236,6 +236,11 @@ Public Class ImportTests
             TargetPlanTests.RightClick(p, p.Form.chkBoxTargets(Enumerable.Range(1, p.Form.XTARGETS.Count).Single(Function(i) p.Form.XTARGETS(i).TargetInfo.NAME = "Frio Top")))
             p.Form.mnuAdjustTarget.PerformClick()
             Assert.Equal("Frio Top", p.Form.tbtTargetName.Text)
+            ' Overwriting the site from an older file whose reference system can't be found keeps the site's slots.
+            p.Answer = "Yes"
+            ImportTransferFile(p, TransferFile.Replace("""5000""", """2003.21""").Replace("WGS84-UTM-15N", "NONE"))
+            Assert.Equal({"Import Transfer File", "HawkEye"}, p.Shown)   ' the overwrite question, then the failure
+            Assert.Equal(2, Rows("Slots").Count(Function(r) r("Struct_ID").Equals(struct("Struct_ID"))))
         End Using
     End Sub
 
