@@ -55,7 +55,7 @@ Public Class GridTests
         End Using
     End Sub
 
-    ''' <summary>An MD outside its neighbours' and an Inc over 180 are refused with the row's error, the edit kept open and the curve unchanged.</summary>
+    ''' <summary>An MD outside its neighbours' and an Inc over 180 are refused with the row's error, the edit kept open and the curve unchanged; an MD corrected in that open edit is taken.</summary>
     <Fact>
     Public Sub OutOfRangeEditsAreRefused()
         Dim v As DataGridView = Nothing
@@ -68,6 +68,10 @@ Public Class GridTests
             Assert.Equal(1000, CurXSurveys("1").XSurvey(1).MD)
             Assert.Equal(0, CurXSurveys("1").XSurvey(1).Inc)
             Assert.False(CurXSurveys("1").IsModified)
+            v.CancelEdit() : v.EndEdit()
+            Assert.False(Edit(v, 1, "MD", "2500"))
+            v.EditingControl.Text = "1500" : Assert.True(v.EndEdit())   ' corrected in the editor the refusal left open
+            Assert.Equal(1500, CurXSurveys("1").XSurvey(1).TVD, 2)
         End Using
     End Sub
 
