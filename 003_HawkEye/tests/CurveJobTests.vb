@@ -115,6 +115,31 @@ Public Class CurveJobTests
     End Sub
 
     ''' <summary>
+    ''' Job 43 on rows apart: in well A's grid, after a survey added at the end, a station inserted between azimuths 350 and 10
+    ''' points north, halfway between them; the first and third rows picked and deleted together leave the second first, tied on
+    ''' where it stood.
+    ''' </summary>
+    <Fact>
+    Public Sub SurveyGridRowsAcrossNorthAndPickedApart()
+        Using p As New TestProject
+            Dim f As Form3D = p.Form
+            f.OpenHawkEyeFile(OpenWithTwoWells(p))
+            f.FormatGrid(True, "")
+            CurContextCurve = 3 : f.mnuWorkSet.PerformClick()
+            f.radProposalCurve.Checked = True : f.radWorkCurve.Checked = True
+            Dim v As DataGridView = f.GridWellData.Controls.OfType(Of DataGridView).First(Function(g) g.DataSource Is CurXSurveys("3").XSurvey)
+            v.CreateControl() : v.Dock = DockStyle.None : v.Size = New Drawing.Size(900, 400)
+            CurXSurveys("3").XSurvey(2).Azm = 350 : CurXSurveys("3").XSurvey(3).Azm = 10
+            f.AddSurvey.PerformClick()
+            RightClickRow(v, 3) : f.InsertSurvey.PerformClick()
+            Assert.Equal({350.0, 0, 10}, CurXSurveys("3").XSurvey.Skip(2).Take(3).Select(Function(s) s.Azm))
+            v.ClearSelection() : v.Rows(0).Selected = True : v.Rows(2).Selected = True
+            RightClickRow(v, 2) : f.DeleteSurvey.PerformClick()
+            Assert.Equal({500.0, 500.0, 1150.0}, {CurXSurveys("3").XSurvey(0).MD, Math.Round(CurXSurveys("3").XSurvey(0).TVD, 2), CurXSurveys("3").XSurvey(1).MD})
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' While it lives, answers the modal windows that open next in place of the fixture's closer: each window of the type of
     ''' the next step with that step (its fields filled, a button clicked; a step may open the next window itself), any other
     ''' closed, its caption kept in Others.
