@@ -164,9 +164,9 @@ Public Class ImportTests
 
     ''' <summary>
     ''' File > Open Compass DB on the open file: the transfer file picked in the file dialog, filtered around well W1 (W2 within
-    ''' the distance given), W1 the referenced well.
+    ''' the distance given), W1 the referenced well (W2 with Ref 1).
     ''' </summary>
-    Friend Shared Sub ImportTransferFile(ByVal p As TestProject, Optional ByVal Text As String = Nothing)
+    Friend Shared Sub ImportTransferFile(ByVal p As TestProject, Optional ByVal Text As String = Nothing, Optional ByVal Ref As Integer = 0)
         Dim utm As String = Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
         Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = Path.Combine(p.Folder, "UTM_HAWKEYE.mdf")
         If Not File.Exists(Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath) Then File.Copy(Path.Combine(GeneralModule.ApplicationPath, "InstallFiles", "UTM_HAWKEYE.mdf"), Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath)
@@ -178,7 +178,7 @@ Public Class ImportTests
                                    CType(f, frmFilterCompass).cmbMaxDist.Text = "1000" : CType(f, frmFilterCompass).txtSP.Text = "0"
                                    CType(f, frmFilterCompass).btnOK.PerformClick()
                                ElseIf f.Text = "Select the referenced well" Then
-                                   Parts(f).OfType(Of ListBox).Single.SelectedIndex = 0
+                                   Parts(f).OfType(Of ListBox).Single.SelectedIndex = Ref
                                    f.AcceptButton.PerformClick()
                                Else
                                    Return FileDialog(f, "Import COMPASS Transfer File", edm)
@@ -196,7 +196,7 @@ Public Class ImportTests
     ''' distance given), written as a field and project with the site's structure, a slot a well with its curve of three
     ''' stations, W1's casings chained in depth order and its formations; the project then opens with those curves, each tied
     ''' on at the file's offsets from its slot on the project's grid north, and W1's target in the ribbon's first target list.
-    ''' The same file imported again takes that project, structure, slots and wells over and refills them.
+    ''' The same file imported again takes that project, structure, slots and wells over and refills them; imported on W2, it keeps the site's target.
     ''' </summary>
     <Fact>
     Public Sub CompassTransferFileImportsWellsCasingsAndFormations()
@@ -241,6 +241,9 @@ Public Class ImportTests
             ImportTransferFile(p, TransferFile.Replace("""5000""", """2003.21""").Replace("WGS84-UTM-15N", "NONE"))
             Assert.Equal({"Import Transfer File", "HawkEye"}, p.Shown)   ' the overwrite question, then the failure
             Assert.Equal(2, Rows("Slots").Count(Function(r) r("Struct_ID").Equals(struct("Struct_ID"))))
+            ' Imported again on W2, which no target is linked to, the site's target is kept.
+            ImportTransferFile(p, Ref:=1)
+            Assert.Contains(Rows("TARGETS"), Function(r) CStr(r("NAME")) = "Frio Top")
         End Using
     End Sub
 
