@@ -112,19 +112,21 @@ Partial Module LT_Viewer
         End Try
     End Sub
 
-    ''' <summary>Adds the pasted slot to colWells, as AddWorkingWellToColWells does for the working well.</summary>
+    ''' <summary>Adds each pasted slot (SlotID holds their IDs, split by "|") to colWells, as AddWorkingWellToColWells does for the working well.</summary>
     Public Sub UpdateColWellsAfterPasting(ByVal SlotID As String, ByVal WellID As String, ByVal LeaseLineID As String, ByVal HardLineID As String, ByVal TVDSSID As String)
-        If Not IsNumeric(SlotID) Then Exit Sub
+        If Not IsNumeric(SlotID.Split("|"c)(0)) Then Exit Sub
         Call frm3D.StructTableAdapter.Fill(frm3D.DataSet_Target.Struct)
         Call frm3D.SlotsTableAdapter.Fill(frm3D.DataSet_Target.Slots)
-        Dim slotRow As System.Data.DataRow = frm3D.DataSet_Target.Slots.FindBySLOT_ID(CInt(SlotID))
-        If slotRow Is Nothing Then Exit Sub
-        Dim structRow As System.Data.DataRow = frm3D.DataSet_Target.Struct.FindByStruct_ID(slotRow.Item("Struct_ID"))
-        If structRow Is Nothing Then Exit Sub
-        Dim Elev As Double = If(IsDBNull(slotRow.Item("dbl1")), structRow.Item("Elevation"), slotRow.Item("dbl1"))
-        With slotRow
-            colWells.Add(.Item("Slot_ID"), .Item("struct_id"), If(IsDBNull(.Item("welluid")), "", .Item("welluid")), .Item("Slot_Name"), Nothing, True, True, Elev, .Item("easting"), .Item("northing"), "", "")
-        End With
+        For Each ID As String In SlotID.Split("|"c)
+            Dim slotRow As System.Data.DataRow = frm3D.DataSet_Target.Slots.FindBySLOT_ID(CInt(ID))
+            If slotRow Is Nothing Then Continue For
+            Dim structRow As System.Data.DataRow = frm3D.DataSet_Target.Struct.FindByStruct_ID(slotRow.Item("Struct_ID"))
+            If structRow Is Nothing Then Continue For
+            Dim Elev As Double = If(IsDBNull(slotRow.Item("dbl1")), structRow.Item("Elevation"), slotRow.Item("dbl1"))
+            With slotRow
+                colWells.Add(.Item("Slot_ID"), .Item("struct_id"), If(IsDBNull(.Item("welluid")), "", .Item("welluid")), .Item("Slot_Name"), Nothing, True, True, Elev, .Item("easting"), .Item("northing"), "", "")
+            End With
+        Next
     End Sub
 
     ''' <summary>Saves the tables the paste changed to the remote server and logs each change.</summary>
