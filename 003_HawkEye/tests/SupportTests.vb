@@ -129,6 +129,7 @@ Public Class SupportTests
         Next
         Assert.Equal({"Box"}, TypeCommands(frm, "TARGET"))
         Assert.Equal({"Typed", "Box"}, TypeCommands(frm, "", "T1:Typed,100,200,5000", "TARGET"))
+        Assert.Equal({"Box"}, TypeCommands(frm, "", "note", "TARGET"))
         Assert.Equal({"Far"}, TypeCommands(frm, "", "OPTION:SLOT", "TARGET"))
         Assert.Equal({"Top sand"}, TypeCommands(frm, "", "TARGETPLANE"))
     End Sub
