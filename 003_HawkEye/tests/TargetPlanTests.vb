@@ -81,7 +81,8 @@ Partial Public Class TargetPlanTests
     End Function
 
     ''' <summary>
-    ''' The lease line editor: a lease line added from the ribbon opens in it with its default segment; four corners
+    ''' The lease line editor: a lease line added from the ribbon opens in it with its default segment; three legs pasted
+    ''' as direction and distance give three points; four corners
     ''' copied as east-north offsets are pasted over it, the line is closed and updated. Reopened, the file holds the
     ''' closed outline, its last point back on the first.
     ''' </summary>
@@ -92,6 +93,10 @@ Partial Public Class TargetPlanTests
             Dim ed As LeaseLineEditor = AddLeaseLine(p, "North lease")
             Assert.Equal("Lease Line Editor", ed.Text)
             Assert.Equal(2, ed.Grid.DataRows.Count)
+            ' Two equal direction-distance legs in a row are two legs, not one repeated.
+            Clipboard.SetText(String.Join(vbCr, "0" & vbTab & "500", "90" & vbTab & "1000", "90" & vbTab & "1000"))
+            Click(ed.PasteByDirDist)
+            Assert.Equal(3, ed.Grid.DataRows.Count)
             Clipboard.SetText(String.Join(vbCr, "-500" & vbTab & "-500", "1500" & vbTab & "-500", "1500" & vbTab & "1500", "-500" & vbTab & "1500"))
             Click(ed.PasteByEW_NS)
             ed.chkClosedLine.Checked = True
