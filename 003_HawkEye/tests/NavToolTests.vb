@@ -178,6 +178,7 @@ Public Class NavToolTests
                 f.ShootDrillCurve()
                 EndsOnTarget(DrillCurve)
                 RTJobFixture.ClickPlaced(f.bntSaveVCBCDDCurves)
+                Assert.DoesNotContain(j.Shown, Function(m) m.StartsWith("Total time"))
                 Assert.Equal(DrillCurve.XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD), ReadNAVDrillCurve().XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD))
                 ' With no yield approved, the yield in force is the motor's least, 0.5°/100 ft, which can't end on the target: Create's
                 ' drill curve turns toward it, within half a turn, to where it comes nearest it (square to the curve, nearer than its start).
