@@ -441,4 +441,25 @@ Public Class NavLiveTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The collector's save of the virtual curve's points where the server holds no row for the interval of the last
+    ''' point: that row gets the points of its interval only, not the whole curve.
+    ''' </summary>
+    <Fact>
+    Public Sub CollectorSavesOnlyTheLastPointsInterval()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Try
+                j.SignIn("dd1", "secret")
+                Assert.True(j.Load())
+                QuickSurveyCalculator.HistoryVirtSurveys = {5950.0, 5990.0, 6010.0, 6030.0}.Select(Function(md) New clsQuickSurvey With {.MD = md}).ToList
+                ReadOPCData = True : LT_Viewer.IamCollecter = True
+                LT_Viewer.OnTimerOPCServerThread(Nothing, Nothing)
+                Assert.Equal({6010.0, 6030.0}, LT_Viewer.GetDataPointsFromDB(indexWorkCurve & "_" & LT_Viewer.curJob.timeloguid, 6030, DepthInterval_NavDataPoints).Select(Function(q) q.MD))
+            Finally
+                ReadOPCData = False : LT_Viewer.IamCollecter = False
+                Reset()
+            End Try
+        End Using
+    End Sub
+
 End Class

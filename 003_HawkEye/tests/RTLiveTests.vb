@@ -364,4 +364,29 @@ Public Class RTLiveTests
             Next
         End Using
     End Sub
+    ''' <summary>
+    ''' Edits another machine logged on the server, more than the 1001 the read first makes room for: the loop's read
+    ''' of the changes takes them all.
+    ''' </summary>
+    <Fact>
+    Public Sub ChangesOfAnotherMachineAreReadAllAtOnce()
+        Using j As New RTJobFixture
+            Try
+                LoadJob(j)
+                Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("INSERT INTO ChangesLog (ID, TableChange, TimeChange, ObjectID, MachineChange, CodeChange) VALUES (@ID, 'targets', @Time, @N, 'OTHER', 1)", con)
+                    con.Open()
+                    cmd.Parameters.AddWithValue("@ID", LT_Viewer.curJob.pdtID) : cmd.Parameters.AddWithValue("@Time", Date.UtcNow) : cmd.Parameters.AddWithValue("@N", "")
+                    For n As Integer = 0 To 1001
+                        cmd.Parameters("@N").Value = CStr(n)
+                        cmd.ExecuteNonQuery()
+                    Next
+                End Using
+                Assert.NotEqual(DefaultDate, LT_Viewer.RT_ReadChanges(Date.UtcNow.AddDays(-2), Date.UtcNow))
+                Assert.Equal(1001, LT_Viewer.arrRTChanges.GetUpperBound(1))
+            Finally
+                LT_Viewer.HaveRTChanges = False
+            End Try
+        End Using
+    End Sub
+
 End Class
