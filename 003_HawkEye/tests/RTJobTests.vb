@@ -133,7 +133,7 @@ Public Class RTJobTests
     ''' <summary>
     ''' Job 63: the loaded job's target moved (its Easting typed in the Target List, its depth) and Save Data reach the
     ''' job's store (under the target's uid) and its server (the job's tables and its message), the scene's targets
-    ''' still on the refilled table; the job then loads from the server's message with the store out of reach.
+    ''' still on the refilled table; Tar Delete, saving on the server at once, takes the target out of the store; the job then loads from the server's message with the store out of reach.
     ''' </summary>
     <Fact>
     Public Sub SavedEditsReachTheStoreAndTheServer()
@@ -161,6 +161,9 @@ Public Class RTJobTests
             Dim saved As String = Rows(RTConnect, "SELECT BigStr FROM JobData").Single
             Assert.StartsWith("<![CDATA[", saved)
             Assert.Single(Rows(RTConnect, "SELECT ID FROM TablesTrack WHERE targets IS NOT NULL AND survinfo IS NOT NULL"))
+            LT_Viewer.SaveManuallyOnServer = False : IndTarget = 1 : j.Answer = "Yes"      ' Tar Delete of its menu, saved to the store at once
+            j.Form.mnuTarDelete.PerformClick()
+            Assert.False(File.Exists(Path.Combine(j.Folder, "witsml", "target", "W-RT1", "B-RT1", "TG-1.xml")))
 
             j.Store.Close()
             j.Restart()
