@@ -80,6 +80,9 @@ Public Class NavToolTests
             f.CheckConfirmationFromDriller(1)
             Assert.Equal("Acknowledged", f.txtDrillerACK.Text)
             Assert.Equal({"1|1|dd1|dd1"}, Rows("SELECT SmallInt1, Acknowledge, DDAcct, DrillerAcct FROM NavSetPts"))
+            f.txtSPM1Input.Text = "" : f.txtSPM2Input.Text = "80"   ' a new set point on pump 2 alone
+            RTJobFixture.ClickPlaced(f.btnAcceptCurSP)
+            Assert.Equal({"0", "80"}, {f.txtSPM1Driller.Text, f.txtSPM2Driller.Text})
         End Using
     End Sub
 
