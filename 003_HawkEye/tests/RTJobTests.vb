@@ -154,7 +154,9 @@ Public Class RTJobTests
                 RTJobFixture.ClickPlaced(j.Form.rbTargetList_2)
             End Using
             j.Form.XTARGETS(1).TargetInfo.TVD = 5100
+            Rows(ConnectString, "UPDATE tblWellPathCasing SET Size = ''")    ' a casing of no size: the store's casing is sent again
             RTJobFixture.Click(j.Form.mnuSaveData)
+            Assert.True(File.Exists(Path.Combine(j.Folder, "witsml", "wbGeometry", "W-RT1", "B-RT1", "Casing.xml")))
             Assert.Equal(420.0, j.Form.XTARGETS(1).TargetInfo.Easting)
             Dim stored = XElement.Load(Path.Combine(j.Folder, "witsml", "target", "W-RT1", "B-RT1", "TG-1.xml"))
             Assert.Equal({"420", "5100"}, {"dispEwCenter", "tvd"}.Select(Function(n) stored.Elements.First(Function(e) e.Name.LocalName = n).Value))
