@@ -164,21 +164,21 @@ Public Class ImportTests
 
     ''' <summary>
     ''' File > Open Compass DB on the open file: the transfer file picked in the file dialog, filtered around well W1 (W2 within
-    ''' the distance given), W1 the referenced well.
+    ''' the distance given), W1 the referenced well (W2 with Ref 1).
     ''' </summary>
-    Friend Shared Sub ImportTransferFile(ByVal p As TestProject)
+    Friend Shared Sub ImportTransferFile(ByVal p As TestProject, Optional ByVal Text As String = Nothing, Optional ByVal Ref As Integer = 0)
         Dim utm As String = Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath
         Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath = Path.Combine(p.Folder, "UTM_HAWKEYE.mdf")
         If Not File.Exists(Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath) Then File.Copy(Path.Combine(GeneralModule.ApplicationPath, "InstallFiles", "UTM_HAWKEYE.mdf"), Global.HawkEye.My.MySettings.Default.UTM_HAWKEYEFilePath)
         Dim edm As String = Path.Combine(p.Folder, "Gulf.edm.xml")
-        File.WriteAllText(edm, TransferFile)
+        File.WriteAllText(edm, If(Text, TransferFile))
         Try
             WithDialogs(p, Function(f)
                                If TypeOf f Is frmFilterCompass Then
                                    CType(f, frmFilterCompass).cmbMaxDist.Text = "1000" : CType(f, frmFilterCompass).txtSP.Text = "0"
                                    CType(f, frmFilterCompass).btnOK.PerformClick()
                                ElseIf f.Text = "Select the referenced well" Then
-                                   Parts(f).OfType(Of ListBox).Single.SelectedIndex = 0
+                                   Parts(f).OfType(Of ListBox).Single.SelectedIndex = Ref
                                    f.AcceptButton.PerformClick()
                                Else
                                    Return FileDialog(f, "Import COMPASS Transfer File", edm)
@@ -196,7 +196,7 @@ Public Class ImportTests
     ''' distance given), written as a field and project with the site's structure, a slot a well with its curve of three
     ''' stations, W1's casings chained in depth order and its formations; the project then opens with those curves, each tied
     ''' on at the file's offsets from its slot on the project's grid north, and W1's target in the ribbon's first target list.
-    ''' The same file imported again takes that project, structure, slots and wells over and refills them.
+    ''' The same file imported again takes that project, structure, slots and wells over and refills them; imported on W2, it keeps the site's target.
     ''' </summary>
     <Fact>
     Public Sub CompassTransferFileImportsWellsCasingsAndFormations()
@@ -236,6 +236,14 @@ Public Class ImportTests
             TargetPlanTests.RightClick(p, p.Form.chkBoxTargets(Enumerable.Range(1, p.Form.XTARGETS.Count).Single(Function(i) p.Form.XTARGETS(i).TargetInfo.NAME = "Frio Top")))
             p.Form.mnuAdjustTarget.PerformClick()
             Assert.Equal("Frio Top", p.Form.tbtTargetName.Text)
+            ' Overwriting the site from an older file whose reference system can't be found keeps the site's slots.
+            p.Answer = "Yes"
+            ImportTransferFile(p, TransferFile.Replace("""5000""", """2003.21""").Replace("WGS84-UTM-15N", "NONE"))
+            Assert.Equal({"Import Transfer File", "HawkEye"}, p.Shown)   ' the overwrite question, then the failure
+            Assert.Equal(2, Rows("Slots").Count(Function(r) r("Struct_ID").Equals(struct("Struct_ID"))))
+            ' Imported again on W2, which no target is linked to, the site's target is kept.
+            ImportTransferFile(p, Ref:=1)
+            Assert.Contains(Rows("TARGETS"), Function(r) CStr(r("NAME")) = "Frio Top")
         End Using
     End Sub
 

@@ -351,6 +351,11 @@ Public Class NavLiveTests
 
                 Drill(j, 51, 61, True)
                 Assert.Equal({"Rotate", "2100", ""}, {f.DCurActivity.Text, f.DCurEndMD.Text, f.DNextEndMD.Text})
+                ' A slide approved as the next set point: its activity picked again shows its own target tool face.
+                f.cmbActNextInput.Text = "Slide" : f.txtStartMDNextInput.Text = "2100" : f.txtEndMDNextInput.Text = "2150" : f.txtTargetTFNextInput.Text = "90"
+                RTJobFixture.Click(f.btnAcceptNextSP)
+                f.cmbActNextInput.Text = "Rotate" : f.cmbActNextInput.Text = "Slide"
+                Assert.Equal("90.0", f.txtTargetTFNextInput.Text)
             Finally
                 Reset()
             End Try
@@ -432,6 +437,27 @@ Public Class NavLiveTests
                 objWells = Nothing                                                    ' the second well's store list, as no start holds it
                 File.Delete(WorkingRTFile) : File.Delete(WorkingRTFile.Replace("W-RT1", "W-RT2"))        ' both wells' files, the first chosen again
                 If Directory.Exists(LT_Viewer.FolderRTJob) Then Directory.Delete(LT_Viewer.FolderRTJob, True)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The collector's save of the virtual curve's points where the server holds no row for the interval of the last
+    ''' point: that row gets the points of its interval only, not the whole curve.
+    ''' </summary>
+    <Fact>
+    Public Sub CollectorSavesOnlyTheLastPointsInterval()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Try
+                j.SignIn("dd1", "secret")
+                Assert.True(j.Load())
+                QuickSurveyCalculator.HistoryVirtSurveys = {5950.0, 5990.0, 6010.0, 6030.0}.Select(Function(md) New clsQuickSurvey With {.MD = md}).ToList
+                ReadOPCData = True : LT_Viewer.IamCollecter = True
+                LT_Viewer.OnTimerOPCServerThread(Nothing, Nothing)
+                Assert.Equal({6010.0, 6030.0}, LT_Viewer.GetDataPointsFromDB(indexWorkCurve & "_" & LT_Viewer.curJob.timeloguid, 6030, DepthInterval_NavDataPoints).Select(Function(q) q.MD))
+            Finally
+                ReadOPCData = False : LT_Viewer.IamCollecter = False
+                Reset()
             End Try
         End Using
     End Sub

@@ -80,6 +80,9 @@ Public Class NavToolTests
             f.CheckConfirmationFromDriller(1)
             Assert.Equal("Acknowledged", f.txtDrillerACK.Text)
             Assert.Equal({"1|1|dd1|dd1"}, Rows("SELECT SmallInt1, Acknowledge, DDAcct, DrillerAcct FROM NavSetPts"))
+            f.txtSPM1Input.Text = "" : f.txtSPM2Input.Text = "80"   ' a new set point on pump 2 alone
+            RTJobFixture.ClickPlaced(f.btnAcceptCurSP)
+            Assert.Equal({"0", "80"}, {f.txtSPM1Driller.Text, f.txtSPM2Driller.Text})
         End Using
     End Sub
 
@@ -178,6 +181,7 @@ Public Class NavToolTests
                 f.ShootDrillCurve()
                 EndsOnTarget(DrillCurve)
                 RTJobFixture.ClickPlaced(f.bntSaveVCBCDDCurves)
+                Assert.DoesNotContain(j.Shown, Function(m) m.StartsWith("Total time"))
                 Assert.Equal(DrillCurve.XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD), ReadNAVDrillCurve().XSurvey.Cast(Of Surveys.Survey).Select(Function(s) s.MD))
                 ' With no yield approved, the yield in force is the motor's least, 0.5°/100 ft, which can't end on the target: Create's
                 ' drill curve turns toward it, within half a turn, to where it comes nearest it (square to the curve, nearer than its start).
