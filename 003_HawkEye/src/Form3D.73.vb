@@ -6,7 +6,6 @@ Imports Microsoft.VisualBasic.Devices
 Imports CommonHawkeyeClasses
 Imports Geo_Hawk
 Imports System.Text.RegularExpressions
-Imports System.Globalization
 Imports Newtonsoft.Json
 
 Partial Public Class Form3D
@@ -63,8 +62,8 @@ Partial Public Class Form3D
         End If
         strInsert = "INSERT INTO  tbkDATUMS ([DATUMID],[DATUM_NAME],[CALCULATION],[ELLIPSE_MODEL], Field5, Field6, Field7, Field8, Field9, Field10, Field11) Values " &
         "('" & Replace(DATUMID, "'", "''") & "', '" & Replace(DATUM_NAME, "'", "''") & "', " &
-                                "'" & Replace(CALCULATION, "'", "''") & "', '" & Replace(ELLIPSE_MODEL, "'", "''") & "', " & x_shift.ToString(CultureInfo.InvariantCulture) & ", " & y_shift.ToString(CultureInfo.InvariantCulture) & ", " & z_shift.ToString(CultureInfo.InvariantCulture) & ", " &
-                                "" & x_rotate.ToString(CultureInfo.InvariantCulture) & ", " & y_rotate.ToString(CultureInfo.InvariantCulture) & ", " & z_rotate.ToString(CultureInfo.InvariantCulture) & ", " & scale_factor.ToString(CultureInfo.InvariantCulture) & ")"
+                                "'" & Replace(CALCULATION, "'", "''") & "', '" & Replace(ELLIPSE_MODEL, "'", "''") & "', " & SqlNum(x_shift) & ", " & SqlNum(y_shift) & ", " & SqlNum(z_shift) & ", " &
+                                "" & SqlNum(x_rotate) & ", " & SqlNum(y_rotate) & ", " & SqlNum(z_rotate) & ", " & SqlNum(scale_factor) & ")"
         ' The Boolean from CheckAndAddNewRow is returned unchanged.
         Return CheckAndAddNewRow(cmdJobID, conUTM_HawkEye, dreader, strSelect, strInsert)
 
@@ -139,9 +138,9 @@ Partial Public Class Form3D
                     "[Projection],[TM_CentralMeridian],[TM_OriginLat],[TM_ScaleFactor]," &
                     "[Lam_Parallel1],[Lam_Parallel2],[Lam_LatOrigin],[Lam_LongOrigin]," &
                     "[False_Easting],[False_Northing],[GROUP_ID]) " &
-                     "Values ('" & Replace(GEO_SYSTEMID, "'", "''") & "', '" & Replace(SYSTEM_NAME, "'", "''") & "', '" & Replace(Datum, "'", "''") & "', '" & Replace(strUnit, "'", "''") & "', '" & Replace(Projection, "'", "''") & "', " & TM_CentralMeridian.ToString(CultureInfo.InvariantCulture) & ", " & TM_OriginLat.ToString(CultureInfo.InvariantCulture) & ", " & TM_ScaleFactor.ToString(CultureInfo.InvariantCulture) & ", " &
-                         "" & Lam_Parallel1.ToString(CultureInfo.InvariantCulture) & ", " & Lam_Parallel2.ToString(CultureInfo.InvariantCulture) & ", " & Lam_LatOrigin.ToString(CultureInfo.InvariantCulture) & ", " & Lam_LongOrigin.ToString(CultureInfo.InvariantCulture) & ", " & False_Easting.ToString(CultureInfo.InvariantCulture) & ", " &
-                         "" & False_Northing.ToString(CultureInfo.InvariantCulture) & ", '" & Replace(GROUP_ID, "'", "''") & "')"
+                     "Values ('" & Replace(GEO_SYSTEMID, "'", "''") & "', '" & Replace(SYSTEM_NAME, "'", "''") & "', '" & Replace(Datum, "'", "''") & "', '" & Replace(strUnit, "'", "''") & "', '" & Replace(Projection, "'", "''") & "', " & SqlNum(TM_CentralMeridian) & ", " & SqlNum(TM_OriginLat) & ", " & SqlNum(TM_ScaleFactor) & ", " &
+                         "" & SqlNum(Lam_Parallel1) & ", " & SqlNum(Lam_Parallel2) & ", " & SqlNum(Lam_LatOrigin) & ", " & SqlNum(Lam_LongOrigin) & ", " & SqlNum(False_Easting) & ", " &
+                         "" & SqlNum(False_Northing) & ", '" & Replace(GROUP_ID, "'", "''") & "')"
 
         Return CheckAndAddNewRow(cmdJobID, conUTM_HawkEye, dreader, strSelect, strInsert)
 
