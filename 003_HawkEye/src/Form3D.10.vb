@@ -309,13 +309,6 @@ Partial Public Class Form3D
                                 End If
                             Next
 
-                            ' If every point was beyond hole depth, the list is empty and the
-                            ' end points are not read.
-                            If listDataPoints.Count > 0 Then
-                                Dim firstMD As Double = listDataPoints.Item(0).MD
-                                Dim lastMD As Double = listDataPoints.Item(listDataPoints.Count - 1).MD
-                                Dim ind As Integer = listDataPoints.Count - 1
-                            End If
                             If listDataPoints IsNot Nothing AndAlso listDataPoints.Count > 2 Then
                                 Dim AllTextLines As String = ""
                                 Dim curDP As clsQuickSurvey
