@@ -51,12 +51,13 @@ Partial Public Class QP_frmPlot
 					Dim dtSurvey As Date = Date.MinValue
 					' An index of -1 means no current curve, and the magnetics date falls back to
 					' today.
+					Dim SlotRow As DataRow = Nothing
 					If indexCurrentCurve <> -1 Then
 						dtSurvey = CurXSurveys(indexCurrentCurve).MagDate
+						SlotRow = frm3D.DataSet_Target.Slots.FindBySLOT_ID(CurXSurveys(indexCurrentCurve).SlotID)
 					Else
 						dtSurvey = Today
 					End If
-					Dim SlotRow As DataRow = frm3D.DataSet_Target.Slots.FindBySLOT_ID(CurXSurveys(indexCurrentCurve).SlotID)
 					Dim UseModelOverride As Boolean = False
 					Dim OverrideValues() As Double = Nothing
 					' Runs before CalculateMagnetics, which takes the override flag and values;
@@ -169,7 +170,7 @@ Partial Public Class QP_frmPlot
 
 		If Curpic.Name = VertBorder.Name Then
 			GR.DrawString(Htext, f, MyGraphs.colors.Color_BorderForeground,
-						  PlotShift.X + (bordersize.Width - vertTextsize.Width - Panel1.Width) / 2,
+						  PlotShift.X + (bordersize.Width - HortTextsize.Width - Panel1.Width) / 2,
 						  PlotShift.Y + bordersize.Height - vertTextsize.Height)
 
 			' Rotating 270 degrees makes text run upward from the origin, so the origin is moved
@@ -194,6 +195,7 @@ Partial Public Class QP_frmPlot
 		' GR is shared with the caller, so the rotation must be undone or later drawing comes out
 		' rotated.
 		GR.ResetTransform()
+		f.Dispose()
 
 		With Curpic
 			.Width /= Screen_Printer_Ratio
