@@ -201,10 +201,10 @@ Partial Public Class QP_frmPlot
             'header
             UL.X = HeaderPic.Left
             UL.Y = HeaderPic.Top
-            GR.DrawRectangle(Pens.Black, RectH)
             ' When the Bool flag is set, white is used instead of the chosen colour. The same
             ' applies to every fill below.
             GR.FillRectangle(IIf(MyGraphs.colors.Bool_header, Brushes.White, MyGraphs.colors.Color_header), RectH)
+            GR.DrawRectangle(Pens.Black, RectH)
             DrawHeader(GR, Outputto.Printer, RectH, UL.X + StartX, UL.Y + StartY)
 
             'Footer
@@ -235,8 +235,8 @@ Partial Public Class QP_frmPlot
                 End Select
 
                 'Vert Section plot area
-                GR.DrawRectangle(Pens.Black, RectB)
                 GR.FillRectangle(IIf(MyGraphs.colors.Bool_Vertbackground, Brushes.White, MyGraphs.colors.Color_VertBackground), RectB)
+                GR.DrawRectangle(Pens.Black, RectB)
 
                 'Paint Vert screen
                 Dim ClipReg As Region = New Region(RectB)
@@ -273,6 +273,7 @@ Partial Public Class QP_frmPlot
                         ClipReg = New Region(RectB3)
                         GR.SetClip(RectB3, Drawing2D.CombineMode.Replace)
                         PaintXYScreen(GR, Outputto.Printer, RectB3)
+                        ClipReg.Dispose()
 
                 End Select
 
@@ -285,8 +286,8 @@ Partial Public Class QP_frmPlot
             Else
 
                 'Traveling cylinder
-                GR.DrawRectangle(Pens.Black, RectO)
                 GR.FillRectangle(Brushes.White, RectO)
+                GR.DrawRectangle(Pens.Black, RectO)
                 PaintTravelingCylinder(GR, Outputto.Printer, RectO)
 
             End If
@@ -335,18 +336,18 @@ Partial Public Class QP_frmPlot
 
         'Change image file to picturebox size
         Dim bm As Image = New Bitmap(Image3DPath)
-        Dim iLeft As Integer = CInt(bm.PhysicalDimension.Width)
-        Dim iTop As Integer = CInt(bm.PhysicalDimension.Height)
 
         'correct display point to major ticks
         Dim iTX As Integer = 0
         Dim iTY As Integer = 0
 
         'Draw the strech and transposed image onto grid
-        GR.DrawImage(bm, (PB.Left * PrintRat) + Mx, (PB.Top * PrintRat) + Myy, iLeft, iTop)
+        GR.DrawImage(bm, EndSection)
 
         'Draw a box around the image
         GR.DrawRectangle(New Pen(Color.Black, 2), (PB.Left * PrintRat) + Mx, (PB.Top * PrintRat) + Myy, (PB.Width * PrintRat), (PB.Height * PrintRat))
+        bm.Dispose()
+        img.Dispose()
 
     End Sub
 
@@ -502,6 +503,7 @@ Partial Public Class QP_frmPlot
         Dim OutputY As Integer = CInt(Y + Math.Abs((CInt(intHeader - OutputHeight) / 2)))
         '                               make the white space devided by 2 for the top and bottom side of picture
         GR.DrawImage(img, OutputX, OutputY, OutputWidth, OutputHeight)
+        img.Dispose()
 
     End Sub
 
