@@ -92,8 +92,12 @@ Partial Public Class QP_frmPlot
                     If DebugMode Then MessageBox.Show(ex.Message + vbNewLine + ex.StackTrace, "UpdateWS3")
                 End Try
 
+            Else
+                frm.Dispose()
             End If
         Catch ex As Exception
+            LogException(ex)
+            If DebugMode Then MessageBox.Show(ex.Message + vbNewLine + ex.StackTrace)
         End Try
     End Sub
     Private Sub chkCasing_CursorChanged(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -247,6 +251,7 @@ Partial Public Class QP_frmPlot
         ' 20 px below Panel3's top.
         frm.Location = New Point(Me.Location.X + Me.Width - Panel1.Width - (frm.Width) - 10, Me.Location.Y + Panel3.Top + 20)
         frm.ShowDialog()
+        frm.Dispose()
 
     End Sub
 
