@@ -32,8 +32,10 @@ Partial Public Class QP_frmPlot
                     'Second, only centerline is printed, so create rectangle of 30 width and 0 height
                     ' to draw on the graphic before invoking the function to print the Northarrow
                     ObjectRect = New Rectangle(0, 0, rect.Width, rect.Height)
-                    GR.FillRectangle(New SolidBrush(Color.White), ObjectRect)
-                    GR.DrawRectangle(New Pen(Color.Black, 1), ObjectRect)
+                    Using whiteBrush As New SolidBrush(Color.White), blackPen As New Pen(Color.Black, 1)
+                        GR.FillRectangle(whiteBrush, ObjectRect)
+                        GR.DrawRectangle(blackPen, ObjectRect)
+                    End Using
 
                     MakeNorthArrows(CurProject.NorthRef, 30, 0, 0, rect, Output, FromPaintEvent, e)
 
@@ -50,7 +52,7 @@ Partial Public Class QP_frmPlot
                     '10 and 10 assignments are placeholder only
                     If Not ImagePath = "" Then
                         If File.Exists(ImagePath) Then
-                            Dim ObjectImg As Image = Image.FromFile(ImagePath)
+                            Using ObjectImg As Image = Image.FromFile(ImagePath)
                             'if the image to be drawn exceeds the argument constraints, constrain the image to the argument constraints
                             'using proportion
                             Dim ImgProportion As Double = ObjectImg.Width / ObjectImg.Height 'get image proportion
@@ -78,6 +80,7 @@ Partial Public Class QP_frmPlot
                             ' of it is scaled into printCustRect. That rectangle is anchored at
                             ' the panel's top-left, with any spare space to the right or below.
                             GR.DrawImage(ObjectImg, printCustRect, New Rectangle(0, 0, ObjectImg.Width, ObjectImg.Height), GraphicsUnit.Pixel)
+                            End Using
                         End If
                     End If
 
@@ -296,6 +299,7 @@ Partial Public Class QP_frmPlot
             End Select
 
             z = DRAWTHETEXT(headerString, "BOLD", "ARIAL", HeaderFontSize, TBRUSH, "CENTERED", intPrintAreaWidth / 2, StartY)
+            HeaderBackBrush.Dispose()
             HeaderBackBrush = Nothing
 
         Catch ex As Exception
@@ -324,8 +328,10 @@ Partial Public Class QP_frmPlot
             rect = New Rectangle(0, 0,
                        intPrintAreaWidth, intPrintAreaHeight)
             ' Filling the whole area white first erases whatever was drawn there before.
-            GR.FillRectangle(New SolidBrush(Color.White), rect)
-            GR.DrawRectangle(New Pen(Color.Black, 1), rect)
+            Using whiteBrush As New SolidBrush(Color.White), blackPen As New Pen(Color.Black, 1)
+                GR.FillRectangle(whiteBrush, rect)
+                GR.DrawRectangle(blackPen, rect)
+            End Using
 
             '"CALL DrawHeader"
             Dim columnList As PBPrintCtrl.MylistItems() = sender.HD11
@@ -488,6 +494,7 @@ Partial Public Class QP_frmPlot
                 LineY = initY
                 If IDinc = curGridTable.Rows.Count - 1 Then count = -1 'reinitialize count
             Next
+            TBRUSH.Dispose()
         Catch ex As Exception
             LogException(ex)
             If DebugMode Then MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace)
