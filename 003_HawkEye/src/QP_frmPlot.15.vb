@@ -103,6 +103,7 @@ Partial Public Class QP_frmPlot
             GP.AddPolygon(apoints)
             Dim p As Point = LogicaltoGraphical(New PointF(MyGraphs.TrackMargin + MyGraphs.TrackWidth, 0), vScaler, 0, 0, 0, 0)
             GR.FillPath(Brushes.Red, GP)
+            GP.Dispose()
             ' The line length follows the zoom relative to the first zoom. At twice initVzoomer it
             ' is twice p.X.
             GR.DrawLine(Pens.Red, 0, 0, CInt(p.X * MyGraphs.Vzoomer / initVzoomer), 0)
@@ -277,9 +278,8 @@ Partial Public Class QP_frmPlot
         Label3.Text = Format(XD * scaler, "#.00") & " " & FeetorMeters() & Str2
         Label4.Text = Format(YD * scaler, "#.00") & " " & FeetorMeters() & Str3
         ' The pop-up shows only while the pointer is within BigCircleRadius / 2 of the point
-        ' (radius1, radius2). radius1 is half the shorter side and radius2 is half the longer
-        ' side.
-        QP_frmLogData.Visible = Math.Sqrt(((e.X - radius1) ^ 2) + ((e.Y - radius2) ^ 2)) <= BigCircleRadius / 2
+        ' CenterPoint, the centre of the box.
+        QP_frmLogData.Visible = Math.Sqrt(((e.X - CenterPoint.X) ^ 2) + ((e.Y - CenterPoint.Y) ^ 2)) <= BigCircleRadius / 2
         Dim index As Integer
         If IsTCPoint(TC_Pt_Regions, e.X, e.Y, RetRegion, index) Then
             ' A region whose LDIndx is past the end of TC_DistRecs leaves the pop-up as it was.
