@@ -178,6 +178,7 @@ Partial Public Class QP_frmPlot
                 Dim gr As Graphics = TCPic.CreateGraphics()
                 ' The circle is drawn after the plot is redrawn, so it stays on top.
                 gr.Clear(Color.White)
+                gr.Dispose()
                 UpdateTCPlot()
                 ResetCircularView()
                 DrawTCCircle()
@@ -238,6 +239,9 @@ Partial Public Class QP_frmPlot
             frm3dTabs = New Control()
             AddHandler ProximityForm.Load, AddressOf TempformLoad
             AddHandler ProximityForm.FormClosing, AddressOf TempFormClosing
+        Else
+            ProximityForm.BringToFront()
+            Exit Sub
         End If
         ' Eleven slots, trimmed below to the real page count.
         ReDim arrTabs(10)
@@ -312,6 +316,7 @@ Partial Public Class QP_frmPlot
     ''' </summary>
     Public Sub JumpStep(ByVal sngStep As Single)
         Dim ePosition As Integer = CInt(IIf(radRefPlan.Checked, indexProposalCurve, indexWorkCurve))
+        If ePosition = -1 Then Exit Sub
         ' The curve needs at least one survey station, or XSurvey(0) fails.
         Dim SurMinMD As Double = CurXSurveys(CStr(ePosition)).XSurvey(0).MD
         Dim SurMaxMD As Double = CurXSurveys(CStr(ePosition)).XSurvey(CurXSurveys(CStr(ePosition)).XSurvey.Count - 1).MD - 1
@@ -323,8 +328,8 @@ Partial Public Class QP_frmPlot
         If NewToMD > SurMaxMD Then NewToMD = SurMaxMD
         If newFromMD < SurMinMD Then newFromMD = SurMinMD
 
-        If newFromMD < SurMinMD Then
-            txtfromMD.Text = Format(SurMinMD, "#")
+        If CSng(txtfromMD.Text) + sngStep < SurMinMD Then
+            txtfromMD.Text = Format(SurMinMD, "0")
             If SurMinMD + Math.Abs(sngStep) <= SurMaxMD Then
                 txtToMD.Text = Format(SurMinMD + Math.Abs(sngStep), "#")
             Else : txtToMD.Text = Format(SurMaxMD, "#")
@@ -332,12 +337,12 @@ Partial Public Class QP_frmPlot
         ElseIf newFromMD > SurMaxMD - Math.Abs(sngStep) Then
             txtToMD.Text = Format(SurMaxMD, "#")
             If SurMaxMD - Math.Abs(sngStep) < 0 Then
-                txtfromMD.Text = Format(SurMinMD, "#")
+                txtfromMD.Text = Format(SurMinMD, "0")
             Else : txtfromMD.Text = Format(SurMaxMD - Math.Abs(sngStep), "#")
             End If
         Else
             If newFromMD > SurMaxMD Then
-                txtfromMD.Text = Format(SurMinMD, "#")
+                txtfromMD.Text = Format(SurMinMD, "0")
             ElseIf newFromMD <= 0 Then
                 ' Format(0, "#") gives an empty string, so zero is written out explicitly.
                 txtfromMD.Text = "0"
