@@ -289,11 +289,11 @@ Partial Public Class QP_frmPlot
 
         Dim PB As System.Windows.Forms.PictureBox = TCPic
 
-        PB.Width = PB.Width * QP_QuickPlotComponents.Screen_Printer_Ratio
-        PB.Height = PB.Height * QP_QuickPlotComponents.Screen_Printer_Ratio
+        Dim pbW As Integer = PB.Width * QP_QuickPlotComponents.Screen_Printer_Ratio
+        Dim pbH As Integer = PB.Height * QP_QuickPlotComponents.Screen_Printer_Ratio
 
-        Dim pwidth As Integer = IIf(QP_QuickPlotComponents.MyGraphs.Landscape, PB.Width, PB.Width)
-        Dim pheight As Integer = IIf(QP_QuickPlotComponents.MyGraphs.Landscape, PB.Height, PB.Height)
+        Dim pwidth As Integer = IIf(QP_QuickPlotComponents.MyGraphs.Landscape, pbW, pbW)
+        Dim pheight As Integer = IIf(QP_QuickPlotComponents.MyGraphs.Landscape, pbH, pbH)
         ' wd is the shorter side and ht the longer. For 600 by 800, wd is 600 and ht is 800.
         Dim wd As Integer = IIf((pwidth < pheight), pwidth, pheight)
         Dim ht As Integer = IIf((pwidth < pheight), pheight, pwidth)
@@ -301,9 +301,10 @@ Partial Public Class QP_frmPlot
         If TC3DREGION Is Nothing Then
 
 
-            ' The ellipse is 85% of TCPic's width, inset 7.5% from the left and centred on ht/2.
+            ' The ellipse is 85% of TCPic's scaled width, inset 7.5% from the left and centred on ht/2.
             ' With a width of 400 and ht of 800 that gives x 31, y 231 and a size of 339 by 338.
-            Dim R As New RectangleF(1 + TCPic.Width * (0.075), 1 + (ht / 2) - TCPic.Width * 0.85 / 2, TCPic.Width * 0.85 - 1, TCPic.Width * 0.85 - 2)
+            Dim R As New RectangleF(1 + pbW * (0.075), 1 + (ht / 2) - pbW * 0.85 / 2, pbW * 0.85 - 1, pbW * 0.85 - 2)
+            TC3DPATH.Reset()
             TC3DPATH.AddEllipse(R)
 
             TC3DREGION = New Drawing.Region(TC3DPATH)
