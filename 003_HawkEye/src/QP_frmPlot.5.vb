@@ -62,8 +62,8 @@ Partial Public Class QP_frmPlot
         MouseOnCurveNdx = -1 'resets for move over curve ellipse for annotation
 
         ' With no records or only one there is nothing to join, so nothing is drawn.
-        If QP_TC.TC_DistRecs Is Nothing Then Exit Sub
-        If QP_TC.TC_DistRecs.GetUpperBound(0) <= 0 Then Exit Sub
+        If QP_TC.TC_DistRecs Is Nothing Then Fnt.Dispose() : Exit Sub
+        If QP_TC.TC_DistRecs.GetUpperBound(0) <= 0 Then Fnt.Dispose() : Exit Sub
 
         ' For example, spcScale 2 and TCSCALE 4 give a scale of 0.5 applied to lr and ud.
         Scale = spcScale / QP_QuickPlotComponents.MyGraphs.TCSCALE 'this half scale allows for circles @1 meter radius, since sizes are set earlier @ 2m
@@ -270,7 +270,9 @@ Partial Public Class QP_frmPlot
                             TC_Pt_Regions(MouseOnCurveNdx).LDIndx = TC_POINTS(SecsubLn)
                             TC_Pt_Regions(MouseOnCurveNdx).LabelRegion = New Region(arowLB2)
 
-                            BufGR.FillEllipse(New SolidBrush(CurColor), FromLR - hADJ, FromUD - hADJ, hADJ * 2, hADJ * 2)
+                            Using ptBrush As New SolidBrush(CurColor)
+                                BufGR.FillEllipse(ptBrush, FromLR - hADJ, FromUD - hADJ, hADJ * 2, hADJ * 2)
+                            End Using
 
                             ' Atan2 gives radians, and dividing by pi/180 gives degrees along the
                             ' segment. Screen y grows downward, so a segment 10 px right and 10 px
@@ -279,7 +281,9 @@ Partial Public Class QP_frmPlot
 
                             ' Format "#" rounds MDFrom to a whole number, so 1234.6 shows as 1235
                             ' and 0 gives an empty label. The text starts 6 px right of the point.
-                            DrawTextROT(BufGR, Format(QP_TC.TC_DistRecs(CInt(TC_POINTS(SecsubLn))).Info.MDFrom, "#"), Fnt.Name, Fnt.Size, FontStyle.Regular, CDbl(FromLR + 6), CDbl(FromUD), TC_Angle, New SolidBrush(CurColor))
+                            Using lbBrush As New SolidBrush(CurColor)
+                                DrawTextROT(BufGR, Format(QP_TC.TC_DistRecs(CInt(TC_POINTS(SecsubLn))).Info.MDFrom, "#"), Fnt.Name, Fnt.Size, FontStyle.Regular, CDbl(FromLR + 6), CDbl(FromUD), TC_Angle, lbBrush)
+                            End Using
                         End If
                     Else
                         Dim arowUR As New System.Drawing.RectangleF(FromLR - pointsize, FromUD - pointsize, pointsize * 2, pointsize * 2)
@@ -287,7 +291,9 @@ Partial Public Class QP_frmPlot
                         TC_Pt_Regions(MouseOnCurveNdx).LDIndx = TC_POINTS(SecsubLn)
                         TC_Pt_Regions(MouseOnCurveNdx).LabelRegion = New Region(arowUR)
 
-                        BufGR.FillEllipse(New SolidBrush(CurColor), FromLR - pointsize, FromUD - pointsize, pointsize * 2, pointsize * 2)
+                        Using smBrush As New SolidBrush(CurColor)
+                            BufGR.FillEllipse(smBrush, FromLR - pointsize, FromUD - pointsize, pointsize * 2, pointsize * 2)
+                        End Using
                     End If
                     'now draw the legend
                     If QP_TC.TC_DistRecs(CInt(TC_POINTS(SecsubLn))).Info.TypeDist = "Crossing" Then
@@ -299,17 +305,24 @@ Partial Public Class QP_frmPlot
                         TC_Pt_Regions(MouseOnCurveNdx).LDIndx = TC_POINTS(SecsubLn)
                         TC_Pt_Regions(MouseOnCurveNdx).LabelRegion = New Region(arowSO)
 
-                        BufGR.FillEllipse(New SolidBrush(Color.Black), FromLR - veADJ, FromUD - veADJ, veADJ * 2, veADJ * 2)
+                        Using crBrush As New SolidBrush(Color.Black)
+                            BufGR.FillEllipse(crBrush, FromLR - veADJ, FromUD - veADJ, veADJ * 2, veADJ * 2)
+                        End Using
 
                         TC_Angle = Atan2((ToUD - FromUD), (ToLR - FromLR)) / 0.017453292519943295
 
-                        DrawTextROT(BufGR, Format(QP_TC.TC_DistRecs(CInt(TC_POINTS(SecsubLn))).Info.MDFrom, "#"), Fnt.Name, Fnt.Size, FontStyle.Bold, CDbl(FromLR + 8), CDbl(FromUD), TC_Angle, New SolidBrush(Color.Black))
+                        Using crLbBrush As New SolidBrush(Color.Black)
+                            DrawTextROT(BufGR, Format(QP_TC.TC_DistRecs(CInt(TC_POINTS(SecsubLn))).Info.MDFrom, "#"), Fnt.Name, Fnt.Size, FontStyle.Bold, CDbl(FromLR + 8), CDbl(FromUD), TC_Angle, crLbBrush)
+                        End Using
                     End If
                     g = Nothing
                 Next
+                TC_Pens(0).Dispose()
+                CircPen.Dispose()
             End If
 
         Next
+        Fnt.Dispose()
 
     End Sub
 
