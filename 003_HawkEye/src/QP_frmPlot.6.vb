@@ -278,6 +278,12 @@ Partial Public Class QP_frmPlot
                 ' The draw order sets the stacking. Targets, path, curves and projections come
                 ' first, then labels, log track and casings, then cover strips, lithology and axis
                 ' labels on top.
+                ' A NaN depth is replaced, and shown in the text box, before DrawTargets and the
+                ' later calls receive it.
+                If Double.IsNaN(MyGraphs.MaxTVD) Then
+                    MyGraphs.MaxTVD = 5000
+                    MaxTVD.Text = "5000"
+                End If
                 Call DrawTargets(BufGR, b, c, drawoffset, VertsecPic, VScaler, V_Axis, Output, "VS", "TVD", 1, Nothing, MyGraphs.MaxTVD)
                 Call DrawBlankPath(BufGR, b, c, drawoffset, VertsecPic, VScaler, V_Axis, Output, "VS", "TVD", 1, Nothing, MyGraphs.MaxTVD)
                 With MyGraphs
@@ -291,12 +297,6 @@ Partial Public Class QP_frmPlot
                         MsgBox("To do: Log needs to go vertical if not Proposal or Horizontal selected")
                     End If
                 End With
-                ' A NaN depth is replaced, and shown in the text box, before DrawCurves and the
-                ' later calls receive it.
-                If Double.IsNaN(MyGraphs.MaxTVD) Then
-                    MyGraphs.MaxTVD = 5000
-                    MaxTVD.Text = "5000"
-                End If
                 Call DrawCurves(BufGR, b, c, drawoffset, VertsecPic, VScaler, V_Axis, Output, "VS", "TVD", 1, Nothing, MyGraphs.MaxTVD)
 
                 Call DrawProjections(BufGR, b, c, drawoffset, VertsecPic, VScaler, V_Axis, Output, "VS", "TVD", 1, Nothing, MyGraphs.MaxTVD)
@@ -594,6 +594,12 @@ Partial Public Class QP_frmPlot
                         gg = True
                     End If
                 End If
+
+                pen.Dispose()
+                V_Labs.Dispose()
+                V_labl.Dispose()
+                V_Axis.Dispose()
+                V_axel.Dispose()
 
                 ' This undoes the scaling at the top so the control keeps its screen size.
                 .Width = .Width / PixelRatio
