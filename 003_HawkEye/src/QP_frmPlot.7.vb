@@ -17,7 +17,8 @@ Partial Public Class QP_frmPlot
         Dim initialstep As Single
         Dim ShiftVal As Point
         Dim iLabelNo As Int32
-        Dim FontGR As Font, BoldFontGR As Drawing.Font, FontGR1 As Drawing.Font
+        Dim FontGR As Font = Nothing, BoldFontGR As Drawing.Font = Nothing, FontGR1 As Drawing.Font = Nothing
+        Dim R As Pen = Nothing
         Dim aPT As Point
         Dim ABSH, ABSV As Int32
         Dim Hfontsize As Single, VFontsize As Single
@@ -60,7 +61,7 @@ Partial Public Class QP_frmPlot
             XY_XOFF = ABSOFFSETH
             XY_Yoff = ABSOFFSETV
 
-            Dim R As New Pen(Color.Red, 20.0F)
+            R = New Pen(Color.Red, 20.0F)
 
             jx = 0
             ' Negative steps also fall back to 20.
@@ -165,7 +166,7 @@ Partial Public Class QP_frmPlot
                         GridStep = initialstep / LINESET(1) * STEP1
                     End If
                     ' ************************************* Draw the  lines *******************************'
-                    If ABSOFFSETV <= PLV And ABSOFFSETV > 0 Then
+                    If ABSOFFSETV <= PLV And ABSOFFSETV >= 0 Then
                         Hseek = 0
                         HOff = 1
                         ' This counts the grid lines between the axis and the bottom edge,
@@ -203,7 +204,7 @@ Partial Public Class QP_frmPlot
                             iCount = iCount + 1
                         Loop
                         ' *********************************************************     REPEAT THE ABOVE FOR THE VERTICLE AXIS
-                        If ABSOFFSETH <= PLH + 1 And ABSOFFSETH > 0 Then
+                        If ABSOFFSETH <= PLH + 1 And ABSOFFSETH >= 0 Then
                             HOff = 0
                             Hseek = 1
                             VPlotupper = CInt(ABSOFFSETH / GridStep + 0.5) + 1
@@ -326,7 +327,7 @@ Partial Public Class QP_frmPlot
                     HBufGR.DrawLine(Pens.Black, GXY_OFFSET.X + SS.Width, GXY_OFFSET.Y + PLV - SS.Height - 2, GXY_OFFSET.X + PLH - SS.Width, GXY_OFFSET.Y + PLV - SS.Height - 2)
                 Else
                     HBufGR.DrawLine(Pens.Black, GXY_OFFSET.X, GXY_OFFSET.Y + SS.Height, GXY_OFFSET.X + PLH, GXY_OFFSET.Y + SS.Height)
-                    HBufGR.DrawLine(Pens.Black, GXY_OFFSET.X, GXY_OFFSET.Y + PLV - SS.Height, GXY_OFFSET.X + PLH, GXY_OFFSET.Y + PLV - SS.Height)
+                    HBufGR.DrawLine(Pens.Black, GXY_OFFSET.X, GXY_OFFSET.Y + PLV - SS.Height - 2, GXY_OFFSET.X + PLH, GXY_OFFSET.Y + PLV - SS.Height - 2)
                 End If
             End If
 
@@ -340,7 +341,7 @@ Partial Public Class QP_frmPlot
             ' A 50 px margin beyond the edge is used here, unlike the grid split above. gi
             ' remembers the last case, so the label arrays are reset only when the axis moves
             ' to a different case, not on every repaint.
-            If ABSOFFSETV <= PLV + 50 And ABSOFFSETV > 0 Then  ' Test to see if we can move the axis label gaps due to small label size and we are printing a large area
+            If ABSOFFSETV <= PLV + 50 And ABSOFFSETV >= 0 Then  ' Test to see if we can move the axis label gaps due to small label size and we are printing a large area
                 If gi <> 1 Then
                     hResetArrays(True)
                     gi = 1
@@ -419,7 +420,7 @@ Partial Public Class QP_frmPlot
             Loop
             ' This uses the same split and 50 px margin for the vertical axis. gj tracks its
             ' case separately from gi.
-            If ABSOFFSETH <= PLH + 50 And ABSOFFSETH > 0 Then
+            If ABSOFFSETH <= PLH + 50 And ABSOFFSETH >= 0 Then
                 If gj <> 1 Then
                     hResetArrays(False)
                     gj = 1
@@ -510,7 +511,10 @@ Partial Public Class QP_frmPlot
             LogException(ex, "", "")
             If DebugMode Then MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "PaintXYScreen")
         Finally
-
+            If R IsNot Nothing Then R.Dispose()
+            If FontGR IsNot Nothing Then FontGR.Dispose()
+            If BoldFontGR IsNot Nothing Then BoldFontGR.Dispose()
+            If FontGR1 IsNot Nothing Then FontGR1.Dispose()
         End Try
         ' This runs after the Try block, so the flag is cleared even when painting failed.
         PaintXYflag = False
