@@ -101,6 +101,7 @@ Partial Public Class QP_frmPlot
 
                             Dim ppt As Point
                             ppt = LogicaltoGraphical(Horizontalcomments(myindex).LogicalPt, MyGraphs.HScaler, 0, 0, XY_XOFF, XY_Yoff)
+                            If Horizontalcomments(myindex).LabelRegion IsNot Nothing Then Horizontalcomments(myindex).LabelRegion.Dispose()
                             Horizontalcomments(myindex).LabelRegion = New Region(New Rectangle(ppt.X, ppt.Y, Rwidth, Rheight))
 
                             Dim pt As Point
@@ -112,6 +113,7 @@ Partial Public Class QP_frmPlot
                             ppt = LogicaltoGraphical(Horizontalcomments(myindex).AnchorPt, MyGraphs.HScaler, 0, 0, XY_XOFF, XY_Yoff)
                             Horizontalcomments(myindex).GraphicalPT.X = e.X - ppt.X
                             Horizontalcomments(myindex).GraphicalPT.Y = e.Y - ppt.Y
+                            If Horizontalcomments(myindex).LabelRegion IsNot Nothing Then Horizontalcomments(myindex).LabelRegion.Dispose()
                             Horizontalcomments(myindex).LabelRegion = New Region(New Rectangle(ppt.X, ppt.Y, Rwidth, Rheight))
 
                             Horizontalcomments(myindex).LogicalPt = GraphtoLogical(AddPTS(Horizontalcomments(myindex).GraphicalPT, ppt), XY_XOFF, XY_Yoff, 0, 0, MyGraphs.HScaler)
@@ -126,6 +128,7 @@ Partial Public Class QP_frmPlot
                             SlotsXY(myindex).LogicalPt.Y = ((-(XY_Yoff - e.Y)) / MyGraphs.HScaler) * fac
                             Dim ppt As Point
                             ppt = LogicaltoGraphical(SlotsXY(myindex).LogicalPt, MyGraphs.HScaler, 0, 0, XY_XOFF, XY_Yoff)
+                            If SlotsXY(myindex).LabelRegion IsNot Nothing Then SlotsXY(myindex).LabelRegion.Dispose()
                             SlotsXY(myindex).LabelRegion = New Region(New Rectangle(ppt.X, ppt.Y, Rwidth, Rheight))
                             Dim pt As Point
                             pt = LogicaltoGraphical(SlotsXY(myindex).AnchorPt, MyGraphs.HScaler, 0, 0, XY_XOFF, XY_Yoff)
@@ -136,6 +139,7 @@ Partial Public Class QP_frmPlot
                             ppt = LogicaltoGraphical(SlotsXY(myindex).AnchorPt, MyGraphs.HScaler, 0, 0, XY_XOFF, XY_Yoff)
                             SlotsXY(myindex).GraphicalPT.X = e.X - ppt.X
                             SlotsXY(myindex).GraphicalPT.Y = e.Y - ppt.Y
+                            If SlotsXY(myindex).LabelRegion IsNot Nothing Then SlotsXY(myindex).LabelRegion.Dispose()
                             SlotsXY(myindex).LabelRegion = New Region(New Rectangle(ppt.X, ppt.Y, Rwidth, Rheight))
 
                             SlotsXY(myindex).LogicalPt = GraphtoLogical(AddPTS(SlotsXY(myindex).GraphicalPT, ppt), XY_XOFF, XY_Yoff, 0, 0, MyGraphs.HScaler)
@@ -148,6 +152,7 @@ Partial Public Class QP_frmPlot
                             CurvesXY(myindex).LogicalPt.Y = ((-(XY_Yoff - e.Y)) / MyGraphs.HScaler) * fac
                             Dim ppt As Point
                             ppt = LogicaltoGraphical(CurvesXY(myindex).LogicalPt, MyGraphs.HScaler, 0, 0, XY_XOFF, XY_Yoff)
+                            If CurvesXY(myindex).LabelRegion IsNot Nothing Then CurvesXY(myindex).LabelRegion.Dispose()
                             CurvesXY(myindex).LabelRegion = New Region(New Rectangle(ppt.X, ppt.Y, Rwidth, Rheight))
                             Dim pt As Point
                             pt = LogicaltoGraphical(CurvesXY(myindex).AnchorPt, MyGraphs.HScaler, 0, 0, XY_XOFF, XY_Yoff)
@@ -158,6 +163,7 @@ Partial Public Class QP_frmPlot
                             ppt = LogicaltoGraphical(CurvesXY(myindex).AnchorPt, MyGraphs.HScaler, 0, 0, XY_XOFF, XY_Yoff)
                             CurvesXY(myindex).GraphicalPT.X = e.X - ppt.X
                             CurvesXY(myindex).GraphicalPT.Y = e.Y - ppt.Y
+                            If CurvesXY(myindex).LabelRegion IsNot Nothing Then CurvesXY(myindex).LabelRegion.Dispose()
                             CurvesXY(myindex).LabelRegion = New Region(New Rectangle(ppt.X, ppt.Y, Rwidth, Rheight))
                             CurvesXY(myindex).LogicalPt = GraphtoLogical(AddPTS(CurvesXY(myindex).GraphicalPT, ppt), XY_XOFF, XY_Yoff, 0, 0, MyGraphs.HScaler)
                         End If
@@ -170,6 +176,7 @@ Partial Public Class QP_frmPlot
                             TargetsXY(myindex).LogicalPt.Y = ((-(XY_Yoff - e.Y)) / MyGraphs.HScaler) * fac
                             Dim ppt As Point
                             ppt = LogicaltoGraphical(TargetsXY(myindex).LogicalPt, MyGraphs.HScaler, 0, 0, XY_XOFF, XY_Yoff)
+                            If TargetsXY(myindex).LabelRegion IsNot Nothing Then TargetsXY(myindex).LabelRegion.Dispose()
                             TargetsXY(myindex).LabelRegion = New Region(New Rectangle(ppt.X, ppt.Y, Rwidth, Rheight))
                             Dim pt As Point
                             pt = LogicaltoGraphical(TargetsXY(myindex).AnchorPt, MyGraphs.HScaler, 0, 0, XY_XOFF, XY_Yoff)
@@ -180,6 +187,7 @@ Partial Public Class QP_frmPlot
                             ppt = LogicaltoGraphical(TargetsXY(myindex).AnchorPt, MyGraphs.HScaler, 0, 0, XY_XOFF, XY_Yoff)
                             TargetsXY(myindex).GraphicalPT.X = e.X - ppt.X
                             TargetsXY(myindex).GraphicalPT.Y = e.Y - ppt.Y
+                            If TargetsXY(myindex).LabelRegion IsNot Nothing Then TargetsXY(myindex).LabelRegion.Dispose()
                             TargetsXY(myindex).LabelRegion = New Region(New Rectangle(ppt.X, ppt.Y, Rwidth, Rheight))
 
                             TargetsXY(myindex).LogicalPt = GraphtoLogical(AddPTS(TargetsXY(myindex).GraphicalPT, ppt), XY_XOFF, XY_Yoff, 0, 0, MyGraphs.HScaler)
@@ -192,6 +200,7 @@ Partial Public Class QP_frmPlot
                             ProjectionsXY(myindex).LogicalPt.Y = ((-(XY_Yoff - e.Y)) / MyGraphs.HScaler) * fac
                             Dim ppt As Point
                             ppt = LogicaltoGraphical(ProjectionsXY(myindex).LogicalPt, MyGraphs.HScaler, 0, 0, XY_XOFF, XY_Yoff)
+                            If ProjectionsXY(myindex).LabelRegion IsNot Nothing Then ProjectionsXY(myindex).LabelRegion.Dispose()
                             ProjectionsXY(myindex).LabelRegion = New Region(New Rectangle(ppt.X, ppt.Y, Rwidth, Rheight))
 
 
@@ -204,6 +213,7 @@ Partial Public Class QP_frmPlot
                             ppt = LogicaltoGraphical(ProjectionsXY(myindex).AnchorPt, MyGraphs.HScaler, 0, 0, XY_XOFF, XY_Yoff)
                             ProjectionsXY(myindex).GraphicalPT.X = e.X - ppt.X
                             ProjectionsXY(myindex).GraphicalPT.Y = e.Y - ppt.Y
+                            If ProjectionsXY(myindex).LabelRegion IsNot Nothing Then ProjectionsXY(myindex).LabelRegion.Dispose()
                             ProjectionsXY(myindex).LabelRegion = New Region(New Rectangle(ppt.X, ppt.Y, Rwidth, Rheight))
 
                             ProjectionsXY(myindex).LogicalPt = GraphtoLogical(AddPTS(ProjectionsXY(myindex).GraphicalPT, ppt), XY_XOFF, XY_Yoff, 0, 0, MyGraphs.HScaler)
