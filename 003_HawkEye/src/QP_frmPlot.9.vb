@@ -67,8 +67,8 @@ Partial Public Class QP_frmPlot
                 Dim blnIsoverlap As Boolean = False, MaxInd As Integer = 0
                 Dim BoldFont As Font = New Font(MainFontname, BODYFONTSIZE, GETFontSTYLE("BOLD"))
                 For k As Integer = 4 To strproj.GetUpperBound(0)
-                    strval = strval & strproj(k)
-                    Dim MySize As Size = TextRenderer.MeasureText(strval, BoldFont)
+                    strval = strval & strproj(k) & " "
+                    Dim MySize As Size = TextRenderer.MeasureText(strval.TrimEnd, BoldFont)
                     If (CURSORPT.X + MySize.Width) > (HeaderPic.Width + 10) * Scale Then
                         blnIsoverlap = True
                         ' MaxInd is the last word that still fits, and the words after it go to a
@@ -77,6 +77,7 @@ Partial Public Class QP_frmPlot
                         Exit For
                     End If
                 Next
+                BoldFont.Dispose()
                 If blnIsoverlap Then
                     Dim strpart1 As String = "", intXpt As Integer
                     For k As Integer = 0 To MaxInd
@@ -154,11 +155,12 @@ Partial Public Class QP_frmPlot
         Do 'This do loop is for those areas when view is smaller and no space left after writing content.
             iCount = iCount + 1
             AvailableHeight = HeaderPic.Height * PRatio - (TextHeight * 8) - 8.0
-            If AvailableHeight <= 0 Then
+            If AvailableHeight <= 0 AndAlso FONTSIZE > 0.2 Then
                 FONTSIZE = FONTSIZE - 0.2
             ElseIf AvailableHeight >= FlCutOff Then
                 FONTSIZE = FONTSIZE + 0.2
             End If
+            BoldFont.Dispose()
             BoldFont = New Font(MyGraphs.Fontname, FONTSIZE, GETFontSTYLE("BOLD"))
             MySize = GR.MeasureString("|", BoldFont)
             TextHeight = MySize.Height
@@ -178,7 +180,7 @@ Partial Public Class QP_frmPlot
             Dim strchk As String = data1(0) + " " + data1(1) + " " + data1(2) + " " + data1(3) + " " + data1(4) + " " + data1(5) + " "
             Dim strval As String = strchk
             For k As Integer = data1.GetUpperBound(0) To 6 Step -1
-                strval = strval & data1(k)
+                strval = strval & data1(k) & " "
                 MySize = GR.MeasureString(strval, BoldFont)
                 ' The left side of this test is the second column's start in the two-column layout
                 ' below.
@@ -197,7 +199,7 @@ Partial Public Class QP_frmPlot
             strInds = strInds.TrimEnd(",")
             Dim strInd() As String = strInds.Split(",")
             For k As Integer = 0 To strInd.GetUpperBound(0)
-                SecStrVal = SecStrVal & strInd(k) & " "
+                SecStrVal = SecStrVal & data1(CInt(strInd(k))) & " "
             Next
             StrIndSize = GR.MeasureString(SecStrVal, BoldFont)
             StrIndSize.Width = StrIndSize.Width + 10
@@ -209,17 +211,19 @@ Partial Public Class QP_frmPlot
             AllignAddress = True
             FlCutOff = 4
             iCount = 0
+            BoldFont.Dispose()
             BoldFont = New Font(MyGraphs.Fontname, FONTSIZE, GETFontSTYLE("BOLD"))
             MySize = GR.MeasureString("|", BoldFont)
             TextHeight = MySize.Height
             Do 'This do loop is for those areas when view is smaller and no space left after writing content.
                 iCount = iCount + 1
                 AvailableHeight = HeaderPic.Height * PRatio - (TextHeight * 6) - 8.0
-                If AvailableHeight <= 0 Then
+                If AvailableHeight <= 0 AndAlso FONTSIZE > 0.2 Then
                     FONTSIZE = FONTSIZE - 0.2
                 ElseIf AvailableHeight >= FlCutOff Then
                     FONTSIZE = FONTSIZE + 0.2
                 End If
+                BoldFont.Dispose()
                 BoldFont = New Font(MyGraphs.Fontname, FONTSIZE, GETFontSTYLE("BOLD"))
                 MySize = GR.MeasureString("|", BoldFont)
                 TextHeight = MySize.Height
@@ -290,6 +294,8 @@ Partial Public Class QP_frmPlot
             HeaderField("Grid Convergence: ", CONVERGENCE, FONTSIZE, BODYTEXTBRUSH, TEXTX, CURSORPT, GR, PRatio)
 
         End If
+        BoldFont.Dispose()
+        BODYTEXTBRUSH.Dispose()
 
     End Sub
 
@@ -332,6 +338,8 @@ Partial Public Class QP_frmPlot
             CURSORPT = New PointF(0, STARTY)
             Dim LineCtr As Integer = 0
             HeaderField(strTextToPrint, "", FONTSIZE, BODYTEXTBRUSH, TEXTX, CURSORPT, GR, PRatio)
+            BoldFont.Dispose()
+            BODYTEXTBRUSH.Dispose()
         Catch ex As Exception
             Call LogException(ex, "", "")
         Finally
