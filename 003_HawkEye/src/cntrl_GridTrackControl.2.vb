@@ -30,7 +30,7 @@ Partial Public Class cntrl_GridTrackControl
             ' Every Exit Sub below still disposes these through the Using blocks.
             Using g As Graphics = Graphics.FromImage(MyBMP)
                 Using br As Brush = New SolidBrush(LogSetting.CurveColor)
-                    Using pen As New Pen(New SolidBrush(LogSetting.CurveColor))
+                    Using pen As New Pen(LogSetting.CurveColor)
                         Using CrvFontXX As New Font("Tahoma", 8, FontStyle.Bold)
                             Using WhitePen As New Pen(Color.White, 2)
                                 Dim i As Int32
@@ -223,7 +223,7 @@ RedrawCurve:
                                                     ' outside the track are not cut off.
                                                     g.ResetClip()
                                                     'MakeTics,  this routine makes little pimples on both side of a coordinate, 2019-03-22 
-                                                    Using SmallTicPen As New Pen(New SolidBrush(LogSetting.CurveColor))
+                                                    Using SmallTicPen As New Pen(LogSetting.CurveColor)
                                                         SmallTicPen.Width = 1
                                                         SmallTicPen.DashStyle = Drawing2D.DashStyle.Solid
                                                         Select Case LogSetting.MakeTics
@@ -255,8 +255,8 @@ RedrawCurve:
                                                                             currenty = CSng(TempRect.Y + (.LASCurveData(j).MD - cx) * PixelsPerDepth)
                                                                         End If
                                                                     End With
-                                                                    Dim p1XX As New Point(CInt(currentx), CInt(TempRect.Y + currenty))
-                                                                    Dim p2 As New Point(CInt(currentx + pixels), CInt(TempRect.Y + currenty))
+                                                                    Dim p1XX As New Point(CInt(currentx), CInt(currenty))
+                                                                    Dim p2 As New Point(CInt(currentx + pixels), CInt(currenty))
                                                                     g.DrawLine(SmallTicPen, p1XX, p2)
                                                                 Next
                                                         End Select
@@ -384,6 +384,7 @@ RedrawCurve:
                                                                         ' Centres the text horizontally and vertically on
                                                                         ' the sample's time row. pb(i) is reused as the
                                                                         ' label position.
+                                                                        Dim CurvePt As PointF = pb(i)
                                                                         pb(i).X = CSng(TempRect.X + (TempRect.Width / 2) - RectSIZE.Width / 2)
                                                                         SecondDepth = CSng((CurrentDataFile.CurveData(CrvIndex).LASCurveData(i). _
                                                                                            aqTime.Subtract(LT_LogModule.Min_RTDateTime).TotalSeconds + StartingSecond) * PixelsPerDepth)
@@ -395,6 +396,7 @@ RedrawCurve:
                                                                         g.DrawRectangle(Pens.Black, New Rectangle(New Point(CInt(pb(i).X), CInt(pb(i).Y)), BoxRectsize))
 
                                                                         g.DrawString(Format(s, ""), CrvFontXX, IIf(MatchBit, Brushes.Green, Brushes.Red), pb(i))
+                                                                        pb(i) = CurvePt
 
                                                                         ' A 3 px green mark at the track's left edge on the
                                                                         ' label's row.
@@ -413,11 +415,13 @@ RedrawCurve:
                                                                         ' text shows.
                                                                         s = Format(Math.Truncate(IIf(HoleDepth < 0, LastVal, HoleDepth)), "#####")
                                                                         Dim RectSIZE As SizeF = g.MeasureString(s, CrvFontXX)
+                                                                        Dim CurvePt As PointF = pb(i)
                                                                         pb(i).X = CSng(TempRect.X + (TempRect.Width / 2) - RectSIZE.Width / 2)
                                                                         pb(i).Y = CSng(TempRect.Y - RectSIZE.Height / 2 + ((CurrentDataFile.CurveData(CrvIndex).LASCurveData(i). _
                                                                                                                                               aqTime.Subtract(LT_LogModule.Min_RTDateTime).TotalSeconds + StartingSecond) * PixelsPerDepth))
                                                                         g.DrawString(Format(s, ""), CrvFontXX,
                                                                                                    IIf(PrinterMode, Brushes.Black, Brushes.White), pb(i))
+                                                                        pb(i) = CurvePt
                                                                     End If
                                                                     ' Tenth marks only while the bit is on bottom: both
                                                                     ' depths positive and exactly equal, which is
@@ -506,8 +510,8 @@ RedrawCurve:
                                                     If drawingnow Or LogLogicOffset = 1 Then LogLogicOffset = LogLogicOffset + 1
                                                     g.ResetClip()
                                                     ' Tick marks only on the first pass.
-                                                    If LogLogicOffset = 0 Then
-                                                        Dim SmallTicPen As New Pen(New SolidBrush(LogSetting.CurveColor))
+                                                    If LogLogicOffset < 2 Then
+                                                        Dim SmallTicPen As New Pen(LogSetting.CurveColor)
                                                         SmallTicPen.Width = 1
                                                         SmallTicPen.DashStyle = Drawing2D.DashStyle.Solid
                                                         Select Case LogSetting.MakeTics
@@ -534,8 +538,8 @@ RedrawCurve:
                                                                             currenty = CSng(TempRect.Y + (.LASCurveData(j).aqTime.Subtract(LT_LogModule.Min_RTDateTime).TotalSeconds + StartingSecond) * PixelsPerDepth)
                                                                         End If
                                                                     End With
-                                                                    Dim p1XX As New Point(CInt(currentx), CInt(TempRect.Y + currenty))
-                                                                    Dim p2 As New Point(CInt(currentx + pixels), CInt(TempRect.Y + currenty))
+                                                                    Dim p1XX As New Point(CInt(currentx), CInt(currenty))
+                                                                    Dim p2 As New Point(CInt(currentx + pixels), CInt(currenty))
                                                                     g.DrawLine(SmallTicPen, p1XX, p2)
                                                                 Next
                                                                 SmallTicPen.Dispose()
@@ -565,7 +569,7 @@ RedrawCurve:
                                         Case Drawing2D.DashStyle.Dash
                                             NextStyle = Drawing2D.DashStyle.DashDot
                                     End Select
-                                    pen.DashStyle = LogSetting.DashStyle
+                                    pen.DashStyle = NextStyle
                                     'April 17, 2019
                                     TempRect = CurrentLogDefinition.TracksCollection(Tcnt).TrackBounds.Bounds
                                     g.SetClip(TempRect)
