@@ -323,11 +323,12 @@ Partial Public Class cntrl_GridTrackControl
                                         ' text longer than that still draw past it.
                                         Dim rf As New RectangleF(GridPoint, New SizeF(RCT.Width, 200))
 
-                                        Dim myCenterFormat As StringFormat = New StringFormat(StringFormatFlags.NoClip)
-                                        myCenterFormat.LineAlignment = StringAlignment.Near
-                                        myCenterFormat.Alignment = StringAlignment.Near
+                                        Using myCenterFormat As StringFormat = New StringFormat(StringFormatFlags.NoClip)
+                                            myCenterFormat.LineAlignment = StringAlignment.Near
+                                            myCenterFormat.Alignment = StringAlignment.Near
 
-                                        GR.DrawString(Trim(MyStr), CommentFont, WhiteBack, rf, myCenterFormat)
+                                            GR.DrawString(Trim(MyStr), CommentFont, IIf(PrinterMode, TrHeadBrush, WhiteBack), rf, myCenterFormat)
+                                        End Using
 
                                     Next
 
@@ -438,9 +439,9 @@ Partial Public Class cntrl_GridTrackControl
 
         If Not LT_Viewer.DrawingLog Then Exit Sub
 
-        Dim LineP As New Pen(New SolidBrush(DarkGray), 2)
+        Dim LineP As New Pen(DarkGray, 2)
         LineP.DashStyle = Drawing2D.DashStyle.Solid
-        Dim LineP2 As New Pen(New SolidBrush(IIf(PrinterMode, LightGreen, LightBlue)), -1)
+        Dim LineP2 As New Pen(If(PrinterMode, LightGreen, LightBlue), -1)
         LineP2.DashStyle = Drawing2D.DashStyle.Dot
 
         Try
@@ -475,7 +476,7 @@ Partial Public Class cntrl_GridTrackControl
 
                 Dim FoundVal As Boolean = False
                 ' Cnt is left at the index of the first tick value at or above Initvalue, and the
-                ' grid loop below starts from that index rather than from zero.
+                ' grid loop below starts from that index, or from zero when the range changes below.
                 For Cnt = 0 To UBound(LogValueArray)
                     If LogValueArray(Cnt) >= Initvalue Then
                         FoundVal = True
@@ -486,11 +487,13 @@ Partial Public Class cntrl_GridTrackControl
                 If FoundVal = False Then
                     Initvalue = 0.2
                     EndValue = 2000
+                    Cnt = 0
                 End If
 
                 If EndValue > 100000 Then
                     EndValue = 100000
                     Initvalue = 10
+                    Cnt = 0
                 End If
 
                 LogL = Math.Log10(Initvalue)
@@ -552,6 +555,7 @@ Partial Public Class cntrl_GridTrackControl
 
                     CornerY = (((BaseCount + Cnt) * LogUnitStep) - StartDepth) * PixelsperInch / LogUnitStep
                     CornerY2 = TB.Left
+                    YPixels = BaseCount + Cnt
 
                     If (YPixels Mod 10) = 0 Then
                         If DrawHeavyLines = True Then GR.DrawLine(LineP, CornerY2, CornerY, CornerY2 + DeltaX, CornerY)
@@ -605,7 +609,7 @@ Partial Public Class cntrl_GridTrackControl
     Public Sub CenterTrackString(ByRef Log As cntrl_GridTrackControl, ByVal Bounds As Rectangle, ByVal GR As Graphics, ByVal W As Single, ByVal Str As String, ByVal F As Font)
 
         Dim Ssize As SizeF
-        Ssize = GR.MeasureString(Str, Me.RngFont)
+        Ssize = GR.MeasureString(Str, F)
         GR.DrawString(Str, F, Brushes.Black, Bounds.X + (W - Ssize.Width) / 2, Bounds.Y + (Bounds.Height - Ssize.Height) / 2)
 
     End Sub
@@ -630,17 +634,20 @@ Partial Public Class cntrl_GridTrackControl
         dep = EndDepth - StartDepth
 
         ' A zero span would divide by zero when mult2 is computed.
-        If dep = 0 Then Exit Sub
+        If dep = 0 Then
+            GR.ResetClip()
+            Exit Sub
+        End If
 
         Dim mult2 As Double = Bounds.Height / Math.Abs(dep)
 
-        ' The step is the largest entry not above a quarter of the span's half (dep / 8), giving
+        ' The step is the largest entry not above a quarter of the span's half (Abs(dep) / 8), giving
         ' about eight or more labels. For example, a span of 1000 gives pm = 125; the first entry
         ' above that is 200, so the step is 100. If the search reaches the last index, 2000 is
         ' used.
         Dim arr() As Integer = {1, 2, 5, 10, 20, 50, 100, 200, 500, 1000, 2000, 5000}
 
-        Dim pm As Single = dep / 8
+        Dim pm As Single = Math.Abs(dep) / 8
 
         Dim cnt As Integer
 
