@@ -62,6 +62,9 @@ Partial Public Class cntrl_GridTrackControl
 
                 ' Old header items are removed before the rebuild, so repeated calls do not stack
                 ' them.
+                For k As Integer = SC.Panel1.Controls.Count - 1 To 0 Step -1
+                    SC.Panel1.Controls(k).Dispose()
+                Next
                 SC.Panel1.Controls.Clear()
 
                 Me.Left = 0
@@ -168,7 +171,7 @@ Partial Public Class cntrl_GridTrackControl
                             Case LT_LogTrack.LT_EnumTrackType.DoubleLinear
                                 LHIT.TrackBar.MaxValue = CInt(Val(LogTrackSetting_.RightVal))
                                 LHIT.TrackBar.MinValue = CInt(Val(LogTrackSetting_.Leftval))
-                                LHIT.TrackBar.Value = CInt((Val(LogTrackSetting_.RightVal) - Val(LogTrackSetting_.Leftval)) / 2)
+                                LHIT.TrackBar.Value = CInt((Val(LogTrackSetting_.RightVal) + Val(LogTrackSetting_.Leftval)) / 2)
 
                             Case LT_LogTrack.LT_EnumTrackType.Time,
                                  LT_LogTrack.LT_EnumTrackType.RTBitDepth,
@@ -345,7 +348,7 @@ Partial Public Class cntrl_GridTrackControl
 
                                         DrawLabelText(GR, HCOT.lblUnit.Text, HDOPOS, HCOT, HCOT.lblUnit)
 
-                                        Using pn As Pen = New Pen(New SolidBrush(HCOT.LINECOLOR))
+                                        Using pn As Pen = New Pen(HCOT.LINECOLOR)
                                             pn.DashStyle = HCOT.DASHSTYLE
                                             pn.Width = HCOT.LINEWIDTH
                                             ' The sample line runs across the middle of the item,
@@ -384,7 +387,7 @@ Partial Public Class cntrl_GridTrackControl
                                                     DrawLabelText(GR, HCOT.lblRT.Text, HDOPOS, HCOT, HCOT.lblRT, 17)
 
                                                     DrawLabelText(GR, HCOT.lblUnit.Text, HDOPOS, HCOT, HCOT.lblUnit, 8)
-                                                    Using pn As Pen = New Pen(New SolidBrush(HCOT.LINECOLOR))
+                                                    Using pn As Pen = New Pen(HCOT.LINECOLOR)
                                                         pn.DashStyle = HCOT.DASHSTYLE
                                                         pn.Width = HCOT.LINEWIDTH
                                                         GR.DrawLine(pn, New Point(HDOPOS.Left + 3, (HCOT.Height / 2) + HDOPOS.Location.Y), New Point(HDOPOS.Location.X + SPNL.Width - 3, (HCOT.Height / 2) + HDOPOS.Location.Y))
@@ -406,6 +409,7 @@ Partial Public Class cntrl_GridTrackControl
                     TitleHdrBMP = New Bitmap(CurrentLogWidth, SC.Panel1.Height * 10, Imaging.PixelFormat.Format32bppArgb)
                     HeaderBMP = New Bitmap(CurrentLogWidth, SC.Panel1.Height, Imaging.PixelFormat.Format32bppArgb)
                 End If
+                HeaderTrackItem.Dispose()
 
 
             End If
@@ -446,9 +450,11 @@ Partial Public Class cntrl_GridTrackControl
             ' OffsetHor. Later pieces stack downward by the measured text height.
             Dim DPOS As New Point(HDOPOS.X + LABEL.Left + OffsetHor + ((LABEL.Width - LBLSIZE.Width) / 2),
                       (HDOPOS.Y) + (l * LBLSIZE.Height) + LABEL.Top + (LABEL.Height - LBLSIZE.Height) / 2)
-            GR.DrawString(ARR(l), LABEL.Font,
-                          New SolidBrush(LABEL.ForeColor),
-                          DPOS)
+            Using lblBrush As New SolidBrush(LABEL.ForeColor)
+                GR.DrawString(ARR(l), LABEL.Font,
+                              lblBrush,
+                              DPOS)
+            End Using
 
         Next
     End Function
@@ -496,8 +502,8 @@ Partial Public Class cntrl_GridTrackControl
             'IBD6 calls Overlay before it is created
             Exit Sub
         End If
-        ' Blocks a nested call while a draw is in progress. The flag is cleared only at the end of
-        ' a completed draw.
+        ' Blocks a nested call while a draw is in progress. The flag is cleared when the call
+        ' ends, however it ends.
         If DRAWREDLINEFLAG = True Then
             Exit Sub
         End If
@@ -525,8 +531,8 @@ Partial Public Class cntrl_GridTrackControl
 
             WIDTHLINE = CurrentLogWidth
 
-            Using PRedline As New Pen(New SolidBrush(Color.IndianRed)),
-                PEND As New Pen(New SolidBrush(Color.Indigo))
+            Using PRedline As New Pen(Color.IndianRed),
+                PEND As New Pen(Color.Indigo)
 
                 Overlay.TextBox1.Visible = False
                 ' Clearing first erases the previous cursor line and frame.
@@ -570,6 +576,7 @@ Partial Public Class cntrl_GridTrackControl
             ' Counts every call that got past the overlay and re-entry checks, including calls
             ' that exit early.
             redlinecnt += 1
+            DRAWREDLINEFLAG = False
         End Try
     End Sub
 
