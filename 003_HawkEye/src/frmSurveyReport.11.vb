@@ -200,6 +200,7 @@ Partial Public Class frmSurveyReport
         End If
         ' copy the image on the left margin of the picture at the top of the right edge-20 space
         e.Graphics.DrawImage(imgToDraw, XX, YY, WidthOutput, HeightOutput)
+        imgToDraw.Dispose()
 
     End Sub
     Private Sub DrawTheIcon(ByRef e As PrintPageEventArgs, ByVal X As Integer, ByVal Y As Integer, ByVal intFlag As Integer)
@@ -247,6 +248,8 @@ Partial Public Class frmSurveyReport
 
             'Draw 
             e.Graphics.DrawImage(ChartEmf, PrintArea, LT_Viewer.frm3D.TChartProximity.Chart.ChartBounds, GraphicsUnit.Pixel)
+            ChartEmf.Dispose()
+            pPen.Dispose()
 
         Catch ex As Exception
 
@@ -304,6 +307,7 @@ Partial Public Class frmSurveyReport
 
             ' copy the image centered in the printable area
             e.Graphics.DrawImage(imgToDraw, XX, YY, WidthOutput, HeightOutput)
+            imgToDraw.Dispose()
             If blnShowInfoFlag Then
                 ' load font
                 StrInfoFontName = GetSetting(strAppName, "Chart2D", "InfoFontName", "Arial")
@@ -417,6 +421,7 @@ Partial Public Class frmSurveyReport
             End If
             RefreshReport()
         Catch ex As Exception
+            MsgBox(ex.Message)
 
         Finally
 
