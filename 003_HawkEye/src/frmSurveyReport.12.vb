@@ -187,13 +187,13 @@ Partial Public Class frmSurveyReport
             ' Finally reset below do not run.
             If GenerateLeastDistanceReport(CDbl(cmbMD.Text)) = False Then Exit Sub
         End If
-        ' Exceptions from RefreshReport are swallowed. The flags are still cleared.
+        ' Exceptions from RefreshReport are shown to the user. The flags are still cleared.
         Try
 
             RefreshReport()
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             blnCreatingLeastDist = False
             DataBinding = False
