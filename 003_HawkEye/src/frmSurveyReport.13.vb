@@ -299,9 +299,13 @@ Partial Public Class frmSurveyReport
 
 
         Catch ex As Exception
-            ' Errors are swallowed unless in debug mode. Finally hides the progress form either
-            ' way.
-            If GeneralModule.DebugMode Then MessageBox.Show(ex.Message + vbNewLine + ex.StackTrace)
+            ' Errors are shown, with the stack trace in debug mode. Finally hides the progress form
+            ' either way.
+            If GeneralModule.DebugMode Then
+                MessageBox.Show(ex.Message + vbNewLine + ex.StackTrace)
+            Else
+                MessageBox.Show(ex.Message)
+            End If
         Finally
             frm3D.SetInvisiblefrmProgress()
 
@@ -327,15 +331,16 @@ Partial Public Class frmSurveyReport
             If RebuildCurve Then
                 ' Blank or non-numeric input falls back to 100 when LENUNIT is set and to 30
                 ' otherwise. Typed values are rounded to 2 decimals.
-                Dim dblStraight As Single = CSng(If(IsNumeric(txtIncrement.Text), Math.Round(CSng(txtIncrement.Text), 2), If(LENUNIT, 100, 30)))
-                Dim dblCurve As Single = CSng(If(IsNumeric(txtIncrementCurve.Text), Math.Round(CSng(txtIncrementCurve.Text), 2), If(LENUNIT, 100, 30)))
+                Dim dblStraight As Single = CSng(If(IsNumeric(txtIncrement.Text) AndAlso Math.Round(CSng(txtIncrement.Text), 2) > 0, Math.Round(CSng(txtIncrement.Text), 2), If(LENUNIT, 100, 30)))
+                Dim dblCurve As Single = CSng(If(IsNumeric(txtIncrementCurve.Text) AndAlso Math.Round(CSng(txtIncrementCurve.Text), 2) > 0, Math.Round(CSng(txtIncrementCurve.Text), 2), If(LENUNIT, 100, 30)))
                 BuildInterpolateSurvey(dblStraight, dblCurve, OriginalSurvey, False, True)
                 ResetCmbMD()
                 INITSURV = 0
             End If
-            ' Errors here are ignored without a message.
+            ' Errors here are shown in a message.
             SurveyReportWithOptions()
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
 
         Finally
 
