@@ -304,8 +304,9 @@ Partial Public Class frmSurveyReport
         Try
             Call RefreshReport()
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "HawkEye", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            ' Cleared even when RefreshReport throws; the exception itself is discarded.
+            ' Cleared even when RefreshReport throws; the error message is shown first.
             blnCreatingLeastDist = False
         End Try
 
@@ -369,7 +370,7 @@ Partial Public Class frmSurveyReport
                 If chkAntiCol_InterpolatedSurveys.Checked = True Then
                     ' A non-numeric increment falls back to 100 ft or 30 m, used for both step
                     ' arguments.
-                    Dim Antic_Increment As Single = IIf(IsNumeric(txtAntiCol_Increment.Text), Math.Round(CSng(txtAntiCol_Increment.Text), 2), IIf(LENUNIT, 100, 30))
+                    Dim Antic_Increment As Single = If(IsNumeric(txtAntiCol_Increment.Text), Math.Round(CSng(txtAntiCol_Increment.Text), 2), If(LENUNIT, 100, 30))
 
                     BuildInterpolateSurvey(Antic_Increment, Antic_Increment, CurCurveAndProj.xsurvey, True, True)
                     Curve.xsurvey.Copy(CurCurveAndProj.xsurvey)
@@ -396,7 +397,7 @@ Partial Public Class frmSurveyReport
 
             ' The 0.01 margin keeps rows whose MD equals StartMD despite rounding. Rows are sorted
             ' by curve and then MD.
-            CompRows = LT_Viewer.frm3D.DatasetSeparationFactor.Tables("tblLadderPlot").Select("CurveID in (" & strCurveChecked & ") AND MD >= " & StartMD - 0.01, "CurveID ASC, MD ASC")
+            CompRows = LT_Viewer.frm3D.DatasetSeparationFactor.Tables("tblLadderPlot").Select("CurveID in (" & strCurveChecked & ") AND MD >= " & (StartMD - 0.01).ToString(System.Globalization.CultureInfo.InvariantCulture), "CurveID ASC, MD ASC")
 
             If Not CheckValidData() Then Return False
             PageNo = 0
