@@ -49,7 +49,7 @@ Partial Public Class frmSurveyReport
 
             Me.chlProComparedCurves.Items.Clear()
             Me.chlProComparedCurves.Items.Add("Check All", False)
-            ReDim arr(500)
+            ReDim arr(CurXSurveys.Count)
             Dim n As Integer = 0
             arr(0) = 0
             ' CurXSurveys is indexed from 1 here.
@@ -60,7 +60,9 @@ Partial Public Class frmSurveyReport
 
                     ' The label is slot name plus curve name, and the item starts checked when the
                     ' curve's plotflag is set.
-                    Me.chlProComparedCurves.Items.Add(LT_Viewer.frm3D.DataSet_Target.Slots.FindBySLOT_ID(CurXSurveys(j).SlotID).Slot_Name & " - " & CurXSurveys(j).Curvename, CurXSurveys(j).plotflag)
+                    Dim slot As Object = LT_Viewer.frm3D.DataSet_Target.Slots.FindBySLOT_ID(CurXSurveys(j).SlotID)
+                    Dim slotLabel As String = If(slot Is Nothing, "", slot.Slot_Name & " - ")
+                    Me.chlProComparedCurves.Items.Add(slotLabel & CurXSurveys(j).Curvename, CurXSurveys(j).plotflag)
                     arr(n) = CurXSurveys(j).Well_ID
                 End If
 
@@ -199,12 +201,12 @@ Partial Public Class frmSurveyReport
         ' ToArgb gives a signed Int32, so CInt reads the stored text back without loss.
         Dim UserColor As Color = Color.FromArgb(CInt(GetSetting(strAppName, "Colors", "HeadColBackColor", DefaultColor.ToArgb.ToString)))
         ' Writes the default back so the key exists after the first use.
-        If UserColor = System.Drawing.Color.FromKnownColor(KnownColor.LightBlue) Then
+        If UserColor.ToArgb = DefaultColor.ToArgb Then
             SaveSetting(strAppName, "Colors", "HeadColBackColor", UserColor.ToArgb.ToString)
         End If
 
         With ColorDialog1
-            .ShowDialog()
+            If .ShowDialog() <> DialogResult.OK Then Exit Sub
             sender.backcolor = .Color
             SaveSetting(strAppName, "Colors", "HeadColBackColor", .Color.ToArgb.ToString)
             RefreshReport()
