@@ -121,7 +121,7 @@ Partial Public Class frmSurveyReport
 
             ' A "SURVEY" curve uses one increment. Any other type also enables the separate curve
             ' increment.
-            ProcessInterpolateWithCP(IIf(Curve.SurveyType = "SURVEY", False, True))
+            ProcessInterpolateWithCP(IIf(Curve IsNot Nothing AndAlso Curve.SurveyType = "SURVEY", False, True))
             cmbCriticality.Text = minCriticality
 
 
@@ -150,9 +150,9 @@ Partial Public Class frmSurveyReport
 
 
         Catch ex As Exception
-            ' Errors are shown only in DebugMode. Otherwise they are swallowed and the remaining
-            ' load steps do not run.
-            If DebugMode Then MessageBox.Show(ex.Message & vbCrLf & vbCrLf & ex.StackTrace)
+            ' The stack trace is shown only in DebugMode. The remaining load steps do not run.
+            blnLoading = False
+            If DebugMode Then MessageBox.Show(ex.Message & vbCrLf & vbCrLf & ex.StackTrace) Else MessageBox.Show(ex.Message)
         End Try
     End Sub
     ''' <summary>
