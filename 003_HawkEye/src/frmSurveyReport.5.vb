@@ -24,8 +24,8 @@ Partial Public Class frmSurveyReport
                 Dim lastOK As Integer = 0
                 Dim txtRendFont As New Font("ARIAL", BODYFONTSIZE, GETFontSTYLE("BOLD"))
                 For j As Integer = 4 To parts.GetUpperBound(0)
-                    temp += parts(j)
-                    Dim txtSize As Size = TextRenderer.MeasureText(temp, txtRendFont)
+                    temp += parts(j) & " "
+                    Dim txtSize As Size = TextRenderer.MeasureText(temp.TrimEnd(), txtRendFont)
                     ' A 2-pixel overrun past the print area is allowed before wrapping.
                     If CURSORPT.X + txtSize.Width > marginLeft + intPrintAreaWidth + 2 Then
                         needNewLine = True
@@ -35,6 +35,7 @@ Partial Public Class frmSurveyReport
                         Exit For
                     End If
                 Next
+                txtRendFont.Dispose()
                 If needNewLine Then
                     Dim strLine As String = ""
                     For j As Integer = 0 To lastOK
