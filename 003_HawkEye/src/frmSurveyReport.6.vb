@@ -16,8 +16,8 @@ Partial Public Class frmSurveyReport
         ' and comment rows add to it, so numbering skips past them.
         increment = 0
         Dim j As Integer
-        ' cs and ch are not reset per row. A survey whose LR or UD value is the -999999.999999
-        ' marker keeps the previous survey's value in the distance and angle columns.
+        ' cs and ch hold the current survey's UD and LR values. A survey whose LR or UD value is
+        ' the -999999.999999 marker gets 0 in the distance and angle columns.
         Dim cs As Double
         Dim ch As Double
 
@@ -27,13 +27,13 @@ Partial Public Class frmSurveyReport
             .NumberFormat = "0.00"
             .HorizontalAlignment = HorizontalAlignmentStyle.Right
         End With
-        ' AddColumns is the last index, not a count. At least two list entries are needed,
+        ' AddColumns is the last index, not a count. At least one list entry is needed,
         ' otherwise nothing is written.
         Dim AddColumns As Integer = ListBox2.Items.Count - 1
         Dim ListofSelectedColumns(AddColumns) As Integer
         Dim ListofSelectedWidth(AddColumns) As Single
         Dim Survey1 As Surveys.Survey
-        If AddColumns > 0 Then
+        If AddColumns >= 0 Then
             GetArrayofColumns(ListofSelectedColumns)
         Else
             MsgBox("No Surveys to print")
@@ -72,7 +72,8 @@ Partial Public Class frmSurveyReport
                 ' are given fixed names so formulas can refer to them.
                 Dim colnam() = {"Type", "_MD2", "_LR", "_UD", "DIST", "_TF"}
                 For i As Integer = 0 To colnam.Count - 1
-                    Dim Textstr = ExcelColumnCollection.ColumnIndexToName(AddColumns + 2 + i) & RowStart
+                    If colnam(i) = "_TF" AndAlso ListofSelectedColumns.Any(Function(c) HD1(c).Itemstr.TrimEnd() = "TF") Then Continue For
+                    Dim Textstr = ExcelColumnCollection.ColumnIndexToName(AddColumns + 2 + i) & (RowStart + 1)
                     Dim R = ws.Cells.GetSubrange(Textstr, Textstr)
                     ws.NamedRanges.Add(colnam(i), R)
                 Next
@@ -95,7 +96,7 @@ Partial Public Class frmSurveyReport
             Charr(0) = CType(" ", Char)
             For m = 1 To AddColumns + 1
                 If HD1(ListofSelectedColumns(m - 1)).Itemstr.TrimEnd().Equals("#") = False Then
-                    Dim Textstr = ExcelColumnCollection.ColumnIndexToName(m) & RowStart
+                    Dim Textstr = ExcelColumnCollection.ColumnIndexToName(m) & (RowStart + 1)
                     Dim R = ws.Cells.GetSubrange(Textstr, Textstr)
                     Dim ColNam$ = HD1(ListofSelectedColumns(m - 1)).Itemstr.TrimEnd(Charr)
                     Dim ColName1$
@@ -173,7 +174,7 @@ Partial Public Class frmSurveyReport
                     Then
 
                     increment += 1
-                    Dim tot = ListofSelectedColumns.Count
+                    Dim tot = ListofSelectedColumns.Count + 1
                     Dim dict As New Dictionary(Of String, Integer)
                     Dim dict1 As New Dictionary(Of String, String)
                     For j = 1 To AddColumns + 1
@@ -187,8 +188,8 @@ Partial Public Class frmSurveyReport
                                 If SurveyList = True Then
                                     ws.Cells(RowStart, j).Style.NumberFormat = "0.00"
                                     ws.Cells(RowStart, j).Value = Survey1.GetProperty(ListofSelectedColumns(j - 1))
-                                    ' Outside proposals, the MD is copied to the column after the
-                                    ' selected ones for the named MD cell.
+                                    ' Outside proposals, the MD is copied to the named MD cell to
+                                    ' the right of the selected ones.
                                     If Not Exoptions.Proposal Then
                                         ws.Cells(RowStart, tot + 1).Style.NumberFormat = "0.00"
                                         ws.Cells(RowStart, tot + 1).Value = ws.Cells(RowStart, j).Value
@@ -234,6 +235,7 @@ Partial Public Class frmSurveyReport
                                 ' -999999.999999 marks a missing value and is shown as "-".
                                 If LRValue = -999999.999999 Then
                                     ws.Cells(RowStart, j).Value = "-"
+                                    ch = Double.NaN
                                 Else
                                     LRValue *= intUDLR
                                     ch = LRValue
@@ -275,6 +277,7 @@ Partial Public Class frmSurveyReport
                                 Dim UDValue As Double = Survey1.GetProperty(ListofSelectedColumns(j - 1))
                                 If UDValue = -999999.999999 Then
                                     ws.Cells(RowStart, j).Value = "-"
+                                    cs = Double.NaN
                                 Else
                                     UDValue *= intUDLR
                                     cs = UDValue
@@ -422,6 +425,7 @@ Partial Public Class frmSurveyReport
 
                             End Select
                         Next
+                        increment += 1
                         RowStart += 1
                     End If
                 End If
@@ -466,6 +470,7 @@ Partial Public Class frmSurveyReport
             RowStart = R2 + RowsIter - StartSurv
             Dim Ruticz As String
             Dim FirstTime As Boolean = False
+            Dim HeaderCurveID As Object = Nothing
             Dim drCount As Integer
             Dim InfoS1 As New InfoStation
             Dim InfoS2 As New InfoStation
@@ -501,11 +506,15 @@ Partial Public Class frmSurveyReport
                     End If
 
 
-                    ' Only the first row that passes the filters writes the header block. It spans
+                    ' The first row that passes the filters, or one whose offset well differs from
+                    ' the last header, writes the header block. It spans
                     ' two merged rows: reference well over C1 to Z and offset well over Z + 1 to
                     ' C2 + 1.
-                    If FirstTime = False Then
+                    If FirstTime = False OrElse CompRows(RowsIter)("CurveID") <> HeaderCurveID Then
+                        ' A later header leaves a blank row below the previous well's rows.
+                        If FirstTime Then RowStart += 1
                         FirstTime = True
+                        HeaderCurveID = CompRows(RowsIter)("CurveID")
                         ws.Cells.GetSubrangeAbsolute(RowStart, C1, RowStart + 1, Z).Merged = True
                         ws.Cells.GetSubrangeAbsolute(RowStart, C1, RowStart + 1, Z).Style = Ref1Style
                         ws.Cells.GetSubrangeAbsolute(RowStart, C1, RowStart + 1, Z).Value = _
@@ -555,6 +564,7 @@ Partial Public Class frmSurveyReport
                             ws.Cells.GetSubrangeAbsolute(RowStart, Z + 1, RowStart + 1, C2 + 1).Style = Ref1Style
                             ws.Cells.GetSubrangeAbsolute(RowStart, Z + 1, RowStart + 1, C2 + 1).Value = _
                                 "   Offset Well: " & GetWellNames(CompRows(RowsIter + 1).Item("CurveID"))
+                            HeaderCurveID = CompRows(RowsIter + 1)("CurveID")
                             ' Together with the increment after End If, this puts the next data
                             ' row directly below the new header.
                             RowStart += 1
