@@ -21,6 +21,15 @@ Partial Public Class frmSurveyReport
         ' integer string. If nothing is saved, light blue is used.
         Dim headColor As String = GetSetting(strAppName, "Colors", "HeadColBackColor", c.ToArgb.ToString)
         Dim HeaderBackColor As New SolidBrush(Color.FromArgb(CInt(headColor)))
+        Dim FontSize As Single = 7.0
+        Dim f As New Font("Microsoft Sans Serif", 24)
+        Dim hdrBrush As New SolidBrush(Color.Black)
+        Dim dataBrush As New SolidBrush(Color.Blue)
+        Dim RedBrush As New SolidBrush(Color.Red)
+        Dim headerMeasureFont As New Font("Arial", 8)
+        Dim cellMeasureFont As New Font("Arial", FontSize)
+        Dim cellBoldMeasureFont As New Font("Arial", FontSize * 1.2)
+        Try
 
         ' An invalid anticollision setup stops before anything is drawn. HasMorePages stays False,
         ' so printing ends.
@@ -36,8 +45,6 @@ Partial Public Class frmSurveyReport
             ScanforSurveytools()
             ScanforMinimums(CompRows)
         End If
-        Dim f As New Font("Microsoft Sans Serif", 24)
-        Dim FontSize As Single = 7.0
 
         PrintPreviewControl1.AutoZoom = True
         Dim TopMargin As Integer = 50
@@ -57,8 +64,8 @@ Partial Public Class frmSurveyReport
                 TopMargin = TopMargin - pd.DefaultPageSettings.HardMarginY
                 SideMargin = SideMargin - pd.DefaultPageSettings.HardMarginX
             Else
-                TopMargin = TopMargin - pd.DefaultPageSettings.HardMarginX
-                SideMargin = SideMargin - pd.DefaultPageSettings.HardMarginY
+                TopMargin = TopMargin - pd.DefaultPageSettings.HardMarginY
+                SideMargin = SideMargin - pd.DefaultPageSettings.HardMarginX
             End If
         End If
 
@@ -105,9 +112,6 @@ Partial Public Class frmSurveyReport
         Dim FontHeader, fontTitle As Single
         fontTitle = 8.0
         FontHeader = 8.0
-        Dim hdrBrush As New SolidBrush(Color.Black)
-        Dim dataBrush As New SolidBrush(Color.Blue)
-        Dim RedBrush As New SolidBrush(Color.Red)
 
         CurveDrawn = False
         ' The header block belongs to the first page, or to page 1 when a cover page took page 0.
@@ -143,11 +147,11 @@ Partial Public Class frmSurveyReport
             If radLeastDist.Checked = True OrElse radDistanceReport.Checked = True Then
                 ' The label column is as wide as the widest label of this layout plus 5 of
                 ' padding. The value column is sized from its widest caption string.
-                widthdescriptions = e.Graphics.MeasureString("Job Number: ", New Font("Arial", 8)).Width + ExtraSpace
-                WidthValues = e.Graphics.MeasureString(ReportMagModel, New Font("Arial", 8)).Width + ExtraSpace
+                widthdescriptions = e.Graphics.MeasureString("Job Number: ", headerMeasureFont).Width + ExtraSpace
+                WidthValues = e.Graphics.MeasureString(ReportMagModel, headerMeasureFont).Width + ExtraSpace
             Else
-                widthdescriptions = e.Graphics.MeasureString("State/County: ", New Font("Arial", 8)).Width + ExtraSpace
-                WidthValues = e.Graphics.MeasureString(ReportGridConv, New Font("Arial", 8)).Width + ExtraSpace
+                widthdescriptions = e.Graphics.MeasureString("State/County: ", headerMeasureFont).Width + ExtraSpace
+                WidthValues = e.Graphics.MeasureString(ReportGridConv, headerMeasureFont).Width + ExtraSpace
                 ' Without an API number there is one fewer header row, so the shading shrinks from
                 ' 118 to 105.
                 If APINAME Is Nothing OrElse APINAME.Trim = "" Then
@@ -597,7 +601,7 @@ Partial Public Class frmSurveyReport
                                             t = Geo.DecimaltoDMS(CDbl(s2.GetProperty(ColsList(j))), False)
                                             YY = DRAWTHETEXT(t, "NORMAL", "ARIAL", 8, hdrBrush, "RIGHT", varYYNext, Lastdrawn)
                                         Case "Easting ", "Northing "
-                                            YY = DRAWTHETEXT(Format(s2.GetProperty(ColsList(j)) * Geo.InternalConversion, "0.00"), "NORMAL", "ARIAL", 8, hdrBrush, "RIGHT", varYYNext, Lastdrawn)
+                                            YY = DRAWTHETEXT(Format(s2.GetProperty(ColsList(j)) / Geo.InternalConversion, "0.00"), "NORMAL", "ARIAL", 8, hdrBrush, "RIGHT", varYYNext, Lastdrawn)
                                         Case "AZM (TN) "
                                         Case "EW (TN) "
                                         Case "NS (TN) "
@@ -966,7 +970,7 @@ Partial Public Class frmSurveyReport
                                 PageNo = PageNo + 1
                                 NumericUpDown1.Maximum = PageNo + 1
                                 Label5.Text = " of " & (PageNo + 1).ToString
-                                StartSurv = i2 + 1
+                                StartSurv = i2
                                 e.HasMorePages = True
                                 Exit Sub
                             Else
@@ -1053,8 +1057,9 @@ Partial Public Class frmSurveyReport
                                             Case 5
                                                 WCol = New SolidBrush(Color.Magenta)
                                         End Select
-                                        Dim S As SizeF = e.Graphics.MeasureString("Level-5", New Font("Arial", FontSize))
+                                        Dim S As SizeF = e.Graphics.MeasureString("Level-5", cellMeasureFont)
                                         e.Graphics.FillRectangle(WCol, varYYNext - 1 - S.Width, Lastdrawn - 2, S.Width, S.Height)
+                                        WCol.Dispose()
                                     End If
                                     YY = DRAWTHETEXT(RowIDEAL("Warning"), "NORMAL", "ARIAL", FontSize, hdrBrush, "RIGHT", varYYNext, Lastdrawn)
 
@@ -1065,7 +1070,7 @@ Partial Public Class frmSurveyReport
                                         ' A minimum is shown bold, red, 1.2 times larger and
                                         ' boxed.
                                         YY = DRAWTHETEXT(Format(RowIDEAL("Dist"), "0.00"), "BOLD", "ARIAL", FontSize * 1.2, RedBrush, "RIGHT", varYYNext, Lastdrawn)
-                                        Dim S As SizeF = e.Graphics.MeasureString(Format(RowIDEAL("Dist"), "0.00"), New Font("Arial", FontSize * 1.2))
+                                        Dim S As SizeF = e.Graphics.MeasureString(Format(RowIDEAL("Dist"), "0.00"), cellBoldMeasureFont)
                                         e.Graphics.DrawRectangle(Pens.Red, varYYNext - 1 - S.Width, Lastdrawn - 2, S.Width, S.Height)
                                     End If
 
@@ -1076,7 +1081,7 @@ Partial Public Class frmSurveyReport
                                         ' For example, 25, 8 and 6 give 11.00, and a negative
                                         ' result prints in red.
                                         YY = DRAWTHETEXT(Format(RowIDEAL("Dist") - (RowIDEAL("Sigma1") + RowIDEAL("Sigma2")), "0.00"), "BOLD", "ARIAL", FontSize * 1.2, RedBrush, "RIGHT", varYYNext, Lastdrawn)
-                                        S = e.Graphics.MeasureString(Format(RowIDEAL("Dist") - (RowIDEAL("Sigma1") + RowIDEAL("Sigma2")), "0.00"), New Font("Arial", FontSize * 1.2))
+                                        S = e.Graphics.MeasureString(Format(RowIDEAL("Dist") - (RowIDEAL("Sigma1") + RowIDEAL("Sigma2")), "0.00"), cellBoldMeasureFont)
                                         e.Graphics.DrawRectangle(Pens.Red, varYYNext - 1 - S.Width, Lastdrawn - 2, S.Width, S.Height)
                                     Else
                                         YY = DRAWTHETEXT(Format(RowIDEAL("Dist") - (RowIDEAL("Sigma1") + RowIDEAL("Sigma2")), "0.00"), "NORMAL", "ARIAL", FontSize, IIf(RowIDEAL("Dist") - (RowIDEAL("Sigma1") + RowIDEAL("Sigma2")) < 0, RedBrush, hdrBrush), "RIGHT", varYYNext, Lastdrawn)
@@ -1093,7 +1098,7 @@ Partial Public Class frmSurveyReport
                                     Else
                                         If RowIDEAL("minSF") Then
                                             YY = DRAWTHETEXT(Format(RowIDEAL("SepFactor"), "0.00"), "BOLD", "ARIAL", FontSize * 1.2, RedBrush, "RIGHT", varYYNext, Lastdrawn)
-                                            Dim S As SizeF = e.Graphics.MeasureString(Format(RowIDEAL("SepFactor"), "0.00"), New Font("Arial", FontSize * 1.2))
+                                            Dim S As SizeF = e.Graphics.MeasureString(Format(RowIDEAL("SepFactor"), "0.00"), cellBoldMeasureFont)
                                             e.Graphics.DrawRectangle(Pens.Red, varYYNext - 1 - S.Width, Lastdrawn - 2, S.Width, S.Height)
                                         Else
                                             ' A separation factor below 1 prints in red.
@@ -1135,9 +1140,9 @@ Partial Public Class frmSurveyReport
                 ElseIf radLeastDist.Checked = True Then
 
 
-                    ' The tool types and critical summary print only when PageNo is 1, followed by
+                    ' The tool types and critical summary print only on the header page, followed by
                     ' the anticollision column header.
-                    If PageNo = 1 Then
+                    If PageNo = 0 Or (PageNo = 1 And chkCoverPage.Checked = True) Then
                         YY.Y += 20
                         Lastdrawn = CInt(YY.Y)
                         PrintToolTypes(YY, hdrBrush)
@@ -1253,7 +1258,7 @@ Partial Public Class frmSurveyReport
                                 PageNo = PageNo + 1
                                 NumericUpDown1.Maximum = PageNo + 1
                                 Label5.Text = " of " & (PageNo + 1).ToString
-                                StartSurv = i2 + 1
+                                StartSurv = i2
                                 e.HasMorePages = True
                                 Exit Sub
                             Else
@@ -1305,8 +1310,9 @@ Partial Public Class frmSurveyReport
                                                 Case 5
                                                     WCol = New SolidBrush(Color.Magenta)
                                             End Select
-                                            Dim S As SizeF = e.Graphics.MeasureString("Level-5", New Font("Arial", FontSize))
+                                            Dim S As SizeF = e.Graphics.MeasureString("Level-5", cellMeasureFont)
                                             e.Graphics.FillRectangle(WCol, varYYNext - 1 - S.Width, Lastdrawn - 2, S.Width, S.Height)
+                                            WCol.Dispose()
                                         End If
                                         YY = DRAWTHETEXT(.Item("Warning"), "NORMAL", "ARIAL", FontSize, hdrBrush, "RIGHT", varYYNext, Lastdrawn)
 
@@ -1315,14 +1321,14 @@ Partial Public Class frmSurveyReport
                                             YY = DRAWTHETEXT(Format(.Item("Dist"), "0.00"), "NORMAL", "ARIAL", FontSize, hdrBrush, "RIGHT", varYYNext, Lastdrawn)
                                         Else
                                             YY = DRAWTHETEXT(Format(.Item("Dist"), "0.00"), "BOLD", "ARIAL", FontSize * 1.2, RedBrush, "RIGHT", varYYNext, Lastdrawn)
-                                            Dim S As SizeF = e.Graphics.MeasureString(Format(.Item("Dist"), "0.00"), New Font("Arial", FontSize * 1.2))
+                                            Dim S As SizeF = e.Graphics.MeasureString(Format(.Item("Dist"), "0.00"), cellBoldMeasureFont)
                                             e.Graphics.DrawRectangle(Pens.Red, varYYNext - 1 - S.Width, Lastdrawn - 2, S.Width, S.Height)
                                         End If
 
                                     Case "Between Ellipses "
                                         If .Item("minES") Then
                                             YY = DRAWTHETEXT(Format(.Item("Dist") - (.Item("Sigma1") + .Item("Sigma2")), "0.00"), "BOLD", "ARIAL", FontSize * 1.2, RedBrush, "RIGHT", varYYNext, Lastdrawn)
-                                            Dim S As SizeF = e.Graphics.MeasureString(Format(.Item("Dist") - (.Item("Sigma1") + .Item("Sigma2")), "0.00"), New Font("Arial", FontSize * 1.2))
+                                            Dim S As SizeF = e.Graphics.MeasureString(Format(.Item("Dist") - (.Item("Sigma1") + .Item("Sigma2")), "0.00"), cellBoldMeasureFont)
                                             e.Graphics.DrawRectangle(Pens.Red, varYYNext - 1 - S.Width, Lastdrawn - 2, S.Width, S.Height)
                                         Else
                                             YY = DRAWTHETEXT(Format(.Item("Dist") - (.Item("Sigma1") + .Item("Sigma2")), "0.00"), "NORMAL", "ARIAL", FontSize, IIf(.Item("Dist") - (.Item("Sigma1") + .Item("Sigma2")) < 0, RedBrush, hdrBrush), "RIGHT", varYYNext, Lastdrawn)
@@ -1339,7 +1345,7 @@ Partial Public Class frmSurveyReport
                                         Else
                                             If .Item("minSF") Then
                                                 YY = DRAWTHETEXT(Format(.Item("SepFactor"), "0.00"), "BOLD", "ARIAL", FontSize * 1.2, RedBrush, "RIGHT", varYYNext, Lastdrawn)
-                                                Dim S As SizeF = e.Graphics.MeasureString(Format(.Item("SepFactor"), "0.00"), New Font("Arial", FontSize * 1.2))
+                                                Dim S As SizeF = e.Graphics.MeasureString(Format(.Item("SepFactor"), "0.00"), cellBoldMeasureFont)
                                                 e.Graphics.DrawRectangle(Pens.Red, varYYNext - 1 - S.Width, Lastdrawn - 2, S.Width, S.Height)
                                             Else
                                                 YY = DRAWTHETEXT(Format(.Item("SepFactor"), "0.00"), "NORMAL", "ARIAL", FontSize, IIf(.Item("SepFactor") < 1, RedBrush, hdrBrush), "RIGHT", varYYNext, Lastdrawn)
@@ -1438,8 +1444,16 @@ Partial Public Class frmSurveyReport
             Label5.Tag = PageNo
         End If
 
-        hdrBrush.Dispose()
-        RedBrush.Dispose()
+        Finally
+            hdrBrush.Dispose()
+            RedBrush.Dispose()
+            dataBrush.Dispose()
+            f.Dispose()
+            HeaderBackColor.Dispose()
+            headerMeasureFont.Dispose()
+            cellMeasureFont.Dispose()
+            cellBoldMeasureFont.Dispose()
+        End Try
     End Sub
 
 End Class
