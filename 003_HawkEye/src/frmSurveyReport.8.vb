@@ -270,7 +270,10 @@ Partial Public Class frmSurveyReport
                                         ' The box is sized to the text "Level-5", so every
                                         ' highlight has the same width whatever the warning text.
                                         ' It is right-aligned to the column edge.
-                                        Dim textSize As SizeF = e.Graphics.MeasureString("Level-5", New Font("Arial", FPsize))
+                                        Dim textSize As SizeF
+                                        Using LevelFont As New Font("Arial", FPsize)
+                                            textSize = e.Graphics.MeasureString("Level-5", LevelFont)
+                                        End Using
                                         e.Graphics.FillRectangle(CriticalBrush, RightX - 1 - textSize.Width, LineY - 2, textSize.Width, textSize.Height)
 
                                     End If
