@@ -59,6 +59,7 @@ Partial Public Class frmSurveyReport
                     StartSurv = Curve.XSurvey.Count
                     strDrawingObject = inputObject
                     e.HasMorePages = True   '-------re-generate it again------------
+                    myBrush.Dispose()
                     Return False
                 End If
                 ' The last argument is False only when the table starts at row 0, and True when a
@@ -170,6 +171,7 @@ Partial Public Class frmSurveyReport
                 StartSurv = Curve.XSurvey.Count
                 strDrawingObject = inputObject
                 e.HasMorePages = True   '-------re-generate it again------------
+                myBrush.Dispose()
                 Return False
             End If
             cursorPt.Y = initY
@@ -184,6 +186,7 @@ Partial Public Class frmSurveyReport
                 curIndexInGrid = -1
             End If
         Next
+        myBrush.Dispose()
         Return True
     End Function
 
@@ -294,6 +297,7 @@ Partial Public Class frmSurveyReport
         pt.Y = Y + lineSize.Height
         ' The font is disposed on every call; the brush belongs to the caller.
         myFont.Dispose()
+        strFormat.Dispose()
         Return pt
     End Function
 
