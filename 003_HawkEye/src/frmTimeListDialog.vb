@@ -59,7 +59,11 @@ Public Class frmTimeListDialog
                     pnlDepths.Enabled = False
                     RTDataRange = DataRange.Job
                     TextBox1.Text = GetMinDepthForTimeLog(curMinDate)
-                    TextBox2.Text = arrTimeLog(TS.HoleDepth)
+                    If TS.HoleDepth > 0 AndAlso IsNumeric(arrTimeLog(TS.HoleDepth)) Then
+                        TextBox2.Text = arrTimeLog(TS.HoleDepth)
+                    Else
+                        TextBox2.Text = "0.00" 'arrTimeLog is not loaded yet
+                    End If
                     DateTimePicker1.Visible = True
                     DateTimePicker2.Visible = True
                     DateTimePicker1.Value = curMinDate.Date
