@@ -732,6 +732,18 @@ Partial Public Class TargetPlanTests
         End Using
     End Sub
 
+    ''' <summary>The quick plot's magnetics panel with no current curve: filled, for today, at the project's origin.</summary>
+    <Fact>
+    Public Sub QuickPlotMagneticsWithoutACurrentCurve()
+        Using p As New TestProject
+            OpenTwoWells(p)
+            QuickPlot(p, Function(f) False, Sub(qp)
+                                                indexCurrentCurve = -1 : qp.chkMagnetics.Checked = True
+                                                Assert.StartsWith("---MAGNETICS INFORMATION---", QP_QuickPlotComponents.RTBList(1).Text)
+                                            End Sub)
+        End Using
+    End Sub
+
     ''' <summary>
     ''' The quick plot's traveling cylinder on the screen: TC draws its rings centred in its box, which spans the plot's
     ''' pane, and the outer ring's foot is seen there (the main window's navigator, docked at the box's foot, hid it). P-VH
@@ -751,6 +763,21 @@ Partial Public Class TargetPlanTests
                                                     g.CopyFromScreen(tc.PointToScreen(Drawing.Point.Empty), Drawing.Point.Empty, bmp.Size)
                                                     Assert.Contains(True, From dy In Enumerable.Range(-3, 7) Let c = bmp.GetPixel(tc.Width \ 2 - 10, tc.Height \ 2 + r + dy) Select c.B > 200 AndAlso c.B - c.R > 60)
                                                 End Using
+                                                ' Stepped up past the curve's top (As drilled: stations from 0), the window keeps a full step; on the plan, with none, a step does nothing.
+                                                Dim s As Double = CDbl(qp.lblStep.Text)
+                                                qp.radAsDrilled.Checked = True : qp.txtfromMD.Text = CStr(s / 2) : qp.txtToMD.Text = CStr(s * 1.5)
+                                                qp.Button12.PerformClick()
+                                                Assert.Equal({0, s}, {Val(qp.txtfromMD.Text), Val(qp.txtToMD.Text)})
+                                                Dim plan As Integer = indexProposalCurve : indexProposalCurve = -1
+                                                qp.radRefPlan.Checked = True : qp.Button7.PerformClick() : indexProposalCurve = plan
+                                                ' Proximity pressed again while its window is open: once it closes, the main window has all its tabs back.
+                                                With p.Form
+                                                    For Each t As TabPage In {.tabGauges, .tabAlertsRT, .tabNAVManager, .TabMY, .tabTF, .tabTFEfficiency, .tabDrillingSetPts1, .tabEDRData, .tabMessages} : .RightTab.TabPages.Remove(t) : Next   ' as the desktop start leaves them
+                                                End With
+                                                Dim tabs As Integer = p.Form.RightTab.TabPages.Count
+                                                qp.Button13.PerformClick() : qp.Button13.PerformClick()
+                                                p.Form.RightTab.FindForm.Close()
+                                                Assert.Equal(tabs, p.Form.RightTab.TabPages.Count)
                                                 qp.butPVH.PerformClick()
                                                 Assert.Same(qp.VertBorder, qp.VertsecPic.Parent)
                                                 Assert.Equal(opened, {qp.XYBorder.Bounds, qp.VertBorder.Bounds})
