@@ -767,7 +767,7 @@ Partial Public Class TargetPlanTests
                                                 Dim s As Double = CDbl(qp.lblStep.Text)
                                                 qp.radAsDrilled.Checked = True : qp.txtfromMD.Text = CStr(s / 2) : qp.txtToMD.Text = CStr(s * 1.5)
                                                 qp.Button12.PerformClick()
-                                                Assert.Equal({0, s}, {Val(qp.txtfromMD.Text), Val(qp.txtToMD.Text)})
+                                                Assert.Equal({"0", CStr(s)}, {qp.txtfromMD.Text, qp.txtToMD.Text})
                                                 Dim plan As Integer = indexProposalCurve : indexProposalCurve = -1
                                                 qp.radRefPlan.Checked = True : qp.Button7.PerformClick() : indexProposalCurve = plan
                                                 ' Proximity pressed again while its window is open: once it closes, the main window has all its tabs back.
