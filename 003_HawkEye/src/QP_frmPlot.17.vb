@@ -358,7 +358,9 @@ Partial Public Class QP_frmPlot
         Dim st = GR.Save()
         GR.TranslateTransform(CSng(X), CSng(Y))
         GR.RotateTransform(CSng(Angle))
-        GR.DrawString(TextValue, New Font(FontName, FontSize, Style), Brush, 0, 0)
+        Using Fnt As New Font(FontName, FontSize, Style)
+            GR.DrawString(TextValue, Fnt, Brush, 0, 0)
+        End Using
         GR.Restore(st)
     End Sub
 
