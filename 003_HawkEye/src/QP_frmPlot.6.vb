@@ -181,7 +181,7 @@ Partial Public Class QP_frmPlot
 
                         End If
                         'Below center line
-                        If c <= StartBelow And c > 0 Then '1st run
+                        If c <= StartBelow And c >= 0 Then '1st run
                             UpLoopStart = 0
                             LowLoopStart = 1
 
@@ -225,7 +225,7 @@ Partial Public Class QP_frmPlot
 
 
                             'things left
-                            If b <= EndLeft + 1 And b > 0 Then
+                            If b <= EndLeft + 1 And b >= 0 Then
                                 LowLoopStart = 0
                                 UpLoopStart = 1
                                 belowlinestart = CInt(b / GridSpacing + 0.5) + 1
@@ -339,7 +339,7 @@ Partial Public Class QP_frmPlot
                         BufGR.DrawLine(Pens.Black, drawoffset.X + WID.Width, drawoffset.Y + StartBelow - WID.Height - 2, drawoffset.X + EndLeft - WID.Width, drawoffset.Y + StartBelow - WID.Height - 2)
                     Else
                         BufGR.DrawLine(Pens.Black, drawoffset.X, drawoffset.Y + WID.Height, drawoffset.X + EndLeft, drawoffset.Y + WID.Height)
-                        BufGR.DrawLine(Pens.Black, drawoffset.X, drawoffset.Y + StartBelow - WID.Height, drawoffset.X + EndLeft, drawoffset.Y + StartBelow - WID.Height)
+                        BufGR.DrawLine(Pens.Black, drawoffset.X, drawoffset.Y + StartBelow - WID.Height - 2, drawoffset.X + EndLeft, drawoffset.Y + StartBelow - WID.Height - 2)
                     End If
                 End If
                 'Lithology Below
@@ -357,7 +357,7 @@ Partial Public Class QP_frmPlot
                 ' The label cases use a 50-pixel margin beyond the view, unlike the grid.
                 ' ResetArrays runs only when the zero line moves into a different case, not on
                 ' every paint.
-                If c <= StartBelow + 50 And c > 0 Then '1st run
+                If c <= StartBelow + 50 And c >= 0 Then '1st run
                     If overidecount <> 1 Then
                         ResetArrays(True)
                         overidecount = 1
@@ -454,7 +454,7 @@ Partial Public Class QP_frmPlot
                     End If
                     UpperGridCount += 1
                 Loop
-                If b <= EndLeft + 50 And b > 0 Then '1st run
+                If b <= EndLeft + 50 And b >= 0 Then '1st run
                     If overidemethod <> 1 Then
                         ResetArrays(False)
                         overidemethod = 1
