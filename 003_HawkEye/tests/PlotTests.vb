@@ -86,6 +86,13 @@ Public Class PlotTests
                     Dim ys As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y + (300 - MyGraphs.MaxTVD) * MyGraphs.Vscaler)
                     Assert.False(vs.GetPixel(CInt(vs.Width * MyGraphs.VertOffPt.X) - 5, ys - 2).GetBrightness < 0.2)
                 End Using
+                ' The plan's north axis on its left edge: the east axis is labelled across the plan, each value under its own line.
+                MyGraphs.XYOFFPT = New PointF(0, 0.5) : qp.UpdateXYPlot() : Snap(qp.XYPLOTPic).Dispose()
+                Dim east = CType(GetType(QP_frmPlot).GetField("hEWAxisRIGHT", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(qp), ClsLabels()).
+                    Where(Function(l) l IsNot Nothing AndAlso l.LabelRegion IsNot Nothing).Select(Function(l) (V:=CDbl(l.Text), X:=l.Location.X + l.width / 2)).ToList
+                Dim last = east.OrderBy(Function(l) l.V).Last
+                Assert.True(last.X > qp.XYPLOTPic.Width * 0.75, last.X & " of " & qp.XYPLOTPic.Width)
+                Assert.All(east, Sub(l) Assert.InRange(l.X - l.V * last.X / last.V, -3, 3))
                 qp.Close()
             End Using
         End Using
