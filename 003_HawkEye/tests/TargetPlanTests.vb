@@ -763,6 +763,11 @@ Partial Public Class TargetPlanTests
                                                     g.CopyFromScreen(tc.PointToScreen(Drawing.Point.Empty), Drawing.Point.Empty, bmp.Size)
                                                     Assert.Contains(True, From dy In Enumerable.Range(-3, 7) Let c = bmp.GetPixel(tc.Width \ 2 - 10, tc.Height \ 2 + r + dy) Select c.B > 200 AndAlso c.B - c.R > 60)
                                                 End Using
+                                                ' The pointer within the rings, up and right of their centre, brings up the pop-up.
+                                                GetType(Control).GetMethod("OnMouseMove", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tc, {New MouseEventArgs(MouseButtons.None, 0, tc.Width \ 2 + r * 2 \ 3, tc.Height \ 2 - r * 2 \ 3, 0)})
+                                                Dim popup As QP_frmLogData = Application.OpenForms.OfType(Of QP_frmLogData).SingleOrDefault
+                                                Assert.True(popup IsNot Nothing AndAlso popup.Visible, tc.Size.ToString)
+                                                popup.Hide()
                                                 ' Stepped up past the curve's top (As drilled: stations from 0), the window keeps a full step; on the plan, with none, a step does nothing.
                                                 Dim s As Double = CDbl(qp.lblStep.Text)
                                                 qp.radAsDrilled.Checked = True : qp.txtfromMD.Text = CStr(s / 2) : qp.txtToMD.Text = CStr(s * 1.5)
