@@ -299,14 +299,10 @@ Partial Public Class QP_frmPlot
 
         If Not MyGraphs.TC3dPos = GraphSettings.TC3DPosition.Circular Then Exit Sub
         Dim tcp As PictureBox = TCPic
-        With tcp
-            .Width *= Screen_Printer_Ratio
-            .Height *= Screen_Printer_Ratio
-        End With
         Dim intwidth, intheight As Integer
         Dim trueWidth, trueHeight As Integer
-        trueWidth = IIf(MyGraphs.Landscape, tcp.Width, tcp.Width)
-        trueHeight = IIf(MyGraphs.Landscape, tcp.Height, tcp.Height)
+        trueWidth = IIf(MyGraphs.Landscape, tcp.Width, tcp.Width) * Screen_Printer_Ratio
+        trueHeight = IIf(MyGraphs.Landscape, tcp.Height, tcp.Height) * Screen_Printer_Ratio
         intwidth = IIf(trueWidth < trueHeight, trueWidth, trueHeight)
         intheight = IIf(trueWidth < trueHeight, trueHeight, trueWidth)
         SetPBInformation(PlotDisplay.Traveling_Cylinder, "PICTURE0", 3, True, New Size(400, 500), "")
@@ -327,7 +323,8 @@ Partial Public Class QP_frmPlot
                 TC3DREGION = Nothing
             End If
             If TC3DREGION Is Nothing Then
-                Dim rec As RectangleF = New RectangleF(CSng(1 + (TCPic.Width * 0.075)), CSng(1 + (intheight / 2) - (TCPic.Width * 0.85 / 2)), CSng((TCPic.Width * 0.85) - 1), CSng((TCPic.Width * 0.85) - 2))
+                Dim rec As RectangleF = New RectangleF(CSng(1 + (trueWidth * 0.075)), CSng(1 + (intheight / 2) - (trueWidth * 0.85 / 2)), CSng((trueWidth * 0.85) - 1), CSng((trueWidth * 0.85) - 2))
+                TC3DPATH.Reset()
                 TC3DPATH.AddEllipse(rec)
                 TC3DREGION = New Region(TC3DPATH)
             End If
