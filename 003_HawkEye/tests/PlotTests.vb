@@ -93,6 +93,11 @@ Public Class PlotTests
                 Dim last = east.OrderBy(Function(l) l.V).Last
                 Assert.True(last.X > qp.XYPLOTPic.Width * 0.75, last.X & " of " & qp.XYPLOTPic.Width)
                 Assert.All(east, Sub(l) Assert.InRange(l.X - l.V * last.X / last.V, -3, 3))
+                ' The header at its least height (10 px) is drawn: its font is fitted to the rows without going below zero.
+                CurProject.GeoMagnetics = "0|UTM|UTM|14|METERS" : qp.HeaderPic.Height = 10
+                Using bmp As New Bitmap(qp.HeaderPic.Width, 10), g As Graphics = Graphics.FromImage(bmp)
+                    qp.DrawHeader(g, QP_frmPlot.Outputto.Screen, New Rectangle(0, 0, bmp.Width, 10), 0, 0)
+                End Using
                 qp.Close()
             End Using
         End Using
