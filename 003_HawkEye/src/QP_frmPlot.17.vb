@@ -196,6 +196,7 @@ Partial Public Class QP_frmPlot
                 If .ShowBox Then GR.FillRectangle(New SolidBrush(.Backcolor), pos.X, pos.Y, sz.Width, sz.Height)
                 If .Framed Then GR.DrawRectangle(New Pen(.forecolor), pos.X, pos.Y, sz.Width, sz.Height)
                 GR.DrawString(.Text, Fnt, New SolidBrush(.forecolor), pos)
+                If .LabelRegion IsNot Nothing Then .LabelRegion.Dispose()
                 .LabelRegion = New Region(New RectangleF(pos, sz))
             End With
         Next
@@ -350,6 +351,7 @@ Partial Public Class QP_frmPlot
             If Not .Visible Then Exit Sub
             If Boxed Then GR.FillRectangle(New SolidBrush(.Backcolor), New RectangleF(.Location, Size))
             GR.DrawString(Text, Fnt, New SolidBrush(.forecolor), .Location)
+            If .LabelRegion IsNot Nothing Then .LabelRegion.Dispose()
             .LabelRegion = New Region(New RectangleF(.Location, Size))
         End With
     End Sub
