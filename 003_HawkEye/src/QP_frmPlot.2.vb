@@ -215,6 +215,9 @@ Partial Public Class QP_frmPlot
 
         If Not QP_QuickPlotComponents.PBList(3) Is Nothing Then
             With QP_QuickPlotComponents.PBList(3)
+                .Controls.Remove(btn3DMove)
+                .Controls.Remove(btn3DResize)
+                .Controls.Remove(btn3dX)
                 .Controls.Remove(frm3D.Picture0)
             End With
             Controls.Remove(PBList(3))
