@@ -783,6 +783,9 @@ Partial Public Class TargetPlanTests
                                                 qp.Button13.PerformClick() : qp.Button13.PerformClick()
                                                 p.Form.RightTab.FindForm.Close()
                                                 Assert.Equal(tabs, p.Form.RightTab.TabPages.Count)
+                                                ' Circular clips the 3-D box to the ring, the box rebuilt with its move buttons.
+                                                qp.radCircular.Checked = True
+                                                Assert.True(QP_QuickPlotComponents.PBList(3).Region.IsVisible(tc.Width \ 2, tc.Height \ 2))
                                                 qp.butPVH.PerformClick()
                                                 Assert.Same(qp.VertBorder, qp.VertsecPic.Parent)
                                                 Assert.Equal(opened, {qp.XYBorder.Bounds, qp.VertBorder.Bounds})
