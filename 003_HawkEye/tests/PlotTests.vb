@@ -105,7 +105,8 @@ Public Class PlotTests
 
     ''' <summary>
     ''' The logger screen of a job opens on its time log of the day (the day file in the job folder, columns mapped by BuildTS):
-    ''' at 06:30 the depth (1030 on 1000-1120) is drawn blue at a quarter of the linear track, the WOB (32.5 on 10-40) red at three quarters.
+    ''' at 06:30 the depth (1030 on 1000-1120) is drawn blue at a quarter of the linear track, the WOB (32.5 on 10-40) red at three quarters;
+    ''' the cursor line is drawn where the mouse moves, also after a drag out past the log's left edge.
     ''' </summary>
     <Fact>
     Public Sub LogViewerDrawsTheTimeLogOfTheDay()
@@ -133,6 +134,12 @@ Public Class PlotTests
                 Assert.Equal({"DEPTH", "WOB"}, HawkeyeLog.CurrentLogDefinition.TracksCollection(1).LogTrackSettings.Select(Function(s) s.Mnemonic))
                 Assert.Contains(True, From dx In Enumerable.Range(-2, 5) From dy In Enumerable.Range(-2, 5) Let c = bmp.GetPixel(155 + dx, y + dy) Select c.B > 200 AndAlso c.R < 80)
                 Assert.Contains(True, From dx In Enumerable.Range(-2, 5) From dy In Enumerable.Range(-2, 5) Select IsRed(bmp.GetPixel(305 + dx, y + dy)))
+                ' The cursor line follows the mouse again after a drag out past the log's left edge.
+                Dim move = GetType(Control).GetMethod("OnMouseMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                move.Invoke(HawkeyeLog.CurrentLogViewPB, {New MouseEventArgs(MouseButtons.Left, 0, -5, y, 0)})
+                Overlay.PT2 = Point.Empty
+                move.Invoke(HawkeyeLog.CurrentLogViewPB, {New MouseEventArgs(MouseButtons.None, 0, 155, y, 0)})
+                Assert.Equal(New Point(CurrentLogWidth, 3), Overlay.PT2)
             End Using
         End Using
         LT_Viewer.curJob = New LT_Viewer.JobInformation : IO.Directory.Delete(dir, True)
