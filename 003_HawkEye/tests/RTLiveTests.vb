@@ -252,6 +252,41 @@ Public Class RTLiveTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Job 60 on the job's own template (tblLogViewerTemplates, as its web portal keeps it): the bit depth track labels its first
+    ''' row, its curve (blue) keeping to its samples and not running to the label; the WOB curve, past its scale's right end,
+    ''' still gets its ticks (red, left of its track); the log track's grid lines are light at each inch, heavy at each tenth.
+    ''' </summary>
+    <Fact>
+    Public Sub RTLogDrawsTheJobsTemplate()
+        Using j As New RTJobFixture
+            Feed(j, True, TodaysRows)
+            LoadJob(j)
+            j.Form.CreateThreadForTimeLog()
+            j.Form.ThreadTime.Join()
+            Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("INSERT INTO tblLogViewerTemplates (ID, TemplateID, strJson) VALUES (@ID, 'Time0', @Json)", con)
+                cmd.Parameters.AddWithValue("@ID", LT_Viewer.curJob.pdtID)
+                cmd.Parameters.AddWithValue("@Json", "{""TypeLog"":0,""TracksCollection"":[{""TrackType"":9,""LogTrackSettings"":[{""Mnemonic"":""BDEP"",""RTLogCurveInfo"":2,""CurveColor"":""Blue""}]}," &
+                    "{""TrackType"":0,""LogTrackSettings"":[{""Mnemonic"":""WOB"",""Leftval"":""0"",""RightVal"":""10"",""RTLogCurveInfo"":3,""CurveColor"":""Red"",""MakeTics"":1}]},{""TrackType"":1}]}")
+                con.Open()
+                cmd.ExecuteNonQuery()
+            End Using
+            RTJobFixture.ClickPlaced(j.Form.rbRTLog)
+            Using LoggerScreen
+                HawkeyeLog.CurrentLogViewPB.Refresh()
+                Assert.Equal(LT_LogTrack.LT_EnumTrackType.RTBitDepth, HawkeyeLog.CurrentLogDefinition.TracksCollection(0).TrackType)
+                Dim bmp As Bitmap = HawkeyeLog.MyBMP
+                Dim y As Integer = CInt(HawkeyeLog.CurrentDataFile.CurveData(2).LASCurveData(0).aqTime.TimeOfDay.TotalSeconds * HawkeyeLog.PixelsperInch / HawkeyeLog.SecondsperInch)
+                Assert.DoesNotContain(True, From x In Enumerable.Range(70, 16) From dy In Enumerable.Range(-10, 11) Let c = bmp.GetPixel(x, Math.Max(0, y + dy)) Select c.B > 200 AndAlso c.R < 80)
+                Assert.Contains(True, From dy In Enumerable.Range(-1, 3) Let c = bmp.GetPixel(95, Math.Max(0, y + dy)) Select c.R > 200 AndAlso c.G < 80)
+                Dim Heavy = Function(Inches As Integer) From x In Enumerable.Range(203, 95) From dy In Enumerable.Range(-2, 5)
+                                                        Let c = bmp.GetPixel(x, CInt(Inches * HawkeyeLog.PixelsperInch) + dy) Select c.R < 60 AndAlso c.G < 60 AndAlso c.B < 60
+                Assert.DoesNotContain(True, Heavy(1))
+                Assert.Contains(True, Heavy(10))
+            End Using
+        End Using
+    End Sub
+
     ''' <summary>Twelve rows of today five seconds apart (from half an hour before now, or from just after midnight): hole and bit depth 2150 to 2155.5, WOB 20, GTF 80 to 91.</summary>
     Private Shared Function TodaysRows() As String()
         Dim t As Date = Date.Now.AddMinutes(-30)
