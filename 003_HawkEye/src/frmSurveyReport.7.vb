@@ -327,12 +327,12 @@ Partial Public Class frmSurveyReport
         End If
 
 
-        ' i3 is the index of the last selected column. With fewer than two columns, nothing below
-        ' runs: no table, no page number, no change to the page count.
+        ' i3 is the index of the last selected column. With no column, nothing below runs: no
+        ' table, no page number, no change to the page count.
         Dim i3 As Integer = ListBox2.Items.Count - 1
         Dim ColsList() As Integer = New Integer(i3) {}
         Dim ColumnsWidth() As Single = New Single(i3) {}
-        If i3 > 0 Then
+        If i3 >= 0 Then
             GetArrayofColumns(ColsList)
             ' When comments print on their own line, the Comment column is left out of the total.
             ' It then keeps width 0 and does not shift later columns.
