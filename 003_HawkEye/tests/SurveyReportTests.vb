@@ -67,7 +67,7 @@ Public Class SurveyReportTests
                                            Return True
                                        End Function,
                                     Sub() GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p.Form.rbMagnetics, {EventArgs.Empty}))
-            Dim csv As String = Path.Combine(p.Folder, "A.csv"), xlsx As String = Path.Combine(p.Folder, "A.xlsx"), target As String = csv
+            Dim csv As String = Path.Combine(p.Folder, "A.csv"), xlsx As String = Path.Combine(p.Folder, "A.xlsx"), target As String = csv, one As String = Path.Combine(p.Folder, "M.xlsx")
             Dim columns As String = "", pages As String = "", dip As String = ""
             OnReport(p, Function() target, Sub(r)
                                                 dip = CStr(GetType(frmSurveyReport).GetField("DIPANGLE", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(r))
@@ -76,6 +76,12 @@ Public Class SurveyReportTests
                                                 r.btnExport.PerformClick()
                                                 target = xlsx
                                                 r.Button1.PerformClick()
+                                                ' Measured Depth alone exported too; the columns are put back for the template kept on closing.
+                                                Dim rest = r.ListBox2.Items.Cast(Of String).Skip(1).ToArray
+                                                For Each c In rest : r.ListBox2.Items.Remove(c) : Next
+                                                target = one
+                                                r.Button1.PerformClick()
+                                                For Each c In rest : r.ListBox2.Items.Add(c) : Next
                                             End Sub)
             Assert.Equal("61.20", dip)
             Assert.Equal("Measured Depth,INC,AZM,TVD,NS,EW,VS,DLS,Comment", columns)
@@ -88,10 +94,43 @@ Public Class SurveyReportTests
                 Dim last = Enumerable.Range(1, ws.Dimension.End.Row).Last(Function(i) ws.Cells(i, 2).Value IsNot Nothing)
                 Assert.Equal({"Measured Depth", "INC", "AZM", "TVD", "NS"}, Enumerable.Range(2, 5).Select(Function(j) ws.Cells(2, j).Text))
                 Assert.Equal({3000, 30, 45, 2820.96, 534.48}, Enumerable.Range(2, 5).Select(Function(j) Math.Round(CDbl(ws.Cells(last, j).Value), 2)))
+                Assert.Equal(0.0, CDbl(ws.Cells(ws.Names("FSR_MD").Start.Row, 2).Value))   ' the name is on the first station
                 Dim meta = x.Workbook.Worksheets("Meta Data")
                 Dim lines = Enumerable.Range(1, meta.Dimension.End.Row).Select(Function(i) meta.Cells(i, 1).Text)
                 Assert.Contains("Northing (US ft): 11615708.41   Easting (US ft): 1547448.81", lines)
                 Assert.Contains(lines, Function(l) l.StartsWith("Latitude: ") AndAlso l.EndsWith("   Longitude: 99" & Chr(176) & " 18' 0.00"" W"))
+            End Using
+            Using x As New OfficeOpenXml.ExcelPackage(New FileInfo(one))
+                Dim ws = x.Workbook.Worksheets("Full Survey Report")
+                Assert.Equal({0.0, 500, 1000, 1300, 1600, 2000, 2500, 3000}, Enumerable.Range(4, 8).Select(Function(i) CDbl(ws.Cells(i, 2).Value)))
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 46's Excel export of the Anticollision Report of well A against well B and a well C vertical to 3000 ft, within
+    ''' 500 ft: well B's deepest stations are left out, and well C's rows still come under a header of their own.
+    ''' </summary>
+    <Fact>
+    Public Sub AnticollisionExcelHeadsEachOffsetWell()
+        Using p As New TestProject
+            CurveJobTests.OpenWithTwoWells(p)
+            Dim csv As String = Path.Combine(p.Folder, "C.csv"), xlsx As String = Path.Combine(p.Folder, "C.xlsx")
+            File.WriteAllText(csv, "0,0,0" & vbLf & "3000,0,0")
+            p.Answer = "OK" : p.Form.ShowImportCSVForm(csv) : p.Answer = Nothing
+            indexCurrentCurve = "3"
+            OnReport(p, Function() xlsx, Sub(r)
+                                           r.radLeastDist.PerformClick()
+                                           For i As Integer = 0 To r.chlProComparedCurves.Items.Count - 1
+                                               r.chlProComparedCurves.SetItemChecked(i, {"Wells - Curve4", "Wells - Curve5"}.Contains(r.chlProComparedCurves.Items(i).ToString))
+                                           Next
+                                           r.txtMaxDist.Text = "500"
+                                           r.btnCreateReport.PerformClick()
+                                           r.Button1.PerformClick()
+                                       End Sub)
+            Using x As New OfficeOpenXml.ExcelPackage(New FileInfo(xlsx))
+                Dim heads = x.Workbook.Worksheets.SelectMany(Function(ws) ws.Cells).Select(Function(c) c.Text).Where(Function(t) t.StartsWith("   Offset Well: "))
+                Assert.Equal({"   Offset Well: Wells-Wells-Curve4", "   Offset Well: Wells-Wells-Curve5"}, heads.Distinct)
             End Using
         End Using
     End Sub
