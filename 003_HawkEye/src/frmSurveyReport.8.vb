@@ -124,6 +124,8 @@ Partial Public Class frmSurveyReport
 
             ' This band lies behind the group row and the column name and unit rows.
             GR.FillRectangle(HeadColBackBrush, New Rectangle(marginLeft + 1, HeadingHeight - 3, intPrintAreaWidth - 2, 38))
+            HeadColBackBrush.Dispose()
+            LevelBrush.Dispose()
 
 
             GR.DrawRectangle(Pens.Black, New Rectangle(marginLeft + 1, HeadingHeight - 3, intPrintAreaWidth - 2, 38))
@@ -275,6 +277,7 @@ Partial Public Class frmSurveyReport
                                             textSize = e.Graphics.MeasureString("Level-5", LevelFont)
                                         End Using
                                         e.Graphics.FillRectangle(CriticalBrush, RightX - 1 - textSize.Width, LineY - 2, textSize.Width, textSize.Height)
+                                        CriticalBrush.Dispose()
 
                                     End If
 
