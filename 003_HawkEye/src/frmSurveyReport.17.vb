@@ -306,6 +306,7 @@ Partial Public Class frmSurveyReport
             StartSurv = Curve.XSurvey.Count
             strDrawingObject = What
             e.HasMorePages = True
+            br.Dispose()
             Return False
         End If
         Dim top As Integer = Lastdrawn
@@ -318,6 +319,7 @@ Partial Public Class frmSurveyReport
         YY.Y = Lastdrawn
         e.HasMorePages = False
         strDrawingObject = ""
+        br.Dispose()
         Return True
     End Function
 
@@ -347,6 +349,7 @@ Partial Public Class frmSurveyReport
         Dim back As New SolidBrush(Color.FromArgb(CInt(GetSetting(strAppName, "Colors", "HeadColBackColor", Color.LightBlue.ToArgb.ToString))))
         GR.FillRectangle(back, marginLeft + 2, Y - 2, intPrintAreaWidth - 4, 50)
         GR.DrawRectangle(Pens.Black, marginLeft + 2, Y - 2, intPrintAreaWidth - 4, 50)
+        back.Dispose()
         Dim rowY As Integer = Y + 8
         If radDistanceReport.Checked OrElse radLeastDist.Checked Then
             Dim tot As Integer = 0, x As Single = marginLeft
@@ -385,6 +388,7 @@ Partial Public Class frmSurveyReport
         Dim back As New SolidBrush(Color.FromArgb(CInt(GetSetting(strAppName, "Colors", "HeadColBackColor", Color.LightBlue.ToArgb.ToString))))
         GR.FillRectangle(back, marginLeft + 2, top, intPrintAreaWidth - 4, 30)
         GR.DrawRectangle(Pens.Black, marginLeft + 2, top, intPrintAreaWidth - 4, 30)
+        back.Dispose()
         Dim left As Single = marginLeft
         For i As Integer = 0 To HD11.GetUpperBound(0)
             Dim w As Single = If(total > 0, CInt(HD11(i).Width / total * (intPrintAreaWidth - 5)), 0)
