@@ -68,7 +68,7 @@ Public Class SurveyReportTests
                                        End Function,
                                     Sub() GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p.Form.rbMagnetics, {EventArgs.Empty}))
             Dim csv As String = Path.Combine(p.Folder, "A.csv"), xlsx As String = Path.Combine(p.Folder, "A.xlsx"), target As String = csv, one As String = Path.Combine(p.Folder, "M.xlsx")
-            Dim columns As String = "", pages As String = "", dip As String = ""
+            Dim columns As String = "", pages As String = "", dip As String = "", onePages As String = ""
             OnReport(p, Function() target, Sub(r)
                                                 dip = CStr(GetType(frmSurveyReport).GetField("DIPANGLE", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(r))
                                                 columns = String.Join(",", r.ListBox2.Items.Cast(Of String).Select(Function(c) c.Trim))
@@ -81,11 +81,15 @@ Public Class SurveyReportTests
                                                 For Each c In rest : r.ListBox2.Items.Remove(c) : Next
                                                 target = one
                                                 r.Button1.PerformClick()
+                                                r.chkCoverPage.Checked = True : r.RefreshReport() : Application.DoEvents()
+                                                onePages = r.Label5.Text
+                                                r.chkCoverPage.Checked = False
                                                 For Each c In rest : r.ListBox2.Items.Add(c) : Next
                                             End Sub)
             Assert.Equal("61.20", dip)
             Assert.Equal("Measured Depth,INC,AZM,TVD,NS,EW,VS,DLS,Comment", columns)
             Assert.Equal(" of 1", pages)
+            Assert.Equal(" of 2", onePages)   ' the cover, then the page of the one column's table
             Dim rows = CsvRows(csv, 6)
             Assert.Equal({0.0, 500, 1000, 1300, 1600, 2000, 2500, 3000}, rows.Select(Function(r) r(0)))
             Assert.Equal({3000, 30, 45, 2820.96, 534.48, 534.48}, rows.Last)
