@@ -368,9 +368,9 @@ Partial Public Class frmSurveyReport
             If radLeastDist.Checked = True OrElse radDistanceReport.Checked = True Then
 
                 If chkAntiCol_InterpolatedSurveys.Checked = True Then
-                    ' A non-numeric increment falls back to 100 ft or 30 m, used for both step
-                    ' arguments.
-                    Dim Antic_Increment As Single = If(IsNumeric(txtAntiCol_Increment.Text), Math.Round(CSng(txtAntiCol_Increment.Text), 2), If(LENUNIT, 100, 30))
+                    ' A non-numeric or non-positive increment falls back to 100 ft or 30 m, used
+                    ' for both step arguments.
+                    Dim Antic_Increment As Single = If(IsNumeric(txtAntiCol_Increment.Text) AndAlso Math.Round(CSng(txtAntiCol_Increment.Text), 2) > 0, Math.Round(CSng(txtAntiCol_Increment.Text), 2), If(LENUNIT, 100, 30))
 
                     BuildInterpolateSurvey(Antic_Increment, Antic_Increment, CurCurveAndProj.xsurvey, True, True)
                     Curve.xsurvey.Copy(CurCurveAndProj.xsurvey)
