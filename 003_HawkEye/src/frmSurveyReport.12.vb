@@ -150,7 +150,8 @@ Partial Public Class frmSurveyReport
             For intLoop As Integer = 0 To RefTable.Rows.Count - 1
                 tmpStr = RefTable.Rows(intLoop).Item("Wellpath_NAME")
                 SlotID = RefTable.Rows(intLoop).Item("Slot_ID")
-                tmpStr = LT_Viewer.frm3D.DataSet_Target.Slots.FindBySLOT_ID(SlotID).Slot_Name & " - " & tmpStr
+                Dim slot As Object = LT_Viewer.frm3D.DataSet_Target.Slots.FindBySLOT_ID(SlotID)
+                If slot IsNot Nothing Then tmpStr = slot.Slot_Name & " - " & tmpStr
                 RefTable.Rows(intLoop).Item("Wellpath_NAME") = tmpStr
             Next
             ' DataBinding is True only while the combo is rebound. The Finally block also resets
