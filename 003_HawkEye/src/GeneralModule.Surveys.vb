@@ -88,7 +88,7 @@ Partial Module GeneralModule
         Do While i < S.Count - 1 AndAlso S(i + 1).MD <= MD
             i += 1
         Loop
-        If i = S.Count - 1 AndAlso i > 0 AndAlso S(i).MD > MD Then i -= 1
+        If i = S.Count - 1 AndAlso i > 0 AndAlso S(i).MD >= MD Then i -= 1
         LowIndex = i
         Dim a As Survey = S(i).Clone, inc As Double = a.Inc, azm As Double = a.Azm
         If i < S.Count - 1 AndAlso MD > a.MD Then
