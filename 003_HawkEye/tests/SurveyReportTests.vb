@@ -150,7 +150,7 @@ Public Class SurveyReportTests
         Using p As New TestProject
             CurveJobTests.OpenWithTwoWells(p)
             indexCurrentCurve = "3"
-            Dim csv As String = Path.Combine(p.Folder, "I.csv"), target As String = csv, crit, dist As Integer, least As Double()()
+            Dim csv As String = Path.Combine(p.Folder, "I.csv"), target As String = csv, crit, dist, interpolated As Integer, least As Double()()
             ' The user ticks well B alone among the compared curves (the project's other curves are listed ticked).
             Dim compareB = Sub(r As frmSurveyReport)
                                For i As Integer = 0 To r.chlProComparedCurves.Items.Count - 1
@@ -179,6 +179,13 @@ Public Class SurveyReportTests
                                             r.btnCreateReport.PerformClick()
                                             dist = rows(r).Length
                                             Application.DoEvents()
+                                            ' The Anticollision Report on interpolated surveys, the increment left blank: well A every 100 ft.
+                                            r.radLeastDist.PerformClick()
+                                            compareB(r)
+                                            r.chkAntiCol_InterpolatedSurveys.Checked = True
+                                            r.txtAntiCol_Increment.Text = ""
+                                            r.btnCreateReport.PerformClick()
+                                            interpolated = rows(r).Length
                                         End Sub)
             Dim md = CsvRows(csv, 1).Select(Function(x) x(0)).ToArray
             Assert.Equal({0.0, 250, 500, 750, 1000, 1100, 1200, 1300}, md.Take(8))
@@ -195,6 +202,7 @@ Public Class SurveyReportTests
                 Assert.Contains(x.Workbook.Worksheets.SelectMany(Function(ws) ws.Cells), Function(c) c.Text = "845.71")
             End Using
             Assert.Equal(8, dist)
+            Assert.Equal(31, interpolated)
             Assert.DoesNotContain("Error", p.Shown)   ' no page of the previews failed
         End Using
     End Sub
