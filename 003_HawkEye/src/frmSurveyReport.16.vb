@@ -22,6 +22,7 @@ Partial Public Class frmSurveyReport
         chkLandScape = Chk("Landscape") : btnPrint = Btn("Print") : chkComments = Chk("Comments on their own line") : Label3 = Lbl("Surveys")
         ProjectSurveys = New ListBox With {.Height = 80, .Width = 280} : Label2 = Lbl("Start at MD") : btnLoadLogo = Btn("Load Logo")
         Label4 = Lbl("Report columns") : chkSnapShot = Chk("Snapshot") : chkCoverPage = Chk("Cover Page") : btnMakeDefault = Btn("Make Default")
+        chkCoverPage.Name = "chkCoverPage" : chkLandScape.Name = "chkLandScape"   ' chkOptions_Click tells them by name
         lblCover = Lbl("Cover page text") : txtCoverPage = New TextBox With {.Multiline = True, .Height = 150, .Width = 280} : Label5 = Lbl(" of 1")
         chkNorthArrow = Chk("North Arrow") : cmbMD = New ComboBox With {.Width = 100}
         grpReportType = New GroupBox With {.Text = "Report", .Dock = DockStyle.Top, .Height = 130}
