@@ -68,7 +68,7 @@ Public Class SurveyReportTests
                                        End Function,
                                     Sub() GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p.Form.rbMagnetics, {EventArgs.Empty}))
             Dim csv As String = Path.Combine(p.Folder, "A.csv"), xlsx As String = Path.Combine(p.Folder, "A.xlsx"), target As String = csv, one As String = Path.Combine(p.Folder, "M.xlsx")
-            Dim columns As String = "", pages As String = "", dip As String = "", onePages As String = ""
+            Dim columns As String = "", pages As String = "", dip As String = "", onePages As String = "", snapshot As Boolean
             OnReport(p, Function() target, Sub(r)
                                                 dip = CStr(GetType(frmSurveyReport).GetField("DIPANGLE", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(r))
                                                 columns = String.Join(",", r.ListBox2.Items.Cast(Of String).Select(Function(c) c.Trim))
@@ -85,11 +85,17 @@ Public Class SurveyReportTests
                                                 onePages = r.Label5.Text
                                                 r.chkCoverPage.Checked = False
                                                 For Each c In rest : r.ListBox2.Items.Add(c) : Next
+                                                ' Cover Page ticked makes its Snapshot option available; unticked again, the template is as it was.
+                                                Dim click = GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                                click.Invoke(r.chkCoverPage, {EventArgs.Empty})
+                                                snapshot = r.chkSnapShot.Enabled
+                                                click.Invoke(r.chkCoverPage, {EventArgs.Empty})
                                             End Sub)
             Assert.Equal("61.20", dip)
             Assert.Equal("Measured Depth,INC,AZM,TVD,NS,EW,VS,DLS,Comment", columns)
             Assert.Equal(" of 1", pages)
             Assert.Equal(" of 2", onePages)   ' the cover, then the page of the one column's table
+            Assert.True(snapshot)
             Dim rows = CsvRows(csv, 6)
             Assert.Equal({0.0, 500, 1000, 1300, 1600, 2000, 2500, 3000}, rows.Select(Function(r) r(0)))
             Assert.Equal({3000, 30, 45, 2820.96, 534.48, 534.48}, rows.Last)
