@@ -243,8 +243,8 @@ Partial Public Class QP_frmPlot
             ProximityForm.BringToFront()
             Exit Sub
         End If
-        ' Eleven slots, trimmed below to the real page count.
-        ReDim arrTabs(10)
+        ' A slot a page; the ReDim Preserve below keeps those filled.
+        ReDim arrTabs(frm3D.RightTab.TabPages.Count - 1)
         Dim iTabPage = 0
         For iTabPage = 0 To frm3D.RightTab.TabPages.Count - 1
             arrTabs(iTabPage) = frm3D.RightTab.TabPages(iTabPage)

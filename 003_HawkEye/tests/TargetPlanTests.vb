@@ -775,10 +775,7 @@ Partial Public Class TargetPlanTests
                                                 Assert.Equal({"0", CStr(s)}, {qp.txtfromMD.Text, qp.txtToMD.Text})
                                                 Dim plan As Integer = indexProposalCurve : indexProposalCurve = -1
                                                 qp.radRefPlan.Checked = True : qp.Button7.PerformClick() : indexProposalCurve = plan
-                                                ' Proximity pressed again while its window is open: once it closes, the main window has all its tabs back.
-                                                With p.Form
-                                                    For Each t As TabPage In {.tabGauges, .tabAlertsRT, .tabNAVManager, .TabMY, .tabTF, .tabTFEfficiency, .tabDrillingSetPts1, .tabEDRData, .tabMessages} : .RightTab.TabPages.Remove(t) : Next   ' as the desktop start leaves them
-                                                End With
+                                                ' Proximity pressed again while its window is open, with more pages than eleven (as the real-time start leaves): once it closes, the main window has all its tabs back.
                                                 Dim tabs As Integer = p.Form.RightTab.TabPages.Count
                                                 qp.Button13.PerformClick() : qp.Button13.PerformClick()
                                                 p.Form.RightTab.FindForm.Close()
