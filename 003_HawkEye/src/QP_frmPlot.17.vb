@@ -196,6 +196,7 @@ Partial Public Class QP_frmPlot
                 If .ShowBox Then GR.FillRectangle(New SolidBrush(.Backcolor), pos.X, pos.Y, sz.Width, sz.Height)
                 If .Framed Then GR.DrawRectangle(New Pen(.forecolor), pos.X, pos.Y, sz.Width, sz.Height)
                 GR.DrawString(.Text, Fnt, New SolidBrush(.forecolor), pos)
+                If .LabelRegion IsNot Nothing Then .LabelRegion.Dispose()
                 .LabelRegion = New Region(New RectangleF(pos, sz))
             End With
         Next
@@ -350,6 +351,7 @@ Partial Public Class QP_frmPlot
             If Not .Visible Then Exit Sub
             If Boxed Then GR.FillRectangle(New SolidBrush(.Backcolor), New RectangleF(.Location, Size))
             GR.DrawString(Text, Fnt, New SolidBrush(.forecolor), .Location)
+            If .LabelRegion IsNot Nothing Then .LabelRegion.Dispose()
             .LabelRegion = New Region(New RectangleF(.Location, Size))
         End With
     End Sub
@@ -358,7 +360,9 @@ Partial Public Class QP_frmPlot
         Dim st = GR.Save()
         GR.TranslateTransform(CSng(X), CSng(Y))
         GR.RotateTransform(CSng(Angle))
-        GR.DrawString(TextValue, New Font(FontName, FontSize, Style), Brush, 0, 0)
+        Using Fnt As New Font(FontName, FontSize, Style)
+            GR.DrawString(TextValue, Fnt, Brush, 0, 0)
+        End Using
         GR.Restore(st)
     End Sub
 

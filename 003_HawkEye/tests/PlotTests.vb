@@ -86,6 +86,18 @@ Public Class PlotTests
                     Dim ys As Integer = CInt(vs.Height * MyGraphs.VertOffPt.Y + (300 - MyGraphs.MaxTVD) * MyGraphs.Vscaler)
                     Assert.False(vs.GetPixel(CInt(vs.Width * MyGraphs.VertOffPt.X) - 5, ys - 2).GetBrightness < 0.2)
                 End Using
+                ' The plan's north axis on its left edge: the east axis is labelled across the plan, each value under its own line.
+                MyGraphs.XYOFFPT = New PointF(0, 0.5) : qp.UpdateXYPlot() : Snap(qp.XYPLOTPic).Dispose()
+                Dim east = CType(GetType(QP_frmPlot).GetField("hEWAxisRIGHT", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(qp), ClsLabels()).
+                    Where(Function(l) l IsNot Nothing AndAlso l.LabelRegion IsNot Nothing).Select(Function(l) (V:=CDbl(l.Text), X:=l.Location.X + l.width / 2)).ToList
+                Dim last = east.OrderBy(Function(l) l.V).Last
+                Assert.True(last.X > qp.XYPLOTPic.Width * 0.75, last.X & " of " & qp.XYPLOTPic.Width)
+                Assert.All(east, Sub(l) Assert.InRange(l.X - l.V * last.X / last.V, -3, 3))
+                ' The header at its least height (10 px) is drawn: its font is fitted to the rows without going below zero.
+                CurProject.GeoMagnetics = "0|UTM|UTM|14|METERS" : qp.HeaderPic.Height = 10
+                Using bmp As New Bitmap(qp.HeaderPic.Width, 10), g As Graphics = Graphics.FromImage(bmp)
+                    qp.DrawHeader(g, QP_frmPlot.Outputto.Screen, New Rectangle(0, 0, bmp.Width, 10), 0, 0)
+                End Using
                 qp.Close()
             End Using
         End Using
@@ -93,7 +105,8 @@ Public Class PlotTests
 
     ''' <summary>
     ''' The logger screen of a job opens on its time log of the day (the day file in the job folder, columns mapped by BuildTS):
-    ''' at 06:30 the depth (1030 on 1000-1120) is drawn blue at a quarter of the linear track, the WOB (32.5 on 10-40) red at three quarters.
+    ''' at 06:30 the depth (1030 on 1000-1120) is drawn blue at a quarter of the linear track, the WOB (32.5 on 10-40) red at three quarters;
+    ''' the cursor line is drawn where the mouse moves, also after a drag out past the log's left edge.
     ''' </summary>
     <Fact>
     Public Sub LogViewerDrawsTheTimeLogOfTheDay()
@@ -121,6 +134,12 @@ Public Class PlotTests
                 Assert.Equal({"DEPTH", "WOB"}, HawkeyeLog.CurrentLogDefinition.TracksCollection(1).LogTrackSettings.Select(Function(s) s.Mnemonic))
                 Assert.Contains(True, From dx In Enumerable.Range(-2, 5) From dy In Enumerable.Range(-2, 5) Let c = bmp.GetPixel(155 + dx, y + dy) Select c.B > 200 AndAlso c.R < 80)
                 Assert.Contains(True, From dx In Enumerable.Range(-2, 5) From dy In Enumerable.Range(-2, 5) Select IsRed(bmp.GetPixel(305 + dx, y + dy)))
+                ' The cursor line follows the mouse again after a drag out past the log's left edge.
+                Dim move = GetType(Control).GetMethod("OnMouseMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                move.Invoke(HawkeyeLog.CurrentLogViewPB, {New MouseEventArgs(MouseButtons.Left, 0, -5, y, 0)})
+                Overlay.PT2 = Point.Empty
+                move.Invoke(HawkeyeLog.CurrentLogViewPB, {New MouseEventArgs(MouseButtons.None, 0, 155, y, 0)})
+                Assert.Equal(New Point(CurrentLogWidth, 3), Overlay.PT2)
             End Using
         End Using
         LT_Viewer.curJob = New LT_Viewer.JobInformation : IO.Directory.Delete(dir, True)

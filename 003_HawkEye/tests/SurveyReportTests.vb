@@ -67,8 +67,8 @@ Public Class SurveyReportTests
                                            Return True
                                        End Function,
                                     Sub() GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(p.Form.rbMagnetics, {EventArgs.Empty}))
-            Dim csv As String = Path.Combine(p.Folder, "A.csv"), xlsx As String = Path.Combine(p.Folder, "A.xlsx"), target As String = csv
-            Dim columns As String = "", pages As String = "", dip As String = ""
+            Dim csv As String = Path.Combine(p.Folder, "A.csv"), xlsx As String = Path.Combine(p.Folder, "A.xlsx"), target As String = csv, one As String = Path.Combine(p.Folder, "M.xlsx")
+            Dim columns As String = "", pages As String = "", dip As String = "", onePages As String = "", snapshot As Boolean
             OnReport(p, Function() target, Sub(r)
                                                 dip = CStr(GetType(frmSurveyReport).GetField("DIPANGLE", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(r))
                                                 columns = String.Join(",", r.ListBox2.Items.Cast(Of String).Select(Function(c) c.Trim))
@@ -76,10 +76,26 @@ Public Class SurveyReportTests
                                                 r.btnExport.PerformClick()
                                                 target = xlsx
                                                 r.Button1.PerformClick()
+                                                ' Measured Depth alone exported too; the columns are put back for the template kept on closing.
+                                                Dim rest = r.ListBox2.Items.Cast(Of String).Skip(1).ToArray
+                                                For Each c In rest : r.ListBox2.Items.Remove(c) : Next
+                                                target = one
+                                                r.Button1.PerformClick()
+                                                r.chkCoverPage.Checked = True : r.RefreshReport() : Application.DoEvents()
+                                                onePages = r.Label5.Text
+                                                r.chkCoverPage.Checked = False
+                                                For Each c In rest : r.ListBox2.Items.Add(c) : Next
+                                                ' Cover Page ticked makes its Snapshot option available; unticked again, the template is as it was.
+                                                Dim click = GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                                click.Invoke(r.chkCoverPage, {EventArgs.Empty})
+                                                snapshot = r.chkSnapShot.Enabled
+                                                click.Invoke(r.chkCoverPage, {EventArgs.Empty})
                                             End Sub)
             Assert.Equal("61.20", dip)
             Assert.Equal("Measured Depth,INC,AZM,TVD,NS,EW,VS,DLS,Comment", columns)
             Assert.Equal(" of 1", pages)
+            Assert.Equal(" of 2", onePages)   ' the cover, then the page of the one column's table
+            Assert.True(snapshot)
             Dim rows = CsvRows(csv, 6)
             Assert.Equal({0.0, 500, 1000, 1300, 1600, 2000, 2500, 3000}, rows.Select(Function(r) r(0)))
             Assert.Equal({3000, 30, 45, 2820.96, 534.48, 534.48}, rows.Last)
@@ -88,10 +104,43 @@ Public Class SurveyReportTests
                 Dim last = Enumerable.Range(1, ws.Dimension.End.Row).Last(Function(i) ws.Cells(i, 2).Value IsNot Nothing)
                 Assert.Equal({"Measured Depth", "INC", "AZM", "TVD", "NS"}, Enumerable.Range(2, 5).Select(Function(j) ws.Cells(2, j).Text))
                 Assert.Equal({3000, 30, 45, 2820.96, 534.48}, Enumerable.Range(2, 5).Select(Function(j) Math.Round(CDbl(ws.Cells(last, j).Value), 2)))
+                Assert.Equal(0.0, CDbl(ws.Cells(ws.Names("FSR_MD").Start.Row, 2).Value))   ' the name is on the first station
                 Dim meta = x.Workbook.Worksheets("Meta Data")
                 Dim lines = Enumerable.Range(1, meta.Dimension.End.Row).Select(Function(i) meta.Cells(i, 1).Text)
                 Assert.Contains("Northing (US ft): 11615708.41   Easting (US ft): 1547448.81", lines)
                 Assert.Contains(lines, Function(l) l.StartsWith("Latitude: ") AndAlso l.EndsWith("   Longitude: 99" & Chr(176) & " 18' 0.00"" W"))
+            End Using
+            Using x As New OfficeOpenXml.ExcelPackage(New FileInfo(one))
+                Dim ws = x.Workbook.Worksheets("Full Survey Report")
+                Assert.Equal({0.0, 500, 1000, 1300, 1600, 2000, 2500, 3000}, Enumerable.Range(4, 8).Select(Function(i) CDbl(ws.Cells(i, 2).Value)))
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 46's Excel export of the Anticollision Report of well A against well B and a well C vertical to 3000 ft, within
+    ''' 500 ft: well B's deepest stations are left out, and well C's rows still come under a header of their own.
+    ''' </summary>
+    <Fact>
+    Public Sub AnticollisionExcelHeadsEachOffsetWell()
+        Using p As New TestProject
+            CurveJobTests.OpenWithTwoWells(p)
+            Dim csv As String = Path.Combine(p.Folder, "C.csv"), xlsx As String = Path.Combine(p.Folder, "C.xlsx")
+            File.WriteAllText(csv, "0,0,0" & vbLf & "3000,0,0")
+            p.Answer = "OK" : p.Form.ShowImportCSVForm(csv) : p.Answer = Nothing
+            indexCurrentCurve = "3"
+            OnReport(p, Function() xlsx, Sub(r)
+                                           r.radLeastDist.PerformClick()
+                                           For i As Integer = 0 To r.chlProComparedCurves.Items.Count - 1
+                                               r.chlProComparedCurves.SetItemChecked(i, {"Wells - Curve4", "Wells - Curve5"}.Contains(r.chlProComparedCurves.Items(i).ToString))
+                                           Next
+                                           r.txtMaxDist.Text = "500"
+                                           r.btnCreateReport.PerformClick()
+                                           r.Button1.PerformClick()
+                                       End Sub)
+            Using x As New OfficeOpenXml.ExcelPackage(New FileInfo(xlsx))
+                Dim heads = x.Workbook.Worksheets.SelectMany(Function(ws) ws.Cells).Select(Function(c) c.Text).Where(Function(t) t.StartsWith("   Offset Well: "))
+                Assert.Equal({"   Offset Well: Wells-Wells-Curve4", "   Offset Well: Wells-Wells-Curve5"}, heads.Distinct)
             End Using
         End Using
     End Sub
@@ -107,7 +156,7 @@ Public Class SurveyReportTests
         Using p As New TestProject
             CurveJobTests.OpenWithTwoWells(p)
             indexCurrentCurve = "3"
-            Dim csv As String = Path.Combine(p.Folder, "I.csv"), target As String = csv, crit, dist As Integer, least As Double()()
+            Dim csv As String = Path.Combine(p.Folder, "I.csv"), target As String = csv, crit, dist, interpolated As Integer, least As Double()()
             ' The user ticks well B alone among the compared curves (the project's other curves are listed ticked).
             Dim compareB = Sub(r As frmSurveyReport)
                                For i As Integer = 0 To r.chlProComparedCurves.Items.Count - 1
@@ -136,6 +185,13 @@ Public Class SurveyReportTests
                                             r.btnCreateReport.PerformClick()
                                             dist = rows(r).Length
                                             Application.DoEvents()
+                                            ' The Anticollision Report on interpolated surveys, the increment left blank: well A every 100 ft.
+                                            r.radLeastDist.PerformClick()
+                                            compareB(r)
+                                            r.chkAntiCol_InterpolatedSurveys.Checked = True
+                                            r.txtAntiCol_Increment.Text = ""
+                                            r.btnCreateReport.PerformClick()
+                                            interpolated = rows(r).Length
                                         End Sub)
             Dim md = CsvRows(csv, 1).Select(Function(x) x(0)).ToArray
             Assert.Equal({0.0, 250, 500, 750, 1000, 1100, 1200, 1300}, md.Take(8))
@@ -152,6 +208,7 @@ Public Class SurveyReportTests
                 Assert.Contains(x.Workbook.Worksheets.SelectMany(Function(ws) ws.Cells), Function(c) c.Text = "845.71")
             End Using
             Assert.Equal(8, dist)
+            Assert.Equal(31, interpolated)
             Assert.DoesNotContain("Error", p.Shown)   ' no page of the previews failed
         End Using
     End Sub
