@@ -392,9 +392,11 @@ Public Class NavLiveTests
                 j.Form.txtTargetTFInput.Text = "38.2"                                 ' the DD's target tool face, on the dial's set-point needle at the next row on bottom
                 Drill(j, 30, 30, False)
                 Assert.Equal(38.2, j.Form.InTargetTF)
-                Dim log = XElement.Load(Path.Combine(j.Folder, "witsml", "log", "W-RT1", "B-RT1", "L-TIME.xml"))     ' the second well's rows, 300 ft deeper
+                Dim log = XElement.Load(Path.Combine(j.Folder, "witsml", "log", "W-RT1", "B-RT1", "L-TIME.xml"))     ' the second well's rows, 300 ft deeper, its last a second ago (in the live window however long the steps above took)
+                Dim late As TimeSpan = Date.UtcNow.AddSeconds(-1) - Times(30)
                 For Each d In log.Descendants(Witsml + "data")
-                    Dim v = d.Value.Split(","c) : v(1) = CStr(CDbl(v(1)) + 300) : v(2) = v(1) : d.Value = String.Join(",", v)
+                    Dim v = d.Value.Split(","c) : v(1) = CStr(CDbl(v(1)) + 300) : v(2) = v(1)
+                    v(0) = Format(Date.Parse(v(0), Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AdjustToUniversal).Add(late), "yyyy-MM-ddTHH:mm:ss.fffZ") : d.Value = String.Join(",", v)
                 Next
                 log.@uidWell = "W-RT2"
                 log.Save(Path.Combine(j.Folder, "witsml", "log", "W-RT2", "B-RT1", "L-TIME.xml"))
