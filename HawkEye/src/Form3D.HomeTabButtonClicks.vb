@@ -438,7 +438,7 @@ Partial Public Class Form3D
             Target.SetAsTarget1(False)
             ' FirstIndex is updated after SetAsTarget1, so the block above still saw the previous
             ' first target.
-            XTARGETS.FirstIndex = CInt(intTargetID)
+            XTARGETS.FirstIndex = intTargetID
             Target = Nothing
         Else
             ' -2 selects the waypoint instead of a stored target. Any other ID not in XTARGETS
@@ -502,7 +502,7 @@ Partial Public Class Form3D
             End If
 
             Target.SetAsTarget2(False)
-            XTARGETS.SecondIndex = CInt(intTargetID)
+            XTARGETS.SecondIndex = intTargetID
             Target = Nothing
         Else
             If intTargetID = -2 Then

@@ -49,14 +49,14 @@ Partial Public Class Form3D
         If Timer5.Tag > 3000 Then
             blnChaseCamera = False
             intTimer5 = 0
-            Timer5.Tag = CInt(0)
+            Timer5.Tag = 0
             Timer5.Enabled = False
             Timer5.Stop()
         End If
         If TempMesh Is Nothing Then
             blnChaseCamera = False
             intTimer5 = 0
-            Timer5.Tag = CInt(0)
+            Timer5.Tag = 0
             Timer5.Enabled = False
             Timer5.Stop()
             Return
@@ -84,7 +84,7 @@ Partial Public Class Form3D
                 End If
             End If
             intTimer5 = 0
-            Timer5.Tag = CInt(0)
+            Timer5.Tag = 0
             Timer5.Enabled = False
             Timer5.Stop()
         End If
