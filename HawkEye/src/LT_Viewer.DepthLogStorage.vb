@@ -128,7 +128,7 @@ Partial Module LT_Viewer
                         cmd2.Parameters.AddWithValue("@endStr", CStr(EndDepth))
                         cmd2.Parameters.AddWithValue("@strXML", stringCompressed & "")
                         cmd2.Parameters.AddWithValue("@BigEndValue", CStr(sStopDepth))
-                        Dim RetVal As Integer = cmd2.ExecuteNonQuery
+                        cmd2.ExecuteNonQuery()
                     Else
                         Dim arrByte() As Byte = OutPutModule.WriteFastSerializer(SerializedData, "", "", "", True, False)
                         Dim OutStr As String = ""
@@ -148,7 +148,7 @@ Partial Module LT_Viewer
                             _cmd.Parameters.AddWithValue("@startStr", CStr(sStartDepth))
                             _cmd.Parameters.AddWithValue("@endStr", CStr(EndDepth))
                             _cmd.Parameters.AddWithValue("@BigEndValue", CStr(sStopDepth))
-                            Dim RetVal As Integer = _cmd.ExecuteNonQuery
+                            _cmd.ExecuteNonQuery()
                         End Using
                     End If
                     If ShowDebug = True Then

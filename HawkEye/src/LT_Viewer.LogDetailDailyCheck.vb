@@ -327,7 +327,7 @@ Partial Module LT_Viewer
                                         AddSqlTextParameter(cmd6, "@SmallEndValue", SmallEndValue)
                                         AddSqlTextParameter(cmd6, "@BigModified", Format(rtBigModified, "yyyy-MM-ddTHH:mm:ss.fff"))
                                         AddLogDetailKeys(cmd6, wbUID, LogUID, StartStr)
-                                        Dim effectedNumber As Integer = cmd6.ExecuteNonQuery()
+                                        cmd6.ExecuteNonQuery()
                                     End Using
 
 
@@ -427,7 +427,7 @@ Partial Module LT_Viewer
                                     Using cmd6 As New SqlCommand(sSQL, cnn)
                                         cmd6.Parameters.Add(New SqlClient.SqlParameter("@ArrByte", ArDataDetail))
                                         AddLogDetailKeys(cmd6, wbUID, LogUID, StartStr)
-                                        Dim effectedNumber As Integer = cmd6.ExecuteNonQuery()
+                                        cmd6.ExecuteNonQuery()
                                     End Using
                                 End If
 

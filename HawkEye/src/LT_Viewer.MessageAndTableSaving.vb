@@ -224,7 +224,7 @@ Partial Module LT_Viewer
                     Using cmdTarget As New SqlClient.SqlCommand(UpdateTarget, SqlConnection)
                         cmdTarget.Parameters.AddWithValue("@Data", sampleReturn)
                         cmdTarget.Parameters.AddWithValue("@ID", JobID)
-                        Dim Xsone As Integer = cmdTarget.ExecuteNonQuery
+                        cmdTarget.ExecuteNonQuery()
                     End Using
                 Else
                     ' Errors on the byte path are caught here under their own title, so they are
@@ -244,7 +244,7 @@ Partial Module LT_Viewer
                             cmd2.Parameters.AddWithValue("@ID", JobID)
                             ' Timestamps are stored as UTC text with milliseconds.
                             cmd2.Parameters.AddWithValue("@Created", Format(Now.ToUniversalTime, "yyyy-MM-ddTHH:mm:ss.fff"))
-                            Dim x22 As Integer = cmd2.ExecuteNonQuery
+                            cmd2.ExecuteNonQuery()
                         End If
 
                         Dim XXsampleReturn As Byte() = WriteFastSerializer(SavedString, curJob.wellname, "Vcurve", "", True, False)
@@ -254,7 +254,7 @@ Partial Module LT_Viewer
                             cmd1_1.Parameters.Add(New SqlClient.SqlParameter("@ArrByte", XXsampleReturn))
                             cmd1_1.Parameters.AddWithValue("@Modified", Format(Now.ToUniversalTime, "yyyy-MM-ddTHH:mm:ss.fff"))
                             cmd1_1.Parameters.AddWithValue("@ID", JobID)
-                            Dim XSone1_1 As Integer = cmd1_1.ExecuteNonQuery
+                            cmd1_1.ExecuteNonQuery()
                         End Using
                         If DebugMode Then
                             ' Timing is reported only for survinfo and only in debug mode.

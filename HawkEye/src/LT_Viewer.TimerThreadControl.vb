@@ -107,7 +107,7 @@ Partial Module LT_Viewer
             sqlComm.Parameters.AddWithValue("@ID", If(curJob.pdtID, ""))
             sqlComm.Parameters.AddWithValue("@objID", objID)
             sqlComm.Parameters.AddWithValue("@DataPoints", strObj)
-            Dim numRec As Integer = sqlComm.ExecuteNonQuery()
+            sqlComm.ExecuteNonQuery()
 
             ' Output To File
             If ClsList IsNot Nothing AndAlso ClsList.Count > 0 Then

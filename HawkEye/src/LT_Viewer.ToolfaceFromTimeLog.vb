@@ -499,7 +499,7 @@ Partial Module LT_Viewer
             cmd.Parameters.AddWithValue("@startStr", If(startStr, ""))
             ' All four keys must match. When no row matches, nothing is updated and no error is
             ' raised.
-            Dim CountRows As Integer = cmd.ExecuteNonQuery()
+            cmd.ExecuteNonQuery()
         Catch ex As Exception
             LogException(ex, "", "")
             If DebugMode Then MessageBox.Show(ex.Message & vbCrLf & ex.StackTrace, "SaveTimeLogDataToSmallXML")
