@@ -148,7 +148,7 @@ Partial Module LT_Viewer
                                 EndStrForUpdate = CType(False, String)
 
                             Else
-                                EndStrForUpdate = CType(EndStr, String)
+                                EndStrForUpdate = EndStr
 
                             End If
 

@@ -148,8 +148,8 @@ Partial Module LT_Viewer
                             If i + subMD <= num Then
                                 Dim str As String = ""
                                 For m As Integer = i To i + subMD Step 1
-                                    If (CType(LogData(m), String) IsNot Nothing AndAlso CType(LogData(m), String) <> "") Then
-                                        str = CType(LogData(m), String)
+                                    If (LogData(m) IsNot Nothing AndAlso LogData(m) <> "") Then
+                                        str = LogData(m)
                                         Dim str2() As String = str.Split(",")
 
                                         If str2.GetUpperBound(0) > 0 Then
@@ -209,7 +209,7 @@ Partial Module LT_Viewer
                             ' a row index. A value greater than i means the final run began after
                             ' the first sample.
                             For m As Integer = 0 To Count - 1
-                                If (CType(mtf(m), String) IsNot Nothing AndAlso CType(mtf(m), String) <> "") AndAlso CType(mtf(m), String) = CType(mtf(m + 1), String) Then
+                                If (mtf(m) IsNot Nothing AndAlso mtf(m) <> "") AndAlso mtf(m) = mtf(m + 1) Then
                                     MaxMTFCount += 1
                                     If LastMTF = -1 Then LastMTF = i + m
                                 Else
@@ -217,7 +217,7 @@ Partial Module LT_Viewer
                                     LastMTF = -1
                                 End If
 
-                                If (CType(gtf(m), String) IsNot Nothing AndAlso CType(gtf(m), String) <> "") AndAlso CType(gtf(m), String) = CType(gtf(m + 1), String) Then
+                                If (gtf(m) IsNot Nothing AndAlso gtf(m) <> "") AndAlso gtf(m) = gtf(m + 1) Then
                                     MaxGTFCount += 1
                                     If LastGTF = -1 Then LastGTF = i + m
                                 Else
