@@ -541,7 +541,7 @@ Partial Module LT_Viewer
 
             ' Loads the cached JobStartDate and JobEndDate first, because GetDateRange compares
             ' its results against them.
-            GetDataFromTblLogMaster(curJob.wbuid, curJob.timeloguid, tblLogMasterIsEmpty, startDateTime, logListString, "Time", CStr(0), JobStartDate, JobEndDate, "")
+            GetDataFromTblLogMaster(curJob.wbuid, curJob.timeloguid, tblLogMasterIsEmpty, startDateTime, logListString, "Time", "0", JobStartDate, JobEndDate, "")
 
             If ConnectedToWITSML Then
                 GetDateRange(NeedSaveMaxRow)
@@ -600,7 +600,7 @@ Partial Module LT_Viewer
                 ' change. It stores the JobStartDate and JobEndDate that GetDateRange just
                 ' updated.
                 If doClearCacheTime OrElse NeedSaveMaxRow Then
-                    UpdateAzureTblLogMaster(curJob.wbuid, curJob.timeloguid, tblLogMasterIsEmpty, startDateTime, True, False, logListString, "Time", CStr(0), JobStartDate, JobEndDate)
+                    UpdateAzureTblLogMaster(curJob.wbuid, curJob.timeloguid, tblLogMasterIsEmpty, startDateTime, True, False, logListString, "Time", "0", JobStartDate, JobEndDate)
                     If doCountlntTimeSpan Then GetInterval("UpdateAzureTblLogMaster", dtstart, tstext)
                 End If
             Else

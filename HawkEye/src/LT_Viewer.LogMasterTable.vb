@@ -439,7 +439,7 @@ Partial Module LT_Viewer
                 UsingUID1 &= "strStart = @strStart, "
                 SetParameters.Add(New SqlParameter("@strStart", LogType))
             End If
-            If DepthSurfaceData = "" Then DepthSurfaceData = CStr(0)
+            If DepthSurfaceData = "" Then DepthSurfaceData = "0"
             UsingUID1 &= "strEnd = @strEnd, "
             SetParameters.Add(New SqlParameter("@strEnd", DepthSurfaceData))
             If JobStartDate <> "" Then
