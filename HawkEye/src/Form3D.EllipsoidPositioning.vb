@@ -490,28 +490,28 @@ Partial Public Class Form3D
                 For j = 0 To 31
 
                     Dim x0, y0, z0, x1, y1, z1 As Double
-                    Dim jens As Integer
+                    Dim jNextRing As Integer
 
                     x0 = ELVLR_HLA(j, i).x
                     y0 = ELVLR_HLA(j, i).y
                     z0 = ELVLR_HLA(j, i).z
 
-                    jens = j + shortest
+                    jNextRing = j + shortest
 
                     ' Only one add or subtract of 32 is applied, so this wrap handles offsets from
                     ' -32 to 63.
-                    If jens < 0 Then
-                        jens += 32
+                    If jNextRing < 0 Then
+                        jNextRing += 32
                     End If
 
-                    If jens >= 32 Then
-                        jens -= 32
+                    If jNextRing >= 32 Then
+                        jNextRing -= 32
                     End If
 
 
-                    x1 = ELVLR_HLA(jens, i + 1).x
-                    y1 = ELVLR_HLA(jens, i + 1).y
-                    z1 = ELVLR_HLA(jens, i + 1).z
+                    x1 = ELVLR_HLA(jNextRing, i + 1).x
+                    y1 = ELVLR_HLA(jNextRing, i + 1).y
+                    z1 = ELVLR_HLA(jNextRing, i + 1).z
 
                     Scr.DRAW_Line3D(x0, y0, z0, x1, y1, z1, RGBA(1, 0, 1, 1), -2)
 

@@ -542,9 +542,9 @@ TrimSlideList:
                 Dim tfo1 As Double = workPoint.TFO
                 Dim slidingmode As Integer = IIf(workPoint.SurveyMode = clsQuickSurvey.Survgenmode.Slide, 1, 0)
                 If slidingmode = 1 Then
-                    Dim shled As RTSlideStation = New RTSlideStation
-                    Dim generatedmd As Double = shled.MD
-                    With shled
+                    Dim slideStation As RTSlideStation = New RTSlideStation
+                    Dim generatedmd As Double = slideStation.MD
+                    With slideStation
                         .MD = workPoint.MD
                         .TF = workPoint.TFO
                         .Length = InputList.Item(i + 1).MD - workPoint.MD
@@ -562,7 +562,7 @@ TrimSlideList:
                         ' with HasBadTF.
                         .HasBadTF = (workPoint.UseThis = False)
                     End With
-                    MyFinalList.Add(shled)
+                    MyFinalList.Add(slideStation)
 
 
                 End If
