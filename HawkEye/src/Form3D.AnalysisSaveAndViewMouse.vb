@@ -123,7 +123,6 @@ Partial Public Class Form3D
             End If
 
 
-            Dim JSONresult As String = ""
             Dim resultBytes As Byte() = Nothing
             If UseFastSerialization = True Then
                 resultBytes = WriteFastSerializer(DataPoints, LT_Viewer.curJob.wellname, CInt(EndSurvey), "", True, False)
@@ -133,7 +132,6 @@ Partial Public Class Form3D
 
             'convert the slide list to byte() to send with the database parameter command below.
 
-            Dim JSONSlideResult As String = ""
             Dim slideResultBytes As Byte() = Nothing
             If Not SlideList Is Nothing Then
                 If SlideList.Count > 0 Then
@@ -378,7 +376,6 @@ Partial Public Class Form3D
                 ' a new hit sets Collision3CharMN again.
                 Collision3CharMN = "Else"
             Case "Cyl"
-                Dim temp As Integer = indexCurrentCurve
                 ProcessLookAtPoint(0, 0)
                 Collision3CharMN = "Else"
             Case "Cas"

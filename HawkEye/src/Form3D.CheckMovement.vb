@@ -14,7 +14,6 @@ Partial Public Class Form3D
         Dim tmpVector1, tmpVector2, tmpVector3, tmpVector4 As DxVBLibA.D3DVECTOR
         Dim AP_Actual_Sight As Double
         Dim bln_Side As Boolean = True
-        Dim Hmnp&
         Dim tmpCurveType As String = ""
         Try
             ' Default rotation factor when there is no TV8. A reported FPS of 0 is replaced by 100
@@ -703,7 +702,6 @@ Partial Public Class Form3D
                             End If
                         End If
                         'Process for Survey Uncertainty
-                        If curPoint.Surv IsNot Nothing Then Hmnp = curPoint.Surv.IndexCurve
                         PositionEllipsoid(indexCurrentCurve, indexCurrentStation, currentMD, curIndexCurveType, Show3DAxes, 0, blnShowEllipsoidHL, blnShowEllipsoidNE, blnShowEllipsoid3D, lookAtX, lookAtY, lookAtZ, Nothing, Nothing)
                         ' The arrows are indexed 0 to 2 and are assumed present whenever the first
                         ' one is.

@@ -277,8 +277,6 @@ Partial Public Class Form3D
             ' The exit confirmation is shown only for the Field viewer.
             If intViewer <> TypeUsage.Field Then ShowExitMessage = False
 
-            Dim _now As DateTime = DateAndTime.Now
-
             If ShowExitMessage Then
                 ' The dialog appears only while the stored setting is still "0". The comparison is
                 ' made as strings.

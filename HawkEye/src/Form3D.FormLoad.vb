@@ -671,7 +671,6 @@ Partial Public Class Form3D
             LastSelectedIndex = 1
             ResizeCylinders()
             If blnDebugVariable Then GetInterval("AFTER ResizeCylinders", dtUnitLoad, tLastVariable)
-            Dim dtMess As Date = Now
             LoadNAVManager()
             If intViewer <> TypeUsage.Field Then
                 cmbMessageSince.SelectedIndex = 2

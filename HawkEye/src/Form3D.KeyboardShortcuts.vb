@@ -22,11 +22,8 @@ Partial Public Class Form3D
     ''' also skip the proximity update and 3D refresh at the bottom.
     ''' </summary>
     Public Sub ToggleEllipticalElement(ByVal A As String)
-        Dim strA As String = A.ToUpper
-        Dim frmNew As Form = Nothing
         Dim tmpStr As String
         Dim imgFile As String
-        Dim imgIndex As Integer
 
         Select Case A.ToUpper
             Case "OEMD5"
@@ -364,9 +361,6 @@ Partial Public Class Form3D
             Case "["
 
             Case Else
-                If strA.StartsWith("OEM") Then
-                    Dim tmpText As String = ""
-                End If
 
         End Select
 

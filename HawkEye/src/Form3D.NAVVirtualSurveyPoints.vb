@@ -364,11 +364,9 @@ Partial Public Class Form3D
                     If lowestIndex > -1 Then
                         HistoryVirtSurveys.RemoveRange(0, lowestIndex + 1)
                     End If
-                    Dim outstring As String = ""
                 End If
                 ' The combined list goes in front of what is left of the history.
                 HistoryVirtSurveys.InsertRange(0, totalList)
-                Dim newcount As Integer = HistoryVirtSurveys.Count
                 If CurXSurveys.Items(indexWorkCurve).XSurvey.Count > 1 Then
                     ' Every survey except the last is copied into ArrSurvey, continuing from the
                     ' shared indArrSurvey. Column 0 holds the 1-based row number as text.

@@ -24,13 +24,10 @@ Partial Public Class Form3D
     Public Sub GetAllProperties()
 
         Dim lngTemp As Integer = DataSet_Target.TARGPOLY.Rows.Count
-        Dim TYPE_GROUP As Int16 = enumTYPEGR.iGrPOLY
         Dim intCount As Int16 = CShort(lngTemp)
         Dim iPoint As Int16 = 0
-        Dim iLine As Int16 = 0
         Dim bln_Enttype As Boolean = True
         Dim parameter_arc As String = "", dtl As Dataset_Target.TARGPOLYDataTable
-        Dim TotalNumberOfPoints As Integer
 
         ' At least two points are needed, because the first and last rows are compared.
         If DataSet_Target.TARGPOLY.Rows.Count < 2 Then
@@ -381,7 +378,6 @@ Partial Public Class Form3D
         Dim dlgStruct = New frmStructEditor()
         If dlgStruct.ShowDialog = Windows.Forms.DialogResult.OK Then
             Dim strName As String
-            Dim blnSlotAdded As Boolean
 
             ' When called from the field, the editor has already run, but the structure is not
             ' added to this project's tree.

@@ -23,7 +23,6 @@ Partial Public Class Form3D
             If outList IsNot Nothing Then
                 ' With fewer than two stations no slide is built and SlideTag is left as passed.
                 If outList.Count > 1 Then
-                    Dim CounterList As Integer = outList.Count
                     Dim StartSlide As Boolean = False
                     Dim StartSlideDepth As Double = -9999.9999
                     Dim EndSlideDepth As Double = 0.0
@@ -33,15 +32,10 @@ Partial Public Class Form3D
                     Dim DeltaTF As Double
 
                     Dim CurrentTF As Double = 0.0
-                    Dim TotalLenSlide As Double = 0.0
                     Dim PointOnSlide As Integer = 0
                     For i As Integer = 0 To outList.Count - 1
                         CurMD = outList(i).MD
                         CurTF = outList(i).TF
-                        If CurMD > 6893.7 Then
-                            Dim test As Integer = outList(i).IsGTF
-                            Dim szTest As String = ""
-                        End If
 
 
                         If StartSlide = False Then
@@ -107,9 +101,6 @@ Partial Public Class Form3D
                                 Dim avgCurAngleAndReset As Double = GetAvgTFOAndReset()
                                 Dim strChannel As String = ""
                                 With outList(StartIndex)
-                                    If .ROP <= 0 AndAlso .Torque <= 0.0 Then
-                                        Dim stest As String = ""
-                                    End If
                                     strChannel = .FlowRate & "|" & .ROP & "|" & .WOB & "|" & .SPP & "|" & .RPM & "|" & .DiffPress & "|" & .Torque & "|" & .SlideTime & "|" & .IsGTF & "|" & .Hookload & "|" & .HasBadTF
                                     GetMinMaxChannelSlide(outList(StartIndex))
                                 End With
@@ -214,13 +205,6 @@ Partial Public Class Form3D
 
         Dim scaleSC As Double = 0.25
         Try
-            If MD = -9999.95 Then
-                Dim omg As String = ""
-            End If
-
-            If MD > 12772 AndAlso MD < 12782 Then
-                Dim stest As String = ""
-            End If
             ' A mesh already registered under this name is reused instead of duplicating a
             ' template.
             mesh = TrueVision3D_Stuffs.TVGlobalsForForm3D.GetMesh("TFPointer|" & Format(MD, "0.00"))
@@ -367,7 +351,6 @@ Partial Public Class Form3D
             If strJsonListOfStation <> "" Then command.Parameters.AddWithValue("@str3", strJsonListOfStation)
             Dim result As Integer = command.ExecuteNonQuery
 
-            Dim YouCanDebugCodeHere As String = ""
             Return result
         Catch ex As Exception
             LogException(ex)

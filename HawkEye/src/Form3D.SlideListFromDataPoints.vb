@@ -308,7 +308,6 @@ TrimSlideList:
     Public Function GetSlideDataFromNAVSurveysAnalysis()
 
         CollectingSlideData = True
-        Dim Pipe12 As String = ""
         Dim strPipe12 As String = ""
 
         Dim command As SqlCommand = Nothing
@@ -510,8 +509,6 @@ TrimSlideList:
         Try
             Dim MyFinalList As New List(Of RTSlideStation)
 
-            Dim t1 As Date = Now
-
             Dim StartIndex As Integer = 0
             ' When LastMaxMD is given, only points deeper than it are processed, so depths already
             ' converted are skipped. If no point is deeper, Nothing is returned.
@@ -538,12 +535,9 @@ TrimSlideList:
                 ' For VC, the first point deeper than MaxDepthOfVC ends the scan, so the input is
                 ' expected in ascending MD.
                 If ThisIsVC AndAlso workPoint.MD > MaxDepthOfVC Then Exit For
-                Dim rpm1 As Double = workPoint.RPM
-                Dim tfo1 As Double = workPoint.TFO
                 Dim slidingmode As Integer = IIf(workPoint.SurveyMode = clsQuickSurvey.Survgenmode.Slide, 1, 0)
                 If slidingmode = 1 Then
                     Dim slideStation As RTSlideStation = New RTSlideStation
-                    Dim generatedmd As Double = slideStation.MD
                     With slideStation
                         .MD = workPoint.MD
                         .TF = workPoint.TFO

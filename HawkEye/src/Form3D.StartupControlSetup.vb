@@ -321,7 +321,6 @@ Partial Public Class Form3D
             HaveNewFile = True
             If SurveyToolsList = "" Or HaveNewFile = True Then
                 Try
-                    Dim dteTime As DateTime = Now
 
                     ' The LocalDB connection points at ISCWSA.mdf in the application folder and
                     ' must be set before Fill.

@@ -36,7 +36,6 @@ Partial Public Class Form3D
         Dim North As Double
         Dim East As Double
 
-        Dim CreateNewItem As Boolean = True
         ' Tags have the form KIND`id`extra. The first part picks the case below.
         Dim arrStr() As String = nodeToFill.Tag.split("`")
         Key_Plugin = arrStr(0)
@@ -189,8 +188,6 @@ Partial Public Class Form3D
 
                 Case "PRO" 'If the node is a Project or Wellpath node
                     blnLoadingProjectNode = True
-                    Dim t0 As Date = Now
-
                     OpenfrmProgress("Please wait while HawkEye is processing data ...", True)
 
                     chkShowEllipses.Checked = False
@@ -262,8 +259,6 @@ Partial Public Class Form3D
                     Geo.InitGeodetics(CurProject.GeoMagnetics, strMagFile, CalculateTRS)
 
 
-                    Dim strStruct() As String
-                    Dim St As Integer
 
                     Select Case LENUNIT
                         Case True
@@ -450,8 +445,6 @@ Partial Public Class Form3D
 
                     If DataSet_Target.Slots.Count > 0 Then
 
-                        Dim t1 As Date = Now
-
                         Dim blnExisted As Boolean = False
 
                         For i As Integer = 0 To DataSet_Target.Slots.Rows.Count - 1
@@ -468,8 +461,6 @@ Partial Public Class Form3D
                         Next
 
                         If blnExisted Then
-                            Dim t2 As Date = Now
-
                             Dim blnUpdated As Boolean = False
                             For i As Integer = 0 To DataSet_Target.Slots.Rows.Count - 1
                                 Dim drSpecificSlot As DataRow = DataSet_Target.Slots.Rows(i)
@@ -488,8 +479,6 @@ Partial Public Class Form3D
                                 drSpecificSlot = Nothing
                             Next
                             If blnUpdated Then
-                                Dim t3 As Date = Now
-
                                 SlotsTableAdapter.Update(DataSet_Target.Slots)
                             End If
                         End If

@@ -51,7 +51,6 @@ Partial Public Class Form3D
     ''' stops the render loop.
     ''' </summary>
     Sub RenderTV(indexViewport As Short, Optional blnIgnorehover As Boolean = False)
-        Dim strWayPointInfo As String = ""
         Dim FoundFmn As String = ""
         Try
             ' While surveys are loading, the whole frame is skipped, including RenderToScreen.
@@ -408,14 +407,6 @@ Partial Public Class Form3D
                             If AlfaAngle < 0 Then AlfaAngle = AlfaAngle + 2 * Math.PI
                             If AlfaAngle > 2 * Math.PI Then AlfaAngle = AlfaAngle - 2 * Math.PI
                         End If
-
-                        Dim bital As Double = sngAngle - Math.PI / 2
-                        If bital < 0 Then bital = bital + 2 * Math.PI
-                        If bital > 2 * Math.PI Then bital = bital - 2 * Math.PI
-
-                        Dim betar As Double = sngAngle + Math.PI / 2
-                        If betar < 0 Then betar = betar + 2 * Math.PI
-                        If betar > 2 * Math.PI Then betar = betar - 2 * Math.PI
 
                         ShowWalls(AlfaAngle)
 

@@ -637,8 +637,6 @@ Partial Public Class Form3D
     Private Sub ReadGeoContent(ByVal strEDM_Geo As String, ByVal NodeName As String, ByRef arrAttributes As String(,))
         Try
 
-            Dim ls_PropID As String = ""
-            Dim Newname As String = ""
 
             Dim xmldoc As XmlDocument
             xmldoc = New XmlDocument()
@@ -684,7 +682,6 @@ Partial Public Class Form3D
         Dim intWellID As Integer = -1
         Dim intProjID As Integer = -1
         Dim blnError As Boolean
-        Dim strError As String = ""
         Dim ListOfWell() As String = Nothing
         ' ReadXMLDataset returns True on error.
         blnError = Me.ReadXMLDataset(XMLFilePath, ListOfWell)

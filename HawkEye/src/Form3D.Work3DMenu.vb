@@ -92,7 +92,6 @@ Partial Public Class Form3D
                     indexCurrentStation = CollisionCurve(2)
                     currentMD = GetMDFromCollidedMesh()
                 Case "mnu2AddSideTrack", "mnu1AddSideTrack"
-                    Dim startIndexCurve As Integer = 0
                     ' A curve picked in the tree takes its station and MD from the curve's own
                     ' LookAt values, not from the last 3D collision.
                     If blnCurveFromTree Then
