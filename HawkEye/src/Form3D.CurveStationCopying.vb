@@ -11,7 +11,7 @@ Partial Public Class Form3D
             .IsModified = True
         End With
         ReadAndUpdateSurvey(CurveID, -1)
-        GetInputFromWinsurv3D_UsingXSurv(CInt(CurProject.Project_ID), CurveID, False, True, False, False)
+        GetInputFromWinsurv3D_UsingXSurv(CurProject.Project_ID, CurveID, False, True, False, False)
         If CStr(GridWellData.Tag) = CStr(CurveID) Then FillGrids(CurveID)
         RenderTV(0, True)
     End Sub

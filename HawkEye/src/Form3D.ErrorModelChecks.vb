@@ -4,7 +4,7 @@ Partial Public Class Form3D
     ''' <summary>Computes the error model of the curve SurveyID.</summary>
     Public Sub CheckISCWSA(ByVal SurveyID As String)
         If Not CurXSurveys.IsContain(SurveyID) Then Exit Sub
-        Dim c As XSurv = CurXSurveys(CStr(SurveyID))
+        Dim c As XSurv = CurXSurveys(SurveyID)
         If c.XSurvey Is Nothing OrElse c.XSurvey.Count < 2 Then Exit Sub
         CalculateErrorModel(c)
     End Sub

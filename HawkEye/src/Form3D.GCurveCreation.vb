@@ -264,10 +264,10 @@ Partial Public Class Form3D
             ProcessingPasteCurve = True
             Try
                 With CurXSurveys(CStr(FromCurveID))
-                    ToCurveID = AddNewWellPath(.TieNS, .TieEW, .TieTVD, CInt(CurProject.CurSlotReference), CurProject.GeoMagnetics, "GCurve", False, PrefixGCurve & "0 Original", 0 - FEvenColor.ToArgb, .Jobno, False, -9999.9999, 0, 0, " ", .VSP, -9999.9999, 0, 0, FromCurveID, True, True)
+                    ToCurveID = AddNewWellPath(.TieNS, .TieEW, .TieTVD, CurProject.CurSlotReference, CurProject.GeoMagnetics, "GCurve", False, PrefixGCurve & "0 Original", 0 - FEvenColor.ToArgb, .Jobno, False, -9999.9999, 0, 0, " ", .VSP, -9999.9999, 0, 0, FromCurveID, True, True)
                     If ToCurveID > 0 Then
                         blnProposalCurveWasCopied = True
-                        GetInputFromWinsurv3D_UsingXSurv(CInt(CurProject.Project_ID), ToCurveID, True, True, False, True, False)
+                        GetInputFromWinsurv3D_UsingXSurv(CurProject.Project_ID, ToCurveID, True, True, False, True, False)
                         SmartTreeView1.Refresh()
                         CurXSurveys(CStr(ToCurveID)).Jobno = .Jobno
                         CurXSurveys(CStr(ToCurveID)).ListBHANo = GetListBHANo(.Jobno)
@@ -338,12 +338,12 @@ Partial Public Class Form3D
             With CurXSurveys(CStr(FromCurveID))
                 ConvertLocalTieInToTrueNorth(CurProject.NorthRef, .XSurvey(0).EW - .TieEW, .XSurvey(0).NS - .TieNS, GStartPoint.EW, GStartPoint.NS, CurProject.Convergence, 0, 0, TieEW, TieNS)
             End With
-            EndceOfColv = LT_Viewer.frm3D.AddNewWellPath(TieNS, TieEW, GStartPoint.TVD + updown, CInt(CurProject.CurSlotReference), CurProject.GeoMagnetics, "GCurve", False, ToCur, CurveColor, Jobno, True, FromMD, dip, dir, " ", CurXSurveys(CStr(FromCurveID)).VSP, MD, dip, dir, CurXSurveys(CStr(FromCurveID)).RootPlanID, True, True)
+            EndceOfColv = LT_Viewer.frm3D.AddNewWellPath(TieNS, TieEW, GStartPoint.TVD + updown, CurProject.CurSlotReference, CurProject.GeoMagnetics, "GCurve", False, ToCur, CurveColor, Jobno, True, FromMD, dip, dir, " ", CurXSurveys(CStr(FromCurveID)).VSP, MD, dip, dir, CurXSurveys(CStr(FromCurveID)).RootPlanID, True, True)
             If EndceOfColv > 0 Then
                 ' The new curve is loaded into CurXSurveys only if it is not already present,
                 ' before its properties are set.
                 If Not CurXSurveys.IsContain(CStr(EndceOfColv)) Then
-                    GetInputFromWinsurv3D_UsingXSurv(CInt(CurProject.Project_ID), EndceOfColv, True, True, False, True, False)
+                    GetInputFromWinsurv3D_UsingXSurv(CurProject.Project_ID, EndceOfColv, True, True, False, True, False)
                 End If
                 SmartTreeView1.Refresh()
                 CurXSurveys(CStr(EndceOfColv)).Jobno = Jobno
@@ -393,7 +393,7 @@ Partial Public Class Form3D
                 For ii = 1 To iXCount
                     If XTARGETS(ii) IsNot Nothing AndAlso Not XTARGETS.Item(ii).IsDeleted Then
                         If Val(XTARGETS.Item(ii).TargetInfo("Field10") & "") = CurContextCurve Then
-                            IndTarget = CInt(XTARGETS.Item(ii).Index)
+                            IndTarget = XTARGETS.Item(ii).Index
                             DeleteSelectedTarget(True)
                         End If
                     End If

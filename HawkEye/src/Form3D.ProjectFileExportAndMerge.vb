@@ -205,7 +205,7 @@ Partial Public Class Form3D
                                                                                       s.BHAno, s.Type, If(s.Comment, "").Replace("|", " "))))
         Using con As New SqlConnection(ConnectString), cmd As New SqlCommand("UPDATE survinfo SET Field1 = @v WHERE Well_ID = @id", con)
             cmd.Parameters.AddWithValue("@v", Curve.NotUseSurveys)
-            cmd.Parameters.AddWithValue("@id", CInt(Curve.Well_ID))
+            cmd.Parameters.AddWithValue("@id", Curve.Well_ID)
             If OpenSQL_Connection(con) Then cmd.ExecuteNonQuery()
         End Using
         Curve.IsModified = True

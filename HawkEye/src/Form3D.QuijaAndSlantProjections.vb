@@ -135,7 +135,7 @@ Partial Public Class Form3D
         ReDim arrMultiNudgeColor(n - 1, 1)
         For k = 0 To n - 1
             arrMultiNudgeColor(k, 0) = If(k Mod 2 = 0, Color.DarkRed, Color.Orange).ToArgb
-            arrMultiNudgeColor(k, 1) = CInt(MaterialForMTF)
+            arrMultiNudgeColor(k, 1) = MaterialForMTF
         Next
     End Sub
 

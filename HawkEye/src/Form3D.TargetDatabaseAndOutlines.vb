@@ -108,7 +108,7 @@ Partial Public Class Form3D
                                    ByVal OffsetEW As Double, ByVal blnShow As Boolean, ByVal Index As Integer)
         If Top Is Nothing OrElse Top.Length = 0 Then Exit Sub
         Dim a As Double = updVSPAngle.Value * Math.PI / 180
-        Dim c As Color = Color.FromArgb(255, Color.FromArgb(CInt(-x.TargetInfo.Color)))
+        Dim c As Color = Color.FromArgb(255, Color.FromArgb(-x.TargetInfo.Color))
         Dim show As Boolean = blnShow AndAlso x.TargetInfo.Visible
         For Each face In {New With {.Outline = Top, .VSP = TargetTopFaceVSP, .Plan = TargetTopFaceTopView}, New With {.Outline = Bottom, .VSP = TargetBotFaceVSP, .Plan = TargetBotFaceTopView}}
             Dim vsp As FastLine = TargetLine(face.VSP, TChartVSP, Index), plan As FastLine = TargetLine(face.Plan, TChartTopView, Index)
@@ -141,7 +141,7 @@ Partial Public Class Form3D
                 AddHandler label.Annos(Index).Click, AddressOf Anno_Click
             End If
             label.Annos(Index).Text = x.TargetInfo.NAME
-            SetAnnoProperties(label.Annos(Index), Index, label.Kind, CInt(-x.TargetInfo.Color), PointerStyles.Rectangle)
+            SetAnnoProperties(label.Annos(Index), Index, label.Kind, -x.TargetInfo.Color, PointerStyles.Rectangle)
             label.Annos(Index).Active = show
         Next
     End Sub

@@ -67,7 +67,7 @@ Partial Public Class Form3D
     End Sub
 
     Private Sub SetUpDown(ByVal ud As NumericUpDown, ByVal v As Double)
-        ud.Value = CDec(Math.Max(ud.Minimum, Math.Min(ud.Maximum, CDec(v))))
+        ud.Value = Math.Max(ud.Minimum, Math.Min(ud.Maximum, CDec(v)))
     End Sub
 
     ''' <summary>The edit panel in line mode, for the polygon editor: the Rotation spin carries the wall thickness.</summary>

@@ -38,7 +38,7 @@ Partial Public Class Form3D
         Dim file As String = IO.Path.Combine(ApplicationPath, "SightImages", CurProject.FieldID & "_" & CurProject.Project_ID & "_" & TargID & ".bmp")
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(file))
         Using bmp As New Bitmap(px, px), g As Graphics = Graphics.FromImage(bmp)
-            g.Clear(Color.FromArgb(CInt(-row.Color)))
+            g.Clear(Color.FromArgb(-row.Color))
             For k As Integer = 0 To 10
                 Dim p As Integer = CInt(k * (px - 1) / 10)
                 g.DrawLine(Pens.Gray, p, 0, p, px) : g.DrawLine(Pens.Gray, 0, p, px, p)
@@ -95,7 +95,7 @@ Partial Public Class Form3D
         Dim x As XTarget = XTARGETS(Index)
         If x Is Nothing OrElse x.IsDeleted OrElse x.TargetMesh Is Nothing OrElse Not x.TargetMesh.IsMeshEnabled OrElse x.mvarXVertex Is Nothing Then Exit Sub
         If x.TargetInfo.SHAPE <> "HARD LINE" AndAlso x.TargetInfo.SHAPE <> "LEASE LINE" Then Exit Sub
-        Dim c As Integer = Color.FromArgb(255, Color.FromArgb(CInt(-x.TargetInfo.Color))).ToArgb
+        Dim c As Integer = Color.FromArgb(255, Color.FromArgb(-x.TargetInfo.Color)).ToArgb
         Dim t() As D3DVECTOR = x.mvarXVertex, b() As D3DVECTOR = x.mvarXBottomVertex
         For k As Integer = 0 To t.Length - 1
             If k > 0 Then
