@@ -298,7 +298,7 @@ Partial Public Class Form3D
             Dim CurveColor As Integer
             Dim NextIndex As Integer
             Dim blnIsContain As Boolean
-            Dim EndceOfColv As Integer
+            Dim TargetLineID As Integer
             If blnProposalCurveWasCopied AndAlso ToCurveID > 0 Then
                 ' Right after a copy, the first target line is number 1 and uses the odd colour,
                 ' following "0 Original" in the even colour.
@@ -338,17 +338,17 @@ Partial Public Class Form3D
             With CurXSurveys(CStr(FromCurveID))
                 ConvertLocalTieInToTrueNorth(CurProject.NorthRef, .XSurvey(0).EW - .TieEW, .XSurvey(0).NS - .TieNS, GStartPoint.EW, GStartPoint.NS, CurProject.Convergence, 0, 0, TieEW, TieNS)
             End With
-            EndceOfColv = LT_Viewer.frm3D.AddNewWellPath(TieNS, TieEW, GStartPoint.TVD + updown, CurProject.CurSlotReference, CurProject.GeoMagnetics, "GCurve", False, ToCur, CurveColor, Jobno, True, FromMD, dip, dir, " ", CurXSurveys(CStr(FromCurveID)).VSP, MD, dip, dir, CurXSurveys(CStr(FromCurveID)).RootPlanID, True, True)
-            If EndceOfColv > 0 Then
+            TargetLineID = LT_Viewer.frm3D.AddNewWellPath(TieNS, TieEW, GStartPoint.TVD + updown, CurProject.CurSlotReference, CurProject.GeoMagnetics, "GCurve", False, ToCur, CurveColor, Jobno, True, FromMD, dip, dir, " ", CurXSurveys(CStr(FromCurveID)).VSP, MD, dip, dir, CurXSurveys(CStr(FromCurveID)).RootPlanID, True, True)
+            If TargetLineID > 0 Then
                 ' The new curve is loaded into CurXSurveys only if it is not already present,
                 ' before its properties are set.
-                If Not CurXSurveys.IsContain(CStr(EndceOfColv)) Then
-                    GetInputFromWinsurv3D_UsingXSurv(CurProject.Project_ID, EndceOfColv, True, True, False, True, False)
+                If Not CurXSurveys.IsContain(CStr(TargetLineID)) Then
+                    GetInputFromWinsurv3D_UsingXSurv(CurProject.Project_ID, TargetLineID, True, True, False, True, False)
                 End If
                 SmartTreeView1.Refresh()
-                CurXSurveys(CStr(EndceOfColv)).Jobno = Jobno
-                CurXSurveys(CStr(EndceOfColv)).ListBHANo = GetListBHANo(Jobno)
-                CurXSurveys(CStr(EndceOfColv)).Labelflag = -1
+                CurXSurveys(CStr(TargetLineID)).Jobno = Jobno
+                CurXSurveys(CStr(TargetLineID)).ListBHANo = GetListBHANo(Jobno)
+                CurXSurveys(CStr(TargetLineID)).Labelflag = -1
                 Dim InfoStat As New InfoStation
                 Dim CalSurvs As Integer = 0
                 Dim blnIgnoreDirection As Boolean = True
@@ -358,9 +358,9 @@ Partial Public Class Form3D
                 ' The source curve is cut at the start MD, and the new line then becomes the
                 ' proposal curve.
                 CutFromHere(FromCurveID, InfoStat)
-                LT_Viewer.frm3D.ProcessSetProposalCurve(EndceOfColv)
+                LT_Viewer.frm3D.ProcessSetProposalCurve(TargetLineID)
             End If
-            CreateTargetPlaneForTL(EndceOfColv)
+            CreateTargetPlaneForTL(TargetLineID)
         Catch ex As Exception
             LogException(ex, "", "")
         Finally
