@@ -278,7 +278,6 @@ Partial Public Class Form3D
   End Sub
 
   Private Sub btnSaveTL_Click(sender As System.Object, e As System.EventArgs)
-    Dim TLString As String
 
     If frmmodDD.DDEnvelope Is Nothing Then Exit Sub
 
@@ -309,7 +308,6 @@ Partial Public Class Form3D
         End If
       End If
 
-      TLString = "'"
       If frmmodDD.DDEnvelope IsNot Nothing Then frmmodDD.UpdateData()
     Catch ex As Exception
       ' Failures are logged. The message is shown only in debug mode.

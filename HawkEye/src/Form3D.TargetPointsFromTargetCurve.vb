@@ -278,7 +278,6 @@ Partial Public Class Form3D
 
                             NumberArcs2 = RetVal4
                             Dim RetVal5 As Integer = CreateSeriesOfAligned(TargetCurve, NumberArcs2, CustomMDAbove, CustomMDBelow, IIf(TempDLS2 > 0, TempDLS2 - CustomMDBelow, 0), DLS1, DLS2)
-                            Dim someting As String = ""
                         End If
                     End If
                 End If
@@ -330,7 +329,6 @@ Partial Public Class Form3D
                                         NumberArcs4 = RetValD
                                         Dim RetValE As Integer = CreateSeriesOfAligned(TargetCurve, NumberArcs4, TempMD3, LastTargetMD, 0, DLS1, DLS2)
 
-                                        Dim UM2 As String = ""
 
                                     End If
                                 End If
@@ -340,10 +338,8 @@ Partial Public Class Form3D
 
                 Case 2
 
-                    Dim Soimething As String = ""
                 Case Else
 
-                    Dim Soimething As String = ""
 
             End Select
 
