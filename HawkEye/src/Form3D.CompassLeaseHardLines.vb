@@ -39,7 +39,7 @@ Partial Public Class Form3D
             Next
 
             TARGPOLYTableAdapter.Connection.ConnectionString = ConnectString
-            ' Existing rows stay unchanged, so the Update at 88 sends only the rows appended
+            ' Existing rows stay unchanged, so the Update after the loop sends only the rows appended
             ' below.
             TARGPOLYTableAdapter.FillByTargIDAsc(CompassDataset.TARGPOLY, 0)
 
@@ -63,7 +63,7 @@ Partial Public Class Form3D
                         End If
                     Next
                     ' Points of targets that are not polygons, or that have no Targ_ID, are
-                    ' skipped by the check at 75.
+                    ' skipped by the PTTargID check below.
                     If Not targFound Then
                         PTTarg = ""
                         PTTargID = 0
@@ -150,7 +150,7 @@ Partial Public Class Form3D
                                 CompassPolylines(3, countPolyl) = rowPR("name")
                             End If
                             ' Maroon's ARGB is -8388608, so 8388608 is stored. It is non-zero, so
-                            ' the black fallback at 433 never applies to these rows.
+                            ' the black fallback in AddCompassHardLeaseLineRowXML never applies to these rows.
                             CompassPolylines(4, countPolyl) = -System.Drawing.Color.Maroon.ToArgb
                             If tblPolylineHead.Columns.Contains("type") Then
                                 If IsDBNull(rowPR("type")) Then
@@ -210,7 +210,7 @@ Partial Public Class Form3D
                                     CompassPolylines(8, countPol) = CompassStruct(0, indCompStruct)
                                     CompassPolylines(11, countPol) = CompassStruct(6, indCompStruct)
                                     ' Site-attached lines take the site's coordinates.
-                                    ' Well-attached lines get theirs from the slot loop at 214.
+                                    ' Well-attached lines get theirs from the slot loop below.
                                     If CompassPolylines(2, countPol) = "CD_SITE" Then
                                         CompassPolylines(6, countPol) = CompassStruct(4, indCompStruct)
                                         CompassPolylines(7, countPol) = CompassStruct(5, indCompStruct)
@@ -223,7 +223,7 @@ Partial Public Class Form3D
                                             ' collection.
                                             If CompassDataset.TARGETS.Rows(indt).RowState <> DataRowState.Deleted Then
                                                 ' Field2 holds header_id|attachment_locator, the key
-                                                ' written at 462 and read back at 276. Changing its
+                                                ' written in AddCompassHardLeaseLineRowXML and read back below. Changing its
                                                 ' format in one place breaks re-import cleanup and
                                                 ' the TARG_ID lookup.
                                                 If CompassDataset.TARGETS.Rows(indt).Item("Field2").ToString = CompassPolylines(0, countPol) & "|" & CompassPolylines(1, countPol) Then
@@ -258,8 +258,8 @@ Partial Public Class Form3D
 
                 TARGETSTableAdapter1.Connection.ConnectionString = ConnectString
                 TARGETSTableAdapter1.ClearBeforeFill = True
-                ' ClearBeforeFill drops the rows left from the structure passes, so the Update at
-                ' 242 sends only the rows added here.
+                ' ClearBeforeFill drops the rows left from the structure passes, so the Update after
+                ' the loop sends only the rows added here.
                 TARGETSTableAdapter1.FillByProjectID(CompassDataset.TARGETS, 0)
 
                 Dim CompStructid = ","
@@ -455,7 +455,7 @@ Partial Public Class Form3D
     End Function
 
     ''' <summary>
-    ''' The row is only added to the table here. It is written by the caller's Update at 242.
+    ''' The row is only added to the table here. It is written by the caller's Update.
     ''' </summary>
     Private Sub AddCompassHardLeaseLineRowXML(ByVal countInd As Integer)
         Dim ChangeRow As DataRow = CompassDataset.TARGETS.NewRow
