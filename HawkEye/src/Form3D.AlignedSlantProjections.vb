@@ -61,7 +61,7 @@ Partial Public Class Form3D
 		Dim a As Double = 0
 		Dim startinc As Double = KOPAlignedInc
 		Dim IncFound As Double = 0
-		Dim downproblem As Double = 0
+		Dim lowerBoundKOP As Double = 0
 		Dim ValueF As Double = 10000
 		Dim ValueLastLoop As Double = 10000
 		Dim badcount As Integer = 0
@@ -80,7 +80,7 @@ Partial Public Class Form3D
 		Dim tmpFirstSurvNor As Double
 		Dim tmpFirstSurvEast As Double
 
-		Dim tieTVD123 As Double
+		Dim trialTieTVD As Double
 
 		Geo.Grid_Easting_X = CurXSurveys.Item(indexCurrentCurve).ReferenceEasting
 		Geo.Grid_Northing_Y = CurXSurveys.Item(indexCurrentCurve).ReferenceNorthing
@@ -161,7 +161,7 @@ Partial Public Class Form3D
 			curXProjections(6).FirstSurveyNorthing = tmpFirstSurvNor
 
 			tmpTVD = PotentialKOP
-			tieTVD123 = tmpTVD
+			trialTieTVD = tmpTVD
 
 			curXProjections(6).XSurvey.Item(0).TVD = TVDTemp
 			curXProjections(6).XSurvey.Item(0).MD = PotentialKOP
@@ -204,22 +204,22 @@ Partial Public Class Form3D
 				If ValueF > 0 Then
 					If Not Converger Then
 						Retries = 1000
-						downproblem = PotentialKOP
-						PotentialKOP = downproblem + Retries
+						lowerBoundKOP = PotentialKOP
+						PotentialKOP = lowerBoundKOP + Retries
 					Else
 						' While bracketing, the current trial becomes the lower bound and the next
 						' trial moves half the last step beyond it.
-						Retries = (PotentialKOP - downproblem)
-						downproblem = PotentialKOP
-						PotentialKOP = downproblem + (Retries / 2)
+						Retries = (PotentialKOP - lowerBoundKOP)
+						lowerBoundKOP = PotentialKOP
+						PotentialKOP = lowerBoundKOP + (Retries / 2)
 					End If
 				ElseIf ValueF < 0 Then
 					' Overshoot starts bracketing: step back by the current step and halve it,
 					' e.g. from 3100 with step 1000 the next trial is 2100 + 500 = 2600.
 					Converger = True
-					downproblem = PotentialKOP - Retries
+					lowerBoundKOP = PotentialKOP - Retries
 					Retries /= 2
-					PotentialKOP = downproblem + Retries
+					PotentialKOP = lowerBoundKOP + Retries
 				Else
 					bFlagSolutionSuccess = True
 					frmProgress.Hide()
@@ -231,9 +231,9 @@ Partial Public Class Form3D
 				' A failed projection is handled like an overshoot, so the KOP moves shallower.
 				Converger = True
 
-				downproblem = PotentialKOP - Retries
+				lowerBoundKOP = PotentialKOP - Retries
 				Retries /= 2
-				PotentialKOP = downproblem + Retries
+				PotentialKOP = lowerBoundKOP + Retries
 
 				' From the third failed projection in a row, each further failure raises both DLS
 				' limits by 5.
@@ -247,7 +247,7 @@ Partial Public Class Form3D
 			bFlagSolutionSuccess = True
 
 			' Holds the trial just evaluated, not the next candidate set above.
-			KOPMD = tieTVD123
+			KOPMD = trialTieTVD
 			' After 50 passes the DLS limits are set to 19.99 and 17.99 and the search runs again
 			' once; if they already hold those values it gives up, leaving KOPMD at -9999.999999
 			' and the inclination at 30.
@@ -446,7 +446,6 @@ Partial Public Class Form3D
 		Dim IO_time1 As Date
 		IO_time1 = Now
 
-		Dim DemandQty_1 As Boolean = False
 		Dim sText As String = ""
 
 		Dim iSolutionType As Double = 0

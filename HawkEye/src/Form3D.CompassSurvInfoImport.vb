@@ -347,12 +347,12 @@ Partial Public Class Form3D
         Dim drL As SqlDataReader = Nothing
         Dim StrSelect As String
 
-        Dim canectUTMHawkeye As New SqlConnection(strSQLLocalDB & My.Settings.UTM_HAWKEYEFilePath)
+        Dim conUTMHawkeye As New SqlConnection(strSQLLocalDB & My.Settings.UTM_HAWKEYEFilePath)
         Try
-            OpenSQL_Connection(canectUTMHawkeye)
+            OpenSQL_Connection(conUTMHawkeye)
             'GRID SYSTEM
             StrSelect = "SELECT * FROM TBKSYSTEM WHERE GEO_SYSTEMID = @GeoSystemID "
-            comst = New SqlClient.SqlCommand(StrSelect, canectUTMHawkeye)
+            comst = New SqlClient.SqlCommand(StrSelect, conUTMHawkeye)
             ' The id is passed as a parameter, so its text never becomes part of the SQL.
             comst.Parameters.AddWithValue("@GeoSystemID", geo_zone_id)
 
@@ -375,7 +375,7 @@ Partial Public Class Form3D
             Return sZone
         Finally
             ' Runs on every path, including the early Returns, so the connection is always closed.
-            CloseSQL_Connection(canectUTMHawkeye)
+            CloseSQL_Connection(conUTMHawkeye)
         End Try
 
     End Function

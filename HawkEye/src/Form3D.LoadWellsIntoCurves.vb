@@ -119,15 +119,15 @@ Partial Public Class Form3D
                         x1.RKBTVD = 0
                         x1.Ellipsemodel = 0
                         x1.Ellipse_Flag = IIf(Convert.IsDBNull(rdr.Item("Ellipse_Flag")), 0, rdr.Item("Ellipse_Flag"))
-                        Dim EvelevationFromTVDWP As Double
-                        EvelevationFromTVDWP = IIf(Convert.IsDBNull(rdr.Item("ELEVATION")), 0, rdr.Item("ELEVATION"))
-                        Dim EvelevationFromSlot As Double
-                        EvelevationFromSlot = IIf(Convert.IsDBNull(rdr.Item("SlotElevation")), 0, rdr.Item("SlotElevation"))
+                        Dim ElevationFromTVDWP As Double
+                        ElevationFromTVDWP = IIf(Convert.IsDBNull(rdr.Item("ELEVATION")), 0, rdr.Item("ELEVATION"))
+                        Dim ElevationFromSlot As Double
+                        ElevationFromSlot = IIf(Convert.IsDBNull(rdr.Item("SlotElevation")), 0, rdr.Item("SlotElevation"))
                         ' Example: with ELEVATION 25, SlotElevation 100 and RefTVDToMSL 10, Subsea
                         ' is 115 and RefTVDtosubsea is 125. A null elevation counts as 0.
-                        x1.Subsea = EvelevationFromTVDWP + EvelevationFromSlot - CurProject.RefTVDToMSL
-                        x1.Rkb = EvelevationFromTVDWP
-                        x1.RefTVDtosubsea = EvelevationFromTVDWP + EvelevationFromSlot
+                        x1.Subsea = ElevationFromTVDWP + ElevationFromSlot - CurProject.RefTVDToMSL
+                        x1.Rkb = ElevationFromTVDWP
+                        x1.RefTVDtosubsea = ElevationFromTVDWP + ElevationFromSlot
                         x1.VsRef = 0
 
                         x1.FIELDID = rdr.Item("FieldID")

@@ -266,8 +266,8 @@ Partial Public Class Form3D
                                 ' Tags hold fields split by a backtick, and field 1 is the id
                                 ' matched against the open list. A tag without a backtick throws
                                 ' here.
-                                Dim strss() As String = (nodeStructure.Tag.ToString.Split("`"c))
-                                If (strss(1) = StructureOpenArray(j)) Then
+                                Dim structureTagFields() As String = (nodeStructure.Tag.ToString.Split("`"c))
+                                If (structureTagFields(1) = StructureOpenArray(j)) Then
                                     'find
                                     FillNode_WinSURV3D(nodeStructure, "")
                                     nodeStructure.Expanded = True
@@ -281,8 +281,8 @@ Partial Public Class Form3D
                                             nodeSlot = nodeStructure.Items(k)
                                             If Not (SlotOpenArray(0) = "~") Then
                                                 For kk = 0 To SlotOpenArray.Length - 1
-                                                    Dim strsk() As String = (nodeSlot.Tag.ToString.Split("`"c))
-                                                    If (strsk(1) = SlotOpenArray(kk)) Then
+                                                    Dim slotTagFields() As String = (nodeSlot.Tag.ToString.Split("`"c))
+                                                    If (slotTagFields(1) = SlotOpenArray(kk)) Then
                                                         'find
                                                         FillNode_WinSURV3D(nodeSlot, "")
                                                         nodeSlot.Expanded = True
@@ -364,16 +364,15 @@ Partial Public Class Form3D
                         ' fields are not used.
                         If Not CurXSurveys.IsContain(strCameraLookat(11)) Then
                             blnHasCameraSetup = False
-                            Dim xLongKk As Integer = CurXSurveys.Count
 
                             If CurXSurveys.Count >= 1 Then
                                 Dim xsFirst As XSurv = CurXSurveys.Item(CStr(If(indexWorkCurve = -1, indexProposalCurve, indexWorkCurve)))
-                                Dim xLongLK As Integer = xsFirst.XSurvey.Count
-                                If xLongLK > 0 Then
+                                Dim stationCount As Integer = xsFirst.XSurvey.Count
+                                If stationCount > 0 Then
                                     ' Stations are zero based, so Count - 1 is the last one.
-                                    Dim xsurvTemp As Survey = xsFirst.XSurvey.Item(xLongLK - 1)
+                                    Dim xsurvTemp As Survey = xsFirst.XSurvey.Item(stationCount - 1)
                                     currentMD = xsurvTemp.MD
-                                    indexCurrentStation = xLongLK - 1
+                                    indexCurrentStation = stationCount - 1
                                     sngRadius = 200
                                     sngAngle = 0.85
                                     sngVerAngle = -1.32

@@ -434,12 +434,11 @@ Partial Public Class Form3D
         Dim UpdateSurvey As Boolean = True
         ' Proximity calculation is switched off during the save, and the previous setting is
         ' restored in Finally, even on error.
-        Dim ltempcalcproximty As Boolean = blnCalculateProximity
+        Dim savedCalculateProximity As Boolean = blnCalculateProximity
         blnCalculateProximity = False
         Try
             ' Nothing is written unless the curve has surveys and was modified or added.
             If CurXSurveys(WellID).XSurvey IsNot Nothing AndAlso CurXSurveys(WellID).XSurvey.Count > 0 AndAlso (CurXSurveys(WellID).IsModified Or CurXSurveys(WellID).IsAdded) Then
-                Dim OperatonTime As Date = Now
                 SURVEYSTableAdapter.Connection.ConnectionString = ConnectString
                 SURVEYSTableAdapter.ClearBeforeFill = True
                 SURVEYSTableAdapter.FillByWellID(DataSet_Target.SURVEYS, CInt(WellID))
@@ -506,7 +505,7 @@ Partial Public Class Form3D
             GeneralModule.LogException(ex, "", "")
             MessageBox.Show("WellID = " & WellID & vbNewLine & ex.Message & vbNewLine & ex.StackTrace, "Error in ReadAndUpdateSurvey")
         Finally
-            blnCalculateProximity = ltempcalcproximty
+            blnCalculateProximity = savedCalculateProximity
         End Try
     End Sub
 

@@ -261,9 +261,9 @@ Partial Public Class Form3D
                                 .Visible = CBool(iHead(4))
                                 'set decim
                                 If iHead(5) > -1 Then
-                                    Dim nhnph As NumberFormatInfo = New CultureInfo("en-US", False).NumberFormat
-                                    nhnph.NumberDecimalDigits = iHead(5)
-                                    .FormatProvider = nhnph
+                                    Dim decimalFormat As NumberFormatInfo = New CultureInfo("en-US", False).NumberFormat
+                                    decimalFormat.NumberDecimalDigits = iHead(5)
+                                    .FormatProvider = decimalFormat
                                     .FormatSpecifier = "F"
                                 End If
                                 'set width
