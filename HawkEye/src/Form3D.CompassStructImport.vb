@@ -79,7 +79,7 @@ Partial Public Class Form3D
                                     ' targets. A higher value overwrites the structure row
                                     ' without asking and keeps its slots and targets.
                                     If OutArr(0) = 3 Then
-                                        dr = MessageBox.Show("Structure """ & CStr(strSiteName) & """ already exists in HawkEye database." & ControlChars.CrLf &
+                                        dr = MessageBox.Show("Structure """ & strSiteName & """ already exists in HawkEye database." & ControlChars.CrLf &
                                                                                       "Do you want to overwrite this structure data in HawkEye database with data in this transfer file?",
                                                                                                "Import Transfer File", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                                         If dr = Windows.Forms.DialogResult.No Then

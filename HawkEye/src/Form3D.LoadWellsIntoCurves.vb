@@ -497,7 +497,7 @@ Partial Public Class Form3D
                         ' under the proposal curve's node, or that node's parent when the proposal
                         ' itself has a root plan.
                         If CurXSurveys.IsContain(NewWellID) AndAlso CurXSurveys(CStr(NewWellID)).RootPlanID <= 0 Then
-                            CreateCurveNode(SlotNode, CurProject.CurSlotReference, True, CInt(NewWellID), blnNewWell)
+                            CreateCurveNode(SlotNode, CurProject.CurSlotReference, True, NewWellID, blnNewWell)
                         Else
                             Dim RootNode As Xceed.SmartUI.Controls.TreeView.Node = Nothing
                             ' A side-track off the work curve goes under the work curve, as the file's tree puts it.
@@ -508,13 +508,13 @@ Partial Public Class Form3D
                             Else
                                 RootNode = CType(CurXSurveys(CStr(indexProposalCurve)).CheckBoxCurve.ParentItem, Xceed.SmartUI.Controls.TreeView.Node)
                             End If
-                            CreateTargetLineNode(RootNode, CurProject.CurSlotReference, True, CInt(NewWellID), blnNewWell)
+                            CreateTargetLineNode(RootNode, CurProject.CurSlotReference, True, NewWellID, blnNewWell)
                         End If
                     End If
                 End If
                 ' Curve comments are redrawn only for existing wells that were reloaded.
                 If Not blnNewWell Then
-                    CreateCurveCommentOn3D(CInt(NewWellID))
+                    CreateCurveCommentOn3D(NewWellID)
                 End If
             End If
         Catch ex As Exception

@@ -461,8 +461,8 @@ Partial Public Class Form3D
             ' the width-based extent.
             FF2 = 2 * CW - FF1
 
-            e.Graphics.DrawLine(myPen, CSng(FF1), CH, CSng(FF2), CH)
-            e.Graphics.DrawLine(myPen, CW, CSng(FF1), CW, CSng(FF2))
+            e.Graphics.DrawLine(myPen, FF1, CH, FF2, CH)
+            e.Graphics.DrawLine(myPen, CW, FF1, CW, FF2)
 
             myPen.Width = 3
             myPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Solid
