@@ -145,7 +145,6 @@ Partial Public Class Form3D
                     Dim typeWell As String = curXCasings(indexWellWin3D).IndexCurveType
                     Dim indexStation As Integer = 0
                     Dim indexCasingSize As Integer = 0
-                    Dim TempIndex As String = 0
                     Dim tempcollections As SurveyCollection = curXCasings(indexWellWin3D).XSurvey
                     Dim blnPlottedWell As Boolean
 

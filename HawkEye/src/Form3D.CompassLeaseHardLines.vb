@@ -114,8 +114,6 @@ Partial Public Class Form3D
             Return -1
         End If
         Dim countSTruct As Integer = -1
-        Dim wellTBF As String = ""
-        Dim currProject As String = ""
 
         Try
             'Polylines Table
@@ -357,7 +355,6 @@ Partial Public Class Form3D
                 Dim vertY As Double = 0
 
                 Dim queryPV = From rowPV In tblVert Order By rowPV("header_id"), Convert.ToInt32(rowPV("sequence_no")) Select rowPV
-                Dim PVTarg As String = ""
                 For Each rowPV In queryPV
                     ' headerId stays -1 when the header has no TARG_ID, so that polyline's
                     ' vertices are skipped. orderVert restarts at 0 for each polyline.

@@ -33,7 +33,6 @@ Partial Public Class Form3D
                     Dim rowProject = From rowPR In dtCompassXMLSite
                                      Where CStr(rowPR.Item("project_id")) = strProjectID
                                      Select rowPR
-                    Dim XMLID As String = ""
                     Dim intindSlot As Integer = 0
                     Dim dtProjectID = CompasstblProjects(8, indProject)
                     Dim utmGEO As New clsGEOProjection

@@ -30,11 +30,9 @@ Partial Public Class Form3D
         If countField = -1 Then Return -1
 
         Dim a As Integer = -1
-        Dim SlotNO As Integer = 0
         Dim WBname As String = ""
         Dim ScenarioName As String = ""
         Dim TheWell_Combined_Name As String = ""
-        Dim ts As DateTime = Now
         Try
             survinfoTableAdapter.Connection.ConnectionString = ConnectString
             ' Each Fill empties survinfo first, so each well path's row is saved before the

@@ -8,7 +8,6 @@ Partial Public Class Form3D
         If XMLDataset.Tables.Contains("DP_PROJECT_TARGET") = False Then Return -1
         Dim cnt As Integer = -1
         Dim sentence As String = ""
-        Dim otyp As String = ""
         Try
             Dim i As Integer
             Dim strSQL As String
@@ -181,7 +180,6 @@ Partial Public Class Form3D
                                                rowPR("project_target_id") = rowSourceID
                                            Order By rowPR("project_id"), rowPR("project_target_id"), Convert.ToInt32(rowPR("sequence_no"))
                                            Select rowPR
-                        Dim s1 As String = ""
                         For Each rowEntry In targetsQuery6
                             pint += 1
                             pArray(0, pint) = rowEntry("coordinate_east")

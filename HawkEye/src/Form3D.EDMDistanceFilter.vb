@@ -93,7 +93,6 @@ Partial Public Class Form3D
             ReDim SequenceNo(5000)
             Dim strCurrent As String = ""
             Dim lastStrCurrent As String = ""
-            Dim lastsequenceno As String = ""
             arrList = New List(Of SurveyCollection)
             Dim currentsurvey As SurveyCollection = Nothing
             ' Covariances are squared lengths, so they scale by the square of the length factor.

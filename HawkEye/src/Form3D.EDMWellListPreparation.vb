@@ -67,7 +67,6 @@ Partial Public Class Form3D
     Public Sub PrepareWellData()
 
         Try
-            Dim dateStart As DateTime = Now
 
             GC.Collect()
 

@@ -162,9 +162,7 @@ Partial Public Class Form3D
                                 SlotOpenArray = tmpSlot.Split(",")
                             End If
                         Else
-                            Dim _datetimeStartCurves As Date = Now
                             Dim tmp_WorkCurveID As Integer = -1
-                            Dim tmp_ProposalID As Integer = -1
 
                             If CurProject.OpenedCurves = "~" Then
                                 Dim tmpCurve1 As String = ""

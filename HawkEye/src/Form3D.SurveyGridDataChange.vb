@@ -431,7 +431,6 @@ Partial Public Class Form3D
     End Sub
 
     Public Sub ReadAndUpdateSurvey(ByVal WellID As Long, Optional ByVal IndexOfWell As Integer = -1)
-        Dim UpdateSurvey As Boolean = True
         ' Proximity calculation is switched off during the save, and the previous setting is
         ' restored in Finally, even on error.
         Dim savedCalculateProximity As Boolean = blnCalculateProximity
