@@ -41,11 +41,11 @@ Partial Module NAV_Module
                     Dim FileMonth As String = RigDate.Month.ToString.PadLeft(2, "0")
                     Dim FileDay As String = RigDate.Day.ToString.PadLeft(2, "0")
                     Dim KpiDataFileName As String = FileYear & "_" & FileMonth & "_" & FileDay & ".csv"
-                    Dim KPIDataPath47 As String = KPIDataPath & KpiDataFileName
+                    Dim KPIDataFilePath As String = KPIDataPath & KpiDataFileName
 
                     ' A day's CSV is reused if it already exists, except for today's, which is
                     ' rebuilt on every pass.
-                    If File.Exists(KPIDataPath47) AndAlso Not RigDate.Date = Today.Date Then
+                    If File.Exists(KPIDataFilePath) AndAlso Not RigDate.Date = Today.Date Then
                     Else
                         Dim FileName As String = FolderRTJob & "\" & curJob.timeloguid & "\" & FileYear & "_" & FileMonth & "_" & FileDay & ".xml"
                         Dim DateTimeBegin As New Date(RigDate.Year, RigDate.Month, RigDate.Day, 0, 0, 0, DateTimeKind.Local)
@@ -64,8 +64,8 @@ Partial Module NAV_Module
                     If GetAllDays Then
                         Using swAllDays As New StreamWriter(WholejobFileName, True)
                             ' A day whose CSV could not be produced adds nothing to AllDays.csv.
-                            If File.Exists(KPIDataPath47) Then
-                                Dim StrList As String() = File.ReadAllLines(KPIDataPath47)
+                            If File.Exists(KPIDataFilePath) Then
+                                Dim StrList As String() = File.ReadAllLines(KPIDataFilePath)
                                 If Not writeHead Then 'write also the headings
                                     writeHead = True
                                     For i = 0 To StrList.GetUpperBound(0)
@@ -136,9 +136,9 @@ Partial Module NAV_Module
         Dim FileMonth As String = InputDate.Month.ToString.PadLeft(2, "0")
         Dim FileDay As String = InputDate.Day.ToString.PadLeft(2, "0")
         Dim SVGTFDataFileName As String = FileYear & "_" & FileMonth & "_" & FileDay & ".json"
-        Dim SVGTFKPIDataPath47 As String = KPIDataPath & SVGTFDataFileName
+        Dim SVGTFDataFilePath As String = KPIDataPath & SVGTFDataFileName
 
-        Return SVGTFKPIDataPath47
+        Return SVGTFDataFilePath
     End Function
 
     ''' <summary>
@@ -157,9 +157,9 @@ Partial Module NAV_Module
             Dim FileMonth As String = InputDate.Month.ToString.PadLeft(2, "0")
             Dim FileDay As String = InputDate.Day.ToString.PadLeft(2, "0")
             Dim KpiDataFileName As String = FileYear & "_" & FileMonth & "_" & FileDay & ".csv"
-            Dim KPIDataPath47 As String = KPIDataPath & KpiDataFileName
+            Dim KPIDataFilePath As String = KPIDataPath & KpiDataFileName
 
-            If File.Exists(KPIDataPath47) AndAlso Not ReGenerateFile Then
+            If File.Exists(KPIDataFilePath) AndAlso Not ReGenerateFile Then
             Else
                 'Create the feed file
                 Dim FileName As String = FolderRTJob & "\" & curJob.timeloguid & "\" & FileYear & "_" & FileMonth & "_" & FileDay & ".xml"
@@ -173,7 +173,7 @@ Partial Module NAV_Module
                 Dim NextFilename As String = FolderRTJob & "\" & curJob.timeloguid & "\" & NextFileYear & "_" & NextFileMonth & "_" & NextFileDay & ".xml"
                 WriteKPIData(KpiDataFileName, NextFilename, DateTimeBegin, DateTimeEnd, True) 'add the beginning of next day
             End If
-            If File.Exists(KPIDataPath47) Then Return KPIDataPath47
+            If File.Exists(KPIDataFilePath) Then Return KPIDataFilePath
             Return ""
         Catch ex As Exception
             LogException(ex)
