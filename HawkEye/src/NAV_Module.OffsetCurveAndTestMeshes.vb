@@ -177,9 +177,6 @@ Partial Module NAV_Module
         Try
             If InputXSurv Is Nothing Then Exit Sub
             i = InputXSurv.XSurvey.Count
-            If indexCurve = 0 Then
-                Dim gg As String = ""
-            End If
             Dim TempXSurv As SurveyCollection = InputXSurv.XSurvey
             If i >= 2 Then
                 Dim matname As String = "TestCurve" & countcurve

@@ -113,7 +113,7 @@ Partial Public Class QP_frmPlot
 
             ' One handler serves many checkboxes and dispatches on the sender's name, compared in
             ' upper case.
-            Select Case CType(sender, Object).name.ToString.ToUpper
+            Select Case sender.name.ToString.ToUpper
 
                 Case "chkCasingList".ToUpper, "chkCasing".ToUpper
 

@@ -449,9 +449,9 @@ Partial Public Class QP_frmPlot
         If RTBList IsNot Nothing AndAlso RTBList(i) IsNot Nothing Then
             RTBList(i).Visible = blnVisible
 
-            If Not CType(BoxInformation(i), ClsLabels) Is Nothing Then
-                DirectCast(BoxInformation(i), ClsLabels).Visible = blnVisible
-                With DirectCast(BoxInformation(i), ClsLabels)
+            If Not BoxInformation(i) Is Nothing Then
+                BoxInformation(i).Visible = blnVisible
+                With BoxInformation(i)
                     RTBList(i).Clear()
                     RTBList(i).Rtf = strText
                     RTBList(i).Width = SizeFrame.Width 'All these changes in Size are done by mouse move over event of Richtextbox!
@@ -463,16 +463,16 @@ Partial Public Class QP_frmPlot
             End If
         Else
             ' New labels start at (100, 500) in Arial 9 pt, black on white.
-            If CType(BoxInformation(i), ClsLabels) Is Nothing Then
+            If BoxInformation(i) Is Nothing Then
                 BoxInformation(i) = New ClsLabels
-                With DirectCast(BoxInformation(i), ClsLabels)
+                With BoxInformation(i)
                     .Font = New Font("Arial", 9, FontStyle.Regular)
                     .Location = New PointF(100, 500)
                     .forecolor = Color.Black
                     .Backcolor = Color.White
                 End With
             End If
-            With DirectCast(BoxInformation(i), ClsLabels)
+            With BoxInformation(i)
                 .width = SizeFrame.Width
                 .Height = SizeFrame.Height
                 .rtf = ""
@@ -489,7 +489,7 @@ Partial Public Class QP_frmPlot
                 Me.Controls.Add(RTBList(i))
             End If
             If Not RTBList(i) Is Nothing Then
-                With DirectCast(BoxInformation(i), ClsLabels)
+                With BoxInformation(i)
                     RTBList(i).Clear()
                     RTBList(i).Rtf = .rtf
                     ' Label coordinates are Single and are rounded to whole pixels here.

@@ -173,7 +173,6 @@ Partial Public Class QP_frmPlot
 
     Public Sub ResetNavigationBar(ByRef ShowNavonHV As Boolean)
 
-        pnlNav = New Control
         pnlNav = frm3D.PnlNavigator
         pnlNav.Dock = DockStyle.Bottom
         If ShowNavonHV Then

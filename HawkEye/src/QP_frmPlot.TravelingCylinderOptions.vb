@@ -368,11 +368,11 @@ Partial Public Class QP_frmPlot
 
         If IsNumeric(txtfromMD.Text) Then
             MyGraphs.TCStartMD = CSng(txtfromMD.Text)
-        Else : MyGraphs.TCStartMD = CDbl(0)
+        Else : MyGraphs.TCStartMD = 0
         End If
         If IsNumeric(txtToMD.Text) Then
             MyGraphs.TCEndMD = CSng(txtToMD.Text)
-        Else : MyGraphs.TCEndMD = CDbl(0)
+        Else : MyGraphs.TCEndMD = 0
         End If
         ' MyGraphs already holds the new range, but a range that is not increasing is not
         ' recalculated.
