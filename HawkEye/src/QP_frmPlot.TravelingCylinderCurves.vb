@@ -277,7 +277,7 @@ Partial Public Class QP_frmPlot
                             ' Atan2 gives radians, and dividing by pi/180 gives degrees along the
                             ' segment. Screen y grows downward, so a segment 10 px right and 10 px
                             ' down gives 45 degrees, turning clockwise.
-                            TC_Angle = Atan2((ToUD - FromUD), (ToLR - FromLR)) / 0.017453292519943295
+                            TC_Angle = Atan2((ToUD - FromUD), (ToLR - FromLR)) / Form3D.DTR
 
                             ' Format "#" rounds MDFrom to a whole number, so 1234.6 shows as 1235
                             ' and 0 gives an empty label. The text starts 6 px right of the point.
@@ -309,7 +309,7 @@ Partial Public Class QP_frmPlot
                             BufGR.FillEllipse(crBrush, FromLR - veADJ, FromUD - veADJ, veADJ * 2, veADJ * 2)
                         End Using
 
-                        TC_Angle = Atan2((ToUD - FromUD), (ToLR - FromLR)) / 0.017453292519943295
+                        TC_Angle = Atan2((ToUD - FromUD), (ToLR - FromLR)) / Form3D.DTR
 
                         Using crLbBrush As New SolidBrush(Color.Black)
                             DrawTextROT(BufGR, Format(QP_TC.TC_DistRecs(CInt(TC_POINTS(SecsubLn))).Info.MDFrom, "#"), Fnt.Name, Fnt.Size, FontStyle.Bold, CDbl(FromLR + 8), CDbl(FromUD), TC_Angle, crLbBrush)

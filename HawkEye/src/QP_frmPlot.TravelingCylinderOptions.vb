@@ -410,15 +410,15 @@ Partial Public Class QP_frmPlot
 
             Dim Dist As DxVBLibA.D3DVECTOR
             TV8math.TVVec3Subtract(Dist, TC_DistRecs(TC_Pt_Regions(iRec).LDIndx).Info.From, TC_DistRecs(TC_Pt_Regions(iRec).LDIndx).Info.ToVector)
-            ' 0.0174532925… is π/180; the horizontal angle is measured from the -z axis toward +x,
+            ' DTR is π/180; the horizontal angle is measured from the -z axis toward +x,
             ' in degrees.
-            Dim dblHAngle As Double = Math.Atan2(CDbl(Dist.x), CDbl(-Dist.z)) / 0.017453292519943295
+            Dim dblHAngle As Double = Math.Atan2(CDbl(Dist.x), CDbl(-Dist.z)) / Form3D.DTR
             Dim dblHMag As Double = Math.Sqrt((Dist.x ^ 2) + (Dist.z ^ 2))
-            Dim dblVAngle As Double = Math.Atan2(CDbl(Dist.y), dblHMag) / 0.017453292519943295
+            Dim dblVAngle As Double = Math.Atan2(CDbl(Dist.y), dblHMag) / Form3D.DTR
             ' A level vector (0°) gives -π/2.
-            sngVerAngle = -(dblVAngle + 90) * 0.017453292519943295
+            sngVerAngle = -(dblVAngle + 90) * Form3D.DTR
             ' This reduces to -dblHAngle in radians, e.g. 30° gives -0.5236.
-            sngAngle = ((-dblHAngle + 90) - 90) * 0.017453292519943295
+            sngAngle = ((-dblHAngle + 90) - 90) * Form3D.DTR
             Dim sngDistance As Single = TV8math.VModulus(Dist)
             CType(Viewports.Item(0).GetCamera, _TVCamera).SetViewFrustum(50, 10000, (1 / 4.0F))
             ' A floor of 20 gives a minimum radius of 20 × 0.05 × 2.7 = 2.7; a distance of 100
