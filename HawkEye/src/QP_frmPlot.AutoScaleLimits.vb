@@ -122,8 +122,7 @@ Partial Public Class QP_frmPlot
                     If CurContextCurve = -1 Then
                         Exit Sub
                     End If
-                    Dim kk As Boolean = False
-                    ShowCasingForm(kk)
+                    ShowCasingForm()
 
                 Case "ChkCRpts".ToUpper
 
@@ -154,9 +153,9 @@ Partial Public Class QP_frmPlot
                     With chkGeoDetics
                         ' Flipping Checked and then restoring it raises its change event twice and
                         ' leaves the value as it was.
-                        Dim cc As Boolean = .Checked
-                        .Checked = Not cc
-                        .Checked = cc
+                        Dim wasChecked As Boolean = .Checked
+                        .Checked = Not wasChecked
+                        .Checked = wasChecked
                     End With
 
                 Case "chkMagnetics".ToUpper
@@ -166,9 +165,9 @@ Partial Public Class QP_frmPlot
                         LT_Viewer.frm3D.ShowMagneticFormForCurve(index)
                     End If
                     With chkMagnetics
-                        Dim cc As Boolean = .Checked
-                        .Checked = Not cc
-                        .Checked = cc
+                        Dim wasChecked As Boolean = .Checked
+                        .Checked = Not wasChecked
+                        .Checked = wasChecked
                     End With
 
                 Case "chkHardlines".ToUpper
@@ -182,8 +181,7 @@ Partial Public Class QP_frmPlot
                     If CurContextCurve = -1 Then
                         Exit Sub
                     End If
-                    Dim kk As Boolean = False
-                    ShowCasingForm(kk)
+                    ShowCasingForm()
 
                     ' Reloads and repaints the second PBList entry only when it exists and is
                     ' visible.
