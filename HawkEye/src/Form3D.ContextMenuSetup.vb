@@ -95,7 +95,7 @@ Partial Public Class Form3D
                 ElseIf SelectedRowsCount = 1 Then
                     Dim row As CellRow
                     row = CType(GridWellData.SelectedRows(0), CellRow)
-                    Dim strMD As String = CType(row, CellRow).Cells("MD").GetDisplayText & FeetorMeters()
+                    Dim strMD As String = row.Cells("MD").GetDisplayText & FeetorMeters()
                     Me.InsertSurvey.ToolTipText = "Insert a survey BEFORE the survey @ " & strMD
                     DeleteSurvey.ToolTipText = "Delete the survey @ " & strMD
                 End If

@@ -33,21 +33,21 @@ Partial Public Class Form3D
                     ' RefTVDToMSL for an MSL_Below datum, or StructAndSlotToMSL for any other
                     ' datum.
                     If radTarSubsea.Checked = True Then
-                        NSRKB = CType(sender, NumericUpDown).Value
-                        TargetListRow.RKB_TVD = CType(sender, NumericUpDown).Value + CurProject.RefTVDToMSL
+                        NSRKB = sender.Value
+                        TargetListRow.RKB_TVD = sender.Value + CurProject.RefTVDToMSL
                     Else
-                        TargetListRow.RKB_TVD = CType(sender, NumericUpDown).Value
+                        TargetListRow.RKB_TVD = sender.Value
                         If CurProject.RefTVDType = CommonHawkeyeClasses.FlowControlReferenceDatumType.MSL_Below Then
-                            NSRKB = CType(sender, NumericUpDown).Value - CurProject.RefTVDToMSL
+                            NSRKB = sender.Value - CurProject.RefTVDToMSL
                         Else
-                            NSRKB = CType(sender, NumericUpDown).Value - StructAndSlotToMSL
+                            NSRKB = sender.Value - StructAndSlotToMSL
                         End If
                     End If
                     ' The target, the list row and the control's Tag all keep the subsea depth,
                     ' not the RKB value.
                     CurTarget.TVD = NSRKB
                     TargetListRow.TVD = NSRKB
-                    CType(sender, NumericUpDown).Tag = NSRKB
+                    sender.Tag = NSRKB
                 Case "NSUPDOWN"
                     Dim error_msg As String = ""
 
@@ -57,9 +57,9 @@ Partial Public Class Form3D
                         Exit Sub
                     End If
 
-                    CurTarget.LocalNS = CType(sender, NumericUpDown).Value
+                    CurTarget.LocalNS = sender.Value
                     If Not (TargetListRow Is Nothing) Then
-                        TargetListRow.NS = CType(CType(sender, NumericUpDown).Value, Double)
+                        TargetListRow.NS = CType(sender.Value, Double)
                     End If
 
                     DataModule.CalcVS(CurTarget.LocalEW, CurTarget.LocalNS, CurTarget.Closure, CurTarget.ClDir)
@@ -75,9 +75,9 @@ Partial Public Class Form3D
                         Exit Sub
                     End If
 
-                    CurTarget.LocalEW = CType(sender, NumericUpDown).Value
+                    CurTarget.LocalEW = sender.Value
                     If Not (TargetListRow Is Nothing) Then
-                        TargetListRow.EW = CType(CType(sender, NumericUpDown).Value, Double)
+                        TargetListRow.EW = CType(sender.Value, Double)
                     End If
 
                     DataModule.CalcVS(CurTarget.LocalEW, CurTarget.LocalNS, CurTarget.Closure, CurTarget.ClDir)
@@ -85,7 +85,7 @@ Partial Public Class Form3D
                     ClosureUpdown.Value = CType(CurTarget.Closure, Decimal)
 
                 Case "CL_DIRUPDOWN"
-                    CurTarget.ClDir = CType(sender, NumericUpDown).Value
+                    CurTarget.ClDir = sender.Value
                     ' The closure direction and distance are turned back into local EW/NS offsets,
                     ' which are then pushed to the NS/EW controls and the row.
                     DataModule.GetXYCoordinates(CurTarget.ClDir, CurTarget.Closure, 1, 0, 0, CurTarget.LocalEW, CurTarget.LocalNS)
@@ -94,25 +94,25 @@ Partial Public Class Form3D
                     TargetListRow.NS = CurTarget.LocalNS
                     TargetListRow.EW = CurTarget.LocalEW
                     ' Field12 carries the closure direction. Field13 carries the closure distance.
-                    TargetListRow.Field12 = CType(sender, NumericUpDown).Value
+                    TargetListRow.Field12 = sender.Value
                 Case "CLOSUREUPDOWN"
-                    CurTarget.Closure = CType(sender, NumericUpDown).Value
+                    CurTarget.Closure = sender.Value
                     DataModule.GetXYCoordinates(CurTarget.ClDir, CurTarget.Closure, 1, 0, 0, CurTarget.LocalEW, CurTarget.LocalNS)
                     NSUpdown.Value = CType(CurTarget.LocalNS, Decimal)
                     EWUpDown.Value = CType(CurTarget.LocalEW, Decimal)
                     TargetListRow.NS = CurTarget.LocalNS
                     TargetListRow.EW = CurTarget.LocalEW
-                    TargetListRow.Field13 = CType(sender, NumericUpDown).Value
+                    TargetListRow.Field13 = sender.Value
                 Case "DIAMETERUPDOWN"
                     CurTarget.Diameter = CType(DiameterUpDown.Value, Single)
-                    TargetListRow.Circle_Diameter = CType(sender, NumericUpDown).Value
+                    TargetListRow.Circle_Diameter = sender.Value
                 Case "ROTATIONUPDOWN"
                     ' The rotation value is kept in WallThickness and Field5.
-                    CurTarget.WallThickness = CType(sender, NumericUpDown).Value
-                    TargetListRow.Field5 = CType(sender, NumericUpDown).Value
+                    CurTarget.WallThickness = sender.Value
+                    TargetListRow.Field5 = sender.Value
                 Case "THICKNESSUPDOWN"
                     CurTarget.Thickness = CType(ThicknessUpDown.Value, Double)
-                    TargetListRow.Thickness = CType(sender, NumericUpDown).Value
+                    TargetListRow.Thickness = sender.Value
                 Case "SIDEAUPDOWN"
                     ' Side lengths are held at a minimum of 1 when LENUNIT is True, or 0.3
                     ' otherwise, before the value is stored.
@@ -120,39 +120,39 @@ Partial Public Class Form3D
                         SideAUpDown.Value = IIf(LENUNIT = True, 1, 0.3)
                     End If
                     CurTarget.Side_A = CType(SideAUpDown.Value, Double)
-                    TargetListRow.Side_A = CType(sender, NumericUpDown).Value
+                    TargetListRow.Side_A = sender.Value
                 Case "SIDEBUPDOWN"
                     If SideBUpDown.Value < IIf(LENUNIT = True, 1, 0.3) Then
                         SideBUpDown.Value = IIf(LENUNIT = True, 1, 0.3)
                     End If
                     CurTarget.Side_B = CType(SideBUpDown.Value, Double)
-                    TargetListRow.Side_B = CType(sender, NumericUpDown).Value
+                    TargetListRow.Side_B = sender.Value
                 Case "DIRDIPUPDOWN"
                     ' 360 is stored as 0, so the same direction is never kept under two values.
-                    If CType(sender, NumericUpDown).Value = 360 Then CType(sender, NumericUpDown).Value = 0
+                    If sender.Value = 360 Then sender.Value = 0
                     CurTarget.RKB_Direction = CType(DirDiPUpDown.Value, Single)
-                    TargetListRow.RKB_DIRECTION = CType(sender, NumericUpDown).Value
-                    CType(sender, NumericUpDown).Tag = CType(sender, NumericUpDown).Value
+                    TargetListRow.RKB_DIRECTION = sender.Value
+                    sender.Tag = sender.Value
                 Case "DIPUPDOWN"
-                    CurTarget.RKB_Dip = CType(CType(sender, NumericUpDown).Value, Single)
-                    TargetListRow.RKB_DIP = CType(sender, NumericUpDown).Value
-                    CType(sender, NumericUpDown).Tag = CType(sender, NumericUpDown).Value
+                    CurTarget.RKB_Dip = CType(sender.Value, Single)
+                    TargetListRow.RKB_DIP = sender.Value
+                    sender.Tag = sender.Value
                 Case "DIROFFUPDOWN"
                     CurTarget.TVD_Offset = CType(DirOffUpDown.Value, Single)
-                    TargetListRow.TVD_Offset = CType(sender, NumericUpDown).Value
+                    TargetListRow.TVD_Offset = sender.Value
                 Case "XOFFUPDOWN"
                     CurTarget.XOffset = CType(XoffUpDown.Value, Double)
-                    TargetListRow.Xoffset = CType(sender, NumericUpDown).Value
+                    TargetListRow.Xoffset = sender.Value
                 Case "YOFFUPDOWN"
                     CurTarget.YOffset = CType(YoffUpDown.Value, Double)
-                    TargetListRow.Yoffset = CType(sender, NumericUpDown).Value
+                    TargetListRow.Yoffset = sender.Value
                 Case "OPACITYUPDOWN"
                     ' Opacity is held within 5..100 before CInt. CInt rounds halves to even, so
                     ' 50.5 becomes 50.
                     If OpacityUpDown.Value < 5 Then OpacityUpDown.Value = 5
                     If OpacityUpDown.Value > 100 Then OpacityUpDown.Value = 100
                     CurTarget.Translucency = CInt(OpacityUpDown.Value)
-                    TargetListRow.Translucency = CType(sender, NumericUpDown).Value
+                    TargetListRow.Translucency = sender.Value
             End Select
 
             Dim XYcoord As Integer

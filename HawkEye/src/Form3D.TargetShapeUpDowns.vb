@@ -419,7 +419,7 @@ Partial Public Class Form3D
         ctrl = sender
         ' Selects the displayed value so typing replaces it. The extra 3 characters allow for
         ' display text longer than Value.ToString.
-        ctrl.Select(0, CType(ctrl.Value.ToString.Length + 3, Integer))
+        ctrl.Select(0, ctrl.Value.ToString.Length + 3)
     End Sub
 
     Private Sub TVDUpDown_MouseClick(sender As Object, e As MouseEventArgs)
