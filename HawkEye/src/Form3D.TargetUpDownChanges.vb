@@ -92,7 +92,7 @@ Partial Public Class Form3D
                     ' For LITH shapes that are not planes, bRefreshed = True skips the mesh
                     ' repositioning, grid recalculation and server update at the end. Plane LITH
                     ' targets still get them.
-                    If CurTarget.Shape = "LITH" AndAlso Not blnMouseWheelingForLITH Then '+++ Dec 20, 2016 Jira #798
+                    If CurTarget.Shape = "LITH" AndAlso Not blnMouseWheelingForLITH Then
                         If CurTarget.TargetType = "PLANE" Then
                             bRefreshed = False
                         Else
@@ -314,7 +314,7 @@ Partial Public Class Form3D
                     If sender.Value = 360 Then
                         sender.Value = 0
                     End If
-                    If CurTarget.Shape = "LITH" AndAlso Not blnMouseWheelingForLITH Then '+++ Dec 20, 2016 Jira #798
+                    If CurTarget.Shape = "LITH" AndAlso Not blnMouseWheelingForLITH Then
                         bRefreshed = True
                         Search3DFormation(CurTarget.Name, CurTarget.TVD,
                             CurTarget.RKB_Dip, sender.Value,
@@ -340,7 +340,7 @@ Partial Public Class Form3D
                         '+++ Dec 6, 2019. Avoid the error such as "dip 90.05"
                         If sender.Value > 89.99 Then sender.Value = 89.99
                     End If
-                    If CurTarget.Shape = "LITH" AndAlso Not blnMouseWheelingForLITH Then '+++ Dec 20, 2016 Jira #798
+                    If CurTarget.Shape = "LITH" AndAlso Not blnMouseWheelingForLITH Then
                         bRefreshed = True
                         Search3DFormation(CurTarget.Name, CurTarget.TVD,
                             sender.Value, CurTarget.RKB_Direction,
