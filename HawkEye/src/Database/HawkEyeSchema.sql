@@ -925,7 +925,7 @@ CREATE TABLE [dbo].[tblMessage] (
 );
 GO
 
--- The project tables that Merge2Databases (Form3D.107.vb) sends to the server (AzureConnect)
+-- The project tables that Merge2Databases (Form3D.ProjectFileExportAndMerge.vb) sends to the server (AzureConnect)
 
 CREATE TABLE [dbo].[WinField] (
     [Field_ID] INT IDENTITY(1,1) NOT NULL,
