@@ -278,8 +278,6 @@ Partial Public Class frmSurveyReport
             CenterMessage(e, cMsg, Y, 24, b, X)
             b = Nothing
         Else
-            ' 23.118.1 ON THE SNAPSHOT AND INFOREPOT add a blue thick frame to fit the background when printing, to the screen
-            ' regression bug 26.109
             Dim CoverSnapshotPath As String = ApplicationPath & "\Snapshots\LastCoverSnapshot.bmp"
 
 
@@ -415,7 +413,6 @@ Partial Public Class frmSurveyReport
 
             ' The template is saved only when one of the four report types is selected.
             If Not (radSurveyReport.Checked = False AndAlso radProjectionOnly.Checked = False AndAlso radCriticalPoints.Checked = False) OrElse radInterpolateSurvey.Checked Then
-                ' Regression PrintPreview40.001 when you save a template with one changes all the template are changed
                 ' Saving the file must be done when we load an existing report or change survey, anyway 
                 SaveTemplateToFile(workingTemplate)
             End If
