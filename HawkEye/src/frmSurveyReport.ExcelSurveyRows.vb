@@ -93,7 +93,7 @@ Partial Public Class frmSurveyReport
             ' Headers carry a trailing space, which is trimmed before mapping to a range name. The
             ' Select Case blocks below match the untrimmed text.
             Dim Charr(0) As Char
-            Charr(0) = CType(" ", Char)
+            Charr(0) = " "c
             For m = 1 To AddColumns + 1
                 If HD1(ListofSelectedColumns(m - 1)).Itemstr.TrimEnd().Equals("#") = False Then
                     Dim Textstr = ExcelColumnCollection.ColumnIndexToName(m) & (RowStart + 1)

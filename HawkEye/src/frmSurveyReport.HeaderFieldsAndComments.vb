@@ -18,8 +18,7 @@ Partial Public Class frmSurveyReport
             ' Only data of five or more words is wrapped. The first four words always stay on the
             ' first line.
             If parts.GetUpperBound(0) > 3 Then
-                Dim str As String = parts(0) & " " & parts(1) & " " & parts(2) & " " & parts(3) & " "
-                Dim temp As String = str
+                Dim temp As String = parts(0) & " " & parts(1) & " " & parts(2) & " " & parts(3) & " "
                 Dim needNewLine As Boolean = False
                 Dim lastOK As Integer = 0
                 Dim txtRendFont As New Font("ARIAL", BODYFONTSIZE, GETFontSTYLE("BOLD"))

@@ -47,9 +47,8 @@ Partial Public Class frmSurveyReport
         If blnLoading Then Exit Sub
 
         OriginalSurvey.Copy(Curve.XSurvey)
-        Dim o = CType(ProjectSurveys, ListBox)
         ' Item text is "name,..." and the first field is the key into CurXSurveys.
-        Dim strName() = o.SelectedItem.ToString.Split(CType(",", Char))
+        Dim strName() = ProjectSurveys.SelectedItem.ToString.Split(","c)
         Curve = CurXSurveys(strName(0))
 
         LT_Viewer.frm3D.CalculateMagneticsForCurve(Curve.SurveyID)
@@ -274,8 +273,7 @@ Partial Public Class frmSurveyReport
             ' middle.
             Y = CInt(marginTop + intPrintAreaHeight / 2 - 100)
             X = CInt(marginLeft + intPrintAreaWidth / 2)
-            Dim cMsg = txtCoverPage.Text
-            CenterMessage(e, cMsg, Y, 24, b, X)
+            CenterMessage(e, txtCoverPage.Text, Y, 24, b, X)
             b = Nothing
         Else
             Dim CoverSnapshotPath As String = ApplicationPath & "\Snapshots\LastCoverSnapshot.bmp"
@@ -317,8 +315,7 @@ Partial Public Class frmSurveyReport
             DrawthickBorder(e, XX, YY, WidthOutput, HeightOutput, Color.Blue, 7, True)
             X = CInt(marginLeft + intPrintAreaWidth / 2)
             Y = marginTop + 5
-            Dim cMsg = txtCoverPage.Text
-            CenterMessage(e, cMsg, Y, 10, b, X)
+            CenterMessage(e, txtCoverPage.Text, Y, 10, b, X)
             b = Nothing
 
         End If

@@ -81,7 +81,7 @@ Partial Public Class frmSurveyReport
         ' The chosen page count is kept so the layout can be applied again later.
         m_numberOfPagesRendered = numberOfPages
         If numberOfPages Mod 2 = 0 Then
-            Dim sq As Double = Math.Sqrt(CType(numberOfPages, Double))
+            Dim sq As Double = Math.Sqrt(numberOfPages)
             PrintPreviewControl1.Columns = CType(Math.Ceiling(sq), Integer)
             PrintPreviewControl1.Rows = CType(Math.Floor(sq), Integer)
         Else
@@ -91,7 +91,7 @@ Partial Public Class frmSurveyReport
 
         ' The smaller of the width fit and the height fit is used, so the whole grid of pages fits
         ' in the control both ways.
-        PrintPreviewControl1.Zoom = Math.Min(PrintPreviewControl1.Width / (CType(pd.DefaultPageSettings.Bounds.Width, Double) * CType(PrintPreviewControl1.Columns, Double)), PrintPreviewControl1.Height / (CType(pd.DefaultPageSettings.Bounds.Height, Double) * CType(PrintPreviewControl1.Rows, Double)))
+        PrintPreviewControl1.Zoom = Math.Min(PrintPreviewControl1.Width / (pd.DefaultPageSettings.Bounds.Width * PrintPreviewControl1.Columns), PrintPreviewControl1.Height / (pd.DefaultPageSettings.Bounds.Height * PrintPreviewControl1.Rows))
     End Sub
 
     ''' <summary>

@@ -232,8 +232,7 @@ Partial Public Class frmSurveyReport
             DrawthickBorder(e, marginLeft + 3, marginTop + 3, intPrintAreaWidth - 6, OffsetHeaderCenter - (marginTop + 3), Color.Black, 3, False)
 
             XX = MX
-            Dim TitleY As Integer = OffsetHeaderCenter + 10
-            YY.Y = TitleY
+            YY.Y = OffsetHeaderCenter + 10
             Dim str As String
             str = lblCentered.Text
             If radLeastDist.Checked = True Then
