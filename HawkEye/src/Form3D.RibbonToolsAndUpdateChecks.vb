@@ -237,16 +237,16 @@ Partial Public Class Form3D
             While Not ftpReader.EndOfStream
                 Dim strValue = ftpReader.ReadLine.ToString
                 If strValue.StartsWith("HawkEye_") = True Then
-                    Dim intFirstUnderscore = strValue.IndexOf("_")
-                    Dim intLastSeparator = strValue.LastIndexOf("_")
-                    Dim strMajorVersion = strValue.Substring(intFirstUnderscore + 1, 1)
+                    Dim intPosition08 = strValue.IndexOf("_")
+                    Dim intPosition21 = strValue.LastIndexOf("_")
+                    Dim strLength1 = strValue.Substring(intPosition08 + 1, 1)
 
-                    Dim strBuildNumber = strValue.Substring(intLastSeparator + 1, strValue.Length - 1 - intLastSeparator)
+                    Dim strLength2 = strValue.Substring(intPosition21 + 1, strValue.Length - 1 - intPosition21)
                     Dim dblVersion As Double = 0
-                    dblVersion = CDbl(strMajorVersion) * 100000 + CDbl(strBuildNumber) * 100
+                    dblVersion = CDbl(strLength1) * 100000 + CDbl(strLength2) * 100
                     If dblVersion > dblVersionNumber Then
                         dblVersionNumber = dblVersion
-                        strLatestVersion = strMajorVersion & ".0.0." & strBuildNumber
+                        strLatestVersion = strLength1 & ".0.0." & strLength2
                     End If
                 End If
             End While
@@ -267,10 +267,10 @@ Partial Public Class Form3D
         Try
             If Version = "" Then Return 0
 
-            Dim strMajorVersion = Version.Substring(0, 1)
-            Dim intLastSeparator = Version.LastIndexOf(".")
-            Dim strBuildNumber = Version.Substring(intLastSeparator + 1, Version.Length - 1 - intLastSeparator)
-            dblVersion = CDbl(strMajorVersion) * 100000 + CDbl(strBuildNumber) * 100
+            Dim strLength1 = Version.Substring(0, 1)
+            Dim intPosition21 = Version.LastIndexOf(".")
+            Dim strLength2 = Version.Substring(intPosition21 + 1, Version.Length - 1 - intPosition21)
+            dblVersion = CDbl(strLength1) * 100000 + CDbl(strLength2) * 100
             Return dblVersion
         Catch ex As Exception
             LogException(ex, "", "")
@@ -332,26 +332,26 @@ Partial Public Class Form3D
             End If
             If strMaxVersionForHawkEyeField = "" Then Exit Sub
 
-            Dim updateInstaller As New MyInstaller
-            updateInstaller.HasMaxVersionDefined = Not blnIgnoreAllNewVersions
-            updateInstaller.whenLoadingHawkEye = WhenLoadingHawkEye
+            Dim aa As New MyInstaller
+            aa.HasMaxVersionDefined = Not blnIgnoreAllNewVersions
+            aa.whenLoadingHawkEye = WhenLoadingHawkEye
             If blnIgnoreAllNewVersions Then
                 '4.1.3.2019 'if we have max version for hawkeye field then download it
-                Dim strMajorVersion = strMaxVersionForHawkEyeField.Substring(0, 1)
-                Dim intLastSeparator = strMaxVersionForHawkEyeField.LastIndexOf(".")
-                Dim strBuildNumber = strMaxVersionForHawkEyeField.Substring(intLastSeparator + 1, strMaxVersionForHawkEyeField.Length - 1 - intLastSeparator)
-                updateInstaller.InstallApplication(strURL & "/Application Files/HawkEye_" & strMajorVersion & "_0_0_" & strBuildNumber & "/hawkeye.application")
+                Dim strLength1 = strMaxVersionForHawkEyeField.Substring(0, 1)
+                Dim intPosition21 = strMaxVersionForHawkEyeField.LastIndexOf(".")
+                Dim strLength2 = strMaxVersionForHawkEyeField.Substring(intPosition21 + 1, strMaxVersionForHawkEyeField.Length - 1 - intPosition21)
+                aa.InstallApplication(strURL & "/Application Files/HawkEye_" & strLength1 & "_0_0_" & strLength2 & "/hawkeye.application")
             Else
                 '4.1.3.2019 'whether or not Max ver is provided, just get present version to end this
                 'if there is no version to be replaced by then end this 
                 If strPresentVersion = "" Then
-                    updateInstaller = Nothing
+                    aa = Nothing
                     Exit Sub
                 End If
-                Dim strMajorVersion = strPresentVersion.Substring(0, 1)
-                Dim intLastSeparator = strPresentVersion.LastIndexOf(".")
-                Dim strBuildNumber = strPresentVersion.Substring(intLastSeparator + 1, strPresentVersion.Length - 1 - intLastSeparator)
-                updateInstaller.InstallApplication(strURL & "/Application Files/HawkEye_" & strMajorVersion & "_0_0_" & strBuildNumber & "/hawkeye.application")
+                Dim strLength1 = strPresentVersion.Substring(0, 1)
+                Dim intPosition21 = strPresentVersion.LastIndexOf(".")
+                Dim strLength2 = strPresentVersion.Substring(intPosition21 + 1, strPresentVersion.Length - 1 - intPosition21)
+                aa.InstallApplication(strURL & "/Application Files/HawkEye_" & strLength1 & "_0_0_" & strLength2 & "/hawkeye.application")
             End If
         Catch ex As Exception
             LogException(ex, "", "")
@@ -378,16 +378,16 @@ Partial Public Class Form3D
         Dim strURL = "http://www.updates.example/desktop"
 
         Try
-            Dim updateInstaller As New MyInstaller
-            updateInstaller.HasMaxVersionDefined = Not blnHasMaxVersion
-            updateInstaller.whenLoadingHawkEye = WhenLoadingHawkEye
+            Dim cc As New MyInstaller
+            cc.HasMaxVersionDefined = Not blnHasMaxVersion
+            cc.whenLoadingHawkEye = WhenLoadingHawkEye
             If blnHasMaxVersion = True Then
-                updateInstaller.InstallApplication(strURL & "/eltetra.application")
+                cc.InstallApplication(strURL & "/eltetra.application")
             Else
-                Dim strMajorVersion = strCurrentVersion.Substring(0, 1)
-                Dim intLastSeparator = strCurrentVersion.LastIndexOf(".")
-                Dim strBuildNumber = strCurrentVersion.Substring(intLastSeparator + 1, strCurrentVersion.Length - 1 - intLastSeparator)
-                updateInstaller.InstallApplication(strURL & "/Application Files/ElteTra_" & strMajorVersion & "_0_0_" & strBuildNumber & "/eltetra.application")
+                Dim strLength1 = strCurrentVersion.Substring(0, 1)
+                Dim intPosition21 = strCurrentVersion.LastIndexOf(".")
+                Dim strLength2 = strCurrentVersion.Substring(intPosition21 + 1, strCurrentVersion.Length - 1 - intPosition21)
+                cc.InstallApplication(strURL & "/Application Files/ElteTra_" & strLength1 & "_0_0_" & strLength2 & "/eltetra.application")
             End If
         Catch ex As Exception
             LogException(ex, "", "")
