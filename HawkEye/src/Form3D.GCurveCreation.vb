@@ -143,8 +143,7 @@ Partial Public Class Form3D
 
     ''' <summary>
     ''' The last matching entry in arrGCurve wins, because the scan runs from the end. The result is
-    ''' True whenever no exception occurs, even when no child matches. In that case the ByRef
-    ''' outputs keep their incoming values.
+    ''' True only when a child matches. Otherwise the ByRef outputs keep their incoming values.
     ''' </summary>
     Function SearchGCurve(ByVal FromCurveID As Integer, ByRef ToCurveID As Integer, ByRef StartMD As Double, ByRef Updown As Double, ByRef Inc As Double, ByRef Azm As Double) As Boolean
         Try
@@ -173,12 +172,12 @@ Partial Public Class Form3D
                                     Azm = .Azm
                                 End With
                             End If
+                            SearchGCurve = True
                             Exit For
                         End If
                     End If
                 Next
             End If
-            SearchGCurve = True
         Catch ex As Exception
             LogException(ex, "", "")
             SearchGCurve = False
