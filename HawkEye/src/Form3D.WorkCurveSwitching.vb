@@ -44,7 +44,8 @@ Partial Public Class Form3D
             Dim intRefSlotID As Integer
 
             ' -1 means there is no context curve, and the project's last drilling site is used
-            ' instead. Without a project or with LastDrillingSite <= 0, nothing changes.
+            ' instead, with its previous work curve. Without a project or with LastDrillingSite <= 0,
+            ' nothing changes.
             If CurContextCurve = -1 Then
 
                 If Not CurProject Is Nothing AndAlso CurProject.LastDrillingSite > 0 Then
@@ -61,6 +62,7 @@ Partial Public Class Form3D
             Dim strProposalFoundIDs As String = ""
 
             GetCurvesIDsInSlot(intRefSlotID, strWorkFoundIDs, strProposalFoundIDs)
+            If CurContextCurve = -1 Then CurContextCurve = SearchPreviousWorkCurve(strWorkFoundIDs, intRefSlotID, CurSlotNode)
 
             Dim RefStructID As String
             RefStructID = "," & CurXSurveys(CStr(CurContextCurve)).STRUCTID & ","
