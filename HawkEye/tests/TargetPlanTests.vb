@@ -353,6 +353,9 @@ Partial Public Class TargetPlanTests
             Assert.Equal({3, 3, 2}, {CInt(indexWorkCurve), CInt(indexCurrentCurve), CurProject.CurSlotReference})
             Assert.Equal({"Beta Actual", "3"}, {CurXSurveys(CStr(indexWorkCurve)).Curvename, CStr(p.Form.GridWellData.Tag)})
             Assert.True(CurXSurveys("3").IsCurrent)                           ' bold in the tree
+            CurProject.LastDrillingSite = 1
+            p.Form.ProcessSetWorkCurve(-1)                                    ' no context curve: the last drilling site's work curve
+            Assert.Equal({4, 1}, {CInt(indexWorkCurve), CurProject.CurSlotReference})
         End Using
     End Sub
 
