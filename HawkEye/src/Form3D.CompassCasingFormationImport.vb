@@ -82,15 +82,15 @@ Partial Public Class Form3D
                         Dim AssemblyFilter As String = Nothing
 
                         ' Each assembly is paired with every CD_CASE row, and only the assembly
-                        ' side is filtered. An empty CD_CASE yields no casings for any survey. A
-                        ' missing CD_CASE table gives Nothing here, so the join throws and the
-                        ' method returns -1.
+                        ' side is filtered, so each assembly is taken once below. An empty CD_CASE
+                        ' yields no casings for any survey. A missing CD_CASE table gives Nothing
+                        ' here, so the join throws and the method returns -1.
                         Dim cutOffArchive = XMLDataRows.AsEnumerable().
                         SelectMany(Function(rowXML) CasingCases.AsEnumerable(), Function(rowPR, rowCase) New With {rowPR, rowCase}).
                         Where(Function(a) a.rowPR("assembly_id").ToString().Equals(scenario_id))
 
                         'order by wellbore_assembly. Lower parent assemblies should have a higher number and be at the bottom
-                        Dim cutOffArchivebyBase = cutOffArchive.OrderBy(Function(a) If(Convert.IsDBNull(a.rowPR("md_assembly_base")), 0, CDbl(a.rowPR("md_assembly_base")))).Select(Function(a) a.rowPR) 'get back in datarow
+                        Dim cutOffArchivebyBase = cutOffArchive.OrderBy(Function(a) If(Convert.IsDBNull(a.rowPR("md_assembly_base")), 0, CDbl(a.rowPR("md_assembly_base")))).Select(Function(a) a.rowPR).Distinct() 'get back in datarow
 
                         Dim assemb As String = ""
 
