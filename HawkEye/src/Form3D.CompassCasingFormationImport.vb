@@ -439,8 +439,8 @@ Partial Public Class Form3D
                                 Where(Function(a) a.WB("sce_record_id").ToString().Equals(Struct_ID)) 'match through shared scenerio ids
 
 
-                            'instead of selecting the whole row, lets select just the 1 reference record in the "from"" table
-                            Dim cutOffArchivebyBase As IEnumerable(Of DataRow) = cutOffArchive.OrderBy(Function(a) Convert.ToDouble(a.WB("sequence_no"))).Select(Function(a) a.WB)
+                            'instead of selecting the whole row, lets select just the 1 reference record in the "from"" table, once for all the link rows it is paired with
+                            Dim cutOffArchivebyBase As IEnumerable(Of DataRow) = cutOffArchive.OrderBy(Function(a) Convert.ToDouble(a.WB("sequence_no"))).Select(Function(a) a.WB).Distinct()
 
                             For Each row In cutOffArchivebyBase
                                 '10/6/2018  These components must match or it doesn't pass the select. This should apply to all of them

@@ -126,7 +126,8 @@ Public Class ImportTests
     ''' <summary>
     ''' A COMPASS transfer file of one project and site (WGS 84 / UTM 15N) with wells W1 and W2 50 ft apart, each with a
     ''' definitive survey to 2000 ft starting 300 ft north of its slot, a scenario and datum; W1's scenario has 20", 13 3/8"
-    ''' and 9 5/8" casings set at 600, 1200 and 1500 ft (listed out of depth order), the file two cases, and two formations, and W1 a target.
+    ''' and 9 5/8" casings set at 600, 1200 and 1500 ft (listed out of depth order), the file two cases, and two formations (the file two
+    ''' scenario formation links), and W1 a target.
     ''' Returns the file's text.
     ''' </summary>
     Private Shared Function TransferFile() As String
@@ -152,7 +153,7 @@ Public Class ImportTests
               E("CD_ASSEMBLY", "assembly_id", "SCW1", "assembly_size", "20", "md_assembly_base", "600"),
               E("CD_ASSEMBLY", "assembly_id", "SCW1", "assembly_size", "13.375", "md_assembly_base", "1200"),
               E("CD_CASE", "case_id", "C1"), E("CD_CASE", "case_id", "C2"),
-              E("CD_SCENARIO_FORMATION_LINK", "sce_record_id", "SCW1"),
+              E("CD_SCENARIO_FORMATION_LINK", "sce_record_id", "SCW1"), E("CD_SCENARIO_FORMATION_LINK", "sce_record_id", "SCW2"),
               E("CD_WELLBORE_FORMATION", "wellbore_formation_id", "F1", "sce_record_id", "SCW1", "formation_name", "Frio", "prognosed_tvd", "800", "sequence_no", "1"),
               E("CD_WELLBORE_FORMATION", "wellbore_formation_id", "F2", "sce_record_id", "SCW1", "formation_name", "Yegua", "prognosed_tvd", "1800", "sequence_no", "2"),
               E("DP_PROJECT_TARGET", "project_id", "P1", "project_target_id", "T1", "target_name", "Frio Top", "target_geometry", "1", "tolerance_forward", "50", "tolerance_right", "50",
