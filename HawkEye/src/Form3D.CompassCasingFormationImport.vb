@@ -253,12 +253,13 @@ Partial Public Class Form3D
 
                         If LithoHasInfo = True Then
 
-                            ' This join has no survey filter, so every survey slot gets the same
-                            ' formation set. Formation rows with a null id, or with no matching
-                            ' lithology class, are dropped.
+                            ' Each survey slot gets the formations of its own scenario, matched as
+                            ' below through shared scenario ids. Formation rows with a null id, or
+                            ' with no matching lithology class, are dropped.
                             Dim cutOffArchive = XMLFormation.AsEnumerable().
                                SelectMany(Function(WB) XMLLithology.AsEnumerable(), Function(WB, LT) New With {WB, LT}).
-                               Where(Function(a) Not a.WB.IsNull("lithology_id") AndAlso
+                               Where(Function(a) a.WB("sce_record_id").ToString().Equals(Struct_ID) AndAlso
+                                    Not a.WB.IsNull("lithology_id") AndAlso
                                     Not a.WB.IsNull("wellbore_formation_id") AndAlso
                                     Not a.LT.IsNull("lithology_id") AndAlso
                                     a.WB("lithology_id") = a.LT("lithology_id"))

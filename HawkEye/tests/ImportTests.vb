@@ -389,4 +389,23 @@ Public Class ImportTests
             Assert.Contains(Rows("TARGETS"), Function(r) CStr(r("NAME")) = "T1" AndAlso r("Struct_ID").Equals(struct("Struct_ID")))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' File > Open Compass DB on a transfer file whose formations name lithology classes, W2's scenario with a formation of
+    ''' its own: each well gets its own scenario's formations.
+    ''' </summary>
+    <Fact>
+    Public Sub CompassFormationsWithLithologiesGoToTheirOwnWell()
+        Using p As New TestProject
+            p.Open("Alpha")
+            Dim x As XElement = XElement.Parse(TransferFile)
+            x.Add(E("CD_WELLBORE_FORMATION", "wellbore_formation_id", "F3", "sce_record_id", "SCW2", "formation_name", "Wilcox", "prognosed_tvd", "900", "sequence_no", "1"),
+                  E("CD_LITHOLOGY_CLASS", "lithology_id", "L1", "lithology", "Shale", "attachment_journal_id", "J1"))
+            For Each f In x.Elements("CD_WELLBORE_FORMATION") : f.Add(New XAttribute("lithology_id", "L1")) : Next
+            ImportTransferFile(p, x.ToString)
+            Dim curves = Rows("survinfo").Where(Function(r) CStr(r("Wellpath_NAME")).EndsWith(" - Plan 1")).ToArray
+            Assert.Equal({"Wellbore W1 - Plan 1|Frio,Yegua", "Wellbore W2 - Plan 1|Wilcox"}, curves.Select(Function(c) c("Wellpath_NAME") & "|" &
+                         String.Join(",", Rows("tblWellpathFormation").Where(Function(r) r("Struct_ID").Equals(c("Well_ID"))).OrderBy(Function(r) CDbl(r("Bottom"))).Select(Function(r) r("Name")))).OrderBy(Function(s) s))
+        End Using
+    End Sub
 End Class
