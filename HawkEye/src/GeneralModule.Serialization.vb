@@ -1,6 +1,7 @@
 Option Strict Off
 Imports System.IO
 Imports System.IO.Compression
+Imports System.Runtime.Serialization
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports System.Xml.Serialization
 
@@ -34,7 +35,7 @@ Public Module Program
             Dim bytes() As Byte = If(TypeOf Data Is Byte(), CType(Data, Byte()), Convert.FromBase64String(CStr(Data)))
             If bytes.Length = 0 Then Return False
             Using ms As New MemoryStream(bytes)
-                Target = New BinaryFormatter().Deserialize(ms)
+                Target = New BinaryFormatter With {.Binder = New StoredTypesBinder}.Deserialize(ms)
             End Using
             Return True
         Catch ex As Exception
@@ -103,7 +104,7 @@ Public Module OutPutModule
                 End Using
             Else
                 Using ms As New MemoryStream(raw)
-                    Target = New BinaryFormatter().Deserialize(ms)
+                    Target = New BinaryFormatter With {.Binder = New StoredTypesBinder}.Deserialize(ms)
                 End Using
             End If
             Return True
@@ -113,3 +114,29 @@ Public Module OutPutModule
         End Try
     End Function
 End Module
+
+''' <summary>
+''' Admits to BinaryFormatter only the types that the program's stored objects are made of: its own classes, and
+''' the framework's values, colours and collections and the 3-D engine's meshes in them. A file or blob naming any
+''' other type is refused.
+''' </summary>
+Public Class StoredTypesBinder
+    Inherits SerializationBinder
+
+    Private Shared ReadOnly Others() As Type = {GetType(String), GetType(Decimal), GetType(Date), GetType(TimeSpan), GetType(Guid),
+        GetType(ArrayList), GetType(List(Of )), GetType(Dictionary(Of ,)), GetType(KeyValuePair(Of ,)), GetType(Color), GetType(Font),
+        GetType(Point), GetType(PointF), GetType(Size), GetType(SizeF), GetType(Rectangle), GetType(RectangleF), GetType(TrueVision3D.TVMesh)}
+
+    Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+        Dim t As Type = Type.GetType(typeName & ", " & assemblyName, False)
+        If t Is Nothing OrElse Not Admitted(t) Then Throw New SerializationException("Type not admitted: " & typeName)
+        Return t
+    End Function
+
+    Private Shared Function Admitted(ByVal t As Type) As Boolean
+        If t.IsArray Then Return Admitted(t.GetElementType)
+        If t.IsGenericType AndAlso Not t.IsGenericTypeDefinition Then Return Admitted(t.GetGenericTypeDefinition) AndAlso t.GetGenericArguments.All(AddressOf Admitted)
+        If t.Assembly Is GetType(String).Assembly AndAlso t.Namespace = "System.Collections.Generic" AndAlso t.Name.Contains("EqualityComparer") Then Return True
+        Return t.IsPrimitive OrElse t.IsEnum OrElse t.Assembly Is GetType(StoredTypesBinder).Assembly OrElse Others.Contains(t)
+    End Function
+End Class

@@ -100,7 +100,7 @@ Partial Public Class QP_frmPlot
                 Fs.Close()
                 Try
                     fileStream = New FileStream(strFile, FileMode.Open)
-                    Dim binaryFormatter As New BinaryFormatter()
+                    Dim binaryFormatter As New BinaryFormatter With {.Binder = New StoredTypesBinder}
                     MyGraphs = CType(binaryFormatter.Deserialize(fileStream), GraphSettings)
                 Catch exp As Exception
                     LogException(exp, "", "")

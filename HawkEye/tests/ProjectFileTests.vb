@@ -801,4 +801,18 @@ Public Class ProjectFileTests
             End Try
         End Using
     End Sub
+
+    ''' <summary>A project's survey blob is read back as the program's own curve; a blob that holds another type (here a file's details) is refused.</summary>
+    <Fact>
+    Public Sub SurveyBlobOfAnotherTypeIsRefused()
+        Dim c As New Surveys.XSurv : c.AddRow(0, 0, 0, 0, "") : c.AddRow(100, 10, 45, 0, "")
+        Dim read As Object = Nothing
+        For Each blob In {c, CObj(New FileInfo("a.txt"))}
+            Using ms As New MemoryStream
+                Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(ms, blob)
+                Assert.Equal(blob Is c, DeserializeObject(ms.ToArray, read))
+            End Using
+        Next
+        Assert.Equal(100, CType(read, Surveys.XSurv).XSurvey(1).MD)
+    End Sub
 End Class
