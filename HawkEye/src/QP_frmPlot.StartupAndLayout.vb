@@ -391,7 +391,9 @@ Partial Public Class QP_frmPlot
         If PBList Is Nothing Then Exit Sub
         For i As Integer = 0 To PBList.GetUpperBound(0)
             If PBList(i) Is Nothing Then Continue For
-            PBList(i).Controls.Remove(LT_Viewer.frm3D.Picture0)
+            For Each c As Control In {LT_Viewer.frm3D.Picture0, btn3DMove, btn3DResize, btn3dX}
+                PBList(i).Controls.Remove(c)
+            Next
             Controls.Remove(PBList(i)) : PBList(i).Dispose() : PBList(i) = Nothing
         Next
     End Sub

@@ -580,7 +580,7 @@ Partial Public Class TargetPlanTests
     ''' projection plotted; Lithology ticked, the formations then typed into its Lithology editor (right click), Sand
     ''' 800-1400 and Shale 1400-2000 ft below sea level, are drawn on the section at Max TVD 1500 (Shale's top at TVD 1450 with
     ''' the structure 50 ft above sea level, as the lithology list gives it) and listed in the lithology list; its vertical scale set one step finer; its VSP set to 210 turns the section and the targets; all
-    ''' saved as the project's template. Reopened, the project's quick plot opens at that scale, its lithology list
+    ''' saved as the project's template and to a template file, which opens again in the open plot. Reopened, the project's quick plot opens at that scale, its lithology list
     ''' shown and ticked, its VSP box at the angle the section is drawn at.
     ''' </summary>
     <Fact>
@@ -594,7 +594,7 @@ Partial Public Class TargetPlanTests
             ProjectMD(p, 500)
             Dim finer() As Double = Nothing
             QuickPlot(p, Function(f)
-                             If TypeOf f IsNot Lithology Then Return False
+                             If TypeOf f IsNot Lithology Then Return ImportTests.FileDialog(f, "", Path.Combine(p.Folder, "Plot.hawkplot"))
                              Dim g As DataGridView = f.Controls.OfType(Of DataGridView).Single
                              For Each l In {("Sand", 800, 1400), ("Shale", 1400, 2000)}
                                  Dim r As DataGridViewRow = g.Rows(g.Rows.Add())
@@ -627,6 +627,9 @@ Partial Public Class TargetPlanTests
                                            Assert.Equal(210D, p.Form.updVSPAngle.Value)
                                            Assert.Equal(t.TargetInfo.NS * Math.Cos(a) + t.TargetInfo.EW * Math.Sin(a), t.TargetInfo.VS, 6)
                                            qp.btnSaveTemplate.PerformClick()
+                                           ' The template file opened again in the open plot reads back its scale.
+                                           qp.btnGetTemplate.PerformClick()
+                                           Assert.Equal(finer, {MyGraphs.VScale, qp.numericupdown1.Value})
                                        End Sub)
             p.Form.OpenHawkEyeFile(file)
             MyGraphs.VScale = 0
