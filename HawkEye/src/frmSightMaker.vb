@@ -573,6 +573,7 @@ Friend Class frmSightMaker
     End Sub
 
     Private Sub ComboBox1_SelectedValueChanged(sender As Object, e As System.EventArgs) Handles ComboBox1.SelectedValueChanged
+        If blnloading Then Exit Sub
         MagnetictoHighSide = CSng(ComboBox1.Text)
     End Sub
 

@@ -86,4 +86,29 @@ Public Class SightEditorTests
             bha.Close()
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The sight editor in the RT viewer shows the RT envelope's magnetic-to-high-side switch, and OK keeps and saves the
+    ''' local value, which only the field viewer edits.
+    ''' </summary>
+    <Fact>
+    Public Sub SightEditorOutsideTheFieldViewerKeepsTheLocalSwitch()
+        GeneralModule.ApplicationPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(IO.Path.DirectorySeparatorChar)
+        MagnetictoHighSide = 3 : DDEnvelope.Mag2Highside = 7.5 : intViewer = TypeUsage.RTViewer
+        Try
+            Using f As New Form3D
+                LT_Viewer.frm3D = f
+                TVEngineSettings(f, f.Picture0)
+                Dim s As New frmSightMaker
+                s.Show()
+                Assert.Equal("7.5", s.ComboBox1.Text)
+                s.btnOK.PerformClick()
+            End Using
+            Assert.Equal(3.0F, MagnetictoHighSide)
+            Assert.Equal("3", GetSetting(strAppName, "FrmMakeCircle", "MagtoHS", ""))
+        Finally
+            intViewer = TypeUsage.Field
+            DeleteSetting(strAppName, "FrmMakeCircle")
+        End Try
+    End Sub
 End Class
