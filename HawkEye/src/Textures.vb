@@ -224,6 +224,7 @@ Friend Class Textures
                     ShowThums()
                 Else
                     VScroll1.Value = 1
+                    ShowThums()
                 End If
             Else
                 ' With an empty folder, Value 0 means nothing to show, and ShowThums and

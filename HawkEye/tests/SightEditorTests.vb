@@ -111,4 +111,28 @@ Public Class SightEditorTests
             DeleteSetting(strAppName, "FrmMakeCircle")
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The texture picker paged on to its second file, then sent by the user to another folder: that folder's thumbnails
+    ''' show from its first file.
+    ''' </summary>
+    <Fact>
+    Public Sub TexturePickerShowsAnotherFolderAfterPaging()
+        Dim textures As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Textures")
+        Dim other As String = IO.Path.Combine(IO.Path.GetTempPath(), "tex-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(other)
+        For Each name As String In {"greenbrown.bmp", "waterfall_color.bmp"}
+            IO.File.Copy(IO.Path.Combine(textures, name), IO.Path.Combine(other, name))
+        Next
+        Using t As New Textures With {.FolderPath = textures, .strFilter = "*.bmp"}
+            t.Show()
+            t.VScroll1.Value = 2
+            t.ShowThums()
+            t.Dir1.Path = other
+            Assert.Equal("greenbrown.bmp", CStr(t.Image1(0).Tag))
+            Assert.True(t.Image1(0).Visible)
+            Assert.NotNull(t.Image1(0).Image)
+        End Using
+        IO.Directory.Delete(other, True)
+    End Sub
 End Class
