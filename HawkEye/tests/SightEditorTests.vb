@@ -94,6 +94,7 @@ Public Class SightEditorTests
     <Fact>
     Public Sub SightEditorOutsideTheFieldViewerKeepsTheLocalSwitch()
         GeneralModule.ApplicationPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(IO.Path.DirectorySeparatorChar)
+        Dim local As Single = MagnetictoHighSide, envelope As Double = DDEnvelope.Mag2Highside
         MagnetictoHighSide = 3 : DDEnvelope.Mag2Highside = 7.5 : intViewer = TypeUsage.RTViewer
         Try
             Using f As New Form3D
@@ -107,7 +108,7 @@ Public Class SightEditorTests
             Assert.Equal(3.0F, MagnetictoHighSide)
             Assert.Equal("3", GetSetting(strAppName, "FrmMakeCircle", "MagtoHS", ""))
         Finally
-            intViewer = TypeUsage.Field
+            intViewer = TypeUsage.Field : MagnetictoHighSide = local : DDEnvelope.Mag2Highside = envelope
             DeleteSetting(strAppName, "FrmMakeCircle")
         End Try
     End Sub
