@@ -18,17 +18,17 @@ Partial Public Class Form3D
         Try
             If curCell Is Nothing OrElse curCell.Value Is Nothing Then Return
             If GridControl1.DataRows.Count = 0 Then Return
-            ' The same index is used for both GridControl1.DataRows and tblWellPlanning.Rows, so
-            ' every read below assumes grid data row N and table row N describe the same plan
-            ' step.
+            ' The grid is bound through TblWellPlanningBindingSource, so grid data row N is the
+            ' binding source's row N: it follows the grid's sort and leaves out deleted rows.
             Dim curRowIndex As Integer = GridControl1.DataRows.IndexOf(curCell.ParentRow)
             If GridControl1.DataRows(curRowIndex) Is Nothing OrElse GridControl1.DataRows(curRowIndex).Cells(3).Value Is Nothing Then Return
-            ' The grid can hold more data rows than the table; those extra rows return unformatted
-            ' instead of indexing past the table.
-            If curRowIndex > DataSet_Target.tblWellPlanning.Rows.Count - 1 Then Return
+            ' The grid can hold more data rows than the binding source; those extra rows return
+            ' unformatted instead of indexing past it.
+            If curRowIndex > TblWellPlanningBindingSource.Count - 1 Then Return
+            Dim planRow As DataRow = CType(TblWellPlanningBindingSource(curRowIndex), DataRowView).Row
             ' Reading fields of a Deleted DataRow throws, so these rows return before any field
             ' access.
-            Select Case DataSet_Target.tblWellPlanning.Rows(curRowIndex).RowState
+            Select Case planRow.RowState
                 Case DataRowState.Deleted, DataRowState.Detached
                     Return
             End Select
@@ -68,8 +68,8 @@ Partial Public Class Form3D
                     ' coordinates editable and MD locked. OrElse keeps the "" test from running on
                     ' DBNull. Fewer than three parts or a non-numeric part throws and the
                     ' exception is logged.
-                    If Convert.IsDBNull(DataSet_Target.tblWellPlanning.Rows(curRowIndex)("ExtraData")) OrElse DataSet_Target.tblWellPlanning.Rows(curRowIndex)("ExtraData") = "" Then DataSet_Target.tblWellPlanning.Rows(curRowIndex)("ExtraData") = "1|0|0"
-                    Dim strEd As String = DataSet_Target.tblWellPlanning.Rows(curRowIndex)("ExtraData")
+                    If Convert.IsDBNull(planRow("ExtraData")) OrElse planRow("ExtraData") = "" Then planRow("ExtraData") = "1|0|0"
+                    Dim strEd As String = planRow("ExtraData")
                     If strEd = "" Then strEd = "1|0|0"
                     Dim strAry() As String = strEd.Split("|")
                     Dim RowEnabledFlag As Integer = CInt(strAry(0))
@@ -138,7 +138,7 @@ Partial Public Class Form3D
                         Case "TargetID"
                             curCell.ReadOnly = True
                         Case "DeltaMD", "DLS", "Inc", "Azm", "TVD"
-                            Dim clsP As New clsProjection(CStr(DataSet_Target.tblWellPlanning.Rows(curRowIndex)("ProjectionData")), "@")
+                            Dim clsP As New clsProjection(CStr(planRow("ProjectionData")), "@")
                             ' Each Quija solve type opens a different set of inputs. Type 1 opens
                             ' DeltaMD and DLS, type 2 opens DLS, Inc and Azm, and type 3 opens
                             ' Inc, Azm and TVD. Any other value locks all five.
@@ -182,7 +182,7 @@ Partial Public Class Form3D
                             curCell.ReadOnly = False
                             ' A TargetID of -2 locks the target cell; any other value leaves it
                             ' editable.
-                            If DataSet_Target.tblWellPlanning.Rows(curRowIndex)("TargetID") = -2 Then
+                            If planRow("TargetID") = -2 Then
                                 curCell.BackColor = HSBtoColor(curColor)
                                 curCell.ReadOnly = True
                             Else
@@ -191,14 +191,14 @@ Partial Public Class Form3D
                             End If
                         Case "DLS", "Inc"
                             If blnFindKOP = False Then
-                                Dim clsP As New clsProjection(CStr(DataSet_Target.tblWellPlanning.Rows(curRowIndex)("ProjectionData")), "@")
+                                Dim clsP As New clsProjection(CStr(planRow("ProjectionData")), "@")
                                 ' Mode 0 opens Inc and mode 1 opens DLS, both only on the row with
                                 ' IndexRow 1. Any other mode leaves ReadOnly unchanged and the
                                 ' cell tinted.
                                 Select Case clsP.SlantSolveMode
                                     Case 0
                                         If ColName = "Inc" AndAlso
-                                                DataSet_Target.tblWellPlanning.Rows(curRowIndex)("IndexRow") = 1 Then
+                                                planRow("IndexRow") = 1 Then
                                             curCell.ReadOnly = False
                                             curCell.BackColor = Color.White
                                         Else
@@ -207,7 +207,7 @@ Partial Public Class Form3D
                                         End If
                                     Case 1
                                         If ColName = "DLS" AndAlso
-                                                DataSet_Target.tblWellPlanning.Rows(curRowIndex)("IndexRow") = 1 Then
+                                                planRow("IndexRow") = 1 Then
                                             curCell.ReadOnly = False
                                             curCell.BackColor = Color.White
                                         Else
@@ -222,14 +222,14 @@ Partial Public Class Form3D
                                 ' DLS and Inc, so the final state there is DLS editable on
                                 ' IndexRow 1 and Inc editable on IndexRow 2.
                                 If (ColName = "DLS" Or ColName = "Inc") AndAlso
-                                                DataSet_Target.tblWellPlanning.Rows(curRowIndex)("IndexRow") = 1 Then
+                                                planRow("IndexRow") = 1 Then
                                     curCell.ReadOnly = False
                                     curCell.BackColor = Color.White
                                 Else
                                     curCell.ReadOnly = True
                                     curCell.BackColor = HSBtoColor(curColor)
                                 End If
-                                With DataSet_Target.tblWellPlanning.Rows(curRowIndex)
+                                With planRow
                                     Select Case ColName
                                         Case "DLS"
                                             If .Item("IndexRow") = 1 Then
@@ -260,19 +260,19 @@ Partial Public Class Form3D
                             curCell.BackColor = HSBtoColor(curColor)
                     End Select
                 Case "Aligned"
-                    Dim curIndexRow As Integer = DataSet_Target.tblWellPlanning.Rows(curRowIndex)("IndexRow")
+                    Dim curIndexRow As Integer = planRow("IndexRow")
                     Dim curDLS, curInc, curAzm, curDeltaMD As Double
                     ' Values are rounded to 2 decimals so the equality tests against rounded
                     ' projection values are not defeated by floating-point noise; for example
                     ' 2.999999 and 3.0 both become 3.
-                    curDLS = Math.Round(DataSet_Target.tblWellPlanning.Rows(curRowIndex)("DLS"), 2)
-                    curInc = Math.Round(DataSet_Target.tblWellPlanning.Rows(curRowIndex)("Inc"), 2)
-                    curAzm = Math.Round(DataSet_Target.tblWellPlanning.Rows(curRowIndex)("Azm"), 2)
-                    curDeltaMD = Math.Round(DataSet_Target.tblWellPlanning.Rows(curRowIndex)("DeltaMD"), 2)
+                    curDLS = Math.Round(planRow("DLS"), 2)
+                    curInc = Math.Round(planRow("Inc"), 2)
+                    curAzm = Math.Round(planRow("Azm"), 2)
+                    curDeltaMD = Math.Round(planRow("DeltaMD"), 2)
                     Select Case ColName
                         Case "TargetID"
                             curCell.ReadOnly = False
-                            If DataSet_Target.tblWellPlanning.Rows(curRowIndex)("TargetID") = -2 Then
+                            If planRow("TargetID") = -2 Then
                                 curCell.BackColor = HSBtoColor(curColor)
                                 curCell.ReadOnly = True
                             Else
@@ -280,7 +280,7 @@ Partial Public Class Form3D
                                 curCell.ReadOnly = False
                             End If
                         Case "DeltaMD", "DLS", "Inc", "Azm"
-                            Dim clsP As New clsProjection(CStr(DataSet_Target.tblWellPlanning.Rows(curRowIndex)("ProjectionData")), "@")
+                            Dim clsP As New clsProjection(CStr(planRow("ProjectionData")), "@")
                             ' IndexRow 1 opens DLS, and Inc only in KOP mode. Otherwise, a row
                             ' whose rounded DLS equals AlignDLS2Proj opens DLS, Inc and Azm for
                             ' flag 0, and only DLS for flag 1. Any other row opens DeltaMD only
@@ -377,12 +377,12 @@ Partial Public Class Form3D
                             curCell.BackColor = HSBtoColor(curColor)
                     End Select
                 Case "Horizontal"
-                    Dim curIndexRow As Integer = DataSet_Target.tblWellPlanning.Rows(curRowIndex)("IndexRow")
+                    Dim curIndexRow As Integer = planRow("IndexRow")
                     Select Case ColName
                         Case "TargetID"
                             curCell.ReadOnly = True
                         Case "DeltaMD", "Inc", "Azm"
-                            Dim clsP As New clsProjection(CStr(DataSet_Target.tblWellPlanning.Rows(curRowIndex)("ProjectionData")), "@")
+                            Dim clsP As New clsProjection(CStr(planRow("ProjectionData")), "@")
                             ' With an extension, the first row (IndexRow 1) opens Inc or Azm
                             ' according to the strike flags, and later rows open only DeltaMD.
                             ' Without one, DeltaMD stays locked and only the flagged Inc or Azm
