@@ -306,9 +306,9 @@ Partial Public Class Form3D
                     Case "txtNavPreHold"
                         If curAPPrehold <> sender.text Then : blnSomethingIsChanged = True : End If
                     Case "txtNavTangent"
-                        ' UseInputTangent is set again on every numeric exit from the tangent box,
-                        ' and it is cleared when the value is unchanged.
-                        If curAPTangent <> sender.text Then : blnSomethingIsChanged = True : UseInputTangent = True : Else : UseInputTangent = False : End If
+                        ' A changed tangent sets UseInputTangent; an exit with the value unchanged
+                        ' leaves it, so the typed tangent stays in use until the next shot.
+                        If curAPTangent <> sender.text Then : blnSomethingIsChanged = True : UseInputTangent = True : End If
                     Case "txtTarg1UpDown"
                         If curAPTarg1UD <> sender.text Then : blnSomethingIsChanged = True : End If
                     Case "txtTarg1LeftRight"

@@ -399,4 +399,28 @@ Public Class NavToolTests
             Assert.Equal({"W-RT1 Acme", "W-RT1 1"}, saved)
         End Using
     End Sub
+
+    ''' <summary>Job 68: a tangent typed into the active plan, its box then entered and left again unchanged, is the hold that Create shoots.</summary>
+    <Fact>
+    Public Sub ActivePlanKeepsTheTypedTangent()
+        Using j As New RTJobFixture(TypeUsage.NAV)
+            Try
+                Dim f As Form3D = DrillOnThePlan(j)
+                f.txtActivePlanDLS.Text = "6"
+                RTJobFixture.ClickPlaced(f.btnAPCreate)
+                Dim Visit = Sub(Text As String)
+                                For Each m In {"OnGotFocus", "OnLostFocus"}
+                                    GetType(Control).GetMethod(m, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(f.txtNavTangent, {EventArgs.Empty})
+                                    If m = "OnGotFocus" Then f.txtNavTangent.Text = Text
+                                Next
+                            End Sub
+                Visit("500")
+                Visit("500")
+                RTJobFixture.ClickPlaced(f.btnAPCreate)
+                Assert.Equal("500", f.txtNavTangent.Text)
+            Finally
+                NavLiveTests.Reset()
+            End Try
+        End Using
+    End Sub
 End Class
