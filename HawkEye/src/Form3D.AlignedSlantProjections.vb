@@ -249,13 +249,13 @@ Partial Public Class Form3D
 			' Holds the trial just evaluated, not the next candidate set above.
 			KOPMD = trialTieTVD
 			' After 50 passes the DLS limits are set to 19.99 and 17.99 and the search runs again
-			' once; if they already hold those values it gives up, leaving KOPMD at -9999.999999
-			' and the inclination at 30.
+			' once, its result being this one's; if they already hold those values it gives up,
+			' leaving KOPMD at -9999.999999 and the inclination at 30.
 			If a > 50 Then
 				If ClassProjection.AlignDLS1Proj <> 19.99 AndAlso ClassProjection.AlignDLS2Proj <> 17.99 Then
 					ClassProjection.AlignDLS1Proj = 19.99
 					ClassProjection.AlignDLS2Proj = 17.99
-					ProcessAlignedKOP()
+					Return ProcessAlignedKOP()
 				Else
 					bFlagSolutionSuccess = False
 					frmProgress.Hide()
