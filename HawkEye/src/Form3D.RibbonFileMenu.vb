@@ -29,6 +29,9 @@ Partial Public Class Form3D
             MessageBox.Show("The selected file does not exist. Please select another one.", "HawkEye", MessageBoxButtons.OK, MessageBoxIcon.Information)
             OpenedHawkeyeFiles.Remove(CInt(item.Tag))
             rbRecentFiles.DropDownItems.Remove(item)
+            For Each other As ToolStripItem In rbRecentFiles.DropDownItems
+                If CInt(other.Tag) > CInt(item.Tag) Then other.Tag = CInt(other.Tag) - 1
+            Next
             Return
         End If
 

@@ -815,4 +815,16 @@ Public Class ProjectFileTests
         Next
         Assert.Equal(100, CType(read, Surveys.XSurv).XSurvey(1).MD)
     End Sub
+
+    ''' <summary>A recent file gone from disk is dropped from the list when clicked; the newer file above it still opens from the list.</summary>
+    <Fact>
+    Public Sub RecentFileGoneThenNewerOneOpened()
+        Using p As New TestProject, a As New Answers(p)
+            Dim alpha As String = Open(p, "Alpha"), gamma As String = Open(p, "Gamma"), beta As String = Open(p, "Beta")
+            File.Delete(gamma)
+            p.Form.rbRecentFiles.DropDownItems(1).PerformClick()
+            p.Form.rbRecentFiles.DropDownItems(0).PerformClick()
+            Assert.Equal({beta, alpha}, p.Form.rbRecentFiles.DropDownItems.Cast(Of ToolStripItem).Take(2).Select(Function(i) i.Text).ToArray)
+        End Using
+    End Sub
 End Class
