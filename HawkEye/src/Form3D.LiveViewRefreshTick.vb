@@ -240,10 +240,10 @@ Partial Public Class Form3D
                             GeneralModule.CurXSurveys(GeneralModule.indexWorkCurve).Slide3D.Add(-9999.95, New List(Of TrueVision3D.TVMesh))
                         End If
 
-                        ' When exactly one slide tag exists, its mesh is built and stored
-                        ' directly. The checks below only extend an existing list.
+                        ' When exactly one slide tag exists and no mesh yet, its mesh is built and
+                        ' stored directly. The checks below only extend an existing list.
                         Dim indexToCheck As Integer = GeneralModule.CurXSurveys(GeneralModule.indexWorkCurve).SlideTag(-9999.95).Count - 1
-                        If indexToCheck = 0 Then
+                        If indexToCheck = 0 AndAlso GeneralModule.CurXSurveys(GeneralModule.indexWorkCurve).Slide3D(-9999.95).Count = 0 Then
                             Dim itemsSplit As String() = GeneralModule.CurXSurveys(GeneralModule.indexWorkCurve).SlideTag(-9999.95)(indexToCheck).Split("`")
                             GeneralModule.CurXSurveys(GeneralModule.indexWorkCurve).Slide3D(-9999.95).Add(BuildSlideMesh(itemsSplit(1), itemsSplit(2), itemsSplit(3), itemsSplit(4)))
                         End If

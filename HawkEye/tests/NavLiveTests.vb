@@ -151,6 +151,11 @@ Public Class NavLiveTests
                 Dim slides = CurXSurveys(indexWorkCurve).SlideStuff(-9999.95)
                 Assert.Equal({2030.0, 2044.5}, {slides.First.MD, slides.Last.MD})
                 Assert.All(slides, Sub(s) Assert.Equal(90.0, s.TF))
+                Dim tags = CurXSurveys(indexWorkCurve).SlideTag(-9999.95), allTags = tags.ToList
+                tags.RemoveRange(1, tags.Count - 1)                     ' the virtual curve's first slide alone, over three ticks: one mesh
+                For k = 1 To 3 : LT_Viewer.blnUpdateTimeLog = True : Tick(j.Form.Timer12) : Next
+                Assert.Single(CurXSurveys(indexWorkCurve).Slide3D(-9999.95))
+                tags.Clear() : tags.AddRange(allTags) : CurXSurveys(indexWorkCurve).Slide3D(-9999.95).Clear()
 
                 PostSurvey(j, 2050, 11.5, 51)
                 Tick(j, True)
