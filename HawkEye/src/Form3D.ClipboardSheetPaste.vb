@@ -370,6 +370,7 @@ Partial Public Class Form3D
                         ' The new target is appended last in the 1-based collection, so Count is
                         ' its index.
                         IndTarget = XTARGETS.Count
+                        HardLineID += XTARGETS(IndTarget).TargetInfo.TARG_ID & "|"
                         With XTARGETS(IndTarget)
                             ' Field6 is 0 when TargetDataArr(2) is true and -1 otherwise.
                             .TargetInfo.Field6 = IIf(CBool(TargetDataArr(2)), 0, -1)
@@ -416,6 +417,7 @@ Partial Public Class Form3D
 
                         CreateNewTargetForProposal(BigArr(i, 5), "LEASE LINE", DiaryInfo, -1, -1, -1, -1, -1, -1, 0, 0, -0.99999, -0.99999, 0, 0, 0, "softblue.bmp", 0, 0, 0, 0, 0, 0, -1, TargetDataArr(8), "", 0, 0, " ", False, 0, 0, 0, 0)
                         IndTarget = XTARGETS.Count
+                        If BigArr(i, 0) = "[HARDLINES]" Then HardLineID += XTARGETS(IndTarget).TargetInfo.TARG_ID & "|" Else LeaseLineID += XTARGETS(IndTarget).TargetInfo.TARG_ID & "|"
                         With XTARGETS(IndTarget)
                             .TargetInfo.Field6 = IIf(CBool(TargetDataArr(2)), 0, -1)
                         End With
