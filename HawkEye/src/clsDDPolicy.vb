@@ -137,13 +137,13 @@ Public Class clsDDPolicy
     Public Function GetCurrentDecision(MD As Single) As String
         Select Case CurrentPhase
             Case 2
-                GetCurrentDecision(CSng(CurrentPhase))
+                Return CheckonStatus()
             Case 3
-                GetCurrentDecision(CSng(CurrentPhase))
+                Return CheckonStatus()
             Case 1
-                GetCurrentDecision(CSng(CurrentPhase))
+                Return CheckonStatus()
             Case 0
-                GetCurrentDecision(CSng(CurrentPhase))
+                Return CheckonStatus()
         End Select
     End Function
 

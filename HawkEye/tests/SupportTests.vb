@@ -144,7 +144,7 @@ Public Class SupportTests
         currentMD = 990
         Assert.Null(p.CheckonStatus())
         currentMD = 1000
-        Assert.Equal("Per Policy - Lower Constraint for Low Limit|Azimuth for correction exceeded.  Begin slide now for 15 MD", p.CheckonStatus())
+        Assert.Equal("Per Policy - Lower Constraint for Low Limit|Azimuth for correction exceeded.  Begin slide now for 15 MD", p.GetCurrentDecision(1000))
         Assert.Equal("1", p.Status)
         currentMD = 1015
         Assert.Equal("Slide has been executed", p.CheckonStatus())
