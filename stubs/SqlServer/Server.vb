@@ -28,7 +28,7 @@ Public Class Server
     End Class
 
     Shared Sub New()
-        For Each t As Type In {GetType(GetDateFunction), GetType(NewIdFunction), GetType(ToDateTimeFunction), GetType(DbNameFunction), GetType(PathCollation), GetType(TextCollation)}
+        For Each t As Type In {GetType(GetDateFunction), GetType(GetUtcDateFunction), GetType(NewIdFunction), GetType(ToDateTimeFunction), GetType(DbNameFunction), GetType(PathCollation), GetType(TextCollation)}
             SqliteFunction.RegisterFunction(t)
         Next
     End Sub

@@ -374,6 +374,14 @@ Public Class GetDateFunction
     End Function
 End Class
 
+<SqliteFunction(Name:="GETUTCDATE", Arguments:=0, FuncType:=FunctionType.Scalar)>
+Public Class GetUtcDateFunction
+    Inherits SqliteFunction
+    Public Overrides Function Invoke(ByVal args() As Object) As Object
+        Return Date.UtcNow.ToString(Session.DateFormat, CultureInfo.InvariantCulture)
+    End Function
+End Class
+
 <SqliteFunction(Name:="NEWID", Arguments:=0, FuncType:=FunctionType.Scalar)>
 Public Class NewIdFunction
     Inherits SqliteFunction
