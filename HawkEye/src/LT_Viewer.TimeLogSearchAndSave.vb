@@ -513,9 +513,9 @@ Partial Module LT_Viewer
 
                         If DoWDebug Then GetInterval("maxlogdata = " & validRows & vbTab & "count = " & count & vbTab & strTime & vbTab & endTime, calendarTime, str)
 
-                        ' Only pages of at least 10 rows are appended to arrResult, and a smaller
-                        ' page ends the day's paging below.
-                        If validRows >= 10 Then
+                        ' Every page's rows are appended to arrResult; a page of fewer than 10 rows
+                        ' ends the day's paging below.
+                        If validRows > 0 Then
                             Dim obj As Object
                             For rowIndex As Integer = 0 To validRows - 1
                                 index = index + 1
