@@ -7,8 +7,9 @@ Partial Module LT_Viewer
     ''' </summary>
     Public Sub UpdateTimeLog()
         ' This runs before the blnUpdateTimeLog check, so the proposed depth is kept current even
-        ' when the log update is off. With no proposal curve it defaults to 10000.
-        If indexProposalCurve = -1 Then frm3D.RHD.ProposedDepth = 10000 Else frm3D.RHD.ProposedDepth = CurXSurveys(indexProposalCurve).XSurvey.Last.MD
+        ' when the log update is off. With no proposal curve, or one without stations yet, it
+        ' defaults to 10000.
+        If indexProposalCurve = -1 OrElse CurXSurveys(indexProposalCurve).XSurvey.Count = 0 Then frm3D.RHD.ProposedDepth = 10000 Else frm3D.RHD.ProposedDepth = CurXSurveys(indexProposalCurve).XSurvey.Last.MD
         ' This exit sits before the Try, so when updates are switched off the Finally block does
         ' not run and proximity is not recomputed. Exits further down are inside the Try, so
         ' proximity is still refreshed for them.
