@@ -205,13 +205,15 @@ Partial Module LT_Viewer
 #End Region
 #Region "Initialize timeLogData as type of structure datapoint to read data" '08272014
     ''' <summary>
-    ''' Every public field of TimeLogData is set to the same InitValue.
+    ''' Every public field of the time log's TimeLogData (TS) is set to the same InitValue.
     ''' </summary>
     Public Sub InitializeTimeLogData(ByVal InitValue As Integer)
         Dim customers As Type = GetType(TimeLogData)
+        Dim Data As ValueType = TS
         For Each field As System.Reflection.FieldInfo In customers.GetFields()
-            field.SetValue(field, InitValue)
+            field.SetValue(Data, InitValue)
         Next
+        TS = Data
     End Sub
 #End Region
 #Region "Check Security for Field" '09162014
