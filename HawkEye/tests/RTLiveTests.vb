@@ -101,8 +101,8 @@ Public Class RTLiveTests
     ''' <summary>
     ''' Job 55 after a pause in the rows: a job loaded while its log had no rows, then loaded again 10 minutes after its
     ''' last row, and again 7 minutes after the next one (each past the live window), shows that last row at the load,
-    ''' and the start's time-log thread then adds it to the day's log that the log viewer reads (ten rows at each time, as
-    ''' the day's log takes pages of ten rows or more).
+    ''' and the start's time-log thread then adds it to the day's log that the log viewer reads, though the day's last
+    ''' page holds fewer than ten rows.
     ''' </summary>
     <Fact>
     Public Sub ReloadAfterAPauseShowsTheLastRow()
@@ -110,7 +110,7 @@ Public Class RTLiveTests
             Feed(j, True)
             LoadJob(j)
             For Each r In {"-600,2151,2151,21,90", "-420,2152,2152,21,90"}
-                Feed(j, False, Enumerable.Repeat(r, 10).ToArray)
+                Feed(j, False, r)
                 j.Restart()
                 j.SignIn("dd1", "secret")
                 Assert.True(j.Load())
@@ -422,6 +422,36 @@ Public Class RTLiveTests
                 LT_Viewer.HaveRTChanges = False
             End Try
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Job 56 with a proposal curve that has no stations yet: the form's tick still shows the newest row's hole depth.
+    ''' </summary>
+    <Fact>
+    Public Sub LiveLoopGoesOnWithAProposalWithoutStations()
+        Using j As New RTJobFixture
+            LoadJob(j)
+            Feed(j, False, "-10,2151,2151,21,90")
+            CurXSurveys.Add(New XSurv, "99") : indexProposalCurve = "99"
+            Try
+                ThreadTick()
+                Tick(j)
+                Assert.Equal("2151.00", j.Form.txtHoleDepth2.Text)
+            Finally
+                indexProposalCurve = "-1"
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>InitializeTimeLogData sets every channel index of the time log (TS) to the value it is given.</summary>
+    <Fact>
+    Public Sub InitializeTimeLogDataSetsEveryChannelOfTheTimeLog()
+        Try
+            LT_Viewer.InitializeTimeLogData(-1)
+            Assert.All(GetType(LT_Viewer.TimeLogData).GetFields(), Sub(f) Assert.Equal(-1, f.GetValue(LT_Viewer.TS)))
+        Finally
+            LT_Viewer.TS = New LT_Viewer.TimeLogData : LT_Viewer.TimeLogData.indDateTime = 0
+        End Try
     End Sub
 
 End Class
