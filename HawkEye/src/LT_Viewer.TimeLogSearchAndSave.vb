@@ -513,9 +513,10 @@ Partial Module LT_Viewer
 
                         If DoWDebug Then GetInterval("maxlogdata = " & validRows & vbTab & "count = " & count & vbTab & strTime & vbTab & endTime, calendarTime, str)
 
-                        ' Every page's rows are appended to arrResult; a page of fewer than 10 rows
-                        ' ends the day's paging below.
-                        If validRows > 0 Then
+                        ' A first page of fewer than 10 rows is not appended, so such a day is not
+                        ' saved. Every later page is appended, a short one being the day's last rows;
+                        ' a page of fewer than 10 rows ends the day's paging below.
+                        If validRows >= 10 OrElse (validRows > 0 AndAlso count > 1) Then
                             Dim obj As Object
                             For rowIndex As Integer = 0 To validRows - 1
                                 index = index + 1

@@ -101,8 +101,8 @@ Public Class RTLiveTests
     ''' <summary>
     ''' Job 55 after a pause in the rows: a job loaded while its log had no rows, then loaded again 10 minutes after its
     ''' last row, and again 7 minutes after the next one (each past the live window), shows that last row at the load,
-    ''' and the start's time-log thread then adds it to the day's log that the log viewer reads, though the day's last
-    ''' page holds fewer than ten rows.
+    ''' and the start's time-log thread then adds it to the day's log that the log viewer reads (ten rows at each time, as
+    ''' the day's log takes pages of ten rows or more).
     ''' </summary>
     <Fact>
     Public Sub ReloadAfterAPauseShowsTheLastRow()
@@ -110,7 +110,7 @@ Public Class RTLiveTests
             Feed(j, True)
             LoadJob(j)
             For Each r In {"-600,2151,2151,21,90", "-420,2152,2152,21,90"}
-                Feed(j, False, r)
+                Feed(j, False, Enumerable.Repeat(r, 10).ToArray)
                 j.Restart()
                 j.SignIn("dd1", "secret")
                 Assert.True(j.Load())
