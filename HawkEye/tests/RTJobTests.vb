@@ -378,4 +378,23 @@ Public Class RTJobTests
             Assert.Equal(12, LT_Viewer.GetTimeLogFromFile(first.ToUniversalTime.Date, "L-TIME").log(0).logData.Count)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Tree Paste in HawkEye RT: a lease line sheet pasted on the job's field becomes a target of the job's file, and its change
+    ''' reaches the job's server once the paste is done (a ChangesLog row of code 0 for its target under "targets").
+    ''' </summary>
+    <Fact>
+    Public Sub PastedLeaseLineReachesTheServer()
+        Using j As New RTJobFixture
+            j.SignIn("dd1", "secret")
+            Assert.True(j.Load())
+            Windows.Forms.Clipboard.SetText(String.Join(vbCrLf, "[LEASELINES]" & vbTab & "[Leases]", "Name" & vbTab & "Lease A", "Close" & vbTab & "True",
+                                                        "Inner" & vbTab & "False", "Offset" & vbTab & "0", "Flag" & vbTab & "0", "Sheet" & vbTab & "Leases", "Single" & vbTab & "True"))
+            j.Answer = "Yes"
+            j.Form.mnuTreePaste.PerformClick()
+            Dim lease As XTarget = j.Form.XTARGETS(j.Form.XTARGETS.Count)
+            Assert.Equal("Lease A", lease.TargetInfo.NAME)
+            Assert.Single(Rows(RTConnect, "SELECT ID FROM ChangesLog WHERE TableChange = 'targets' AND CodeChange = 0 AND ObjectID = '" & lease.TargetInfo.TARG_ID & "'"))   ' the paste's own, beside the new target's (1)
+        End Using
+    End Sub
 End Class
