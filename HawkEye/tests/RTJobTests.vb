@@ -394,7 +394,7 @@ Public Class RTJobTests
             j.Form.mnuTreePaste.PerformClick()
             Dim lease As XTarget = j.Form.XTARGETS(j.Form.XTARGETS.Count)
             Assert.Equal("Lease A", lease.TargetInfo.NAME)
-            Assert.Single(Rows(RTConnect, "SELECT ID FROM ChangesLog WHERE TableChange = 'targets' AND CodeChange = 0 AND ObjectID = '" & lease.TargetInfo.TARG_ID & "'"))   ' the paste's own, beside the new target's (1)
+            Assert.Single(Rows(RTConnect, "SELECT ObjectID FROM ChangesLog WHERE TableChange = 'targets' AND CodeChange = 0"), CStr(lease.TargetInfo.TARG_ID))   ' the paste's own, beside the new target's (1)
         End Using
     End Sub
 End Class

@@ -105,7 +105,7 @@ Public Class SupportTests
     End Sub
 
     ''' <summary>The row with every column but the key set to zero, empty or False.</summary>
-    Private Shared Function Blank(ByVal Row As Object) As Object
+    Friend Shared Function Blank(ByVal Row As Object) As Object
         For Each c As Object In Row.Table.Columns
             If Not c.AutoIncrement Then Row(c) = If(c.DataType Is GetType(String), "", If(c.DataType Is GetType(Boolean), CObj(False), Convert.ChangeType(0, c.DataType)))
         Next
