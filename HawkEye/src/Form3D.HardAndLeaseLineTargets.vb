@@ -193,7 +193,7 @@ Partial Public Class Form3D
             ' When IsCurrentTarget is set, nothing is created here and the existing target found
             ' by TargetID is reused.
             If Not IsCurrentTarget Then
-                If (CreateNewTargetForProposal(arrSpecialHardLine(0), strShape, strKey, -1, -1, -1, intTranslucency, -1, -1, 0, 0, -0.99999, -0.99999, 0, 0, 0, strTexture, 0, 0, 0, 0, 0, 0, -1, intColor, "", 0, 0, ObjectUid, IsCurrentTarget, TargetID, IsInner, 0, 0)) = 0 Then Return 0
+                If CreateNewTargetForProposal(arrSpecialHardLine(0), strShape, strKey, -1, -1, -1, intTranslucency, -1, -1, 0, 0, -0.99999, -0.99999, 0, 0, 0, strTexture, 0, 0, 0, 0, 0, 0, -1, intColor, "", 0, 0, ObjectUid, IsCurrentTarget, TargetID, IsInner, 0, 0) = 0 Then Return 0
             End If
         End If
 
