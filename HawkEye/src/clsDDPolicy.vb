@@ -241,12 +241,9 @@ Public Class clsDDPolicy
                     Status = 1
 
                     ' CurrentPhase is a String. The values 0 to 3 follow Phase order: Vertical,
-                    ' Tangent, Curve, Lateral.
+                    ' Tangent, Curve, Lateral. Each phase reads the correction policy.
                     Select Case CurrentPhase
-                        Case 2
-                        Case 3
-                        Case 1
-                        Case 0
+                        Case 2, 3, 1, 0
                             Select Case CurrentCorrectionPolicy
                                 Case CorrectionPolicy.None
                                     CheckonStatus = "Per Policy - Drilling to KOP without DD correction..."

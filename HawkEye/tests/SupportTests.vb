@@ -134,7 +134,7 @@ Public Class SupportTests
         Assert.Equal({"Top sand"}, TypeCommands(frm, "", "TARGETPLANE"))
     End Sub
 
-    ''' <summary>A vertical-phase policy with an azimuth limit exceeded and a 15 ft slide: advised at the start depth, finished at the end depth.</summary>
+    ''' <summary>A vertical-phase policy with an azimuth limit exceeded and a 15 ft slide: advised at the start depth, finished at the end depth; a lateral-phase policy is advised the same way.</summary>
     <Fact>
     Public Sub DDPolicyAdvisesSlideThenFinishes()
         Dim p As New clsDDPolicy With {.Status = "0", .CurrentPhase = "0", .StartMD = 1000, .EndMD = 1015, .CurrentCorrectionPolicy = clsDDPolicy.CorrectionPolicy.Immediate}
@@ -149,6 +149,8 @@ Public Class SupportTests
         currentMD = 1015
         Assert.Equal("Slide has been executed", p.CheckonStatus())
         Assert.Equal("2", p.Status)
+        p.Status = 0 : p.CurrentPhase = "3"
+        Assert.Equal("Per Policy - Lower Constraint for Low Limit|Azimuth for correction exceeded.  Begin slide now for 15 MD", p.CheckonStatus())
     End Sub
 
     ''' <summary>Each limit is counted in its own slot; with none exceeded the policy rotates; a slide under the minimum or a None policy goes back to Pending; one over the maximum is cut to it.</summary>
