@@ -235,9 +235,9 @@ Public Class clsDDPolicy
         Select Case Status
             Case 0
                 If currentMD >= _StartMD Then
-                    ' The status moves to Executing before the policy is read. The None and
-                    ' "OKmin" branches put it back to Pending, so the next call checks the start
-                    ' depth again.
+                    ' The status moves to Executing before the policy is read. The None, rotate
+                    ' and "OKmin" branches put it back to Pending, so the next call checks the
+                    ' start depth again.
                     Status = 1
 
                     ' CurrentPhase is a String. The values 0 to 3 follow Phase order: Vertical,
@@ -251,6 +251,7 @@ Public Class clsDDPolicy
                                 Case CorrectionPolicy.Constrained_to_Connection
                                     If GetConstraints() = "" Then
                                         CheckonStatus = "Per Policy - Rotate to next connection Pt"
+                                        Status = 0
                                     Else
                                         Select Case SetSlideLimit()
                                             Case "OK"
@@ -281,6 +282,7 @@ Public Class clsDDPolicy
                                 Case CorrectionPolicy.Constrained_Until_Immediate
                                     If GetConstraints() = "" Then
                                         CheckonStatus = "Per Policy - Rotate to next connection Pt"
+                                        Status = 0
                                     Else
                                         Select Case SetSlideLimit()
                                             Case "OK"
@@ -299,6 +301,7 @@ Public Class clsDDPolicy
                                 Case CorrectionPolicy.Immediate
                                     If GetConstraints() = "" Then
                                         CheckonStatus = "Per Policy - Rotate to next connection Pt"
+                                        Status = 0
                                     Else
                                         Select Case SetSlideLimit()
                                             Case "OK"

@@ -153,7 +153,7 @@ Public Class SupportTests
         Assert.Equal("Per Policy - Lower Constraint for Low Limit|Azimuth for correction exceeded.  Begin slide now for 15 MD", p.CheckonStatus())
     End Sub
 
-    ''' <summary>Each limit is counted in its own slot; with none exceeded the policy rotates; a slide under the minimum or a None policy goes back to Pending; one over the maximum is cut to it.</summary>
+    ''' <summary>Each limit is counted in its own slot; with none exceeded the policy rotates and stays Pending; a slide under the minimum or a None policy goes back to Pending; one over the maximum is cut to it.</summary>
     <Fact>
     Public Sub DDPolicyRules()
         currentMD = 1000
@@ -161,7 +161,8 @@ Public Class SupportTests
         p.CurrentConstraints.Add(New clsDD_Constraint With {.DDConstraint = 0, .LowValue = 10, .HighValue = 20})
         p.Values.CUrrentInclination = 5
         Assert.Equal("Per Policy - Rotate to next connection Pt", p.CheckonStatus())
-        p.Status = 0 : p.Values.CUrrentInclination = 12 : p.Values.CurrentSlideDistance = 5
+        Assert.Equal("0", p.Status)
+        p.Values.CUrrentInclination = 12 : p.Values.CurrentSlideDistance = 5
         Assert.Contains("is less than 6", p.CheckonStatus())
         Assert.Equal("0", p.Status)
         p.Values.CurrentSlideDistance = 30
