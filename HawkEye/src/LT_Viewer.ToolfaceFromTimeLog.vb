@@ -516,7 +516,6 @@ Partial Module LT_Viewer
             Exit Sub
         End If
 
-        ' pdtID is only validated here. The queries below match ID against curJob.pdtID.
         If pdtID = "" OrElse wbUID = "" OrElse LogUID = "" Then
             MessageBox.Show("Please check pdtID, wbUID and LogUID.")
             Exit Sub
@@ -544,7 +543,7 @@ Partial Module LT_Viewer
                 Dim strSQL As String = "UPDATE tblLogDetail SET strXML = '" & strXML & "', endStr = @endStr WHERE ID = @ID AND wbUID = @wbUID AND LogUID = @LogUID AND startStr = @startStr "
                 Dim cmd As New SqlCommand(strSQL, con)
                 cmd.Parameters.AddWithValue("@endStr", If(HasFullData, ""))
-                cmd.Parameters.AddWithValue("@ID", If(curJob.pdtID, ""))
+                cmd.Parameters.AddWithValue("@ID", If(pdtID, ""))
                 cmd.Parameters.AddWithValue("@wbUID", If(wbUID, ""))
                 cmd.Parameters.AddWithValue("@LogUID", If(LogUID, ""))
                 cmd.Parameters.AddWithValue("@startStr", If(startStr, ""))
@@ -557,7 +556,7 @@ Partial Module LT_Viewer
                 & "AND LogUID = @LogUID AND startStr = @startStr "
                 Using cmd2 As New SqlCommand(strSQL2, con)
                     cmd2.Parameters.Add(New SqlParameter("@ArrByte", byteArr))
-                    cmd2.Parameters.AddWithValue("@ID", If(curJob.pdtID, ""))
+                    cmd2.Parameters.AddWithValue("@ID", If(pdtID, ""))
                     cmd2.Parameters.AddWithValue("@wbUID", If(wbUID, ""))
                     cmd2.Parameters.AddWithValue("@LogUID", If(LogUID, ""))
                     cmd2.Parameters.AddWithValue("@startStr", If(startStr, ""))

@@ -454,4 +454,20 @@ Public Class RTLiveTests
         End Try
     End Sub
 
+    ''' <summary>A day's log file is stored in the tblLogDetail row of the job it is given, not of the job loaded.</summary>
+    <Fact>
+    Public Sub LogFileIsStoredForTheJobItIsGiven()
+        Using j As New RTJobFixture
+            LoadJob(j)
+            Dim file As String = Path.Combine(j.Folder, "day.xml")
+            IO.File.WriteAllText(file, "<logs/>")
+            Using con As New SqlConnection(RTConnect), cmd As New SqlCommand("INSERT INTO tblLogDetail (ID, wbUID, LogUID, startStr) VALUES ('OTHER', 'B-RT1', 'L-TIME', '2024-05-01')", con)
+                con.Open() : cmd.ExecuteNonQuery()
+                LT_Viewer.UpdateTblLogDetailFromLocalFile("OTHER", "B-RT1", "L-TIME", "2024-05-01", "True", file)
+                cmd.CommandText = "SELECT endStr FROM tblLogDetail WHERE ID = 'OTHER'"
+                Assert.Equal("True", cmd.ExecuteScalar)
+            End Using
+        End Using
+    End Sub
+
 End Class
