@@ -248,7 +248,7 @@ Partial Module LT_Viewer
         Dim i As Integer
         Dim logDate As DateTime
 
-        If log4 Is Nothing Then
+        If log4 Is Nothing OrElse log4.log Is Nothing OrElse log4.log.Count = 0 OrElse log4.log(0).logData Is Nothing Then
             ' With no data, move to the next file, but never past maxIndexFile.
             If TimeLogIndexFile < maxIndexFile Then
                 TimeLogIndexFile += 1
@@ -316,7 +316,7 @@ Partial Module LT_Viewer
 
         TimeLogIndexFile = maxIndexFile
         Dim log4 As obj_logs = GetDataFromServer(curJob.welluid, curJob.wbuid, curJob.timeloguid, strTime, "GetLog_StartTime", "")
-        If Not log4 Is Nothing Then
+        If Not log4 Is Nothing AndAlso Not log4.log Is Nothing AndAlso log4.log.Count > 0 AndAlso Not log4.log(0).logData Is Nothing AndAlso log4.log(0).logData.Count > 0 Then
             Dim arr4() As String = log4.log(0).logData(log4.log(0).logData.Count - 1).Split(",")
             maxTimeLog = Convert.ToDateTime(arr4(0), MyCultureInfo)
         End If

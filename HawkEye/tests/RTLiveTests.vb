@@ -470,4 +470,17 @@ Public Class RTLiveTests
         End Using
     End Sub
 
+    ''' <summary>The search of the time log for the row at the current time, when the store holds no row from then on, finds none.</summary>
+    <Fact>
+    Public Sub TimeLogSearchWithoutRowsFindsNone()
+        Dim saved As Date = LT_Viewer.currentTime
+        Using j As New RTJobFixture
+            LoadJob(j)
+            LT_Viewer.currentTime = Now
+            LT_Viewer.SearchTimeLog()
+            Assert.Equal(-1, LT_Viewer.FoundIndTimeLog)
+        End Using
+        LT_Viewer.currentTime = saved
+    End Sub
+
 End Class
