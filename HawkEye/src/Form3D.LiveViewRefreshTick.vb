@@ -262,10 +262,12 @@ Partial Public Class Form3D
                                 Dim tag() As String = GeneralModule.CurXSurveys(GeneralModule.indexWorkCurve).Slide3D(-9999.95)(index2Check).Tag.Split("|")
                                 If itemsSplit(1) < GeneralModule.MaxDepthOfVC Then 'this statement wil check the depth of the current slide < Max Depth of Virtual Curve
                                     ' Same start within 0.01 means the same slide. It is rebuilt
-                                    ' only if it grew by more than 0.01.
+                                    ' only if it grew by more than 0.01, and the new mesh takes
+                                    ' the old one's place.
                                     If Math.Abs(itemsSplit(1) - tag(1)) < 0.01 Then
                                         If itemsSplit(2) - tag(2) > 0.01 Then
-                                            BuildSlideMesh(itemsSplit(1), itemsSplit(2), itemsSplit(3), itemsSplit(4))
+                                            TrueVision3D_Stuffs.TVGlobalsForForm3D.DestroyMesh(GeneralModule.CurXSurveys(GeneralModule.indexWorkCurve).Slide3D(-9999.95)(index2Check))
+                                            GeneralModule.CurXSurveys(GeneralModule.indexWorkCurve).Slide3D(-9999.95)(index2Check) = BuildSlideMesh(itemsSplit(1), itemsSplit(2), itemsSplit(3), itemsSplit(4))
                                         End If
                                     Else
                                         ' A new mesh is appended only when the start is more than

@@ -155,6 +155,9 @@ Public Class NavLiveTests
                 tags.RemoveRange(1, tags.Count - 1)                     ' the virtual curve's first slide alone, over three ticks: one mesh
                 For k = 1 To 3 : LT_Viewer.blnUpdateTimeLog = True : Tick(j.Form.Timer12) : Next
                 Assert.Single(CurXSurveys(indexWorkCurve).Slide3D(-9999.95))
+                Dim grown = tags(0).Split("`"c) : grown(2) = Format(CDbl(grown(2)) + 1, "0.00") : tags(0) = String.Join("`", grown)
+                LT_Viewer.blnUpdateTimeLog = True : Tick(j.Form.Timer12)  ' the slide grown: its mesh replaces the stored one
+                Assert.Equal(grown(2), CurXSurveys(indexWorkCurve).Slide3D(-9999.95).Single.Tag.Split("|"c)(2))
                 tags.Clear() : tags.AddRange(allTags) : CurXSurveys(indexWorkCurve).Slide3D(-9999.95).Clear()
 
                 PostSurvey(j, 2050, 11.5, 51)
