@@ -230,9 +230,9 @@ Partial Public Class Form3D
                             LogException(ex, "", "")
                         End Try
                     End If
-                    ' Both dictionaries get the -9999.95 entry before they are indexed below, so
-                    ' missing keys cannot throw.
-                    If Not CollectingSlideData AndAlso AlreadyRunProcessSlideMesh Then
+                    ' Runs only with a work curve. Both dictionaries get the -9999.95 entry
+                    ' before they are indexed below, so missing keys cannot throw.
+                    If Not CollectingSlideData AndAlso AlreadyRunProcessSlideMesh AndAlso GeneralModule.indexWorkCurve <> -1 AndAlso GeneralModule.CurXSurveys.IsContain(GeneralModule.indexWorkCurve) Then
                         If Not GeneralModule.CurXSurveys(GeneralModule.indexWorkCurve).SlideTag.ContainsKey(-9999.95) Then
                             GeneralModule.CurXSurveys(GeneralModule.indexWorkCurve).SlideTag.Add(-9999.95, New List(Of String))
                         End If

@@ -158,6 +158,10 @@ Public Class NavLiveTests
                 Dim grown = tags(0).Split("`"c) : grown(2) = Format(CDbl(grown(2)) + 1, "0.00") : tags(0) = String.Join("`", grown)
                 LT_Viewer.blnUpdateTimeLog = True : Tick(j.Form.Timer12)  ' the slide grown: its mesh replaces the stored one
                 Assert.Equal(grown(2), CurXSurveys(indexWorkCurve).Slide3D(-9999.95).Single.Tag.Split("|"c)(2))
+                Dim work = indexWorkCurve : indexWorkCurve = "-1"        ' no work curve: the tick still goes on to release a finished thread
+                j.Form.ThreadRTSlide = New Threading.Thread(Sub() Return) : j.Form.ThreadRTSlide.Start() : j.Form.ThreadRTSlide.Join()
+                LT_Viewer.blnUpdateTimeLog = True : Tick(j.Form.Timer12) : indexWorkCurve = work
+                Assert.Null(j.Form.ThreadRTSlide)
                 tags.Clear() : tags.AddRange(allTags) : CurXSurveys(indexWorkCurve).Slide3D(-9999.95).Clear()
 
                 PostSurvey(j, 2050, 11.5, 51)
