@@ -292,9 +292,9 @@ Partial Public Class Form3D
             selected = gridMY.SelectedRows(0)
             selectedIdx = gridMY.DataRows.IndexOf(gridMY.SelectedRows(0))
 
-            ' The grid position is used as the DataTable row index. This holds only while the grid
-            ' shows the table's rows in the same order, unsorted and unfiltered.
-            RTDataSet.NavSurveysAnalysis.Rows(selectedIdx).Delete()
+            ' The grid is bound through NavSurveysAnalysisBindingSource, so grid data row N is the
+            ' binding source's row N, in the grid's sort.
+            CType(NavSurveysAnalysisBindingSource(selectedIdx), DataRowView).Row.Delete()
             ' The deletion is written to the database immediately, not on a later save.
             NavSurveysAnalysisTableAdapter.Update(RTDataSet.NavSurveysAnalysis)
             gridMY.Invalidate()

@@ -423,4 +423,18 @@ Public Class NavToolTests
             End Try
         End Using
     End Sub
+
+    ''' <summary>Job 67: the motor-yield grid sorted by its end survey, Delete on the row selected deletes that analysis row.</summary>
+    <Fact>
+    Public Sub SortedMotorYieldGridDeletesTheSelectedRow()
+        Using f As New Form3D
+            Dim t As DataTable = f.RTDataSet.Tables("NavSurveysAnalysis")
+            t.Rows.Add("a", "1", 2000, 2050) : t.Rows.Add("a", "1", 2050, 2100)
+            Dim v = f.gridMY.Controls.OfType(Of DataGridView).First
+            v.Sort(v.Columns("EndSurvey"), System.ComponentModel.ListSortDirection.Descending)
+            v.ClearSelection() : v.Rows(0).Selected = True
+            RTJobFixture.Click(f.btnDeleteRow)
+            Assert.Equal(2050.0, CDbl(t.Rows.Cast(Of DataRow).Single()("EndSurvey")))
+        End Using
+    End Sub
 End Class
