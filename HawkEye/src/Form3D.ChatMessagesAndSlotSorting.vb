@@ -178,8 +178,8 @@ Partial Public Class Form3D
 
     Private Sub txtCurveVSDir_LostFocus(sender As Object, e As EventArgs)
         With txtCurveVSDir
-            ' The text must be numeric, because the implicit conversion to Double throws
-            ' otherwise.
+            ' Text that is not a number is left as typed.
+            If Not IsNumeric(.Text) Then Exit Sub
             Dim Azm As Double = .Text
             NormalizeAzm(Azm)
             .Text = Azm
