@@ -237,9 +237,9 @@ Partial Public Class Form3D
                                 'QUATTRO ELEVATION IN FEET
                                 'CONVERSION TO HAE COMPENSATION TO ME SLOT GROUND ELEV
                                 If CompassSlots(7, TempSlot) = -1 Then
-                                    .Item("ELEVATION") = rowQw.datum_elevation * outCompassConv * convCompassLength
+                                    .Item("ELEVATION") = If(Convert.IsDBNull(rowQw.datum_elevation), 0, rowQw.datum_elevation) * outCompassConv * convCompassLength
                                 Else
-                                    .Item("ELEVATION") = (CDbl(rowQw.datum_elevation) * outCompassConv * convCompassLength) - CompassSlots(8, TempSlot)
+                                    .Item("ELEVATION") = (CDbl(If(Convert.IsDBNull(rowQw.datum_elevation), 0, rowQw.datum_elevation)) * outCompassConv * convCompassLength) - CompassSlots(8, TempSlot)
                                 End If
                                 ' Kept per slot so that it is written to the Slots table at the
                                 ' end.

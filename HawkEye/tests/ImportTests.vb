@@ -245,6 +245,10 @@ Public Class ImportTests
             ' Imported again on W2, which no target is linked to, the site's target is kept.
             ImportTransferFile(p, Ref:=1)
             Assert.Contains(Rows("TARGETS"), Function(r) CStr(r("NAME")) = "Frio Top")
+            ' A datum without its elevation gives its curve elevation 0, and the import goes on past it.
+            ImportTransferFile(p, TransferFile.Replace("datum_id=""DW2"" datum_elevation=""25""", "datum_id=""DW2"""))
+            Assert.Equal({"Wellbore W1 - Plan 1|25", "Wellbore W2 - Plan 1|0"}, curves.Select(Function(c) Rows("survinfo").Single(Function(r) r("Well_ID").Equals(c("Well_ID")))).
+                         Select(Function(r) r("Wellpath_NAME") & "|" & Math.Round(CDbl(r("ELEVATION")), 1)).OrderBy(Function(s) s))
         End Using
     End Sub
 
