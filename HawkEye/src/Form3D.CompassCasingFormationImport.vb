@@ -240,9 +240,8 @@ Partial Public Class Form3D
 
                 Dim TopOfHoleDepth As Double
                 For i = 0 To countField
-                    ' Nothing compares as an empty string here, so an empty slot passes this test.
-                    ' In this branch, only the formation rows are guarded against a Nothing name.
-                    If CompassSurvinfo(0, i) <> "~$" Then
+                    ' An empty slot is skipped, as in the casing import.
+                    If CompassSurvinfo(0, i) IsNot Nothing AndAlso CompassSurvinfo(0, i) <> "~$" Then
                         Dim FormationCount As Integer = -1
                         ' Both the Top chain and the formation position restart for each survey.
                         TopOfHoleDepth = 0
