@@ -70,9 +70,8 @@ Partial Public Class Form3D
 
             GC.Collect()
 
-            ' There is room for 5001 wells; more throws and is logged, leaving the lists partly
-            ' filled.
-            ReDim arrWell(5000)
+            ' There is room for every well of the file.
+            ReDim arrWell(XMLDataset.Tables("CD_WELL").Rows.Count - 1)
             arrWellInfo = New List(Of WellEdmObject)
             arrWellList = New List(Of WellEdmObject)
             Dim indexWell As Integer = -1
@@ -120,13 +119,13 @@ Partial Public Class Form3D
                 oneWell.Distance = surface_distance
                 Dim water_depth As Double = 0
 
-                If contains_water_depth Then
+                If contains_water_depth AndAlso Not IsDBNull(rowWell("water_depth")) Then
                     water_depth = rowWell("water_depth")
                 End If
 
                 arrWellInfo.Add(oneWell)
                 ' The fields are joined with pipes: id, east, north, water depth (0 when that
-                ' column is absent).
+                ' column is absent or empty).
                 arrWell(indexWell) = well_id & "|" & slot_ew & "|" & slot_ns & "|" & water_depth
 
             Next

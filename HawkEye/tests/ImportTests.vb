@@ -396,7 +396,7 @@ Public Class ImportTests
 
     ''' <summary>
     ''' File > Open Compass DB on a transfer file whose formations name lithology classes, W2's scenario with a formation of
-    ''' its own: each well gets its own scenario's formations.
+    ''' its own, and a water depth given for W1 alone: each well gets its own scenario's formations.
     ''' </summary>
     <Fact>
     Public Sub CompassFormationsWithLithologiesGoToTheirOwnWell()
@@ -406,6 +406,7 @@ Public Class ImportTests
             x.Add(E("CD_WELLBORE_FORMATION", "wellbore_formation_id", "F3", "sce_record_id", "SCW2", "formation_name", "Wilcox", "prognosed_tvd", "900", "sequence_no", "1"),
                   E("CD_LITHOLOGY_CLASS", "lithology_id", "L1", "lithology", "Shale", "attachment_journal_id", "J1"))
             For Each f In x.Elements("CD_WELLBORE_FORMATION") : f.Add(New XAttribute("lithology_id", "L1")) : Next
+            x.Element("CD_WELL").Add(New XAttribute("water_depth", "30"))   ' W1's water depth; the file leaves W2's out
             ImportTransferFile(p, x.ToString)
             Dim curves = Rows("survinfo").Where(Function(r) CStr(r("Wellpath_NAME")).EndsWith(" - Plan 1")).ToArray
             Assert.Equal({"Wellbore W1 - Plan 1|Frio,Yegua", "Wellbore W2 - Plan 1|Wilcox"}, curves.Select(Function(c) c("Wellpath_NAME") & "|" &
