@@ -450,9 +450,8 @@ Partial Public Class Form3D
                             Exit Sub
 
                         Case Else
-                            ' Overwrite is False, so File.Copy throws IOException if the
-                            ' destination already exists.
-                            File.Copy(HawkEyeFilePath, strExportFilePath, False)
+                            ' The save dialog has asked before an existing file is replaced.
+                            File.Copy(HawkEyeFilePath, strExportFilePath, True)
                     End Select
                 End If
 
