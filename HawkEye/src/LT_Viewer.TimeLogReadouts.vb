@@ -499,15 +499,15 @@ Partial Module LT_Viewer
                         .txtTorque2.Text = "-"
                     Else
                         If TS.BlockHeight >= 0 Then
-                            Dim HoleDepth As Object = arrTimeLog(TS.HoleDepth)
-                            Dim BitDepth As Object = arrTimeLog(TS.BitDepth)
+                            Dim HoleDepth As Object = If(TS.HoleDepth >= 0, arrTimeLog(TS.HoleDepth), Nothing)
+                            Dim BitDepth As Object = If(TS.BitDepth >= 0, arrTimeLog(TS.BitDepth), Nothing)
                             ' RHD gets the corrected block height, while the text box shows the
                             ' raw reading.
                             .RHD.BlockHeight = .RHD.CalcBheight.GetCorrectedHeight(arrTimeLog(TS.BlockHeight))
 
                             .RHD.picFloorZone.Invalidate()
 
-                            .lblTorqueUnit.Text = arrTimeUnit(TS.BitDepth)
+                            If TS.BitDepth >= 0 Then .lblTorqueUnit.Text = arrTimeUnit(TS.BitDepth)
                             .txtBlockHeight.Text = Format(CDbl(arrTimeLog(TS.BlockHeight)), "0.0")
 
                         Else
