@@ -550,7 +550,7 @@ Partial Module LT_Viewer
                     ' non-negative number. The pressure difference below can replace it.
                     If TS.DiffPressure <> -1 AndAlso TS.DiffPressure <= arrTimeLog.GetUpperBound(0) AndAlso IsNumeric(arrTimeLog(TS.DiffPressure)) AndAlso arrTimeLog(TS.DiffPressure) >= 0 Then
                         .txtDeltaPess2.Text = Format(CSng(arrTimeLog(TS.DiffPressure)), "0.0")
-                        .lblDeltaPressUnit.Text = arrTimeUnit(TS.PipePress)
+                        If TS.PipePress >= 0 Then .lblDeltaPressUnit.Text = arrTimeUnit(TS.PipePress)
                     Else
                         .txtDeltaPess2.Text = "-"
                     End If
