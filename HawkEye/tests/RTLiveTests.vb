@@ -483,4 +483,25 @@ Public Class RTLiveTests
         LT_Viewer.currentTime = saved
     End Sub
 
+    ''' <summary>
+    ''' Job 56 on a time log whose server maps a block height but no hole depth channel, and a differential pressure but no
+    ''' pipe pressure channel: the form's tick still shows the newest row's block height and tool face.
+    ''' </summary>
+    <Fact>
+    Public Sub LiveLoopShowsTheReadoutsWithoutHoleDepthOrPipePressure()
+        Using j As New RTJobFixture
+            j.SignIn("dd1", "secret")
+            Dim infos = Enumerable.Repeat("`", 80).ToArray
+            infos(0) = "`TIME" : infos(2) = "`BDEP" : infos(12) = "`GTF" : infos(15) = "`DEPT" : infos(79) = "`WOB"
+            RTJobFixture.MapChannels("W-RT1", String.Join("|", infos))
+            Assert.True(j.Load())
+            j.Form.ThreadObjWells.Join()
+            LT_Viewer.CountSkip = 0 : LT_Viewer.CountBadResult = 0
+            Feed(j, False, "-10,2151,2150,21,90")
+            ThreadTick()
+            Tick(j)
+            Assert.Equal({"2151.0", "90.0"}, {j.Form.txtBlockHeight.Text, j.Form.txtToolFace2.Text})
+        End Using
+    End Sub
+
 End Class
