@@ -532,9 +532,9 @@ Partial Module LT_Viewer
                                 If Not arr Is Nothing AndAlso arr.GetUpperBound(0) >= 0 Then
                                     If IsDate(arr(LogDepthIndex)) Then
                                         calDate = GetUtcTime(arr(LogDepthIndex))
-                                        ' The next page starts 1 second after the last row's
+                                        ' The next page starts 3 seconds after the last row's
                                         ' index time, so that row is not requested again.
-                                        strTime = Format(calDate.AddSeconds(1), "yyyy-MM-dd""T""HH:mm:ss.FFF""Z""")
+                                        strTime = Format(calDate.AddSeconds(3), "yyyy-MM-dd""T""HH:mm:ss.FFF""Z""")
                                         EndValue = Format(calDate, "yyyy-MM-dd""T""HH:mm:ss")
                                     End If
                                 End If
