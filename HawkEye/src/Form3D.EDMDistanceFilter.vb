@@ -50,9 +50,8 @@ Partial Public Class Form3D
             ' column 17.
             Dim surveyprogramlist = From rowPR In surveyprogramtable
                                     Group rowPR By well_id = rowPR("well_id"), wellbore_id = rowPR("wellbore_id"), def_survey_header_id = rowPR("def_survey_header_id") Into Max = Max(CDbl(rowPR("sequence_no")))
-            ' This holds at most 5001 headers. A larger count throws, and the exception ends in
-            ' the outer Catch.
-            Dim DefSurveyHeaderList(20, 5000) As String
+            ' There is room for every header of the survey program.
+            Dim DefSurveyHeaderList(20, surveyprogramlist.Count - 1) As String
             Dim indexweCounter As Integer = -1
             Dim strWewb As String = ""
             For Each rowPR In surveyprogramlist
@@ -82,15 +81,15 @@ Partial Public Class Form3D
             Dim definitivesurveytable As DataTable = XMLDataset.Tables("CD_DEFINITIVE_SURVEY_STATION")
             Dim indexCounter As Integer = -1
             Dim countercheck As Integer = -1
-            ' Arrays are sized to 5001 entries and are trimmed to indexCounter once all rows are
-            ' read.
-            ReDim arrDefHeader(5000)
-            ReDim arrEW(5000)
-            ReDim arrNS(5000)
-            ReDim TieEW(5000)
-            ReDim TieNS(5000)
-            ReDim TieTVD(5000)
-            ReDim SequenceNo(5000)
+            ' Arrays have room for one header per station row and are trimmed to indexCounter
+            ' once all rows are read.
+            ReDim arrDefHeader(definitivesurveytable.Rows.Count - 1)
+            ReDim arrEW(definitivesurveytable.Rows.Count - 1)
+            ReDim arrNS(definitivesurveytable.Rows.Count - 1)
+            ReDim TieEW(definitivesurveytable.Rows.Count - 1)
+            ReDim TieNS(definitivesurveytable.Rows.Count - 1)
+            ReDim TieTVD(definitivesurveytable.Rows.Count - 1)
+            ReDim SequenceNo(definitivesurveytable.Rows.Count - 1)
             Dim strCurrent As String = ""
             Dim lastStrCurrent As String = ""
             arrList = New List(Of SurveyCollection)
